@@ -1,0 +1,14 @@
+namespace RenroTia.adTempus.Transport
+{
+    /// <summary>
+    /// How a job task's submission ended.
+    /// </summary>
+    public enum JobExecutionTaskSubmissionResult
+    {
+        New,
+        PendingDispatch,
+        Submitted,
+        SubmissionFailed,
+        ConfigurationError
+    }
+}

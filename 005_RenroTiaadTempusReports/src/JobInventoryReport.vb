@@ -1,0 +1,6 @@
+''' <summary>
+''' Layout is in the designer file; detail sections print in Level order.
+''' </summary>
+Public Class JobInventoryReport
+
+End Class

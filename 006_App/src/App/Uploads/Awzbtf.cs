@@ -1,0 +1,628 @@
+using System;
+using nsoftware.IPWorksCloud;
+
+namespace App.Uploads
+{
+	/// <summary>
+	/// Wraps BlobClient with path-based operations; every public path is split by PathParser.b into
+	/// a container part and a blob-name part.
+	/// </summary>
+	internal sealed class AzureBlobStore : BlobClient
+	{
+		/// <summary>
+		/// Set only while an existence check or a prefix listing is running.
+		/// </summary>
+		public bool IsBusy;
+		public AzureBlobStore(object owner, object config) : base(owner, config)
+		{
+			IsBusy = false;
+		}
+		/// <summary>
+		/// Treats any ProviderException from the metadata request as "does not exist", so errors
+		/// other than a missing blob also give false.
+		/// </summary>
+		private bool BlobExists(string blobName)
+		{
+			bool exists = false;
+			IsBusy = true;
+			try
+			{
+				GetBlobMetadata(blobName);
+				exists = true;
+			}
+			catch (ProviderException)
+			{
+			}
+			// Reached on both outcomes because the catch swallows the exception.
+			IsBusy = false;
+			return exists;
+		}
+		private void SelectContainer(TextBuilder container)
+		{
+			// An empty container part is rejected before any request is made.
+			if (container.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+			SetContainerName(container.a());
+		}
+		public void SetClientRequestId(string path)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, container, name, true);
+			SelectContainer(container);
+			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
+			DeleteBlob(name.a(), 0);
+		}
+		public void SetMarker(string path)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, container, name, true);
+			SelectContainer(container);
+			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
+			DownloadBlob(name.a());
+		}
+		public void PurgeDirectory(string path, bool recursive)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder prefix = new TextBuilder();
+			PathParser.b(path, container, prefix, true);
+			// With no container part, all containers are listed page by page until the container
+			// marker comes back empty.
+			bool flag = !(container.h() == 0);
+			if (!flag)
+			{
+				do
+				{
+					ListContainersPage();
+					// A non-empty marker means another page remains; the loop stops on an empty
+					// marker.
+					flag = this.M(this.GetContainerMarker()) > 0;
+				}
+				while(flag);
+			}
+			else
+			{
+				SetContainerName(container.a());
+				flag = recursive;
+				if (!flag)
+				{
+					SetDelimiter("/");
+				}
+				flag = prefix.h() <= 0;
+				if (!flag)
+				{
+					flag = prefix.Jp("/");
+					if (!flag)
+					{
+						prefix.g("/");
+					}
+					this.SetPrefix(prefix.a());
+					this.SetStorePrefixList(true);
+				}
+				// Delimiter, prefix and prefix-list storage are reset in finally so later listings
+				// are not filtered by this call, even if a page fails.
+				try
+				{
+					do
+					{
+						ListBlobs();
+						flag = this.M(GetMarker()) > 0;
+					}
+					while(flag);
+				}
+				finally
+				{
+					SetDelimiter("");
+					this.SetPrefix("");
+					this.SetStorePrefixList(false);
+				}
+			}
+		}
+		public void ClearDirectory(string path)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, container, name, true);
+			SelectContainer(container);
+			// An empty name creates the container itself; otherwise a zero-length blob ending in
+			// "/" is written as a directory marker.
+			bool flag = !(name.h() == 0);
+			if (!flag) this.CreateContainer();
+			else
+			{
+				flag = name.Jp("/");
+				if (!flag)
+				{
+					name.g("/");
+				}
+				this.PutBlob(name.a(), 0, -1L);
+			}
+		}
+		public void DeleteDirectoryRecursive(string path)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder directory = new TextBuilder();
+			PathParser.b(path, container, directory, true);
+			SelectContainer(container);
+			string blobName;
+			int index;
+			bool flag = !(directory.h() == 0);
+			// An empty directory part deletes the whole container.
+			if (!flag) DeleteContainer();
+			else
+			{
+				// The trailing "/" keeps the prefix from matching sibling names that share its
+				// start, e.g. "dir" and "dir2".
+				flag = directory.Jp("/");
+				if (!flag)
+				{
+					directory.g("/");
+				}
+				IsBusy = true;
+				try
+				{
+					this.SetPrefix(directory.a());
+					// All pages are listed first so the deletions below do not disturb the
+					// marker-driven paging.
+					do
+					{
+						ListBlobs();
+						flag = this.M(GetMarker()) > 0;
+					}
+					while(flag);
+				}
+				finally
+				{
+					IsBusy = false;
+					this.SetPrefix("");
+				}
+				// Deletion walks the accumulated item list; the entry whose name matches the
+				// directory is skipped here and deleted last, after its contents.
+				for (index = 0; index < this.GetBlobItems().N(); index++)
+				{
+					blobName = ((ListingItem)this.GetBlobItems().k(index)).eB();
+					flag = directory.W(blobName);
+					if (!flag)
+					{
+						DeleteBlob(blobName, 0);
+					}
+				}
+				// Removes the "/"-terminated marker blob itself.
+				DeleteBlob(directory.a(), 0);
+			}
+		}
+		public void UploadFile(string path)
+		{
+			TextBuilder container = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, container, name, true);
+			SelectContainer(container);
+			bool flag = !(name.h() == 0);
+			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureBlob account.");
+			// The existence check is skipped when bee is set; otherwise an existing blob stops the
+			// upload with error 608.
+			flag = bee || !BlobExists(name.a());
+			if (!flag) throw new ProviderException(608, "Item with the same name already exists.");
+			this.PutBlob(name.a(), 0, -1L);
+		}
+	}
+	/// <summary>
+	/// Share-based counterpart of AzureBlobStore; the first path part selects the share.
+	/// </summary>
+	internal sealed class AzureFileStore : FileStoreBase
+	{
+		public bool IsWorking;
+		public AzureFileStore(object owner, object config) : base(owner, config)
+		{
+			IsWorking = false;
+		}
+		/// <summary>
+		/// Any ProviderException from wk is read as "file absent".
+		/// </summary>
+		private bool FileExists(string fileName)
+		{
+			bool exists = false;
+			IsWorking = true;
+			try
+			{
+				this.wk(fileName);
+				exists = true;
+			}
+			catch (ProviderException)
+			{
+			}
+			IsWorking = false;
+			return exists;
+		}
+		private void SelectShare(TextBuilder share)
+		{
+			if (share.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+			r(share.a());
+		}
+		public void DeleteFileObject(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, share, name, true);
+			SelectShare(share);
+			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
+			this.ww(name.a());
+		}
+		public void RemoveFileObject(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, share, name, true);
+			SelectShare(share);
+			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
+			this.wo(name.a());
+		}
+		public void PurgeShareDirectory(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder directory = new TextBuilder();
+			PathParser.b(path, share, directory, true);
+			// With no share part, shares are listed page by page until RP returns empty.
+			bool flag = !(share.h() == 0);
+			if (!flag)
+			{
+				do
+				{
+					hg();
+					flag = this.M(this.RP()) > 0;
+				}
+				while(flag);
+			}
+			else
+			{
+				r(share.a());
+				do
+				{
+					// The directory part may be empty, which lists at the share's top level.
+					wl(directory.a());
+					flag = this.M(this.RS()) > 0;
+				}
+				while(flag);
+			}
+		}
+		public void DeleteItem(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, share, name, true);
+			SelectShare(share);
+			// An empty name part acts on the share itself through hw.
+			if (name.h() == 0) hw();
+			else this.V(name.a());
+		}
+		public void DeleteFolder(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, share, name, true);
+			SelectShare(share);
+			// An empty name part acts on the share through hR.
+			if (name.h() == 0) hR();
+			else wA(name.a());
+		}
+		public void UploadFileObject(string path)
+		{
+			TextBuilder share = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			PathParser.b(path, share, name, true);
+			SelectShare(share);
+			bool flag = !(name.h() == 0);
+			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureFile account.");
+			// When the file already exists, it is removed with ww first if bee is set, otherwise
+			// the call fails with 608; wb runs only after that.
+			flag = !this.FileExists(name.a());
+			if (!flag)
+			{
+				flag = !bee;
+				if (!flag)
+				{
+					this.ww(name.a());
+				}
+				else throw new ProviderException(608, "Item with the same name already exists.");
+			}
+			this.wb(name.a());
+		}
+	}
+	/// <summary>
+	/// Wraps B2Client. Paths are trimmed of slashes and the bucket name is then replaced by its
+	/// bucket id; the name-to-id pairs are cached in two parallel lists that share indexes.
+	/// </summary>
+	internal sealed class BucketStore : B2Client
+	{
+		public bool IsTransferring;
+		private TextBuilder pathBuffer = new TextBuilder();
+		private DateConverter dateConverter = new DateConverter();
+		private TextBuilder timestampBuffer = new TextBuilder();
+		private StringList bucketIds = new StringList();
+		private StringList bucketNames = new StringList();
+		public BucketStore(object owner, object config) : base(owner, config)
+		{
+			IsTransferring = false;
+		}
+		public string FormatTimestamp(long timestamp)
+		{
+			timestampBuffer.x();
+			// A zero timestamp yields an empty string.
+			if (timestamp == 0L) return timestampBuffer.a();
+			else
+			{
+				try
+				{
+					this.dateConverter.l(timestamp);
+					this.dateConverter.o(timestampBuffer, "yyyy-MM-ddTHH:mm:ss.xxx'Z'");
+				}
+				catch (System.Exception)
+				{
+					timestampBuffer.V(timestamp);
+				}
+				return timestampBuffer.a();
+			}
+		}
+		/// <summary>
+		/// Strips one leading and one trailing "/" only, e.g. "/b/x/" becomes "b/x". The result
+		/// comes from the shared pathBuffer.
+		/// </summary>
+		private string TrimSlashes(string path)
+		{
+			pathBuffer.M(path);
+			bool flag = !pathBuffer.JJ("/");
+			if (!flag) pathBuffer.H(1);
+			flag = !pathBuffer.Jp("/");
+			if (!flag) pathBuffer.h(0, pathBuffer.h() - 1);
+			return pathBuffer.a();
+		}
+		private void CacheBucket(string bucketName, string bucketId)
+		{
+			// Empty names and a bare "/" are never cached.
+			bool flag = this.M(bucketName) != 0 && T("/", bucketName) != 0;
+			if (!flag) return;
+			bucketName = TrimSlashes(bucketName);
+			// An existing name is left unchanged, so the first id stored for a name wins.
+			flag = bucketNames.t(bucketName) >= 0;
+			if (!flag)
+			{
+				bucketNames.C(bucketName);
+				bucketIds.C(bucketId);
+			}
+		}
+		private void RemoveCachedBucket(string bucketId)
+		{
+			// Looked up by id; both lists are cut at the same index to keep them aligned.
+			int index = bucketIds.t(bucketId);
+			if (index > -1)
+			{
+				bucketNames.l(index);
+				bucketIds.l(index);
+			}
+		}
+		private bool TryGetCachedBucketId(string bucketName, TextBuilder bucketId)
+		{
+			int index;
+			bool flag = this.M(bucketName) != 0 && T("/", bucketName) != 0;
+			if (!flag) return false;
+			else
+			{
+				bucketName = TrimSlashes(bucketName);
+				index = bucketNames.t(bucketName);
+				flag = index <= -1;
+				if (!flag)
+				{
+					bucketId.M(bucketIds.O(index));
+					return true;
+				}
+				else return false;
+			}
+		}
+		private void ResolveBucketId(string path, TextBuilder bucketId)
+		{
+			TextBuilder trimmed = new TextBuilder();
+			trimmed.M(TrimSlashes(path));
+			TextBuilder bucketName, rest;
+			bool found;
+			int index;
+			ItemInfo bucket;
+			TextBuilder message;
+			// A cache hit returns without a network call; on a miss every listed bucket is cached
+			// as the list is walked.
+			bool flag = this.TryGetCachedBucketId(trimmed.a(), bucketId);
+			if (!flag)
+			{
+				bucketName = new TextBuilder();
+				rest = new TextBuilder();
+				PathParser.b(trimmed.a(), bucketName, rest, true);
+				ListBuckets();
+				found = false;
+				for (index = 0; index < GetBuckets().N(); index++)
+				{
+					bucket = (ItemInfo)GetBuckets().k(index);
+					this.CacheBucket(bucket.GetCode(), bucket.GetCaption());
+					// Only the bucket part of the path is compared, so trailing path segments are
+					// ignored.
+					flag = !bucketName.W(bucket.GetCode());
+					if (!flag)
+					{
+						bucketId.M(bucket.GetCaption());
+						found = true;
+						break;
+					}
+				}
+				flag = found;
+				if (!flag)
+				{
+					// The output is cleared so a failed lookup never leaves a stale id.
+					bucketId.x();
+					message = new TextBuilder();
+					message.M("Bucket not found: ");
+					message.g(bucketName.a());
+					throw new ProviderException(604, message.a());
+				}
+			}
+		}
+		public void IsDefined(string path)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, name, true);
+			// The bucket builder is overwritten in place: it goes in holding the name and comes
+			// out holding the id.
+			this.ResolveBucketId(bucket.a(), bucket);
+			this.DeleteFileVersions(bucket.a(), name.a());
+		}
+		public void DeleteObject(string path)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, name, true);
+			DownloadFileByName(bucket.a(), name.a());
+		}
+		public void PurgeContainer(string path, bool recursive)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder prefix = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, prefix, true);
+			bool flag = !(bucket.h() == 0);
+			if (!flag)
+			{
+				ListBuckets();
+			}
+			else
+			{
+				try
+				{
+					IsTransferring = true;
+					// A failed lookup throws out of the method before any listing settings are
+					// changed.
+					this.ResolveBucketId(bucket.a(), bucket);
+				}
+				finally
+				{
+					IsTransferring = false;
+				}
+				flag = recursive;
+				if (!flag)
+				{
+					SetDelimiter("/");
+				}
+				flag = prefix.h() <= 0;
+				if (!flag)
+				{
+					flag = prefix.Jp("/");
+					if (!flag)
+					{
+						prefix.g("/");
+					}
+					SetNamePrefix(prefix.a());
+				}
+				try
+				{
+					do
+					{
+						ListFileNames(bucket.a());
+						flag = this.M(GetStartFileName()) > 0;
+					}
+					while(flag);
+				}
+				finally
+				{
+					SetDelimiter("");
+					SetNamePrefix("");
+					base.IsDefined("");
+				}
+			}
+		}
+		public void SetRawResponseHeaders(string path)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder folder = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, folder, true);
+			string bucketId;
+			bool flag = !(folder.h() == 0);
+			if (!flag)
+			{
+				// An empty folder part creates the bucket and caches its new id at once.
+				bucketId = this.CreateBucket(bucket.a(), "");
+				this.CacheBucket(bucket.a(), bucketId);
+			}
+			else
+			{
+				flag = folder.Jp("/");
+				if (!flag)
+				{
+					folder.g("/");
+				}
+				this.ResolveBucketId(bucket.a(), bucket);
+				UploadFile(bucket.a(), folder.a());
+			}
+		}
+		public void SetApplicationKeyId(string path)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder folder = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, folder, true);
+			this.ResolveBucketId(bucket.a(), bucket);
+			TableInfo file;
+			int index;
+			bool flag = !(folder.h() == 0);
+			if (!flag)
+			{
+				do
+				{
+					ListFileVersions(bucket.a());
+					flag = this.M(this.GetFileVersionCursor()) > 0;
+				}
+				while(flag);
+				// Files are walked from the end. Entries whose GetPublisher equals "start" are
+				// cancelled as large files; all others are deleted as versions. This happens
+				// before the bucket itself is deleted.
+				for (index = GetFiles().N() - 1; index >= 0; index--)
+				{
+					file = (TableInfo)GetFiles().k(index);
+					flag = !(T("start", file.GetPublisher()) == 0);
+					if (!flag)
+					{
+						CancelLargeFile(file.GetAuthor());
+					}
+					else
+					{
+						DeleteFileVersion(file.GetAuthor());
+					}
+				}
+				DeleteBucket(bucket.a());
+				// RemoveCachedBucket is called with what is now the resolved id, matching how the
+				// cache is keyed by id.
+				RemoveCachedBucket(bucket.a());
+			}
+			else
+			{
+				flag = folder.Jp("/");
+				if (!flag)
+				{
+					folder.g("/");
+				}
+				this.DeleteFileVersions(bucket.a(), folder.a());
+			}
+		}
+		public void MoveItem(string path, bool overwrite)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+			path = TrimSlashes(path);
+			PathParser.b(path, bucket, name, true);
+			// The existence check uses the bucket name, before it is resolved to an id on the next
+			// line.
+			if (!(overwrite ? true : !FileExists(bucket.a(), name.a()))) throw new ProviderException(608, "Item with the same name already exists.");
+			this.ResolveBucketId(bucket.a(), bucket);
+			UploadFile(bucket.a(), name.a());
+		}
+	}
+}

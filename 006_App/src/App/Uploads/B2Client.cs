@@ -1,0 +1,2263 @@
+using System;
+using System.Windows.Forms;
+
+namespace App.Uploads {
+internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFileTransferClient {
+  private bool listWithMetadata;
+  private int maxAppKeyResults; private int maxPartResults; private int maxResults; private bool sendMetadataOnCopy;
+  protected internal long simpleUploadLimit;
+  
+  private int nextPartNumber;
+  private RequestContext2 hashContext;
+  private int requestKind;
+  private bool credentialsChanged; private bool retryingPart; private int lastListType;
+
+  private DocumentInfo accountInfo = new DocumentInfo();
+  private EntryList appKeys = new EntryList();
+  private EntryList buckets = new EntryList();
+  private EntryList files = new EntryList();
+  private EntryList fileMetadata = new EntryList();
+  private EntryList parts = new EntryList();
+  private EntryList customHeaders = new EntryList();
+  private TextBuilder apiUrl = new TextBuilder();
+  private TextBuilder appKeyCursor = new TextBuilder();
+  private TextBuilder applicationKey = new TextBuilder();
+  private TextBuilder applicationKeyId = new TextBuilder();
+  private TextBuilder clientModifiedTime = new TextBuilder();
+  private TextBuilder contentType = new TextBuilder();
+  private TextBuilder delimiter = new TextBuilder();
+  private TextBuilder downloadAuthToken = new TextBuilder();
+  private TextBuilder downloadUrl = new TextBuilder();
+  private ByteBuffer fileData = new ByteBuffer();
+  private TextBuilder startFileName = new TextBuilder();
+  private TextBuilder ifRevision = new TextBuilder();
+  private TextBuilder partCursor = new TextBuilder();
+  private TextBuilder namePrefix = new TextBuilder();
+  private TextBuilder rawResponseHeaders = new TextBuilder();
+  private TextBuilder fileVersionCursor = new TextBuilder();
+  private TextBuilder uploadPartAuthToken = new TextBuilder();
+  private TextBuilder largeFileId = new TextBuilder();
+  private TextBuilder uploadPartUrl = new TextBuilder();
+  private IFileEventSink eventSink = null;
+  
+
+  private TextBuilder authToken = new TextBuilder();
+
+
+  public B2Client(Object osp, Object crb) : base(osp, crb) {
+    // Events reach the host only when the owner implements the event sink; otherwise they are
+    // dropped.
+    if (osp is IFileEventSink) eventSink = (IFileEventSink) osp;
+    hashContext = new RequestContext2(osp, crb);
+    ResetState();
+  }
+
+  private void ResetState() {
+    credentialsChanged = false;
+    requestKind = 0;
+    bed = -1;
+    lastListType = -1;
+    listWithMetadata = false;
+    maxAppKeyResults = -1;
+    maxPartResults = -1;
+    maxResults = -1;
+    nextPartNumber = 0;
+
+    beu = true;
+    sendMetadataOnCopy = false;
+    simpleUploadLimit = -1L;
+    retryingPart = false;
+
+    accountInfo.Reset();
+    apiUrl.x();
+    appKeyCursor.x();
+    appKeys.Clear();
+    applicationKey.x();
+    applicationKeyId.x();
+    authToken.x();
+    uploadPartAuthToken.x();
+    largeFileId.x();
+    uploadPartUrl.x();
+    buckets.Clear();
+    clientModifiedTime.x();
+    contentType.x();
+    delimiter.x();
+    downloadAuthToken.x();
+    downloadUrl.x();
+    fileData.t();
+    startFileName.x();
+    files.Clear();
+    hashContext.j();
+    ifRevision.x();
+
+    fileMetadata.Clear();
+    partCursor.x();
+    parts.Clear();
+    namePrefix.x();
+    customHeaders.Clear();
+    rawResponseHeaders.x();
+    fileVersionCursor.x();
+  }
+
+  
+  public DocumentInfo GetName() {
+    return accountInfo;
+  }
+
+  public String SetupWriter() {
+    return appKeyCursor.a();
+  }
+
+  public void SetApplicationKeyCursor(String value) {
+    appKeyCursor.M(value);
+  }
+
+  public EntryList GetAppKeys() {
+    return appKeys;
+  }
+
+  public String GetApplicationKey() {
+    return applicationKey.a();
+  }
+
+  public void SetApplicationKey(String value) {
+    // Flags a change only when an earlier non-empty value is being replaced by a different one.
+    // The first assignment does not count.
+    if (!(applicationKey.h() <= 0 || applicationKey.W(value))) credentialsChanged = true;
+
+    applicationKey.M(value);
+  }
+
+  public String GetApplicationKeyId() {
+    return applicationKeyId.a();
+  }
+
+  public void SetApplicationKeyId(String value) {
+    if (!(applicationKeyId.h() <= 0 || applicationKeyId.W(value))) credentialsChanged = true;
+
+    applicationKeyId.M(value);
+  }
+
+  public EntryList GetBuckets() {
+    return buckets;
+  }
+
+  public String GetText() {
+    return contentType.a();
+  }
+
+  public void SetContentType(String value) {
+    contentType.M(value);
+  }
+
+  public String GetSubTree() {
+    return delimiter.a();
+  }
+
+  public void SetDelimiter(String value) {
+    delimiter.M(value);
+  }
+
+  public byte[] GetFileData() {
+    return fileData.m();
+  }
+
+  public void SetFileData(byte[] value) {
+    fileData.a(value);
+  }
+
+  public String GetStartFileName() {
+    return startFileName.a();
+  }
+
+  public void IsDefined(String value) {
+    startFileName.M(value);
+  }
+
+  public EntryList GetFiles() {
+    return files;
+  }
+
+  public int GetFragmentSize() {
+    return bed;
+  }
+
+  public void SetFragmentSize(int value) {
+    // 5242880 bytes is 5 MiB, so fragments are at least that size.
+    if (!(value >= 5242880 && value <= int.MaxValue)) throw new ProviderException(202, "Valid values for FragmentSize are 5242880 to 2147483647, inclusive.");
+
+    bed = value;
+  }
+
+  private int GetMaxAppKeyResults() {
+    return maxAppKeyResults;
+  }
+
+  private void SetMaxAppKeyResults(int value) {
+    if (!(value == -1 || value >= 1 && value <= 10000)) throw new ProviderException(202, "Valid values for MaxAppKeyResults are -1 or 1-10000 (inclusive).");
+
+    maxAppKeyResults = value;
+  }
+
+  private int GetMaxPartResults() {
+    return maxPartResults;
+  }
+
+  private void SetMaxPartResults(int value) {
+    if (!(value == -1 || value >= 1 && value <= 1000)) throw new ProviderException(202, "Valid values for MaxPartResults are -1 or 1-1000 (inclusive).");
+
+    maxPartResults = value;
+  }
+
+  private int GetMaxResults() {
+    return maxResults;
+  }
+
+  private void SetMaxResults(int value) {
+    if (!(value == -1 || value >= 1 && value <= 10000)) throw new ProviderException(202, "Valid values for MaxResults are -1 or 1-10000 (inclusive).");
+
+    maxResults = value;
+  }
+
+  public EntryList GetParent() {
+    return fileMetadata;
+  }
+
+  public String GetRawResponseHeaders() {
+    return rawResponseHeaders.a();
+  }
+
+  public void SetRawResponseHeaders(String value) {
+    rawResponseHeaders.M(value);
+  }
+
+  public String GetPartCursor() {
+    return partCursor.a();
+  }
+
+  public void SetPartCursor(String value) {
+    partCursor.M(value);
+  }
+
+  public EntryList GetParts() {
+    return parts;
+  }
+
+  public String GetNamePrefix() {
+    return namePrefix.a();
+  }
+
+  public void SetNamePrefix(String value) {
+    namePrefix.M(value);
+  }
+
+  public EntryList GetCustomHeaders() {
+    return customHeaders;
+  }
+
+  public String GetRange() {
+    return beh.a();
+  }
+
+  public void SetRange(String value) {
+    beh.M(value);
+  }
+
+  /// <summary>
+  /// Empty unless an upload is in progress. Format is fileId, separator, next part number, then
+  /// optionally the part URL and its token. Example: "abc&lt;#[|]#&gt;3" or
+  /// "abc&lt;#[|]#&gt;3&lt;#[|]#&gt;url&lt;#[|]#&gt;tok".
+  /// </summary>
+  public String GetResumableUploadState() {
+    bool nfv = nextPartNumber > 0 && largeFileId.h() != 0;
+    if (!nfv) return "";
+
+    bev.JR(largeFileId);
+    bev.g("<#[|]#>");
+    bev.O(nextPartNumber);
+
+    nfv = uploadPartUrl.h() > 0 && uploadPartAuthToken.h() > 0;
+    if (nfv) {
+      bev.g("<#[|]#>");
+      bev.g(uploadPartUrl.a());
+      bev.g("<#[|]#>");
+      bev.g(uploadPartAuthToken.a());
+    }
+
+    return bev.a();
+  }
+
+  public void ApplyResumableUploadState(String value) {
+    StringList eeg = new StringList();
+    s(value, "<#[|]#>", eeg);
+
+    // Only the 2-field and 4-field forms from GetResumableUploadState are accepted. A 3-field
+    // value is rejected.
+    bool nfv = eeg.A() == 2 || eeg.A() == 4;
+    if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
+
+    largeFileId.M(eeg.O(0));
+    nextPartNumber = eeg.m(1);
+    
+    // Part numbers start at 1, so zero or negative would not name a part to resume from.
+    nfv = nextPartNumber > 0;
+    if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
+
+    nfv = eeg.A() == 4;
+    if (nfv) {
+      uploadPartUrl.M(eeg.O(2));
+      uploadPartAuthToken.M(eeg.O(3));
+    }
+  }
+
+  public long GetSimpleUploadLimit() {
+    return simpleUploadLimit;
+  }
+
+  public void SetSimpleUploadLimit(long value) {
+    // 5368709120 bytes is 5 GiB. -1 turns off the large-file path.
+    if (!(value >= -1 && value <= 5368709120L)) throw new ProviderException(202, "SimpleUploadLimit must be a value in the range -1 to 5368709120, inclusive.");
+
+    simpleUploadLimit = value;
+  }
+
+  public String GetFileVersionCursor() {
+    return fileVersionCursor.a();
+  }
+
+  public void SetFileVersionCursor(String value) {
+    fileVersionCursor.M(value);
+  }
+
+  /// <summary>
+  /// Resets this client's settings and cached results after the base state is reset.
+  /// </summary>
+  public override void Refresh() {
+    base.Refresh();
+    ResetState();
+  }
+
+  protected internal override String EvaluateFunction(ConfigProperty oew) {
+    bool nfv = !oew.i("APIURL") || !oew.W();
+    if (!nfv) {
+      return apiUrl.a();
+    }
+
+    nfv = !oew.i("APIVersion") || !oew.W();
+    if (!nfv) {
+      return "v2";
+    }
+
+    nfv = !oew.i("ClientModifiedTime");
+    if (!nfv) {
+      nfv = !oew.W();
+      if (!nfv) return clientModifiedTime.a();
+
+      clientModifiedTime.M(oew.y());
+
+    }
+    else {
+      nfv = !oew.i("DownloadAuthToken");
+      if (!nfv) {
+        nfv = !oew.W();
+        if (!nfv) return downloadAuthToken.a();
+
+        downloadAuthToken.M(oew.y());
+
+      }
+      else {
+        nfv = !oew.i("DownloadURL");
+        if (!nfv) {
+          nfv = !oew.W();
+          if (!nfv) return downloadUrl.a();
+
+          downloadUrl.M(oew.y());
+
+        }
+        else {
+          nfv = !oew.i("FragmentSize");
+          if (!nfv) {
+            nfv = !oew.W();
+            if (!nfv) return GetFragmentSize().ToString();
+
+            SetFragmentSize(oew.u());
+
+          }
+          else {
+            nfv = !oew.i("IfRevision");
+            if (!nfv) {
+              nfv = !oew.W();
+              if (!nfv) return ifRevision.a();
+
+              ifRevision.M(oew.y());
+
+            }
+            else {
+              nfv = !oew.i("ListWithMetadata");
+              if (!nfv) {
+                nfv = !oew.W();
+                if (!nfv) return listWithMetadata ? "True" : "False";
+
+                listWithMetadata = oew.m();
+
+              }
+              else {
+                nfv = !oew.i("MaxAppKeyResults");
+                if (!nfv) {
+                  nfv = !oew.W();
+                  if (!nfv) return GetMaxAppKeyResults().ToString();
+
+                  SetMaxAppKeyResults(oew.u());
+
+                }
+                else {
+                  nfv = !oew.i("MaxPartResults");
+                  if (!nfv) {
+                    nfv = !oew.W();
+                    if (!nfv) return GetMaxPartResults().ToString();
+
+                    SetMaxPartResults(oew.u());
+
+                  }
+                  else {
+                    nfv = !oew.i("MaxResults");
+                    if (!nfv) {
+                      nfv = !oew.W();
+                      if (!nfv) return GetMaxResults().ToString();
+
+                      SetMaxResults(oew.u());
+
+                    }
+                    else {
+                      nfv = !oew.i("ResumableUploadState");
+                      if (!nfv) {
+                        nfv = !oew.W();
+                        if (!nfv) return GetResumableUploadState();
+
+                        ApplyResumableUploadState(oew.y());
+
+                      }
+                      else {
+                        nfv = !oew.i("SendMetadataOnCopy");
+                        if (!nfv) {
+                          nfv = !oew.W();
+                          if (!nfv) return sendMetadataOnCopy ? "True" : "False";
+
+                          sendMetadataOnCopy = oew.m();
+
+                        }
+                        else {
+                          nfv = !oew.i("SimpleUploadLimit");
+                          if (!nfv) {
+                            nfv = !oew.W();
+                            if (!nfv) return GetSimpleUploadLimit().ToString();
+
+                            SetSimpleUploadLimit(oew.V());
+
+                          }
+                          else {
+                            return base.EvaluateFunction(oew);
+                          }
+                        }
+                      }
+                    }
+                  }
+                }
+              }
+            }
+          }
+        }
+      }
+    }
+
+    return "";
+  }
+
+  public void CancelLargeFile(String multipartFileId) {
+    EnsureAuthorized();
+
+    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_cancel_large_file", nx);
+
+    Ey("fileId", multipartFileId);
+
+    C(nx.a(), 1, "");
+  }
+
+  public void AddFileMetadata(String name, String value) {
+    Eh(name, "Name must be specified when calling this method.");
+
+    ValuePair eg = new ValuePair();
+    eg.SetLabel(name);
+    eg.SetText(value);
+
+    fileMetadata.Add(eg);
+  }
+
+  public void AddCustomHeader(String name, String value) {
+    C(customHeaders, name, value, false);
+  }
+
+  public void Authorize2() {
+    Eh(applicationKeyId.a(), "The ApplicationKeyId property must be set before calling this method.");
+
+    Eh(applicationKey.a(), "The ApplicationKey property must be set before calling this method.");
+
+    bq(0);
+
+    bs(applicationKeyId.a());
+
+    bK(applicationKey.a());
+
+    // Set to -1, not 0, so SendUploadPart does not replace the key credentials with the account
+    // token.
+    requestKind = -1;
+
+    C("https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
+
+    ParseAuthorization();
+  }
+
+  public void FinishLargeFile(String multipartFileId) {
+    EnsureAuthorized();
+
+    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+
+    try {
+      beq = true;
+
+      wt();
+
+      EntryList vxb = new EntryList();
+
+      // bev serves as the part cursor here and must start empty so listing begins at the first
+      // part.
+      bev.x();
+
+      TextBuilder nx;
+      
+      ElementState mgb;
+      int iq;
+      bool nfv;
+
+      do {
+        // All parts are gathered, 1000 per page, without raising list events. The SHA-1 array
+        // below is built in the order the server lists them.
+        ListPartsPage(multipartFileId, 1000, false, vxb, bev);
+
+        nfv = bev.h() > 0;
+      } while (nfv);
+
+      nx = new TextBuilder();
+      BuildApiUrl("b2_finish_large_file", nx);
+
+      base.SetupWriter();
+      resultWriter.EV();
+      WriteAttribute("fileId", multipartFileId);
+      resultWriter.l("partSha1Array");
+
+      resultWriter.ED();
+
+      mgb = null;
+
+      for (iq = 0; iq < vxb.N(); iq++) {
+        mgb = (ElementState) vxb.k(iq);
+          resultWriter.j(mgb.GetDescription(), 2);
+      }
+
+      resultWriter.Ek();
+
+      resultWriter.EJ();
+
+      C(nx.a(), 2, resultWriter.V());
+    }
+    finally {
+      beq = false;
+      ClearRequestState();
+    }
+  }
+
+  public String CopyFile(String srcFileId, String destBucketId, String destFileName) {
+    EnsureAuthorized();
+
+    F(srcFileId, "SrcFileId must be specified when calling this method.", true);
+
+    F(destFileName, "DestFileName must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_copy_file", nx);
+
+    base.SetupWriter();
+    resultWriter.EV();
+    WriteAttribute("sourceFileId", srcFileId);
+    WriteValue("destinationBucketId", destBucketId, 2);
+    WriteAttribute("fileName", destFileName);
+    WriteValue("range", beh.a(), 2);
+
+    // Metadata is replaced only when SendMetadataOnCopy is on and there is a content type, time or
+    // metadata to send. Otherwise the source's metadata is copied.
+    bool nfv = !sendMetadataOnCopy || !(contentType.h() > 0 || clientModifiedTime.h() > 0 || fileMetadata.N() > 0);
+    if (!nfv) {
+      WriteAttribute("metadataDirective", "REPLACE");
+      // Without a content type the service is asked to detect one.
+      WriteAttribute("contentType", contentType.h() > 0 ? contentType.a() : "b2/x-auto");
+
+      WriteFileInfo("fileInfo", false);
+    }
+    else {
+      WriteAttribute("metadataDirective", "COPY");
+    }
+
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+
+    SetPath("/json/fileId");
+
+    return base.GetText();
+  }
+
+  public void CopyPart(String srcFileId, String multipartFileId, int partNumber) {
+    EnsureAuthorized();
+
+    F(srcFileId, "SrcFileId must be specified when calling this method.", true);
+
+    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_copy_part", nx);
+
+    base.SetupWriter();
+    resultWriter.EV();
+    WriteAttribute("sourceFileId", srcFileId);
+    WriteAttribute("largeFileId", multipartFileId);
+
+    WriteInt("partNumber", partNumber);
+
+    WriteValue("range", beh.a(), 2);
+
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+  }
+
+  public String CreateKey(String keyName, String capabilities, String allowedBucketId, String allowedPrefix, long validDuration) {
+    EnsureAuthorized();
+
+    Eh(keyName, "KeyName must be specified when calling this method.");
+
+    Eh(capabilities, "Capabilities cannot be empty.");
+
+    // A prefix is accepted only together with a bucket id; a bucket id alone is allowed.
+    bool nfv = M(allowedBucketId) != 0 || M(allowedPrefix) <= 0;
+    if (!nfv) throw new ProviderException(202, "A value must be specified for AllowedBucketId in order to specify a value for AllowedPrefix.");
+
+    TextBuilder nx = new TextBuilder();
+    StringList eeg = new StringList();
+
+    BuildApiUrl("b2_create_key", nx);
+    s(capabilities, ",", eeg);
+
+    base.SetupWriter();
+    resultWriter.EV();
+    WriteAttribute("accountId", accountInfo.GetHeader());
+    WriteArrayItems("capabilities", eeg, 2);
+    WriteAttribute("keyName", keyName);
+
+    // Zero or negative durations leave the field out.
+    nfv = validDuration > 0;
+    if (nfv) {
+      WriteLong("validDurationInSeconds", validDuration);
+    }
+
+    WriteValue("bucketId", allowedBucketId, 2);
+    WriteValue("namePrefix", allowedPrefix, 2);
+
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+
+    SetPath("/json/applicationKeyId");
+    // Returns id and secret on two lines, id first.
+    bev.M(base.GetText());
+
+    bev.N('\n');
+
+    SetPath("/json/applicationKey");
+    bev.g(base.GetText());
+
+    return bev.a();
+  }
+
+  public String CreateBucket(String bucketName, String bucketType) {
+    EnsureAuthorized();
+
+    F(bucketName, "BucketName must be specified when calling this method.", true);
+
+    // An empty bucket type becomes a private bucket.
+    if (M(bucketType) == 0) bucketType = "allPrivate";
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_create_bucket", nx);
+
+    base.SetupWriter();
+    resultWriter.EV();
+    WriteAttribute("accountId", accountInfo.GetHeader());
+    WriteAttribute("bucketName", bucketName);
+    WriteAttribute("bucketType", bucketType);
+    
+    WriteFileInfo("bucketInfo", false);
+    
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+
+    SetPath("/json/bucketId");
+
+    return base.GetText();
+  }
+
+  public void DeleteKey(String keyId) {
+    EnsureAuthorized();
+
+    F(keyId, "KeyId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_delete_key", nx);
+
+    Ey("applicationKeyId", keyId);
+
+    C(nx.a(), 1, "");
+  }
+
+  public void DeleteBucket(String bucketId) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_delete_bucket", nx);
+
+    Ey("accountId", accountInfo.GetHeader());
+    Ey("bucketId", bucketId);
+    
+    C(nx.a(), 1, "");
+  }
+
+  public void DeleteFileVersions(String bucketId, String fileName) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    F(fileName, "FileName must be specified when calling this method.", true);
+
+    try {
+      beq = true;
+
+      wt();
+
+      StringList eeg = new StringList();
+
+      TextBuilder nx = new TextBuilder();
+
+      CollectFileVersionIds(bucketId, fileName, eeg);
+
+      BuildApiUrl("b2_delete_file_version", nx);
+      
+      // Ids are deleted in the reverse of the order they were listed.
+      for (int iq = eeg.A() - 1; iq >= 0; iq--) {
+        Ey("fileName", fileName);
+        Ey("fileId", eeg.O(iq));
+
+        C(nx.a(), 1, "");
+      }
+    }
+    finally {
+      beq = false;
+      ClearRequestState();
+    }
+  }
+
+  public void DeleteFileVersion(String fileId) {
+    EnsureAuthorized();
+
+    F(fileId, "FileId must be specified when calling this method.", true);
+
+    try {
+      beq = true;
+
+      wt();
+
+      TableInfo saiv = new TableInfo();
+
+      TextBuilder nx = new TextBuilder();
+      
+      FetchFileInfo(fileId, saiv);
+
+      BuildApiUrl("b2_delete_file_version", nx);
+
+      Ey("fileName", saiv.GetIsbn());
+      Ey("fileId", fileId);
+
+      C(nx.a(), 1, "");
+    }
+    finally {
+      beq = false;
+      ClearRequestState();
+    }
+  }
+
+  public void DownloadFileByName(String bucketName, String fileName) {
+    // With no account token, download may use only the DownloadURL and DownloadAuthToken configs.
+    // The two must be set together, or both left empty, which triggers a sign-in.
+    bool nfv = !(authToken.h() == 0);
+    if (!nfv) {
+      nfv = !(downloadAuthToken.h() > 0 && downloadUrl.h() == 0);
+      if (!nfv) throw new ProviderException(202, "The DownloadURL config must be set if the DownloadAuthToken config is set.");
+
+      nfv = !(downloadAuthToken.h() == 0 && downloadUrl.h() > 0);
+      if (!nfv) {
+        // If only DownloadURL is set, signing in with keys is still allowed. With no keys either,
+        // this fails.
+        nfv = !(applicationKeyId.h() == 0 && applicationKey.h() == 0);
+        if (!nfv) throw new ProviderException(202, "The DownloadAuthToken config must be set if the DownloadURL config is set.");
+
+        Authorize2();
+      }
+
+      nfv = !(downloadAuthToken.h() == 0 && downloadUrl.h() == 0);
+      if (!nfv) {
+        Authorize2();
+      }
+    }
+    else {
+      // With an account token, DownloadURL comes from sign-in or was set by hand.
+      nfv = !(downloadUrl.h() == 0);
+      if (!nfv) throw new ProviderException(202, "The DownloadURL config cannot be empty; call Authorize() or set it manually.");
+    }
+
+    F(bucketName, "BucketName must be specified when calling this method.", true);
+
+    F(fileName, "FileName must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    nx.M(downloadUrl.a());
+    nx.g("/file/");
+    nx.JN(bucketName);
+    nx.N('/');
+    nx.JN(fileName);
+
+    nfv = downloadAuthToken.h() > 0;
+    // Makes a token error here report code 701, and no token is cleared.
+    if (nfv) requestKind = 1;
+
+    Download(nx.a(), downloadAuthToken.h() > 0 ? downloadAuthToken.a() : authToken.a());
+  }
+
+  public void DownloadFileById(String fileId) {
+    EnsureAuthorized();
+
+    F(fileId, "FileId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_download_file_by_id", nx);
+
+    Ey("fileId", fileId);
+
+    Download(nx.a(), authToken.a());
+  }
+
+  public void ListBucketById(String bucketId) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_list_buckets", nx);
+
+    Ey("accountId", accountInfo.GetHeader());
+    Ey("bucketId", bucketId);
+
+    C(nx.a(), 1, "");
+
+    SetPath("/json/buckets");
+
+    // An empty list is reported as not found, because the call filters by bucket id.
+    if (GetChildCount() == 0) throw new ProviderException(600, "Server Error [not_found]: Bucket not found.");
+
+    fileMetadata.Clear();
+    buckets.Clear();
+
+    ParseBuckets(true, true);
+  }
+
+  public String GetDownloadAuthorization(String allowedBucketId, String allowedPrefix, int validDuration) {
+    EnsureAuthorized();
+
+    Eh(allowedBucketId, "AllowedBucketId must be specified when calling this method.");
+
+    Eh(allowedPrefix, "AllowedPrefix must be specified when calling this method.");
+
+    // 604800 seconds is seven days.
+    if (!(validDuration >= 1 && validDuration <= 604800)) throw new ProviderException(202, "ValidityDuration must be a value in the range 1 to 604800, inclusive");
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_get_download_authorization", nx);
+
+    Ey("bucketId", allowedBucketId);
+    Ey("fileNamePrefix", allowedPrefix);
+    EE("validDurationInSeconds", validDuration);
+
+    C(nx.a(), 1, "");
+
+    SetPath("/json/authorizationToken");
+
+    return base.GetText();
+  }
+
+  public void GetFileInfo(String fileId) {
+    EnsureAuthorized();
+
+    F(fileId, "FileId must be specified when calling this method.", true);
+
+    TableInfo saiv = new TableInfo();
+
+    FetchFileInfo(fileId, saiv);
+
+    files.Clear();
+    files.Add(saiv);
+
+    fileMetadata.Clear();
+    FireFileList(saiv.GetAuthor(), saiv.GetIsbn(), saiv.GetTitle(), saiv.GetWeight(), saiv.GetSubtitle(), saiv.GetYear(), saiv.GetPages(), saiv.GetPublisher(), saiv.GetGenre());
+    ParseMetadata("/json/fileInfo", saiv.GetTitle(), saiv.GetAuthor(), fileMetadata);
+  }
+
+  public String HideFile(String bucketId, String fileName) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    F(fileName, "FileName must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_hide_file", nx);
+
+    Ey("bucketId", bucketId);
+    Ey("fileName", fileName);
+
+    C(nx.a(), 1, "");
+
+    SetPath("/json/fileId");
+
+    return base.GetText();
+  }
+
+  public void ListKeys() {
+    EnsureAuthorized();
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_list_keys", nx);
+
+    Ey("accountId", accountInfo.GetHeader());
+
+    W(maxAppKeyResults != -1, "maxKeyCount", maxAppKeyResults);
+
+    EX("startApplicationKeyId", appKeyCursor.a());
+
+    C(nx.a(), 1, "");
+
+    // Key results are appended only when continuing from a cursor and the base flag U is set.
+    bool nfv = base.U && appKeyCursor.h() != 0;
+    if (!nfv) {
+      appKeys.Clear();
+    }
+    
+    ParseAppKeys();
+
+    nfv = TryGetValueAt("/json/nextApplicationKeyId", true, appKeyCursor);
+    if (!nfv) {
+      appKeyCursor.x();
+    }
+  }
+
+  public void ListBuckets() {
+    EnsureAuthorized();
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_list_buckets", nx);
+
+    Ey("accountId", accountInfo.GetHeader());
+    EX("bucketId", accountInfo.GetFooter());
+
+    C(nx.a(), 1, "");
+
+    buckets.Clear();
+
+    ParseBuckets(listWithMetadata, false);
+  }
+
+  public void ListFileNames(String bucketId) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    ListFiles(0, bucketId);
+  }
+
+  public void ListFileVersions(String bucketId) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    ListFiles(2, bucketId);
+  }
+
+  public void ListUnfinishedLargeFiles(String bucketId) {
+    EnsureAuthorized();
+
+    F(bucketId,"BucketId must be specified when calling this method.", true);
+
+    ListFiles(1, bucketId);
+  }
+
+  public void ListParts(String multipartFileId) {
+    EnsureAuthorized();
+
+    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+
+    ListPartsPage(multipartFileId, maxPartResults, true, parts, partCursor);
+  }
+
+  public void SendRequest(String httpMethod, String operation, String data) {
+    int method = y(httpMethod, 1);
+    bool nfv = method == 1 || method == 3 || method == 2;
+
+    if (!nfv) throw new ProviderException(202, "HttpMethod must be GET, HEAD, or POST.");
+
+    Eh(operation, "Operation must be specified when calling this method.");
+
+    TextBuilder nx = new TextBuilder();
+
+    BuildApiUrl(operation, nx);
+
+    j(false, -1L, false);
+
+    M(nx.a(), method, data, false);
+
+    a(fileData, false);
+
+    nfv = !IsJson();
+    if (!nfv) {
+      TextBuilder zy = new TextBuilder();
+
+      UQ(zy);
+      WriteContent(zy);
+    }
+  }
+
+  public String StartLargeFile(String bucketId, String fileName) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    F(fileName, "FileName must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_start_large_file", nx);
+
+    base.SetupWriter();
+    resultWriter.EV();
+
+    WriteAttribute("bucketId", bucketId);
+    WriteAttribute("fileName", fileName);
+    WriteAttribute("contentType", contentType.h() > 0 ? contentType.a() : "b2/x-auto");
+
+    WriteFileInfo("fileInfo", false);
+
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+
+    SetPath("/json/fileId");
+
+    return base.GetText();
+  }
+
+  public void UpdateBucket(String bucketId, String bucketType, bool bucketInfoExists) {
+    // Nothing to change means no request, and no sign-in either.
+    bool nfv = M(bucketType) > 0 || bucketInfoExists;
+    if (!nfv) return;
+
+    EnsureAuthorized();
+
+    F(bucketId,"BucketId must be specified when calling this method.", true);
+
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_update_bucket", nx);
+
+    base.SetupWriter();
+    resultWriter.EV();
+    WriteAttribute("accountId", accountInfo.GetHeader());
+    WriteAttribute("bucketId", bucketId);
+    WriteValue("bucketType", bucketType, 2);
+
+    // Passing true forces a bucketInfo object even with no entries, so existing info can be
+    // replaced by an empty one.
+    nfv = !bucketInfoExists;
+    if (!nfv) {
+      WriteFileInfo("bucketInfo", true);
+    }
+
+    // ifRevisionIs is sent only when IfRevision is set.
+    nfv = !(ifRevision.h() > 0);
+    if (!nfv) {
+      WriteLong("ifRevisionIs", ifRevision.Y());
+    }
+
+    resultWriter.EJ();
+
+    C(nx.a(), 2, resultWriter.V());
+  }
+
+  public String UploadFile(String bucketId, String fileName) {
+    EnsureAuthorized();
+
+    F(bucketId, "BucketId must be specified when calling this method.", true);
+
+    F(fileName, "FileName must be specified when calling this method.", true);
+    
+    // With a limit of -1 every upload goes through a single request, whatever its size.
+    bool nfv = simpleUploadLimit == -1;
+    if (!nfv) {
+      wb();
+
+      long fileSize = UH(fileData);
+
+      nfv = !(fileSize > simpleUploadLimit);
+      if (!nfv) {
+        return UploadLargeFile(bucketId, fileName, fileSize);
+      }
+    }
+
+    try {
+      beq = true;
+
+      wt();
+
+      TextBuilder nx = new TextBuilder();
+      TextBuilder eeg = new TextBuilder();
+      TextBuilder mgb = new TextBuilder();
+
+      GetUploadUrl(bucketId, false, nx, eeg);
+
+      mgb.JN(fileName);
+
+      t("X-Bz-File-Name", mgb.a());
+      Tz(contentType.h() > 0 ? contentType.a() : "b2/x-auto");
+      Ev("X-Bz-Info-src_last_modified_millis", clientModifiedTime.a());
+
+      ValuePair eg;
+      for (int iq = 0; iq < fileMetadata.N(); iq++) {
+        eg = (ValuePair) fileMetadata.k(iq);
+
+        bev.M("X-Bz-Info-");
+        bev.g(eg.GetLabel());
+
+        mgb.x();
+        mgb.JN(eg.GetText());
+
+        t(bev.a(), mgb.a());
+      }
+
+      // Kind 2 makes a token error report 702 without clearing any stored token.
+      requestKind = 2;
+
+      UploadData(nx.a(), eeg.a(), true);
+    }
+    finally {
+      beq = false;
+      ClearRequestState();
+    }
+
+    SetPath("/json/fileId");
+
+    return base.GetText();
+  }
+
+  public void UploadPart(String multipartFileId, int partNumber) {
+    EnsureAuthorized();
+
+    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    
+    try {
+      beq = true;
+      
+      wt();
+
+      TextBuilder nx = new TextBuilder();
+      TextBuilder eeg = new TextBuilder();
+      GetUploadUrl(multipartFileId, true, nx, eeg);
+
+      f("X-Bz-Part-Number", partNumber);
+
+      // Same as in UploadFile: a token error here reports 702.
+      requestKind = 2;
+
+      UploadData(nx.a(), eeg.a(), false);
+    }
+    finally {
+      beq = false;
+      ClearRequestState();
+    }
+  }
+
+  private void WriteFileInfo(String field, bool commaBefore) {
+    bool src = T("fileInfo", field) == 0 && clientModifiedTime.h() > 0;
+
+    // With commaBefore false the object is left out entirely when there is nothing to write.
+    bool nfv = !commaBefore && fileMetadata.N() == 0 && !src;
+    if (nfv) return;
+
+    resultWriter.l(field);
+    resultWriter.EV();
+
+    nfv = !src;
+    if (!nfv) {
+      WriteAttribute("src_last_modified_millis", clientModifiedTime.a());
+    }
+
+    ValuePair eg;
+    for (int iq = 0; iq < fileMetadata.N(); iq++) {
+      eg = (ValuePair) fileMetadata.k(iq);
+      WriteAttribute(eg.GetLabel(), eg.GetText());
+    }
+
+    resultWriter.EJ();
+  }
+
+  private void EnsureAuthorized() {
+    if (authToken.h() == 0) Authorize2();
+  }
+	
+	private void BuildApiUrl(String operation, TextBuilder url) {
+    url.M(apiUrl.a());
+    url.g("/b2api/");
+    url.g("v2");
+    url.N('/');
+    url.g(operation);
+	}
+
+	private void Download(String url, String downloadAuthToken) {
+		UP(bev);
+		Ev("Range", bev.a());
+
+		try {
+			UN(true);
+			UB(true);
+			bO(downloadAuthToken);
+
+			M(url, 1, "", false);
+		} finally {
+      wI();
+		}
+
+		a(fileData, true);
+	}
+
+  protected internal bool FileExists(String bucketName, String fileName) {
+    TextBuilder nx = new TextBuilder();
+    
+    nx.M(downloadUrl.a());
+    nx.g("/file/");
+    nx.JN(bucketName);
+    nx.N('/');
+    nx.JN(fileName);
+    
+    try {
+      C(nx.a(), 3, "");
+      return true;
+    }
+    catch (ProviderException) {}
+    
+    return false;
+  }
+
+  private void ComputeSha1(String filePath, ByteBuffer sourceStream, TextBuilder result) {
+    hashContext.j();
+    hashContext.k(L);
+    hashContext.i(0);
+    hashContext.i("CloseInputStreamAfterProcessing=False");
+
+    long sourceStreamLength = -1;
+    
+    // The hash source is taken in order: the given stream, a path, the base input stream, then the
+    // stored file data.
+    bool nfv = sourceStream == null;
+    if (!nfv) {
+      hashContext.N(sourceStream.m());
+    }
+    else {
+      nfv = M(filePath) <= 0;
+      if (!nfv) {
+        hashContext.S(filePath);
+      }
+      else {
+        nfv = beo == null;
+        if (!nfv) {
+          sourceStreamLength = wF();
+          hashContext.o(beo);
+        }
+        else {
+          nfv = E.H() <= 0;
+          if (!nfv) {
+            hashContext.S(d());
+          }
+          else {
+            hashContext.N(fileData.m());
+          }
+        }
+      }
+    }
+
+    hashContext.C();
+
+    // Passes the stream length, -1 unless the base input stream was hashed.
+    base.C(sourceStreamLength);
+
+    result.d(hashContext.y());
+    result.F();
+  }
+  
+  private void FetchFileInfo(String fileId, TableInfo fdc) {
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_get_file_info", nx);
+
+    Ey("fileId", fileId);
+
+    C(nx.a(), 1, "");
+
+    ParseFileInfo("/json", fdc);
+  }
+
+  private void ListFiles(int listType, String bucketId) {
+    TextBuilder nx = new TextBuilder();
+
+    // A call continues from the saved cursor only when it lists the same kind as the previous call
+    // and a cursor is present. Switching kinds starts again from the first page.
+    bool more = lastListType == listType && ((listType == 2 && fileVersionCursor.h() > 0) || startFileName.h() > 0);
+    	
+    StringList eeg;
+
+    // With no prefix set, a key restricted to a name prefix at sign-in supplies it.
+    bool nfv = M(accountInfo.GetNotes()) <= 0 || namePrefix.h() != 0;
+    if (!nfv) {
+      namePrefix.M(accountInfo.GetNotes());
+    }
+
+    Ey("bucketId", bucketId);
+    // Unfinished-large-file listing takes the prefix under a different parameter name.
+    EX(listType == 1 ? "namePrefix" : "prefix", namePrefix.a());
+
+    switch (listType) {
+      case 2:
+        
+        BuildApiUrl("b2_list_file_versions", nx);
+
+        EX("delimiter", delimiter.a());
+
+        W(maxResults != -1, "maxFileCount", maxResults);
+
+        nfv = !more;
+        if (!nfv) {
+          eeg = new StringList();
+          s(fileVersionCursor.a(), "<#[|]#>", eeg);
+
+          // startFileId is sent only when the cursor held both parts.
+          Ey("startFileName", eeg.O(0));
+
+          i(eeg.A() == 2, "startFileId", eeg.O(1));
+        }
+
+        break;
+      case 1:
+
+        BuildApiUrl("b2_list_unfinished_large_files", nx);
+
+        nfv = !more;
+        if (!nfv) {
+          // For unfinished large files the cursor is a file id, kept in startFileName.
+          Ey("startFileId", startFileName.a());
+        }
+
+        break;
+      case 0:
+
+        BuildApiUrl("b2_list_file_names", nx);
+
+        EX("delimiter", delimiter.a());
+
+        W(maxResults != -1, "maxFileCount", maxResults);
+
+        nfv = !more;
+        if (!nfv) {
+          Ey("startFileName", startFileName.a());
+        }
+
+        break;
+    }
+
+    C(nx.a(), 1, "");
+
+    // Results are appended only when continuing the same listing; otherwise earlier entries are
+    // dropped.
+    nfv = base.U && lastListType == listType && more;
+		if (!nfv) {
+			files.Clear();
+		}
+
+		ParseFiles();
+
+    switch (listType) {
+      case 0:
+        nfv = TryGetValueAt("/json/nextFileName", true, startFileName);
+        if (!nfv) {
+          startFileName.x();
+        }
+        break;
+      case 1:
+        nfv = TryGetValueAt("/json/nextFileId", true, startFileName);
+        if (!nfv) {
+          startFileName.x();
+        }
+        break;
+      case 2:
+        // The version cursor holds the next file name and, when given, the next file id after a
+        // separator. It is split again at the top of this method.
+        nfv = !TryGetValueAt("/json/nextFileName", true, fileVersionCursor);
+        if (!nfv) {
+          nfv = !base.IsDefined("/json/nextFileId") || IsNullLiteral();
+
+          if (!nfv) {
+            fileVersionCursor.g("<#[|]#>");
+            fileVersionCursor.g(base.GetText());
+          }
+        }
+        else {
+          fileVersionCursor.x();
+        }
+
+        break;
+    }
+
+    lastListType = listType;
+  }
+
+  private void CollectFileVersionIds(String bucketId, String prefix, StringList allFiles) {
+    TextBuilder nx = new TextBuilder();
+    TextBuilder eeg = new TextBuilder();
+    TextBuilder mgb = new TextBuilder();
+
+    BuildApiUrl("b2_list_file_versions", nx);
+
+    int iq, rug;
+    bool nfv;
+    
+    do {
+      Ey("bucketId", bucketId);
+      // 10000 per page. The loop ends when the server returns no next name and no next id.
+      EE("maxFileCount", 10000);
+      Ey("prefix", prefix);
+      EX("startFileName", eeg.a()); // could be the empty string
+      EX("startFileId", mgb.a()); // could be the empty string
+
+      C(nx.a(), 1, "");
+
+      SetPath("/json/files");
+
+      rug = GetChildCount();
+
+      for (iq = 1; iq <= rug; iq++) { // JSON arrays are 1-based
+        WriteIndexedPath("/json/files", iq, "/fileName");
+
+        nfv = T(prefix, base.GetText()) == 0;
+        if (!nfv) {
+          continue; // if file doesn't match the desired prefix, skip to the next file
+        }
+
+        WriteIndexedPath("/json/files", iq, "/fileId");
+        allFiles.C(base.GetText());
+      }
+
+      nfv = TryGetValueAt("/json/nextFileName", true, eeg);
+      if (!nfv) {
+        eeg.x();
+      }
+
+      nfv = TryGetValueAt("/json/nextFileId", true, mgb);
+      if (!nfv) {
+        mgb.x();
+      }
+    } while (eeg.h() > 0 || mgb.h() > 0); // loop while there are more file names and/or files ids
+  }
+
+  private void ListPartsPage(String multipartFileId, int maxPartCount, bool resultsToList, EntryList partsList, TextBuilder startPartNumber) {
+    TextBuilder nx = new TextBuilder();
+    BuildApiUrl("b2_list_parts", nx);
+    
+    Ey("fileId", multipartFileId);
+
+    W(startPartNumber.h() > 0, "startPartNumber", startPartNumber.d());
+
+    W(maxPartCount != -1, "maxPartCount", maxPartCount);
+    
+    C(nx.a(), 1, "");
+
+    // The caller's list is cleared unless this page continues a cursor. Public listing also needs
+    // the base flag U to keep earlier pages.
+    bool nfv = (!resultsToList || base.U) && startPartNumber.h() != 0;
+		if (!nfv) {
+			partsList.Clear();
+		}
+		
+		ParseParts(resultsToList, partsList);
+
+    // An absent or null nextPartNumber empties the cursor. Callers looping on it then stop.
+    nfv = TryGetValueAt("/json/nextPartNumber", true, startPartNumber);
+    if (!nfv) {
+      startPartNumber.x();
+    }
+  }
+  
+  private void ParseAuthorization() {
+    bool nfv = TryGetValue("/json/apiUrl", apiUrl) && TryGetValue("/json/downloadUrl", downloadUrl);
+    if (!nfv) throw new ProviderException(600, "The server's response did not include the required information.");
+
+    nfv = !base.IsDefined("/json/accountId");
+    if (!nfv) {
+      accountInfo.SetHeader(base.GetText());
+    }
+
+    nfv = !base.IsDefined("/json/allowed/bucketId") || IsNullLiteral();
+    if (!nfv) {
+      accountInfo.SetFooter(base.GetText());
+    }
+
+    nfv = !base.IsDefined("/json/allowed/bucketName") || IsNullLiteral();
+    if (!nfv) {
+      accountInfo.SetBody(base.GetText());
+    }
+    
+    nfv = !base.IsDefined("/json/allowed/namePrefix") || IsNullLiteral();
+    if (!nfv) {
+      accountInfo.SetNotes(base.GetText());
+    }
+
+    nfv = !base.IsDefined("/json/authorizationToken");
+    if (!nfv) {
+      accountInfo.SetSummary(base.GetText());
+      authToken.M(base.GetText());
+    }
+
+    nfv = !base.IsDefined("/json/allowed/capabilities");
+    if (!nfv) {
+      StringList eeg = new StringList();
+
+      CopyItemsTo(eeg);
+      H(eeg, ",", bev);
+
+      accountInfo.SetRemarks(bev.a());
+    }
+
+    nfv = !base.IsDefined("/json/absoluteMinimumPartSize");
+    if (!nfv) {
+      accountInfo.SetAnchor(GetLongValue());
+    }
+
+    nfv = !base.IsDefined("/json/recommendedPartSize");
+    if (!nfv) {
+      long eeg = GetLongValue();
+      accountInfo.SetCursor(eeg);
+
+      // Fragment size and simple-upload limit come from the server only on the first sign-in, or
+      // after the key or key id changed. A value set by the caller otherwise survives
+      // re-authorization.
+      nfv = bed != -1 && !credentialsChanged;
+      if (!nfv) {
+        // Example: a recommended size of 100000000 gives FragmentSize 100000000 and
+        // SimpleUploadLimit 200000000. Sizes above int.MaxValue are clamped for FragmentSize only.
+        bed = eeg > int.MaxValue ? int.MaxValue : (int)eeg;
+        simpleUploadLimit = 2 * eeg;
+        credentialsChanged = false;
+      }
+    }
+  }
+
+  private void ParseAppKeys() {
+    StringList jeo = new StringList();
+    SetPath("/json/keys");
+    TextBuilder nx = new TextBuilder();
+
+    int saib = GetChildCount(), count = 1;
+    while (count <= saib) {
+      WriteIndexed("/json/keys", count);
+      nx.M(GetPath());
+
+      RecordInfo vx = new RecordInfo();
+
+      bool nfv = !IsDefinedPair(nx.a(), "/bucketId");
+      if (!nfv) {
+        vx.SetTitle(base.GetText());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/namePrefix");
+      if (!nfv) {
+        vx.SetAuthor(base.GetText());
+      }
+      
+      nfv = !IsDefinedPair(nx.a(), "/capabilities");
+      if (!nfv) {
+        CopyItemsTo(jeo);
+        H(jeo, ",", bev);
+        vx.SetCategory(bev.a());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/expirationTimestamp");
+      if (!nfv) {
+        vx.SetId(GetLongValue());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/applicationKeyId");
+      if (!nfv) {
+        vx.SetTags(base.GetText());
+      }
+      
+      nfv = !IsDefinedPair(nx.a(), "/keyName");
+      if (!nfv) {
+        vx.SetDescription(base.GetText());
+      }
+
+      appKeys.Add(vx);
+
+      FireAppKeyList(vx.GetTags(), vx.GetDescription(), vx.GetCategory(), vx.GetTitle(), vx.GetAuthor(), vx.GetId());
+
+      count++;
+    }
+  }
+
+  private void ParseBuckets(bool listWithMetadata, bool getBucketInfo) {
+    SetPath("/json/buckets");
+    TextBuilder nx = new TextBuilder();
+
+    int saib = GetChildCount(), count = 1;
+    while (count <= saib) {
+      WriteIndexed("/json/buckets", count);
+      nx.M(GetPath());
+
+      ItemInfo xa = new ItemInfo();
+
+      bool nfv = !IsDefinedPair(nx.a(), "/bucketId");
+      if (!nfv) {
+        xa.SetCaption(base.GetText());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/bucketType");
+      if (!nfv) {
+        xa.SetComment(base.GetText());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/bucketName");
+      if (!nfv) {
+        xa.SetCode(base.GetText());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/revision");
+      if (!nfv) {
+        xa.SetIndex(GetLongValue());
+      }
+
+      buckets.Add(xa);
+
+      FireBucketList(xa.GetCaption(), xa.GetCode(), xa.GetComment(), xa.GetIndex());
+
+      // Bucket metadata is read only when asked for and non-empty. With getBucketInfo it is also
+      // collected into fileMetadata, which ListBucketById clears beforehand.
+      nfv = !(listWithMetadata && IsDefinedPair(nx.a(), "/bucketInfo")) || !(GetChildCount() > 0);
+      if (!nfv) {
+        nx.M(GetPath());
+        ParseMetadata(nx.a(), xa.GetCaption(), "", getBucketInfo ? fileMetadata : null);
+      }
+
+      count++;
+    }
+  }
+
+  private void ParseFiles() {
+    SetPath("/json/files");
+    TextBuilder nx = new TextBuilder();
+
+    int saib = GetChildCount(), count = 1;
+    while (count <= saib) {
+      WriteIndexed("/json/files", count);
+      nx.M(GetPath());
+      TableInfo fdc = new TableInfo();
+      ParseFileInfo(nx.a(), fdc);
+      files.Add(fdc);
+
+      FireFileList(fdc.GetAuthor(), fdc.GetIsbn(), fdc.GetTitle(), fdc.GetWeight(), fdc.GetSubtitle(), fdc.GetYear(), fdc.GetPages(), fdc.GetPublisher(), fdc.GetGenre());
+
+      bool nfv = !(listWithMetadata && IsDefinedPair(nx.a(), "/fileInfo")) || !(GetChildCount() > 0);
+      if (!nfv) {
+        nx.M(GetPath());
+
+        ParseMetadata(nx.a(), fdc.GetTitle(), fdc.GetAuthor(), null);
+      }
+      
+      count++;
+    }
+  }
+
+  private void ParseFileInfo(String baseJsonPath, TableInfo fdc) {
+    bool nfv = !IsDefinedPair(baseJsonPath, "/bucketId");
+    if (!nfv) {
+      fdc.SetTitle(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/contentType") || IsNullLiteral();
+    if (!nfv) {
+      fdc.SetSubtitle(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/uploadTimestamp");
+    if (!nfv) {
+      fdc.SetYear(GetLongValue());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/fileId") || IsNullLiteral();
+    if (!nfv) {
+      fdc.SetAuthor(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/action");
+    if (!nfv) {
+      fdc.SetPublisher(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/contentMd5") || IsNullLiteral();
+    if (!nfv) {
+      fdc.SetEdition(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/fileInfo/src_last_modified_millis") || IsNullLiteral();
+    if (!nfv) {
+      fdc.SetPages(GetLongValue());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/fileName");
+    if (!nfv) {
+      fdc.SetIsbn(base.GetText());
+    }
+    
+    // A SHA-1 of "none" or null is not stored.
+    nfv = !(IsDefinedPair(baseJsonPath, "/contentSha1") && !IsNullLiteral()) || g("none", base.GetText()) == 0;
+    if (!nfv) {
+      fdc.SetGenre(base.GetText());
+    }
+
+    nfv = !IsDefinedPair(baseJsonPath, "/contentLength");
+    if (!nfv) {
+      fdc.SetWeight(GetLongValue());
+    }
+  }
+
+  private void ParseMetadata(String path, String fileId, String fileName, EntryList bucketInfo) {
+    // Events are raised only when an id is given. The bucket path passes an empty file name.
+    bool fireEvents = M(fileId) > 0;
+
+    SetPath(path);
+
+    int saib = GetChildCount();
+
+    for (int i = 1 ; i <= saib; i++) { // JSON arrays are 1-based
+      WriteIndexed(path, i);
+
+      bool nfv = bucketInfo == null;
+      if (!nfv) {
+        ValuePair eg = new ValuePair();
+        eg.SetLabel(base.GetName());
+        eg.SetText(base.GetText());
+        bucketInfo.Add(eg);
+      }
+
+      nfv = !fireEvents;
+      if (!nfv) {
+        FireMetadataList(fileId, fileName, base.GetName(), base.GetText());
+      }
+    }
+  }
+  
+  private void ParseParts(bool resultsToList, EntryList uploadedParts) {
+    SetPath("/json/parts");
+    TextBuilder nx = new TextBuilder();
+    
+    int saib = GetChildCount(), count = 1;
+    while (count <= saib) {
+      WriteIndexed("/json/parts", count);
+      nx.M(GetPath());
+
+      ElementState mgb = new ElementState();
+
+      bool nfv = !IsDefinedPair(nx.a(), "/uploadTimestamp");
+      if (!nfv) {
+        mgb.SetOffset(GetLongValue());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/contentMd5") || IsNullLiteral();
+      if (!nfv) {
+        mgb.SetName(base.GetText());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/partNumber");
+      if (!nfv) {
+        mgb.SetLevel(GetIntValue());
+      }
+
+      nfv = !IsDefinedPair(nx.a(), "/contentSha1");
+      if (!nfv) {
+        mgb.SetDescription(base.GetText());
+      }
+      
+      nfv = !IsDefinedPair(nx.a(), "/contentLength");
+      if (!nfv) {
+        mgb.SetOffset(GetLongValue());
+      }
+      
+      uploadedParts.Add(mgb);
+
+      nfv = !resultsToList;
+      if (!nfv) {
+        FirePartList(mgb.GetLevel(), mgb.GetName(), mgb.GetLength(), mgb.GetOffset(), mgb.GetDescription());
+      }
+
+      count++;
+    }
+  }
+  
+  private void GetUploadUrl(String key, bool url, TextBuilder uploadUrl, TextBuilder authToken) {
+    BuildApiUrl(url ? "b2_get_upload_part_url" : "b2_get_upload_url", uploadUrl);
+
+    Ey(url ? "fileId" : "bucketId", key);
+
+    C(uploadUrl.a(), 1, "");
+
+    SetPath("/json/uploadUrl");
+
+    uploadUrl.M(base.GetText());
+
+    SetPath("/json/authorizationToken");
+
+    authToken.M(base.GetText());
+  }
+  
+  private String UploadLargeFile(String bucketId, String fileName, long fileSize) {
+    TextBuilder vy = new TextBuilder();
+    
+    bool localCache = false;
+    try {
+      beq = true;
+      
+      wt();
+      
+      // An id already present, set by ApplyResumableUploadState or left by a failed upload,
+      // resumes that file instead of starting a new one.
+      bool saib = largeFileId.h() > 0;
+      if (!saib) {
+        largeFileId.M(StartLargeFile(bucketId, fileName));
+        nextPartNumber = 1;
+      }
+      
+      // bej holds bytes already sent. When it reaches fileSize no parts are sent, and only the
+      // finish call runs.
+      saib = bej < fileSize;
+      if (saib) {
+        bool nfv = fileSize > 0 || beo != null;
+        nfv = nfv && wy();
+        if (nfv) {
+          UU(vy);
+          t(vy.a(), true, fileData, beo);
+          localCache = true;
+          fileSize = US(vy.a());
+        }
+
+        // Part URL and token restored from resumable state are reused; otherwise they are
+        // requested.
+        nfv = uploadPartUrl.h() != 0 && uploadPartAuthToken.h() != 0;
+        if (!nfv) {
+          GetUploadUrl(largeFileId.a(), true, uploadPartUrl, uploadPartAuthToken);
+        }
+        
+        m(fileSize, fileData, vy.a());
+      }
+      
+      FinishLargeFile(largeFileId.a());
+
+      bev.M(largeFileId.a());
+
+      // Resets only after FinishLargeFile succeeds. On failure the state stays, so a later call
+      // can resume.
+      bej = 0;
+      nextPartNumber = 0;
+      uploadPartUrl.x();
+      uploadPartAuthToken.x();
+      largeFileId.x();
+
+      return bev.a();
+    }
+    finally {
+      beq = false;
+
+      if (localCache) Ue(vy.a());
+
+      ClearRequestState();
+    }
+  }
+
+  private void UploadData(String url, String withAuthToken, bool isSimpleUpload) {
+    
+    wb();
+
+    TextBuilder vy = new TextBuilder();
+    
+    bool localCache = false;
+    long fileSize = UH(fileData);
+
+    // Only single-request uploads go through the local copy. Parts come with their own buffer.
+    if (isSimpleUpload && (fileSize > 0 || beo != null) && wy()) {
+      UU(vy);
+      t(vy.a(), true, fileData, beo);
+      localCache = true;
+      fileSize = US(vy.a());
+    }
+
+    try {
+      UJ(fileSize);
+
+      ComputeSha1(vy.a(), null, bev);
+      t("X-Bz-Content-Sha1", bev.a());
+
+      bO(withAuthToken);
+
+      // Sends from memory when there is no local file to stream from.
+      bool nfjr = Ui(vy.a());
+      if (nfjr) {
+        SendUploadPart(url, 2, fileData.m(), fileData.l(), true);
+      }
+      else {
+        C(url, 2, "");
+      }
+    }
+    finally {
+      wr();
+
+      if (localCache) Ue(vy.a());
+    }
+  }
+
+  protected internal override void UploadStream(ByteBuffer sourceStream, long sourceStreamLength) {
+    TextBuilder nx = new TextBuilder();
+
+    try {
+      ComputeSha1("", sourceStream, nx);
+      SendPart(sourceStream, nx.a());
+    }
+    catch (ProviderException e) {
+        // Only 702 gets a retry, and only once. The part URL and token are fetched again and the
+        // same SHA-1 in nx is reused, so the data is not hashed twice. nextPartNumber rises only
+        // after a send returns, so the retry sends the same part number.
+        if (e.j() == 702) {
+          retryingPart = true;
+
+          // Clears per-request state before the extra upload-URL call. retryingPart makes
+          // ClearRequestState clear only the header lists.
+          ClearRequestState();
+
+          GetUploadUrl(largeFileId.a(), true, uploadPartUrl, uploadPartAuthToken);
+
+          SendPart(sourceStream, nx.a());
+        }
+        else throw;
+    }
+    finally {
+      retryingPart = false;
+      ClearRequestState();
+    }
+  }
+
+  private void SendPart(ByteBuffer sourceStream, String sha) {
+    requestKind = 3;
+    bO(uploadPartAuthToken.a());
+
+    // Part numbers start at 1, set when the large file starts, and go up by one per part sent.
+    f("X-Bz-Part-Number", nextPartNumber);
+    t("X-Bz-Content-Sha1", sha);
+    SendUploadPart(uploadPartUrl.a(), 2, sourceStream.m(), sourceStream.l(), true);
+
+    // Byte count and part number advance only after SendUploadPart returns. A part that throws is
+    // neither counted nor skipped.
+    bej += sourceStream.l();
+
+    nextPartNumber++;
+  }
+
+  private void BuildRequestUrl(String result, TextBuilder cvar) {
+    cvar.M(result);
+    cvar.I();
+
+    int jep;
+    HeaderEntry dgj;
+    for (jep = 0; jep < customHeaders.N(); jep++) {
+      dgj = (HeaderEntry) customHeaders.k(jep);
+      Ey(dgj.j(), dgj.m());
+    }
+
+    int eq = cvar.JK('?');
+    if (eq > -1) {
+      StringList eeg = new StringList();
+      s(cvar.JE(eq + 1), "&", eeg);
+      cvar.h(0, eq);
+      TextBuilder nx = new TextBuilder();
+      TextBuilder vy = new TextBuilder();
+
+      for (jep = 0; jep < eeg.A(); jep++) {  
+        nx.M(eeg.O(jep));
+
+        eq = nx.JK('=');
+
+        // A pair with no '=' or a trailing '=' gets an empty value, and a pair starting with '='
+        // is dropped. Example: "a=1&b&=x" gives a=1 and b="".
+        if (!(eq >= 0 && eq < nx.h() - 1)) {
+          vy.x();
+        }
+        else {
+          if (eq > 0) {
+            vy.M(nx.JE(eq + 1));
+            nx.h(0, eq);
+          }
+          else continue;
+        }
+        Ey(nx.a(), vy.a());
+      }
+    }
+
+    for (jep = 0; jep < J.N(); jep++) {
+      dgj = (HeaderEntry) J.k(jep);
+
+      // The first parameter starts with '?', the rest with '&'.
+      cvar.N(jep > 0 ? '&' : '?');
+      cvar.JN(dgj.j());
+      cvar.N('=');
+      cvar.JN(dgj.m());
+    }
+  }
+
+  protected internal void ParseResponseHeaders() {
+    TextBuilder cvar = new TextBuilder();
+    LineReader wpo = new LineReader();
+    HeaderEntry dgj = null;
+
+    wpo.N(rawResponseHeaders.a(), "\r\n");
+    wpo.a(true);
+
+    while (wpo.l()) {
+      cvar.M(wpo.a());
+
+      // A line without a colon continues the previous header and is joined with a space. Such a
+      // line before any header is ignored.
+      int wz = cvar.JK(':');
+      if (wz >= 0) {
+        dgj = new HeaderEntry();
+        dgj.H(cvar.a(), wz);
+        cvar.JA(wz + 1);
+        cvar.C();
+        dgj.j(cvar.a());
+        bep.Add(dgj);
+      }
+      else {
+        if (dgj != null) {
+          cvar.C();
+          dgj.m(" ");
+          dgj.m(cvar.a());
+        }
+      }
+    }
+  }
+
+  private void WriteHeaders() {
+    TextBuilder cvar = new TextBuilder();
+
+    HeaderEntry dgj = null;
+
+    for (int i = 0; i < bep.N(); i++) {
+      dgj = (HeaderEntry) bep.k(i);
+      cvar.g(dgj.j());
+      cvar.g(": ");
+      cvar.g(dgj.m());
+      cvar.g("\r\n");
+    }
+
+    bM(cvar.a());
+  }
+
+  protected internal override void SendUploadPart(string url, int method, byte[] postData, int count, bool closeAfter) {
+    // A negative count sends the whole array.
+    bool nfv = count >= 0;
+    if (!nfv) count = postData.Length;
+
+    TextBuilder vy = new TextBuilder();
+    
+    try {
+      // Kind 0 means an API call with the account token. Upload and download kinds set their own
+      // token earlier.
+      nfv = !(requestKind == 0);
+      if (!nfv) {
+        bO(authToken.a());
+      }
+
+      BuildRequestUrl(url, vy);
+      ParseResponseHeaders();
+      WriteHeaders();
+      TJ(vy.a());
+      k(postData, 0, count);
+      N(method, closeAfter);
+    }
+    finally {
+      nfv = beq;
+      if (!nfv) wt();
+
+      wh();
+      ClearRequestState();
+    }
+  }
+
+  protected internal override void ClearRequestState() {
+    requestKind = 0;
+
+    // During a part retry only header lists are cleared, not the base state the retry still needs.
+    if (retryingPart) {
+      bep.Clear();
+      customHeaders.Clear();
+    }
+    else base.ClearRequestState();
+
+    bs("");
+    bK("");
+    bO("");
+    Tz("");
+    bM("");
+    ((IGlacierOperations) this).i("");
+  }
+
+  protected internal override void ThrowResponseError(TextBuilder result) {
+    TextBuilder cvar = new TextBuilder();
+    SetupJsonWriter();
+
+    try {
+      jsonWriter.d(result.a());
+      jsonWriter.En();
+      jsonWriter.q("/json/code");
+      cvar.C("Server Error [%s]", new object[] { base.GetText() });
+
+      bool nfv = !base.IsDefined("/json/message") || IsNullLiteral();
+      if (!nfv) {
+        cvar.M(": %s", new object[] { base.GetText() });
+      }
+    }
+    catch (System.Exception) {
+      cvar.d(result.V());
+    }
+
+    // The flag is true when neither token error text appears, so this branch handles expired or
+    // bad tokens. The error code depends on requestKind. For kind 0 the account token is cleared,
+    // so the next EnsureAuthorized signs in again. For kind 3 the part URL and token are cleared
+    // so they are fetched afresh. Code 702 is the one UploadStream catches to retry a part.
+    bool isAuthError = !cvar.Jq("bad_auth_token") && !cvar.Jq("expired_auth_token");
+    if (!isAuthError) {
+      int iq = 700;
+      // Kind -1 (set during Authorize2) matches no case here. A token error while signing in
+      // therefore keeps code 700 and clears nothing.
+      switch (requestKind) {
+        case 0:
+          authToken.x();
+          break;
+        case 1:
+          iq = 701;
+          break;
+        case 2:
+          iq = 702;
+          break;
+        case 3:
+          uploadPartAuthToken.x();
+          uploadPartUrl.x();
+
+          iq = 702;
+          break;
+      }
+
+      throw new ProviderException(iq, cvar.a());
+    }
+
+    isAuthError = !cvar.Jq("service_unavailable") || !cvar.Jq("busy");
+    if (!isAuthError) {
+      throw new ProviderException(702, cvar.a());
+    }
+
+    isAuthError = !cvar.Jq("unauthorized") && !cvar.Jq("unsupported");
+    if (!isAuthError) {
+      throw new ProviderException(603, cvar.a());
+    }
+
+    throw new ProviderException(600, cvar.a());
+  }
+
+
+  public void FireAppKeyList(String applicationKeyId, String accountId, String capabilities, String action, String applicationKey, long expirationTime) {
+    if (eventSink != null) {
+      eventSink.FireAppKeyList(applicationKeyId, accountId, capabilities, action, applicationKey, expirationTime);
+    }
+  }
+
+  public void FireBucketList(String bucketId, String bucketName, String bucketType, long revision) {
+    if (eventSink != null) {
+      eventSink.FireBucketList(bucketId, bucketName, bucketType, revision);
+    }
+  }
+
+  public void FireFileList(String bucketId, String fileName, String contentType, long uploadTimestamp, String fileId, long contentLength, long timeCreated, String md5, String sha1) {
+    if (eventSink != null) {
+      eventSink.FireFileList(bucketId, fileName, contentType, uploadTimestamp, fileId, contentLength, timeCreated, md5, sha1);
+    }
+  }
+  
+  /// <summary>
+  /// Forwards fragment progress, including the restart array, to the host when it takes events.
+  /// </summary>
+  public override void FireFragmentComplete(int index, int count, bool[] restart) {
+    if (eventSink != null) {
+      eventSink.FireFragmentComplete(index, count, restart);
+    }
+  }
+
+  public void FireMetadataList(String fileId, String fileName, String key, String value) {
+    if (eventSink != null) {
+      eventSink.FireMetadataList(fileId, fileName, key, value);
+    }
+  }
+
+  public void FirePartList(int partNumber, String sha1, long uploadTimestamp, long size, String md5) {
+    if (eventSink != null) {
+      eventSink.FirePartList(partNumber, sha1, uploadTimestamp, size, md5);
+    }
+  }
+}
+}

@@ -1,0 +1,308 @@
+using System;
+
+namespace App.Uploads {
+  /// <exclude/>
+  internal abstract class ClientBase: PathParser
+  {
+    TextBuilder textBuffer = new TextBuilder();
+    protected internal XPathCursor SetupNavigator;
+	protected internal XPathCursor Navigator;
+
+	/// <summary>
+	/// Both cursors are built before Reinitialize, which clears and sets them up.
+	/// </summary>
+	public ClientBase(Object config, Object owner) : base(config, owner)
+	{
+		SetupNavigator = new XPathCursor(config, owner);
+		Navigator = new XPathCursor(config, owner);
+		Reinitialize();
+	}
+	protected internal void Reinitialize()
+	{
+		InitializeDocument();
+		ConfigureOptions();
+		textBuffer.x();
+	}
+	public EntryList GetNodeSet()
+	{
+		return Navigator.u();
+	}
+
+	public int GetChildCount()
+	{
+		return Navigator.S();
+	}
+
+	public string GetName()
+	{
+		return Navigator.C();
+	}
+
+	public string GetParentPath()
+	{
+		return Navigator.k();
+	}
+
+	public string GetXPath()
+	{
+		return Navigator.g();
+	}
+
+	public void SetPath(string path)
+	{
+		Navigator.C(path);
+	}
+
+	public string GetSubTree()
+	{
+		return Navigator.e();
+	}
+
+	public string GetText()
+	{
+		return Navigator.j();
+	}
+
+	/// <summary>
+	/// Reinitialize runs after the base reset so the document and options are rebuilt on top of it.
+	/// </summary>
+	public override void ResetTransfer()
+	{
+		base.ResetTransfer();
+		Reinitialize();
+	}
+
+	/// <summary>
+	/// Each X property is served only on the W() branch. Only XPath also accepts a value, which
+	/// moves Navigator. Other names go to the base class.
+	/// </summary>
+	protected internal override string GetAttributeValue(ConfigProperty property)
+	{
+		int index;
+
+		// ChildCount property
+		if (property.i("XChildCount"))
+		{
+			if (property.W())
+			{
+				return "" + GetChildCount();
+			}
+		}
+		// ChildName property
+		else if (property.i("XChildName"))
+		{
+			if (property.W())
+			{
+				index = property.H();
+				// Any index outside 0 to GetChildCount() - 1 falls through and returns "".
+				if (index >= 0 && index < GetChildCount())
+				{
+					return ((NodeItem)GetNodeSet().k(index)).a();
+				}
+			}
+		}
+		// ChildXText property
+		else if (property.i("XChildXText"))
+		{
+			if (property.W())
+			{
+				index = property.H();
+				if (index >= 0 && index < GetChildCount())
+				{
+					return ((NodeItem)GetNodeSet().k(index)).Yk();
+				}
+			}
+		}
+		// Element property
+		else if (property.i("XElement"))
+		{
+			if (property.W())
+			{
+				return GetName();
+			}
+		}
+		// Parent property
+		else if (property.i("XParent"))
+		{
+			if (property.W())
+			{
+				return GetParentPath();
+			}
+		}
+		// Path property
+		else if (property.i("XPath"))
+		{
+			if (property.W())
+			{
+				return GetXPath();
+			}
+			else
+			{
+				SetPath(property.y());
+			}
+		}
+		// Subtree property
+		else if (property.i("XSubTree"))
+		{
+			if (property.W())
+			{
+				return GetSubTree();
+			}
+		}
+		// Text property
+		else if (property.i("XText"))
+		{
+			if (property.W())
+			{
+				return GetText();
+			}
+		}
+		else
+		{
+			return base.GetAttributeValue(property);
+		}
+		// Reached for a set, or for a child index out of range.
+		return "";
+	}
+
+	protected internal bool IsXmlContent()
+	{
+		// Return true if the content is application/xml data
+		textBuffer.M(LP());
+		return textBuffer.Jq("application/xml");
+	}
+
+	/// <summary>
+	/// ConfigureOptions runs before the empty check, so even an empty response leaves Navigator
+	/// cleared with its options set again.
+	/// </summary>
+	protected internal override void WriteResponseLog(TextBuilder response)
+	{
+		// Ensure config has been restored since Reset may have cleared it 
+		ConfigureOptions();
+
+		if (response.h() == 0) return;
+		
+		// Set the data for the component
+		Navigator.V(response.a());
+		Navigator.d();
+	}
+
+	internal void InitializeDocument()
+	{
+		// Clear 
+		SetupNavigator.q();
+		SetupNavigator.a(true);
+	}
+
+	internal void SetOption(string name, string value)
+	{
+		SetupNavigator.e(name, "", value);
+	}
+
+	internal void ConfigureOptions()
+	{
+		// Clear 
+		Navigator.q();
+		Navigator.a(true);
+
+		// Turn off XPath caching
+		Navigator.i("StringProcessingOptions=1");
+
+		// Turn off reevaluation of XPath after setting the value
+		Navigator.i("ResolveXPathOnSet=False");
+	}
+
+	/// <summary>
+	/// Only the exact text "true" counts, as judged by g.
+	/// </summary>
+	internal bool IsTrueValue()
+	{
+		return g("true", GetText()) == 0;
+	}
+
+	internal int CountNodes()
+	{
+		textBuffer.M(GetText());
+		return textBuffer.d();
+	}
+
+	internal long GetLongSize()
+	{
+		textBuffer.M(GetText());
+		return textBuffer.Y();
+	}
+
+	internal void SetIndexed(string path, int index)
+	{
+		SetIndexedPath(path, index, "");
+	}
+
+	internal void SetIndexedPath(string path, int index, string suffix)
+	{
+		// Builds a path such as "a/b" with index 2 and suffix "/c" into "a/b/[2]/c".
+		SetPath(path + "/[" + index + "]" + suffix);
+	}
+
+	internal bool TryMoveTo(string path)
+	{
+		return Navigator.d(path);
+	}
+
+	internal bool TryMoveToJoined(string path, string suffix)
+	{
+		return TryMoveTo(path + suffix);
+	}
+
+	/// <summary>
+	/// Reads an attribute at path, then moves back to the saved position. Returns false if the path
+	/// is missing or the value is empty.
+	/// </summary>
+	internal bool TryReadPath(string path, string attribute, TextBuilder result)
+	{
+		String savedPath;
+		savedPath = Navigator.g();
+		// On a failed move this returns before the saved path is put back.
+		if (!MoveToPath(path))
+		{
+			return false;
+		}
+		result.M(Navigator.t(attribute));
+		Navigator.C(savedPath);
+
+		return result.h() > 0;
+	}
+
+	/// <summary>
+	/// Unlike TryReadPath, this returns true even when the element's text is empty.
+	/// </summary>
+	internal bool TryReadValue(string path, TextBuilder result)
+	{
+		String savedPath;
+		savedPath = Navigator.g();
+		if (!MoveToPath(path))
+		{
+			return false;
+		}
+		result.M(Navigator.j());
+		Navigator.C(savedPath);
+
+		return true;
+	}
+
+	internal bool MoveToPath(string path)
+	{
+		return Navigator.k(path);
+	}
+
+	internal bool MoveToJoinedPath(string path, string suffix)
+	{
+		return MoveToPath(path + suffix);
+	}
+
+	internal bool HasIndexedPath(string path, int index, string suffix)
+	{
+		return MoveToPath(path + "/[" + index + "]" + suffix);
+	}
+  }
+}

@@ -1,0 +1,55 @@
+using System.Security.Cryptography;
+
+namespace App.Uploads {
+  /// <exclude/>
+  internal sealed class Encryptor : BlockTransformBase {
+    private  uint[] subkeys = new uint[64];
+    private int rounds=10;
+
+    internal Encryptor(byte[] key, byte[] iv, System.Security.Cryptography.CipherMode cipherMode,System.Security.Cryptography.PaddingMode paddingMode, int securityLevel) : base(iv, 16, 16, cipherMode,paddingMode, securityLevel) {
+      // The returned value replaces the default round count.
+      rounds=BlockCipherCore.a(key, 0, key.Length, subkeys,new uint[64]);
+      ar=true;
+      at = true;
+    }
+    /// <exclude/>
+    protected override void EncryptBlock(){
+      BlockCipherCore.k(bl, subkeys, rounds);
+    }
+  }
+
+  /// <exclude/>
+  internal sealed class Decryptor : ModalBlockBase 
+  {
+    /// <summary>
+    /// Value 6 lies outside the CipherMode members that .NET defines, so it is cast here to name
+    /// it.
+    /// </summary>
+    private const System.Security.Cryptography.CipherMode InterleavedCfb = (System.Security.Cryptography.CipherMode)6;
+    private  uint[] subkeys = new uint[64];
+    private int rounds=10;
+    internal Decryptor(byte[] key, byte[] iv, System.Security.Cryptography.CipherMode cipherMode, System.Security.Cryptography.PaddingMode paddingMode, int securityLevel) : base(iv, 16, 16, cipherMode, paddingMode,securityLevel) {
+      // CFB, OFB and mode 6 only run the cipher forward, even when decrypting, so they keep the
+      // schedule from the fourth argument, as the encryptor does. Other modes keep the fifth, and
+      // the unused array is discarded.
+      if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
+        rounds = BlockCipherCore.a(key, 0, key.Length, subkeys, new uint[64]);
+      } 
+      else { rounds = BlockCipherCore.a(key, 0, key.Length, new uint[64], subkeys); }
+      ar=true;
+      at = true;
+    }
+    /// <exclude/>
+    protected override void TransformBlock() {
+      // This test must match the one in the constructor, or a block would run with the wrong
+      // schedule.
+      if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
+        BlockCipherCore.k(bl, subkeys, rounds);
+      }
+      else {
+        BlockCipherCore.Y(bl, subkeys, rounds);
+      }
+    }
+  }
+
+} //namespace

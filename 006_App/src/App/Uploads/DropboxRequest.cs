@@ -1,0 +1,2060 @@
+using System;
+using System.IO;
+using System.Net;
+using System.Security;
+
+namespace App.Uploads {
+class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTransferClient {
+    
+       public AccountInfo GetAccountInfo() {
+           return accountInfo;
+       }
+
+       public string GetNodes() {
+           return folderCursor.a();
+       }
+
+       public void SetFolderCursor(string s) {
+           // A folder cursor and a change marker are never both held: setting either one to a
+           // non-empty value clears the other. Setting an empty value clears nothing, so the two
+           // setters cannot call each other in a loop.
+           if ((M(s) > 0) && (M(GetChangeMarker()) > 0)) {
+               SetChangeMarker("");
+           }
+           folderCursor.M(s);
+       }
+
+       public int GetCreateLinkVisibility() {
+           return createLinkVisibility;
+       }
+
+       public void SetCreateLinkVisibility(int val) {
+           if (val < 0 || val > 2) throw new ProviderException(202, "CreateLinkVisibility must be set to 0, 1, or 2.");
+           createLinkVisibility = val;
+       }
+
+       public int GetSubTree() {
+           return downloadType;
+       }
+
+       public void SetDownloadType(int val) {
+           if (val < 0 || val > 2) throw new ProviderException(202, "DownloadType must be set to 0, 1, or 2.");
+           downloadType = val;
+       }
+
+       public string GetRevisionId() {
+           return revisionId.a();
+       }
+
+       public void SetRevisionId(string s) {
+           // An empty value is allowed and clears the revision. Any other value must be longer
+           // than "rev:" and start with it, so "rev:" on its own is rejected.
+           if ((M(s) > 0) && !IsRevision(s)) throw new ProviderException(202, "Invalid revision Id, must start with \"rev:\".");
+           revisionId.M(s);
+       }
+
+       public int GetListRevisionsMode() {
+           return listRevisionsMode;
+       }
+
+       public void SetListRevisionsMode(int val) {
+           if (val < 0 || val > 2) throw new ProviderException(202, "ListRevisionsMode must be set to 0, 1, or 2.");
+           listRevisionsMode = val;
+       }
+
+       public int GetMaxResults() {
+           return maxResults;
+       }
+
+       public void SetMaxResults(int val) {
+           // The && binds before ||, so this reads (val != -1 && val < 1) || val > 2000. For
+           // example, -1 and 1 through 2000 pass, while 0, -2 and 2001 throw. A value of -1 leaves
+           // out the "limit" field entirely.
+           if (val != -1 && val < 1 || val > 2000) throw new ProviderException(202, "Valid values for MaxResults are -1 or 1-2000 (inclusive).");
+           maxResults = val;
+       }
+
+       public int GetMaxRevisionResults() {
+           return maxRevisionResults;
+       }
+
+       public void SetMaxRevisionResults(int val) {
+           // This uses the same precedence as SetMaxResults: -1 or 1 through 100 pass, and 0 or
+           // 101 throw.
+           if (val != -1 && val < 1 || val > 100) throw new ProviderException(202, "Valid values for MaxRevisionResults are -1 or 1-100 (inclusive).");
+           maxRevisionResults = val;
+       }
+
+       public int GetMaxSearchResults() {
+           return maxSearchResults;
+       }
+
+       public void SetMaxSearchResults(int val) {
+           // This uses the same precedence as SetMaxResults: -1 or 1 through 1000 pass, and 0 or
+           // 1001 throw.
+           if (val != -1 && val < 1 || val > 1000) throw new ProviderException(202, "Valid values for MaxSearchResults are -1 or 1-1000 (inclusive).");
+           maxSearchResults = val;
+       }
+
+       public string GetChangeMarker() {
+           return changeMarker.a();
+       }
+
+       public void SetChangeMarker(string s) {
+           // This mirrors SetFolderCursor. A non-empty change marker drops the folder cursor, so
+           // the next ListFolderAll starts from the marker and not from a page cursor.
+           if ((M(s) > 0) && (M(GetNodes()) > 0)) {
+               SetFolderCursor("");
+           }
+           changeMarker.M(s);
+       }
+
+       public EntryList GetHeaders() {
+           return headers;
+       }
+
+       public bool IsRenameIfExists() {
+           return renameIfExists;
+       }
+
+       public void SetRenameIfExists(bool val) {
+           renameIfExists = val;
+       }
+
+       public byte[] GetContent() {
+           return content.m();
+       }
+
+       public void SetContent(byte[] value) {
+           content.a(value);
+       }
+
+       public string GetFolderPath() {
+           return folderPath.a();
+       }
+
+       public void SetFolderPath(string s) {
+           folderPath.M(s);
+       }
+
+       public EntryList GetResourceResults() {
+           return resources;
+       }
+
+       public string GetFileCategories() {
+           return fileCategories.a();
+       }
+
+       public void SetFileCategories(string s) {
+           fileCategories.M(s);
+       }
+
+       public string GetFileExtensions() {
+           return fileExtensions.a();
+       }
+
+       public void SetFileExtensions(string s) {
+           fileExtensions.M(s);
+       }
+
+       public int GetSearchMode() {
+           return searchMode;
+       }
+
+       public void SetSearchMode(int val) {
+           if (val < 0 || val > 1) throw new ProviderException(202, "SearchMode must be set to 0 or 1.");
+           searchMode = val;
+       }
+
+       public string GetSearchCursor() {
+           return searchCursor.a();
+       }
+
+       public void SetSearchCursor(string s) {
+           searchCursor.M(s);
+       }
+
+       public bool IsSearchFilenameOnly() {
+           return searchFilenameOnly;
+       }
+
+       public void SetSearchFilenameOnly(bool val) {
+           searchFilenameOnly = val;
+       }
+
+       public string GetSharedLinkCursor() {
+           return sharedLinkCursor.a();
+       }
+
+       public void SetSharedLinkCursor(string s) {
+           sharedLinkCursor.M(s);
+       }
+
+       public EntryList GetSharedLinkResults() {
+           return sharedLinks;
+       }
+
+       public int GetThumbnailFormat() {
+           return thumbnailFormat;
+       }
+
+       public void SetThumbnailFormat(int val) {
+           if (val < 0 || val > 1) throw new ProviderException(202, "ThumbnailFormat must be set to 0 or 1");
+           thumbnailFormat = val;
+       }
+
+       public int GetThumbnailMode() {
+           return thumbnailMode;
+       }
+
+       public void SetThumbnailMode(int val) {
+           if (val < 0 || val > 2) throw new ProviderException(202, "ThumbnailMode must be set to 0, 1, or 2.");
+           thumbnailMode = val;
+       }
+
+       public int GetThumbnailSize() {
+           return thumbnailSize;
+       }
+
+       public void SetThumbnailSize(int val) {
+           if (val < 0 || val > 8) throw new ProviderException(202, "ThumbnailSize must be set to a value in the range 0-8 (inclusive).");
+           thumbnailSize = val;
+       }
+
+       public string GetUploadSessionId() {
+           return uploadSessionId.a();
+       }
+
+       public void SetUploadSessionId(string s) {
+           uploadSessionId.M(s);
+       }
+
+       public override void Refresh() {
+           base.Refresh();
+           // ResetState runs after the base refresh, so every setting, cursor and stored result
+           // goes back to its default.
+           ResetState();
+       }
+
+       protected internal override string EvaluateFunction(ConfigProperty ln) {
+            // Each branch below returns the current value when its W() check holds. Otherwise it
+            // stores the new value and falls through to the empty return. The three account
+            // entries are read-only.
+            if (ln.i("AccountHomeNamespace") && ln.W()) {
+                return accountInfo.u();
+            }
+            else if (ln.i("AccountHomePath") && ln.W()) {
+                return accountInfo.P();
+            }
+            else if (ln.i("AccountRootNamespace") && ln.W()) {
+                return accountInfo.f();
+            }
+            else if (ln.i("AllowCopySharedFolders")) {
+                if (ln.W()) return this.allowCopySharedFolders ? "True" : "False";
+                this.allowCopySharedFolders = ln.m();
+            }
+            else if (ln.i("AllowFolderDownloads")) {
+                if (ln.W()) return this.allowFolderDownloads ? "True" : "False";
+                allowFolderDownloads = ln.m();
+            }
+            else if (ln.i("AllowOwnershipTransfers")) {
+                if (ln.W()) return this.allowOwnershipTransfers ? "True" : "False";
+                this.allowOwnershipTransfers = ln.m();
+            }
+            else if (ln.i("ClientModifiedTime")) {
+                if (ln.W()) return clientModifiedTime.a();
+                clientModifiedTime.M(ln.y());
+            }
+            else if (ln.i("CreateLinkExpiration")) {
+                if (ln.W()) return this.createLinkExpiration.a();
+                this.createLinkExpiration.M(ln.y());
+            }
+            else if (ln.i("CreateLinkPassword")) {
+                if (ln.W()) return this.createLinkPassword.a();
+                this.createLinkPassword.M(ln.y());
+            }
+            else if (ln.i("CreateLinkVisibility")) {
+                if (ln.W()) return GetCreateLinkVisibility().ToString();
+                SetCreateLinkVisibility(ln.u());
+            }
+            else if (ln.i("IfRevision")) {
+                if (ln.W()) return GetRevisionId();
+                SetRevisionId(ln.y());
+            }
+            else if (ln.i("IncludeDeleted")) {
+                if (ln.W()) return includeDeleted ? "True" : "False";
+                includeDeleted = ln.m();
+            }
+            else if (ln.i("IncludeMounted")) {
+                if (ln.W()) return includeMounted ? "True" : "False";
+                includeMounted = ln.m();
+            }
+            else if (ln.i("ListRevisionsMode")) {
+                if (ln.W()) return GetListRevisionsMode().ToString();
+                SetListRevisionsMode(ln.u());
+            }
+            else if (ln.i("MaxResults")) {
+                if (ln.W()) return GetMaxResults().ToString();
+                SetMaxResults(ln.u());
+            }
+            else if (ln.i("MaxRevisionResults")) {
+                if (ln.W()) return GetMaxRevisionResults().ToString();
+                SetMaxRevisionResults(ln.u());
+            }
+            else if (ln.i("MaxSearchResults")) {
+                if (ln.W()) return GetMaxSearchResults().ToString();
+                SetMaxSearchResults(ln.u());
+            }
+            else if (ln.i("MuteFileUploads")) {
+                if (ln.W()) return muteFileUploads ? "True" : "False";
+                muteFileUploads = ln.m();
+            }
+            else if (ln.i("PermanentlyDelete")) {
+                if (ln.W()) return permanentlyDelete ? "True" : "False";
+                permanentlyDelete = ln.m();
+            }
+            else if (ln.i("RecurseSubfolders")) {
+                if (ln.W()) return recurseSubfolders ? "True" : "False";
+                recurseSubfolders = ln.m();
+            }
+            else if (ln.i("RenameIfExists")) {
+                if (ln.W()) return IsRenameIfExists() ? "True" : "False";
+                SetRenameIfExists(ln.m());
+            }
+            else if (ln.i("ThumbnailFormat")) {
+                if (ln.W()) return GetThumbnailFormat().ToString();
+                SetThumbnailFormat(ln.u());
+            }
+            else if (ln.i("ThumbnailMode")) {
+                if (ln.W()) return GetThumbnailMode().ToString();
+                SetThumbnailMode(ln.u());
+            }
+            else if (ln.i("ThumbnailSize")) {
+                if (ln.W()) return GetThumbnailSize().ToString();
+                SetThumbnailSize(ln.u());
+            }
+            else {
+                return base.EvaluateFunction(ln);
+            }
+            return "";
+       }
+
+
+   public String CopyResource(String f, String t) {
+     TextBuilder ft=new TextBuilder(), tt=new TextBuilder();
+     ValidateResourcePath("FromResource", f, true, false, true, false, false, ft);
+     // The target may be a bare id only when renameIfExists is set; a target given as an id with a
+     // path is always accepted. The source may never be an id with a path.
+     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
+
+
+     CopyOrMove(ft.a(), tt.a(), true);
+     SetPath("/json/metadata/id");
+
+     return GetText();
+   }
+
+       public void AddHeader(string s, string s2) {
+           C(headers, s, s2, false);
+       }
+
+       public string CreateFolder(string s) {
+           TextBuilder ur=new TextBuilder();
+
+           // A bare id is not accepted for a new folder. An id followed by a path is resolved into
+           // a full path before the request is sent.
+           ValidateResourcePath("NewFolderPath", s, true, true, false, false, false, ur);
+           ResolveParentPath(ur);
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", ur.a());
+           WriteBool("autorename", renameIfExists);
+           this.resultWriter.EJ();
+
+           C("https://api.dropboxapi.com/2/files/create_folder_v2", 2, this.resultWriter.V());
+           SetPath("/json/metadata/id");
+
+           return GetText();
+       }
+
+       public string CreateSharedLink(string s) {
+           TextBuilder ur=new TextBuilder();
+           
+           ValidateResourcePath("Resource", s, true, true, true, false, false, ur);
+
+           // A password is required only for visibility 2. For other visibilities, an empty value
+           // is sent in its place, and any stored password is not included.
+           if ((createLinkVisibility == 2) && (createLinkPassword.h() == 0)) throw new ProviderException(202, "Must set CreateLinkPassword before calling this method when CreateLinkVisibility is set to 2.");
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", ur.a());
+           this.resultWriter.l("settings");
+           this.resultWriter.EV();
+           FormatVisibility(createLinkVisibility, ur);
+           WriteAttribute("requested_visibility", ur.a());
+           // The same builder ur is reused here. It first held the path and then the visibility
+           // text, and from this line on it holds the password.
+           ur.M((createLinkVisibility == 2) ? createLinkPassword.a() : "");
+           WriteValue("link_password", ur.a(), 2);
+           WriteValue("expires", createLinkExpiration.a(), 2);
+           this.resultWriter.EJ();
+           this.resultWriter.EJ();
+
+           C("https://api.dropboxapi.com/2/sharing/create_shared_link_with_settings", 2, this.resultWriter.V());
+           SetPath("/json/url");
+
+           return GetText();
+       }
+
+       public void DeleteResource(string s) {
+           TextBuilder ur=new TextBuilder();
+
+           ValidateResourcePath("Resource", s, true, true, true, false, false, ur);
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", ur.a());
+           WriteValue("parent_rev", revisionId.a(), 2);
+           this.resultWriter.EJ();
+
+           C(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.V());
+       }
+
+       public void DownloadResource(string s) {
+           TextBuilder ur=new TextBuilder();
+
+           ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
+           MetadataEntry metaData = new MetadataEntry();
+           LoadMetadata(ur.a(), metaData);
+
+           // A folder can only be downloaded as a zip archive. Downloading one throws unless
+           // AllowFolderDownloads is on, and thumbnail settings never apply to it.
+           bool isFolder = metaData.JJ() == 1;
+
+           if (isFolder && !allowFolderDownloads) throw new ProviderException(607, "The AllowDownloadFolders configuration setting must be enabled before attempting to download a folder resource.");
+           // A file whose metadata carries an export format goes through the export endpoint and
+           // not the plain download endpoint.
+           bool isExport = !isFolder && (M(metaData.N()) > 0);
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", ur.a());
+
+           // Thumbnail format, mode and size are written only for file thumbnails. Previews and
+           // plain downloads send only the path.
+           if (!isFolder && (downloadType == 1)) {
+               FormatThumbnailFormat(thumbnailFormat, ur);
+               WriteAttribute("format", ur.a());
+               FormatThumbnailMode(thumbnailMode, ur);
+               WriteAttribute("mode", ur.a());
+               FormatThumbnailSize(thumbnailSize, ur);
+               WriteAttribute("size", ur.a());
+           }
+
+           this.resultWriter.EJ();
+           Ey("arg", this.resultWriter.V());
+
+           if (isFolder) {
+               ExecuteDownload("https://content.dropboxapi.com/2/files/download_zip", false);
+           }
+           else {
+               // The export extension is built as "." plus the export format, compared in the case
+               // form given by s(), and appended to the local name only when the Jp test on the
+               // current name fails.
+               if (isExport && (this.E.H() > 0) && (ben == null)) {
+                   TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
+                   tmp.M(".");
+                   tmp.g(metaData.N());
+                   tmp.s();
+
+                   inp.M(this.E.C());
+                   inp.s();
+
+                   if (!inp.Jp(tmp.a())) {
+                       this.E.H(".");
+                       this.E.H(metaData.N());
+
+                       Rx(this.E);
+                   }
+               }
+
+               switch (downloadType) {
+                   case 0:
+                       ExecuteDownload(isExport ? "https://content.dropboxapi.com/2/files/export" : "https://content.dropboxapi.com/2/files/download", !isExport);
+                       break;
+                   case 1:
+                       ExecuteDownload("https://content.dropboxapi.com/2/files/get_thumbnail", false);
+                       break;
+                   case 2:
+                       ExecuteDownload("https://content.dropboxapi.com/2/files/get_preview", false);
+                       break;
+               }
+           }
+       }
+
+       public void LoadAccountDetails() {
+           try {
+               // beq is set only for the two account calls and is cleared even when one of them
+               // fails.
+               beq = true;
+               wt();
+
+               accountInfo.N();
+
+               // Each call resets noContentType through Cleanup, so it is set again before the
+               // second request.
+               noContentType = true;
+               C("https://api.dropboxapi.com/2/users/get_current_account", 2, "");
+               ParseAccount(accountInfo);
+
+               noContentType = true;
+               C("https://api.dropboxapi.com/2/users/get_space_usage", 2, "");
+               ParseSpaceUsage(accountInfo);
+           }
+           finally {
+               beq = false;
+           }
+       }
+
+       public void ListFolder(string s) {
+           TextBuilder ur=new TextBuilder(), rs=new TextBuilder();
+           
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
+           
+           rs.M("https://api.dropboxapi.com/2/files/list_folder");
+           rs.g("/get_latest_cursor");
+           
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", ur.a());
+           WriteBool("recursive", recurseSubfolders);
+           WriteBool("include_deleted", includeDeleted);
+           WriteBool("include_mounted_folders", includeMounted);
+           if (maxResults > 0) {
+               WriteInt("limit", maxResults);
+           }
+           this.resultWriter.EJ();
+
+           C(rs.a(), 2, this.resultWriter.V());
+
+           SetChangeMarker(IsDefined("/json/cursor") ? GetText() : "");
+       }
+
+       public void GetMetadata(string s) {
+           TextBuilder ur=new TextBuilder();
+           
+           ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
+
+           MetadataEntry metaData = new MetadataEntry();
+           FetchMetadata(ur.a(), metaData);
+           
+           // GetMetadata replaces the whole result list with this one entry.
+           resources.Clear();
+           resources.Add(metaData);
+           FireResourceList(metaData.k(), metaData.S(), metaData.r(), metaData.JJ(), metaData.C(), metaData.JE(), metaData.H(), metaData.f(), metaData.X(), metaData.W());
+       }
+
+       public void ListFolderAll(string s) {
+           TextBuilder ur=new TextBuilder();
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
+           ExecuteListRequest(0, ur.a(), "");
+       }
+
+       public void ListFolderPage(string s) {
+           TextBuilder ur=new TextBuilder();
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
+           ExecuteListRequest(1, ur.a(), "");
+       }
+
+       public void ListFileRevisions(string s) {
+           TextBuilder ur=new TextBuilder();
+           ValidateResourcePath("FileResource", s, true, true, true, false, false, ur);
+           ExecuteListRequest(2, ur.a(), "");
+       }
+
+       public void ListSharedLinks(string s) {
+           TextBuilder ur = new TextBuilder();
+           ValidateResourcePath("Resource", s, true, true, true, false, true, ur);
+
+           SetupWriter();
+           // A stored cursor takes precedence over the path. With neither, the body is empty and
+           // no content type is sent.
+           if (this.sharedLinkCursor.h() > 0) {
+               this.resultWriter.EV();
+               WriteAttribute("cursor", this.sharedLinkCursor.a());
+               this.resultWriter.EJ();
+           }
+           else if (ur.h() > 0)
+           {
+               this.resultWriter.EV();
+               WriteAttribute("path", ur.a());
+               this.resultWriter.EJ();
+           }
+           else {
+               noContentType = true;
+           }
+
+           C("https://api.dropboxapi.com/2/sharing/list_shared_links", 2, this.resultWriter.V());
+
+           // Earlier links are kept only when the previous call left a cursor and base.U holds.
+           // The cursor check comes before the cursor is replaced below.
+           if (!base.U || (this.sharedLinkCursor.h() == 0)) {
+               sharedLinks.Clear();
+           }
+           ParseSharedLinks();
+
+           // The cursor is kept only while has_more is true, so an empty cursor means the last
+           // page has been read.
+           SetSharedLinkCursor(IsDefined("/json/has_more") && IsTrueLiteral() && IsDefined("/json/cursor") ? GetText() : "");
+       }
+
+   public void MoveResource(String f, String t) {
+     TextBuilder ft=new TextBuilder(), tt=new TextBuilder();
+     ValidateResourcePath("FromResource", f, true, false, true, false, false, ft);
+     // This applies the same source and target rules as CopyResource.
+     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
+
+
+     CopyOrMove(ft.a(), tt.a(), false);
+   }
+
+   public String RestoreRevision(String r, String t) {
+     TextBuilder ur=new TextBuilder(), tt=new TextBuilder();
+     ValidateResourcePath("Revision", r, false, false, false, true, false, ur);
+     ValidateResourcePath("ToResourcePath", t, true, false, false, false, false, tt);
+
+     ur.H(4);
+
+     SetupWriter();
+     this.resultWriter.EV();
+     WriteAttribute("rev", ur.a());
+     WriteAttribute("path", tt.a());
+     this.resultWriter.EJ();
+
+     C("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.V());
+     SetPath("/json/id");
+
+     return GetText();
+   }
+
+       public void RevokeSharedLink(string s) {
+           Eh(s, "Invalid value provided for SharedLink.");
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("url", s);
+           this.resultWriter.EJ();
+
+           M("https://api.dropboxapi.com/2/sharing/revoke_shared_link", 2, this.resultWriter.V(), false);
+       }
+
+   public void SearchFolder(String folderPath, String query) {
+     TextBuilder ur=new TextBuilder();
+     ValidateResourcePath("FolderResource", folderPath, true, true, true, false, true, ur);
+     ExecuteListRequest(3, ur.a(), query);
+   }
+
+       public void SendRequest(string m, string p, string r) {
+           int iMethod = y(m, 2);
+           // Only GET and POST are accepted, and the path is joined to the API root with exactly
+           // one '/' between them.
+           if (iMethod != 1 && iMethod != 2) throw new ProviderException(202, "HttpMethod must be GET or POST.");
+
+           if (M(p) == 0) throw new ProviderException(202, "RequestPath must not be empty.");
+
+           TextBuilder url = new TextBuilder();
+           url.M("https://api.dropboxapi.com/2");
+
+           if (p[0] != '/') {
+               url.N('/');
+           }
+
+           url.g(p);
+
+           // An empty body is sent without a content type.
+           if (M(r) == 0) {
+               noContentType = true;
+           }
+
+           j(false, -1, false);
+           M(url.a(), iMethod, r, false);
+           a(content, false);
+
+           if (IsJson()) {
+               TextBuilder tmp = new TextBuilder();
+
+               UQ(tmp);
+               WriteContent(tmp);
+           }
+       }
+
+       public string UploadFile(string s) {
+           TextBuilder md = new TextBuilder();
+           // An existing revision turns the upload into an update against that revision.
+           // Otherwise, the upload overwrites only when renaming is off and bee holds; in every
+           // other case it adds.
+           if (revisionId.h() > 0) {
+               md.M("update");
+           }
+           else if (!renameIfExists && bee) {
+               md.M("overwrite");
+           }
+           else {
+               md.M("add");
+           }
+
+           TextBuilder url = new TextBuilder();
+           // A bare id target is allowed only when the upload replaces an existing file (update or
+           // overwrite), never when it adds a new one.
+           ValidateResourcePath("NewFileResource", s, true, true, !md.W("add"), false, false, url);
+
+           HandleUpload(url.a(), md.a());
+           SetPath("/json/id");
+           return GetText();
+       }
+
+       public bool WaitForChanges(int iTimeout) {
+           // The long-poll wait must be 30 to 480 seconds, and a change marker from a full listing
+           // is required.
+           if (iTimeout < 30 || iTimeout > 480) throw new ProviderException(202, "Timeout must be a value in the range 30-480 (inclusive).");
+
+           if (changeMarker.h() == 0) throw new ProviderException(202, "NextChangeMarker must be populated before calling this method.");
+
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("cursor", changeMarker.a());
+           WriteInt("timeout", iTimeout);
+           this.resultWriter.EJ();
+
+           bool bRet = false;
+           int oldTimeout = ((HttpClientBase)this).d();
+
+           try {
+               // The HTTP timeout is set 90 seconds longer than the wait, so the connection
+               // outlasts the server's hold. Example: a wait of 480 allows 570 seconds. The old
+               // timeout is restored even on failure.
+               cG(iTimeout + 90);
+               // The long-poll request is sent without the authorization value.
+               noAuthorization = true;
+               C("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.V());
+
+               bRet = IsDefined("/json/changes") && IsTrueLiteral();
+           }
+           finally {
+               cG(oldTimeout);
+           }
+
+           return bRet;
+       }
+       
+//***************************************************************************
+//* Builds the JSON arguments of an upload request from the supplied values.
+//* When a resumable upload is committed, the arguments hold the session
+//* cursor and the commit information.
+//*
+//* @param path
+//* @param upMode
+//* @param commitLength
+//* @param jsonObj
+//***************************************************************************
+       private void BuildUploadArgs(string path, string upMode, long commitLength, TextBuilder jsonObj) {
+           SetupWriter();
+           this.resultWriter.EV();
+
+           // When a session is committed, the usual upload fields move inside a "commit" object
+           // next to a "cursor" object that holds the session id and the offset. The matching
+           // extra close is at the end of this method.
+           if ((commitLength > 0) && bel) {
+               if (uploadSessionId.h() == 0) throw new ProviderException(508, "UploadSessionId must be set before attempting to commit a resumable upload.");
+
+               this.resultWriter.l("cursor");
+               this.resultWriter.EV();
+               WriteAttribute("session_id", uploadSessionId.a());
+               WriteLong("offset", commitLength);
+               this.resultWriter.EJ();
+
+               this.resultWriter.l("commit");
+               this.resultWriter.EV();
+           }
+
+           WriteAttribute("path", path);
+
+           // An update mode is sent as an object with ".tag" set to "update" and the revision to
+           // replace. The other modes are sent as a plain string.
+           if (T(upMode, "update") == 0) {
+               this.resultWriter.l("mode");
+               this.resultWriter.EV();
+               WriteAttribute(".tag", upMode);
+               WriteAttribute("update", revisionId.a());
+               this.resultWriter.EJ();
+           }
+           else {
+               WriteAttribute("mode", upMode);
+           }
+
+           WriteBool("autorename", renameIfExists);
+           WriteValue("client_modified", clientModifiedTime.a(), 2);
+           WriteBool("mute", muteFileUploads);
+           this.resultWriter.EJ();
+
+           if ((commitLength > 0) && bel) {
+               this.resultWriter.EJ();
+           }
+
+           jsonObj.M(this.resultWriter.V());
+       }
+
+//***************************************************************************
+//* Parses the provided input, ensuring it is a valid format for a Dropbox
+//* resource request. It also restructures the given path to ensure it ends
+//* and begins correctly.
+//***************************************************************************
+       private void ValidateResourcePath(string sPathType, string s, bool bAllowPath, bool bAllowIdPath, bool bAllowId, bool bAllowRevision, bool bAllowEmpty, TextBuilder ur) {
+           TextBuilder ftemp=new TextBuilder();
+           
+           ftemp.M(s);
+           // A single trailing '/' is dropped first. That makes "/" empty, which is valid only
+           // where bAllowEmpty is set, and it turns "docs/" into "docs", which the steps below
+           // turn into "/docs".
+           if ((ftemp.h() > 0) && (ftemp.JM(ftemp.h() - 1) == '/')) {
+               ftemp.h(0, ftemp.h() - 1);
+           }
+
+           // The accepted shapes are tried in this order: empty (only where allowed), an id
+           // followed by a path, a bare id, and a revision. Any of these is copied through
+           // unchanged. Only plain paths get a leading '/' added.
+           if ((bAllowEmpty && ftemp.h() == 0) || (bAllowIdPath && IsIdPath(ftemp.a())) || (bAllowId && IsId(ftemp.a())) || (bAllowRevision && IsRevision(ftemp.a()))) {
+               ur.M(ftemp.a());
+               return;
+           }
+           else if (bAllowPath && (ftemp.h() > 0)) {
+               if (ftemp.JM(0) != '/') {
+                   ur.M("/");
+               }
+
+               ur.g(ftemp.a());
+
+               // If the prefixed text is still not a valid path (for example, it contains "id:"),
+               // ur is emptied and the error below names the original input s.
+               if (IsPath(ur.a())) {
+                   return;
+               }
+               else {
+                   ur.x();
+               }
+           }
+
+           ftemp.C("Invalid value \"%s\" provided for the '%s' parameter.", new object[] { s, sPathType });
+           throw new ProviderException(604, ftemp.a());
+       }
+
+//***************************************************************************
+//* Builds and makes a "copy_v2" or "move_v2" request with the correct settings
+//*
+//* @param fromPath verified resource path
+//* @param toPath verified resource path
+//* @param toCopy if true, the request will be built for a copy resource, not a move (delete)
+//***************************************************************************
+       private void CopyOrMove(string fromPath, string toPath, bool toCopy) {
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("from_path", fromPath);
+           WriteAttribute("to_path", toPath);
+           WriteBool("autorename", renameIfExists);
+           WriteBool(toCopy ? "allow_shared_folder" : "allow_ownership_transfer", toCopy ? allowCopySharedFolders : allowOwnershipTransfers);
+           this.resultWriter.EJ();
+
+           C(toCopy ? "https://api.dropboxapi.com/2/files/copy_v2" : "https://api.dropboxapi.com/2/files/move_v2", 2, this.resultWriter.V());
+       }
+
+//***************************************************************************
+//* Executes the download API with the given method, setting the correct
+//* parameters before starting the transaction.
+//*
+//* @param m API url to be used
+//***************************************************************************
+       private void ExecuteDownload(string m, bool isDwnld) {
+           TextBuilder tmpDwnld=new TextBuilder(), tmpUpld=new TextBuilder();
+
+           try {
+               UN(isDwnld);
+
+               // When resuming from offset bej, a Range header is added to the extra header text.
+               // Example: with bej = 1024 the line "Range: bytes=1024-" asks for the rest of the
+               // file.
+               if (bej > 0) {
+                   tmpDwnld.M(LM());
+                   // A copy taken before the Range line is added is put back in the finally block,
+                   // so the Range header does not carry over to later requests.
+                   tmpUpld.M(LM());
+
+                   // If the existing header text does not end with CRLF, one is added so the Range
+                   // line starts on its own line.
+                   if (tmpDwnld.h() > 0 && !tmpDwnld.Jp("\r\n")) {
+                       tmpDwnld.g("\r\n");
+                   }
+
+                   tmpDwnld.g("Range: bytes=");
+                   tmpDwnld.Y(bej);
+                   tmpDwnld.g("-\r\n");
+
+                   bM(tmpDwnld.a());
+               }
+
+               // Every request starts from a cleared flag set, so callers must set
+               // noAuthorization, noContentType or skipHeaders again before each call that needs
+               // them.
+               noContentType = true;
+               UB(isDwnld);
+
+               M(m, 2, "", false);
+           }
+           finally {
+               bM(tmpUpld.a());
+               wI();
+           }
+
+           a(content, isDwnld);
+       }
+
+
+//***************************************************************************
+//* Fetches cached Metadata using Resource/Path provided (if present)
+//*
+//* @param resource Resource Path or ID
+//* @return cached Metadata
+//***************************************************************************
+       private MetadataEntry FindCachedMetadata(string resource) {
+           // An empty key never matches. Otherwise, the first cached entry whose k(), r() or f()
+           // matches is returned; r() is compared through g().
+           if (M(resource) == 0) return null;
+
+           for (int i = 0; i < resources.N(); ++i) {
+               MetadataEntry entry = (MetadataEntry)resources.k(i);
+
+               if (T(resource, entry.k()) == 0 || g(resource, entry.r()) == 0 || T(resource, entry.f()) == 0) {
+                   return entry;
+               }
+           }
+
+           return null;
+       }
+
+//***************************************************************************
+//* Fetches Resource Metadata using the Resource Path provided... will utilize
+//* cached metadata if possible
+//*
+//* @param resource Resource Path or ID
+//*
+//* @return Metadata for the given Resource
+//***************************************************************************
+       private void LoadMetadata(string resource, MetadataEntry entry) {
+           MetadataEntry tmp = FindCachedMetadata(resource);
+           if (tmp != null) {
+               // A cached entry is copied into the caller's entry, so the caller never holds a
+               // reference into the result list.
+               entry.y(tmp);
+           }
+           else {
+               FetchMetadata(resource, entry);
+           }
+       }
+
+
+//***************************************************************************
+//* Parse User Account Type from account_type API response
+//*
+//* @param sAccountType account type response ("basic" or "pro" or "business")
+//* @return AccountType Enumeration
+//***************************************************************************
+       private int ParseAccountType(string sAccountType) {
+           // Any type other than basic or pro, including an unknown one, maps to 2.
+           if (T(sAccountType, "basic") == 0) return 0;
+           else if (T(sAccountType, "pro") == 0) return 1;
+           else return 2;
+       }
+
+//***************************************************************************
+//* Parse the shared link visibility from the resolved_visibility API response
+//*
+//* @param sVisibility visibility response ("public", "team_only", "password", ...)
+//* @return Visibility value
+//***************************************************************************
+       private int ParseVisibility(string sVisibility) {
+           // Unknown visibility tags map to 4.
+           if (T(sVisibility, "public") == 0) return 0;
+           else if (T(sVisibility, "team_only") == 0) return 1;
+           else if (T(sVisibility, "password") == 0) return 2;
+           else if (T(sVisibility, "team_and_password") == 0) return 3;
+           else return 4;
+       }
+
+
+//***************************************************************************
+//* Creates a String containing the sharing visibility neccessary for an API
+//* request, based on the given input integer value.
+//*
+//* @param visibility integer value
+//***************************************************************************
+       private void FormatVisibility(int visibility, TextBuilder sVisibility) {
+           // The setter allows only 0 through 2, so cases 3 and 4 are reached only through direct
+           // calls. Any unmatched value is sent as public.
+           switch (visibility) {
+               case 1:
+                   sVisibility.M("team_only");
+                   break;
+               case 2:
+                   sVisibility.M("password");
+                   break;
+               case 3:
+                   sVisibility.M("team_and_password");
+                   break;
+               case 4:
+                   sVisibility.M("shared_folder_only");
+                   break;
+               default:
+                   sVisibility.M("public");
+                   break;
+           }
+       }
+
+//***************************************************************************
+//* Creates a String containing the list_revisions mode neccessary for an API
+//* request, based on the given input integer value.
+//*
+//* @param mode integer value
+//***************************************************************************
+       private void FormatListRevisionsMode(int mode, TextBuilder sListrevisionsmode) {
+           if (mode == 1) {
+               sListrevisionsmode.M("path");
+           }
+           else if (mode == 2) {
+               sListrevisionsmode.M("id");
+           }
+           else throw new ProviderException(508, "Invalid list revisions mode.");
+       }
+
+//***************************************************************************
+//* Creates a String containing the file status neccessary for an API request,
+//* based on the given input integer value.
+//*
+//* @param status integer value
+//***************************************************************************
+       private void FormatFileStatus(int status, TextBuilder sFilestatus) {
+           if (status == 1) sFilestatus.M("deleted");
+           else sFilestatus.M("active");
+       }
+
+//***************************************************************************
+//* Sends GetMetadata request with the given path and handles the nested
+//* Metadata response
+//*
+//* @param path verified resource path
+//***************************************************************************
+       protected internal void FetchMetadata(string path, MetadataEntry entry) {
+           SetupWriter();
+           this.resultWriter.EV();
+           WriteAttribute("path", path);
+           WriteBool("include_deleted", includeDeleted);
+           this.resultWriter.EJ();
+           C("https://api.dropboxapi.com/2/files/get_metadata", 2, this.resultWriter.V());
+
+           ParseMetadata("/json", entry);
+       }
+
+//***************************************************************************
+//* Creates a json string containing the thumbnail format neccessary for an API
+//* request, based on the given input integer value.
+//*
+//* @param format integer value
+//***************************************************************************
+       private void FormatThumbnailFormat(int format, TextBuilder sFormat) {
+           if (format == 1) sFormat.M("png");
+           else sFormat.M("jpeg");
+       }
+
+//***************************************************************************
+//* Creates a json string containing the thumbnail mode neccessary for an API
+//* request, based on the given input integer value.
+//*
+//* @param mode integer value
+//***************************************************************************
+       private void FormatThumbnailMode(int mode, TextBuilder sMode) {
+           switch (mode) {
+               case 1:
+                   sMode.M("bestfit");
+                   break;
+               case 2:
+                   sMode.M("fitone_bestfit");
+                   break;
+               default:
+                   sMode.M("strict");
+                   break;
+           }
+       }
+
+//***************************************************************************
+//* Creates a json string containing the thumbnail size neccessary for an API
+//* request, based on the given input integer value.
+//*
+//* @param size integer value
+//***************************************************************************
+       private void FormatThumbnailSize(int size, TextBuilder sSize) {
+           // Size 1 falls through to the default, "w64h64", which is also the size set by
+           // ResetState.
+           switch (size) {
+               case 0:
+                   sSize.M("w32h32");
+                   break;
+               case 2:
+                   sSize.M("w128h128");
+                   break;
+               case 3:
+                   sSize.M("w256h256");
+                   break;
+               case 4:
+                   sSize.M("w480h320");
+                   break;
+               case 5:
+                   sSize.M("w640h480");
+                   break;
+               case 6:
+                   sSize.M("w960h640");
+                   break;
+               case 7:
+                   sSize.M("w1024h768");
+                   break;
+               case 8:
+                   sSize.M("w2048h1536");
+                   break;
+               default:
+                   sSize.M("w64h64");
+                   break;
+           }
+       }
+
+//***************************************************************************
+//* Evaluates a given resource given as a path. This returns true if the resource
+//* is a path to the root folder OR if the resource path begins with an '/'
+//* and holds no "id:" part
+//*
+//* @param resource the DropboxResource to verify as a path
+//***************************************************************************
+       private bool IsPath(string resource) {
+           int resLen = M(resource);
+           // An empty string counts as a path (the root). Otherwise, the text must be at least 2
+           // characters long and must not contain "id:" anywhere, so "/" alone and "/a/id:x" are
+           // both rejected.
+           return resLen == 0 || (resLen > 1 && b("/", resource, 1) == 0 && !resource.Contains("id:"));
+       }
+
+//***************************************************************************
+//* Returns true if the resource is an ID followed by a relative path
+//* (it starts with "id:" and holds a '/' after the ID)
+//*
+//* @param resource resource object to verify
+//***************************************************************************
+       private bool IsIdPath(string resource) {
+           // The text needs more than 6 characters and a '/' at index 4 or later, so at least one
+           // character must sit between "id:" and the slash. For example, "id:ab/c" (7 characters)
+           // passes, while "id:a/b" (6 characters) fails the length test.
+           return M(resource) > 6 && b("id:", resource, 3) == 0 && resource.IndexOf('/', 4) >= 4;
+       }
+
+//***************************************************************************
+//* Returns true if the resource is a plain ID (it starts with "id:" and
+//* holds no '/')
+//*
+//* @param resource the resource to validate
+//***************************************************************************
+       private bool IsId(string resource) {
+           // A bare id is "id:" followed by at least one character and no '/' anywhere. For
+           // example, "id:x" passes and "id:x/" fails.
+           return M(resource) > 3 && b("id:", resource, 3) == 0 && resource.IndexOf('/') == -1;
+       }
+
+//***************************************************************************
+//* Returns true if the resource is a resource revision (it starts with "rev:")
+//*
+//* @param resource resource object to verify
+//***************************************************************************
+       private bool IsRevision(string resource) {
+           // The text must be longer than the 4-character prefix, so "rev:" on its own is not a
+           // revision.
+           return M(resource) > 4 && b("rev:", resource, 4) == 0;
+       }
+
+//***************************************************************************
+//* Build an API method based on the input type, resource and cursor
+//* if a Cursored Request is supplied. This builds and executes the following API
+//* call combinations:
+//*   ListFolder / ListFolder Continue
+//*   ListRevisions
+//*   Search / Search Continue
+//*
+//* @param requestType (Folder = 0 or 1, Revisions = 2, Search = 3)
+//* @param path verified resource path
+//* @param id search query
+//***************************************************************************
+       private void ExecuteListRequest(int requestType, string path, string id) {
+           TextBuilder url=new TextBuilder(), tmp=new TextBuilder();
+           
+           bool isCursoredRequest = false;
+           
+           SetupWriter();
+           this.resultWriter.EV();
+           switch (requestType) {
+               case 0:
+               case 1:
+                   TextBuilder cursorId=new TextBuilder();
+                   
+                   // A paged listing continues only from folderPath. A full listing prefers the
+                   // page cursor and otherwise falls back to the change marker, which asks only
+                   // for changes made since that marker.
+                   if (requestType == 1) {
+                       isCursoredRequest = folderPath.h() > 0;
+                       cursorId.JR(folderPath);
+                   }
+                   else {
+                       isCursoredRequest = folderCursor.h() > 0;
+                       cursorId.JR(isCursoredRequest ? folderCursor : changeMarker);
+                   }
+                   
+                   url.M("https://api.dropboxapi.com/2/files/list_folder");
+                   
+                   // A cursor takes the place of all listing options: the continue endpoint
+                   // receives only the cursor, so path, recursion and limit settings have no
+                   // effect on that request.
+                   if (cursorId.h() > 0) {
+                       url.g("/continue");
+                       WriteAttribute("cursor", cursorId.a());
+                   }
+                   else {
+                       WriteAttribute("path", path);
+                       WriteBool("recursive", recurseSubfolders);
+                       WriteBool("include_deleted", includeDeleted);
+                       WriteBool("include_mounted_folders", includeMounted);
+                       if (maxResults > 0) {
+                           WriteInt("limit", maxResults);
+                       }
+                   }
+                   break;
+
+               case 2:
+                   int useMode;
+                   // Mode 0 picks a mode by itself: a bare "id:" resource is listed by id (2) and
+                   // anything else by path (1). FormatListRevisionsMode throws for any value other
+                   // than 1 or 2, and useMode never holds another value.
+                   if (listRevisionsMode != 0)
+                       useMode = listRevisionsMode;
+                   else useMode = IsId(path) ? 2 : 1;
+                   
+                   url.M("https://api.dropboxapi.com/2/files/list_revisions");
+                   FormatListRevisionsMode(useMode, tmp);
+                   WriteAttribute("path", path);
+                   WriteAttribute("mode", tmp.a());
+                   if (maxRevisionResults > 0) {
+                       WriteInt("limit", maxRevisionResults);
+                   }
+                   break;
+
+               case 3:
+                   // A stored search cursor wins over the query and the folder, so a new search
+                   // needs the cursor cleared first.
+                   if (searchCursor.h() > 0) {
+                       isCursoredRequest = true;
+                       url.M("https://api.dropboxapi.com/2/files/search/continue_v2");
+                       WriteAttribute("cursor", searchCursor.a());
+                   }
+                   else {
+                       StringList tmpList=new StringList();
+                       
+                       url.M("https://api.dropboxapi.com/2/files/search_v2");
+                       WriteAttribute("query", id);
+                       this.resultWriter.l("options");
+                       this.resultWriter.EV();
+                       WriteValue("path", path, 2);
+                       FormatFileStatus(searchMode, tmp);
+                       WriteAttribute("file_status", tmp.a());
+                       WriteBool("filename_only", searchFilenameOnly);
+                       s(fileCategories.a(), ",", tmpList);
+                       WriteNamedArray("file_categories", tmpList, 2);
+                       s(fileExtensions.a(), ",", tmpList);
+                       WriteNamedArray("file_extensions", tmpList, 2);
+                       // A value of -1 leaves out max_results, so the service applies its own
+                       // default.
+                       if (maxSearchResults > 0) {
+                           WriteInt("max_results", maxSearchResults);
+                       }
+                       this.resultWriter.EJ();
+                   }
+                   break;
+           }
+           this.resultWriter.EJ();
+
+           C(url.a(), 2, this.resultWriter.V());
+
+           // Earlier results are kept only when the same list type is continued through a cursor
+           // and base.U holds. lastRequestType starts at -1, so the first list call after a reset
+           // always clears the results.
+           if (!(base.U && (lastRequestType == requestType) && isCursoredRequest)) {
+               resources.Clear();
+           }
+           ParseResourceList();
+
+           //Store the cursors used by continuing requests
+           if (requestType != 2) {
+               bool hasMore = IsDefined("/json/has_more") && IsTrueLiteral();
+               switch (requestType) {
+                   case 0:
+                       // A full folder listing leaves exactly one cursor behind. With has_more it
+                       // becomes the page cursor for the next call. Without has_more the final
+                       // cursor becomes the change marker that WaitForChanges needs.
+                       SetFolderCursor(hasMore && IsDefined("/json/cursor") ? GetText() : "");
+                       SetChangeMarker(!hasMore && IsDefined("/json/cursor") ? GetText() : "");
+                       break;
+                   case 1:
+                       // The page cursor of a paged folder listing is kept in folderPath, and it
+                       // is cleared once has_more is false.
+                       SetFolderPath(hasMore && IsDefined("/json/cursor") ? GetText() : "");
+                       break;
+                   case 3:
+                       SetSearchCursor(hasMore && IsDefined("/json/cursor") ? GetText() : "");
+                       break;
+               }
+           }
+
+           // This is updated last, so the keep-or-clear test above compares against the type of
+           // the previous call.
+           lastRequestType = requestType;
+       }
+
+//***************************************************************************
+//* Handles the get_current_account response and stores the Account
+//* Data in the given AccountInfo Object.
+//*
+//* @param acctData contains the AccountInfo object to be filled
+//***************************************************************************
+       private void ParseAccount(AccountInfo acctData) {
+           //Top Level Data
+           if (IsDefined("/json/country")) {
+               acctData.j(GetText());
+           }
+           
+           //Name Section
+           if (IsDefined("/json/name/display_name")) {
+               acctData.C(GetText());
+           }
+           if (IsDefined("/json/email")) {
+               acctData.u(GetText());
+           }
+           if (IsDefined("/json/name/given_name")) {
+               acctData.N(GetText());
+           }
+           
+           //Root Info Section
+           if (IsDefined("/json/root_info/home_path")) {
+               acctData.W(GetText());
+           }
+           if (IsDefined("/json/root_info/home_namespace_id")) {
+               acctData.S(GetText());
+           }
+           
+           if (IsDefined("/json/account_id")) {
+               acctData.d(GetText());
+           }
+           
+           if (IsDefined("/json/name/surname")) {
+               acctData.r(GetText());
+           }
+           
+           if (IsDefined("/json/root_info/root_namespace_id")) {
+               acctData.i(GetText());
+           }
+           
+           //Team Section
+           if (IsDefined("/json/team/id")) {
+               acctData.f(GetText());
+           }
+           if (IsDefined("/json/team_member_id")) {
+               acctData.o(GetText());
+           }
+           if (IsDefined("/json/team/name")) {
+               acctData.q(GetText());
+           }
+
+           if (IsDefined("/json/account_type/.tag")) {
+               acctData.LT(ParseAccountType(GetText()));
+           }
+       }
+
+//***************************************************************************
+//* Handles the nested get_space_usage Metadata response and stores the space
+//* data in the given AccountInfo Object.
+//*
+//* @param acctData contains the AccountInfo object to be filled
+//***************************************************************************
+       private void ParseSpaceUsage(AccountInfo acctData) {
+           if (IsDefined("/json/used")) {
+               acctData.LL(this.GetLongValue());
+           }
+           
+           SetPath("/json/allocation/.tag");
+           //if individual... otherwise it's "team" allocation
+           if (T("individual", GetText()) == 0) {
+               if (IsDefined("/json/allocation/allocated")) {
+                   acctData.z(GetLongValue());
+               }
+           }
+           else {
+               if (IsDefined("/json/allocation/allocated")) {
+                   acctData.e(GetLongValue());
+               }
+               if (IsDefined("/json/allocation/used")) {
+                   acctData.k(GetLongValue());
+               }
+               if (IsDefined("/json/allocation/user_within_team_space_allocated")) {
+                   acctData.z(GetLongValue());
+               }
+               
+               // If no per-user allocation is set, the team's allocated value is used in its
+               // place.
+               if (acctData.LL() == 0) {
+                   acctData.z(acctData.C());
+               }
+           }
+       }
+
+//***************************************************************************
+//* Handle Nested Resource Metadata returned from list_revisions, list_folder
+//* and search API commands and store the relevant data into our Resource
+//* Metadata Collection List
+//***************************************************************************
+       private void ParseResourceList() {
+           TextBuilder url = new TextBuilder();
+           // A top-level is_deleted flag marks every entry in the response as deleted.
+           bool isDeleted = IsDefined("/json/is_deleted") && IsTrueLiteral();
+           bool isSearchResultSet = IsDefined("/json/matches");
+
+           if (!isSearchResultSet) {
+               SetPath("/json/entries");
+           }
+
+           // Child positions are 1-based, so the loop runs from 1 through the count. Search
+           // results nest each item's metadata two levels down under matches.
+           int rev = GetChildCount(), offset = 1;
+           while (offset <= rev) {
+               MetadataEntry metaDataEntry = new MetadataEntry();
+
+               url.C(isSearchResultSet ? "/json/matches/[%d]/metadata/metadata" : "/json/entries/[%d]", new object[] { offset });
+               ParseMetadata(url.a(), metaDataEntry);
+
+               if (isDeleted) {
+                   metaDataEntry.u(true);
+               }
+
+               resources.Add(metaDataEntry);
+               FireResourceList(metaDataEntry.k(), metaDataEntry.S(), metaDataEntry.r(), metaDataEntry.JJ(), metaDataEntry.C(), metaDataEntry.JE(), metaDataEntry.H(), metaDataEntry.f(), metaDataEntry.X(), metaDataEntry.W());
+
+               offset++;
+           }
+       }
+
+//***************************************************************************
+//* Parses the nested Metadata response one Resource at a time. Path indicates
+//* the path to be used to parse the API response to extract the full Metadata of
+//* the desired Resource.
+//*
+//* @param path
+//* @param metaData contains the MetadataEntry object to be filled
+//***************************************************************************
+       private void ParseMetadata(string path, MetadataEntry metaData) {
+           TextBuilder tmp=new TextBuilder();
+           bool isFile = true;
+
+           if (IsDefinedPair(path, "/.tag")) {
+               tmp.M(GetText());
+
+               metaData.u(tmp.W("deleted"));
+               isFile = !tmp.W("folder");
+           }
+
+           metaData.i(isFile ? 0 : 1);
+
+           if (IsDefinedPair(path, "/name")) {
+               metaData.j(GetText());
+           }
+           if (IsDefinedPair(path, "/path_lower")) {
+               metaData.d(GetText());
+           }
+
+           // A deleted entry keeps only its tag, name and lowercase path. Its id, sharing, size
+           // and revision are not read.
+           if (metaData.W()) return;
+
+           if (IsDefinedPair(path, "/id")) {
+               metaData.g(GetText());
+           }
+
+           //Initialize Sharing Permissions before parsing metadata
+           metaData.H(0);
+
+           if (IsDefinedPair(path, "/sharing_info")) {
+               // Only the first matching flag is used: traverse_only gives 2 and no_access gives 3
+               // (folders only), and read_only gives 1.
+               if (!isFile && IsDefinedPair(path, "/sharing_info/traverse_only") && IsTrueLiteral()) {
+                   metaData.H(2);
+               }
+               else if (!isFile && IsDefinedPair(path, "/sharing_info/no_access") && IsTrueLiteral()) {
+                   metaData.H(3);
+               }
+               else if (IsDefinedPair(path, "/sharing_info/read_only") && IsTrueLiteral()) {
+                   metaData.H(1);
+               }
+
+               if (!isFile && IsDefinedPair(path, "/sharing_info/shared_folder_id")) {
+                   metaData.t(GetText());
+               }
+               if (IsDefinedPair(path, "/sharing_info/parent_shared_folder_id")) {
+                   metaData.q(GetText());
+               }
+           }
+
+           if (isFile) {
+               if (IsDefinedPair(path, "/client_modified")) {
+                   metaData.S(GetText());
+               }
+               if (IsDefinedPair(path, "/export_info/export_as")) {
+                   metaData.C(GetText());
+               }
+               if (IsDefinedPair(path, "/content_hash")) {
+                   metaData.k(GetText());
+               }
+               if (IsDefinedPair(path, "/server_modified")) {
+                   metaData.e(GetText());
+               }
+               if (IsDefinedPair(path, "/rev")) {
+                   // The "rev:" prefix is added so the stored value can be passed back to
+                   // SetRevisionId. An empty rev gives only the 4 prefix characters and is not
+                   // stored.
+                   tmp.M("rev:");
+                   tmp.g(GetText());
+                   
+                   if (tmp.h() > 4) {
+                       metaData.o(tmp.a());
+                   }
+               }
+               if (IsDefinedPair(path, "/size")) {
+                   metaData.N(GetLongValue());
+               }
+           }
+       }
+
+//***************************************************************************
+//* Handle Nested Shared_Link_Metadata returned from list_shared_links
+//* API command and store the relevant data into our Shared_Link_Metadata Collection
+//* List
+//***************************************************************************
+       private void ParseSharedLinks() {
+           TextBuilder url = new TextBuilder();
+           SetPath("/json/links");
+
+           int rev = GetChildCount(), offset = 1;
+           while (offset <= rev)
+           {
+               SharedLinkEntry linkEntry = new SharedLinkEntry();
+
+               url.C("/json/links/[%d]", new object[] { offset });
+               ParseSharedLink(url.a(), linkEntry);
+
+               sharedLinks.Add(linkEntry);
+               FireSharedLinkList(linkEntry.u(), linkEntry.y(), linkEntry.q(), linkEntry.a(), linkEntry.m(), linkEntry.V(), linkEntry.W());
+
+               offset++;
+           }
+       }
+
+//***************************************************************************
+//* Parses the nested Shared_Link_Metadata response one Link at a time. Path indicates
+//* the path to be used to parse the API response to extract the full Metadata of
+//* the desired Link.
+//*
+//* @param path
+//* @param entry contains the SharedLinkEntry object to be filled
+//***************************************************************************
+       private void ParseSharedLink(string path, SharedLinkEntry entry) {
+           // A link without a tag is treated as a parse failure and stops the whole listing. The
+           // value "file" maps to 0 and any other tag to 1.
+           if (!IsDefinedPair(path, "/.tag")) throw new ProviderException(600, "Cannot parse shared link.");
+
+           entry.i(T("file", GetText()) == 0 ? 0 : 1);
+
+           if (IsDefinedPair(path, "/link_permissions/can_revoke")) {
+               entry.e(IsTrueLiteral());
+           }
+           if (IsDefinedPair(path, "/expires")) {
+               entry.S(GetText());
+           }
+           if (IsDefinedPair(path, "/id")) {
+               entry.H(GetText());
+           }
+           if (IsDefinedPair(path, "/name")) {
+               entry.P(GetText());
+           }
+           if (IsDefinedPair(path, "/path_lower")) {
+               entry.N(GetText());
+           }
+           if (IsDefinedPair(path, "/url")) {
+               entry.l(GetText());
+           }
+
+           if (IsDefinedPair(path, "/link_permissions/resolved_visibility/.tag")) {
+               entry.W(ParseVisibility(GetText()));
+           }
+       }
+
+//***************************************************************************
+//* Resolves a resource given as an ID followed by a relative path into a
+//* full path, by looking up the metadata of the resource the ID refers to.
+//*
+//* @param ResourcePath to resolve if neccessary
+//***************************************************************************
+       private void ResolveParentPath(TextBuilder ResourcePath) {
+           if (!IsIdPath(ResourcePath.a())) {
+               return;
+           }
+
+           TextBuilder tmpUrl=new TextBuilder();
+           MetadataEntry tmpMData=new MetadataEntry();
+
+           tmpUrl.M(ResourcePath.a());
+           // Example: "id:abc/sub/new" is cut at its first '/' to give "id:abc". The metadata for
+           // that id is fetched, and its path from r() replaces the id part of the full text.
+           tmpUrl.h(0, tmpUrl.JK('/'));
+
+           FetchMetadata(tmpUrl.a(), tmpMData);
+           ResourcePath.j(tmpUrl.a(), tmpMData.r());
+       }
+
+       
+//***************************************************************************
+//* Handle the upload, including resumable uploads of large files which are
+//* sent through an upload session before the session is finished with the
+//* resource arguments
+//*
+//* @param resource resource path to upload.
+//* @param mode upload mode ("add", "overwrite" or "update")
+//***************************************************************************
+       private void HandleUpload(string resource, string mode) {
+           // To resume a chunked upload, the caller must supply the session id that the earlier
+           // chunks were sent under.
+           if (bel && bej > 0 && uploadSessionId.h() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
+
+           wb();
+
+           TextBuilder tmpFile = new TextBuilder();
+           bool inited = false;
+           long commitLength = UH(content);
+
+           // When there is data to send and wy() holds, the content is first written to a
+           // temporary file, and commitLength becomes that file's length. The finally block below
+           // removes the file only if it was created.
+           if ((commitLength > 0 || beo != null) && wy()) {
+               UU(tmpFile);
+               t(tmpFile.a(), true, content, beo);
+
+               inited = true;
+               commitLength = US(tmpFile.a());
+           }
+
+           TextBuilder tmpContentType=new TextBuilder(), fStream=new TextBuilder();
+           int origTimeout;
+
+           // The content type, the extra header text and the timeout are saved before the upload
+           // changes them. All three are restored in the finally block, even when the upload
+           // fails.
+           tmpContentType.M(LJ());
+           fStream.M(LM());
+
+           origTimeout = yN();
+           try {
+               wt();
+               Tz("application/octet-stream");
+               beq = true;
+
+               TextBuilder jsonObj=new TextBuilder();
+
+               // A chunked upload sends the data through session start and append calls. The
+               // finish call then carries only the JSON arguments, with the total length as the
+               // commit offset.
+               if (commitLength > 0 && bel) {
+                   bn(0);
+                   m(commitLength, content, tmpFile.a());
+
+                   BuildUploadArgs(resource, mode, commitLength, jsonObj);
+                   Ey("arg", jsonObj.a());
+
+                   C("https://content.dropboxapi.com/2/files/upload_session/finish", 2, "");
+                   // Once the finish call succeeds, the session is closed, so the stored id is
+                   // cleared to stop it from being reused.
+                   uploadSessionId.x();
+               }
+               else {
+                   BuildUploadArgs(resource, mode, commitLength, jsonObj);
+
+                   Ey("arg", jsonObj.a());
+                   SendUploadData(commitLength, tmpFile.a());
+               }
+           }
+           finally {
+               if (inited) Ue(tmpFile.a());
+
+               Tz(tmpContentType.a());
+               bM(fStream.a());
+               bn(origTimeout);
+
+               beq = false;
+
+               Cleanup();
+           }
+
+       }
+
+//***************************************************************************
+//* Finish the upload by sending the binary data: the content buffer, a file,
+//* or a stream (only one of which will be filled).
+//***************************************************************************
+       private void SendUploadData(long oldEndOffset, string fileName) {
+           try {
+               UJ(oldEndOffset);
+
+               if (Ui(fileName)) {
+                   SendRequestBody("https://content.dropboxapi.com/2/files/upload", 2, content.m(), content.l(), true);
+               }
+               else {
+                   C("https://content.dropboxapi.com/2/files/upload", 2, "");
+               }
+           }
+           finally {
+               wr();
+           }
+       }
+
+//***************************************************************************
+//* Overridden fragmentation method which implements the Upload Session
+//* API commands by sending the input data in chunks before finalizing the
+//* upload request with JSON arguments that act as 'resource metadata'
+//*
+//* @param b data chunk to be sent
+//* @param totalLength total length of the upload
+//***************************************************************************
+       protected internal override void UploadChunk(ByteBuffer b, long totalLength) {
+           // The first chunk opens a session and carries no arg header. Every later chunk is
+           // appended under the stored session id at offset bej.
+           if (uploadSessionId.h() != 0) {
+               TextBuilder tmpArg = new TextBuilder();
+               tmpArg.C("{\"cursor\":{\"session_id\":\"%s\",\"offset\":%lld}}", new object[] { uploadSessionId.a(), bej });
+               
+               Ey("arg", tmpArg.a());
+           }
+
+           SendRequestBody(uploadSessionId.h() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.m(), b.l(), uploadSessionId.h() == 0);
+
+           if (uploadSessionId.h() == 0) {
+               // A start call that returns no session id would leave later chunks with nowhere to
+               // go, so the upload stops here.
+               if (!IsDefined("/json/session_id")) throw new ProviderException(600, "Failed to create upload session.");
+
+               uploadSessionId.M(GetText());
+           }
+
+           // The offset grows by each chunk's length. Example: with 4 MB chunks, the appends go
+           // out at 4194304, 8388608 and so on.
+           bej += b.l();
+       }
+
+//***************************************************************************
+//* Builds API GET Arguments from User Input
+//* @param request path
+//* @param GET params
+//***************************************************************************
+       private void BuildRequestUrl(string APIRequest, TextBuilder APIHeaders) {
+           APIHeaders.M(APIRequest);
+           APIHeaders.I();
+
+           // With skipHeaders set, only the bare request text is copied, and neither custom
+           // headers nor query values are added.
+           if (skipHeaders) return;
+
+           for (int i = 0; i < headers.N(); ++i) {
+               HeaderEntry temp = (HeaderEntry)headers.k(i);
+               Ey(temp.j(), temp.m());
+           }
+
+           int qIndex = APIHeaders.JK('?');
+
+           //Unify APIRequest
+           if (qIndex > -1) {
+               StringList strList = new StringList();
+               TextBuilder nvPair = new TextBuilder();
+               TextBuilder nvValue = new TextBuilder();
+
+               s(APIHeaders.JE(qIndex + 1), "&", strList);
+               APIHeaders.h(0, qIndex);
+
+               for (int i = 0; i < strList.A(); ++i) {
+                   nvPair.M(strList.O(i));
+
+                   int eqIndex = nvPair.JK('=');
+
+                   // A pair without '=' or ending in '=' is passed on with an empty value. A pair
+                   // that starts with '=' has no name and is skipped. Example: "a=1&b&=x" gives
+                   // a=1 and b with an empty value.
+                   if (eqIndex < 0 || eqIndex >= nvPair.h() - 1) {
+                       nvValue.x();
+                   }
+                   else if(eqIndex > 0) {
+                       nvValue.M(nvPair.JE(eqIndex + 1));
+                       nvPair.h(0, eqIndex);
+                   }
+                   else continue;
+
+                   Ey(nvPair.a(), nvValue.a());
+               }
+           }
+
+           //append appropriate GET params if need be
+           for (int i = 0; i < base.J.N(); ++i) {
+               HeaderEntry tmpQP = (HeaderEntry)base.J.k(i);
+
+               APIHeaders.N(i > 0 ? '&' : '?');
+               APIHeaders.JN(tmpQP.j());
+               APIHeaders.N('=');
+               APIHeaders.JN(tmpQP.m());
+           }
+       }
+
+//***************************************************************************
+//* Sends the request to the API with the given body data
+//*
+//* @param m API url to be used
+//* @param rType the type of the request (GET, POST)
+//* @param s additional data necessary for the request (byte array)
+//* @param bLength length of byte array
+//* @param WebRequest is this a webrequest?
+//***************************************************************************
+       protected internal override void SendRequestBody(string m, int rType, byte[] s, int bLength, bool WebRequest) {
+           TextBuilder temp=new TextBuilder(), temp2=new TextBuilder(), tempType=new TextBuilder();
+
+           // A negative length means the whole array is sent.
+           if (bLength < 0) bLength = s.Length;
+
+           try {
+               // The authorization value and the content type are cleared only for this request.
+               // Each is put back in the finally block, but only when the saved copy was
+               // non-empty.
+               if (noAuthorization) {
+                   temp2.M(LQ());
+                   bO("");
+               }
+
+               if (noContentType) {
+                   tempType.M(LJ());
+                   Tz("");
+               }
+
+               BuildRequestUrl(m, temp);
+               TJ(temp.a());
+
+               k(s, 0, bLength);
+               N(rType, WebRequest);
+           }
+           finally {
+               if (temp2.h() > 0) {
+                   bO(temp2.a());
+               }
+
+               if (tempType.h() > 0) {
+                   Tz(tempType.a());
+               }
+
+               // While beq is set, wt() is not called here. Multi-step operations set beq around
+               // their calls and call wt() themselves.
+               if (!beq) wt();
+
+               wh();
+               Cleanup();
+           }
+       }
+
+       //Resets the per-request flags... called with every API call
+       protected internal override void Cleanup() {
+           noAuthorization = false;
+           noContentType = false;
+           skipHeaders = false;
+
+           base.Cleanup();
+       }
+
+       //*************************************************************************
+       //* Overridden Error handler which grabs the correct error information from
+       //* the associated json response
+       //*************************************************************************
+       protected internal override void ThrowServerError(TextBuilder resBody) {
+           TextBuilder errorMessage=new TextBuilder();
+
+           SetupJsonWriter();
+           try {
+               jsonWriter.d(resBody.a());
+               jsonWriter.En();
+               jsonWriter.q("/json/error/.tag");
+               errorMessage.C("Server Error [%s]", new object[] { GetText() });
+               if (IsDefined("/json/user_message")) {
+                   errorMessage.M(": %s", new object[] { GetText() });
+               }
+               else if (IsDefined("/json/error_summary")) {
+                   errorMessage.M(": %s", new object[] { GetText() });
+                   errorMessage.JL('.');
+               }
+           }
+           catch (System.Exception)
+           {
+               errorMessage.d(resBody.V());
+           }
+
+           // An invalid or expired token gives code 603 so callers can tell it apart from other
+           // server errors, which give 600.
+           if (errorMessage.Jq("invalid_access_token") || errorMessage.Jq("expired_access_token"))
+               throw new ProviderException(603, errorMessage.a());
+           else throw new ProviderException(600, errorMessage.a());
+       }
+
+       
+   public override void FireFragmentComplete(int iUploadID, int iPercentDone, bool[] bCancel) {
+       if (events != null) {
+           events.FireFragmentComplete(iUploadID, iPercentDone, bCancel);
+       }
+   }
+
+   public void FireResourceList(string sPath, string sName, string sID, int iResourceType, string sOwningUser, long lSize, int iSharingPermissions, string sSharedFolder, string sParentSharedFolder, bool bReadOnly) {
+       if (events != null) {
+           events.FireResourceList(sPath, sName, sID, iResourceType, sOwningUser, lSize, iSharingPermissions, sSharedFolder, sParentSharedFolder, bReadOnly);
+       }
+   }
+
+   public void FireSharedLinkList(string sType, string sID, string sName, string sPath, int iVisbility, int iExpires, string sURL) {
+       if (events != null) {
+           events.FireSharedLinkList(sType, sID, sName, sPath, iVisbility, iExpires, sURL);
+       }
+   }
+
+/////////////////////////////////////////////////////////////////
+   // Class Variables
+/////////////////////////////////////////////////////////////////
+   private bool allowCopySharedFolders;
+   private bool allowFolderDownloads;
+   private bool allowOwnershipTransfers;
+   private int createLinkVisibility;
+   private int downloadType;
+   private bool includeDeleted;
+   private bool includeMounted;
+   private int listRevisionsMode;
+   private int maxResults;
+   private int maxRevisionResults;
+   private int maxSearchResults;
+   private bool muteFileUploads;
+   private bool permanentlyDelete;
+   private bool recurseSubfolders;
+   private bool renameIfExists;
+   private int searchMode;
+   private bool searchFilenameOnly;
+   private int thumbnailFormat;
+   private int thumbnailMode;
+   private int thumbnailSize;
+   private AccountInfo accountInfo = new AccountInfo();
+   private EntryList headers = new EntryList();
+   private EntryList resources = new EntryList();
+   private EntryList sharedLinks = new EntryList();
+   private TextBuilder folderCursor = new TextBuilder();
+   private TextBuilder createLinkExpiration = new TextBuilder();
+   private TextBuilder createLinkPassword = new TextBuilder();
+   private TextBuilder revisionId = new TextBuilder();
+   private TextBuilder changeMarker = new TextBuilder();
+   private ByteBuffer content = new ByteBuffer();
+   private TextBuilder folderPath = new TextBuilder();
+   private TextBuilder fileCategories = new TextBuilder();
+   private TextBuilder fileExtensions = new TextBuilder();
+   private TextBuilder searchCursor = new TextBuilder();
+   private TextBuilder sharedLinkCursor = new TextBuilder();
+   private TextBuilder clientModifiedTime = new TextBuilder();
+   private TextBuilder uploadSessionId = new TextBuilder();
+   private bool noAuthorization;
+   private bool noContentType;
+   private bool skipHeaders;
+   private int lastRequestType;
+   private IDropboxEvents events = null;
+
+/////////////////////////////////////////////////////////////////
+//* Constructor
+/////////////////////////////////////////////////////////////////
+    public DropboxRequest(object callingControl, object container) : base(callingControl, container) {
+      // Events are raised only when the calling control implements IDropboxEvents. Otherwise, the
+      // Fire methods do nothing.
+      if ( callingControl is IDropboxEvents ) events = (IDropboxEvents) callingControl;
+      ResetState();
+    }
+    
+    private void ResetState() {
+      allowCopySharedFolders = false;
+      this.allowFolderDownloads = false;
+      allowOwnershipTransfers = false;
+      createLinkVisibility = 0;
+      downloadType = 0;
+      noAuthorization = false;
+      noContentType = false;
+      skipHeaders = false;
+      includeDeleted = false;
+      // These are the defaults after construction or Refresh. A limit of -1 means none is sent,
+      // mounted folders are included, and size 1 selects 64x64 thumbnails.
+      includeMounted = true;
+      lastRequestType = -1;
+      listRevisionsMode = 0;
+      maxResults = -1;
+      maxRevisionResults = -1;
+      maxSearchResults = -1;
+      muteFileUploads = false;
+      permanentlyDelete = false;
+      recurseSubfolders = false;
+      renameIfExists = false;
+      searchMode = 0;
+      searchFilenameOnly = false;
+      thumbnailFormat = 0;
+      thumbnailMode = 0;
+      thumbnailSize = 1;
+      
+      Tz("application/json");
+
+      accountInfo.N();
+      folderCursor.x();
+      createLinkExpiration.x();
+      createLinkPassword.x();
+      revisionId.x();
+      changeMarker.x();
+      headers.Clear();
+      resources.Clear();
+      content.t();
+      folderPath.x();
+      fileCategories.x();
+      fileExtensions.x();
+      searchCursor.x();
+      sharedLinks.Clear();
+      sharedLinkCursor.x();
+      clientModifiedTime.x();
+      uploadSessionId.x();
+
+    }
+    
+  }
+}

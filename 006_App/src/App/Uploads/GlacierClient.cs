@@ -1,0 +1,2072 @@
+using System;
+using System.Xml.Serialization;
+using System.Xml.Schema;
+using System.Windows.Forms;
+using System.Runtime.InteropServices;
+
+
+namespace App.Uploads
+{
+	internal sealed class GlacierClient : PathParser
+	{
+		//Properties
+		private EntryList jobs = new EntryList();
+		public EntryList GetJobs()
+		{
+			return jobs;
+		}
+
+		private int completionFilter;
+		private int statusFilter;
+		private int operation;
+		private int jobType;
+		private int partNumber;
+		private int maxVaultResults;
+		private int maxJobResults;
+		private int maxPartResults;
+		private int maxUploadResults;
+		private int inventoryFormat;
+		private int partSizeMb;
+		private EntryList uploads = new EntryList();
+		public EntryList GetUploads()
+		{
+			return uploads;
+		}
+
+		private EntryList parts = new EntryList();
+		public EntryList GetParts()
+		{
+			return parts;
+		}
+
+		private long archiveSize;
+		private bool useSsl;
+		private SignatureBuilder signer;
+		private XmlPathReader xmlReader;
+		private JsonPathReader jsonReader;
+		private bool isJson;
+		private EntryList vaults = new EntryList();
+		private NotificationConfig notificationConfig = new NotificationConfig();
+		private TextBuilder requestId = new TextBuilder();
+		private ByteBuffer payload = new ByteBuffer();
+		private TextBuilder responseText = new TextBuilder();
+		private TextBuilder vaultMarker = new TextBuilder();
+		private TextBuilder jobMarker = new TextBuilder();
+		private TextBuilder partMarker = new TextBuilder();
+		private TextBuilder uploadMarker = new TextBuilder();
+		private TextBuilder archiveId = new TextBuilder();
+		private TextBuilder snsTopic = new TextBuilder();
+		private TextBuilder vaultName = new TextBuilder();
+		private TextBuilder archiveDescription = new TextBuilder();
+		private TextBuilder treeHash = new TextBuilder();
+		private TextBuilder uploadId = new TextBuilder();
+		private TextBuilder jobId = new TextBuilder();
+		private TextBuilder retrievalByteRange = new TextBuilder();
+		private TextBuilder outputByteRange = new TextBuilder();
+		private TextBuilder jobDescription = new TextBuilder();
+		private TextBuilder contentHash = new TextBuilder();
+		private TextBuilder location = new TextBuilder();
+		private StringList partHashes = new StringList();
+		private TextBuilder baseUrl = new TextBuilder();
+		private TextBuilder rawHeaders = new TextBuilder();
+		private TextBuilder region = new TextBuilder();
+		private TextBuilder accountId = new TextBuilder();
+		private TextBuilder accessKey = new TextBuilder();
+
+		public NotificationConfig GetNotificationConfig()
+		{
+			return notificationConfig;
+		}
+
+		public void SetNotificationConfig(NotificationConfig value)
+		{
+			notificationConfig = value;
+		}
+
+		public string AccountId()
+		{
+			return accountId.a();
+		}
+
+		public void SetAccountId(string value)
+		{
+			accountId.M(value);
+			accountId.C();
+		}
+
+		public string GetRawResponseHeaders()
+		{
+			return rawHeaders.a();
+		}
+
+		public void SetRawResponseHeaders(string value)
+		{
+			rawHeaders.M(value);
+		}
+
+		public byte[] ReadPayload()
+		{
+			return payload.m();
+		}
+
+		public void SetPayload(byte[] value)
+		{
+			payload.a(value);
+		}
+
+		public string GetBaseUrl()
+		{
+			return baseUrl.a();
+		}
+
+		/// <summary>
+		/// A trailing slash is removed so the paths BuildUrl adds, which all start with "/", do not
+		/// give a double slash.
+		/// </summary>
+		public void SetBaseUrl(string value)
+		{
+			baseUrl.M(value);
+			baseUrl.I();
+			if (baseUrl.Jp("/"))
+			{
+				baseUrl.h(0, baseUrl.h() - 1);
+			}
+		}
+
+		public byte[] GetResponseBytes()
+		{
+			return Codec.cZ(responseText.a());
+		}
+
+		public string GetJobMarker()
+		{
+			return jobMarker.a();
+		}
+
+		public void SetJobMarker(string value)
+		{
+			jobMarker.M(value);
+		}
+
+		public string GetUploadMarker()
+		{
+			return uploadMarker.a();
+		}
+
+		public void SetUploadMarker(string value)
+		{
+			uploadMarker.M(value);
+		}
+
+		public string GetPartMarker()
+		{
+			return partMarker.a();
+		}
+
+		public void SetPartMarker(string value)
+		{
+			partMarker.M(value);
+		}
+
+		public string GetRegion()
+		{
+			return region.a();
+		}
+
+		/// <summary>
+		/// An empty region falls back to us-east-1, and the short form "eu" is mapped to eu-west-1.
+		/// Any other value is used as given.
+		/// </summary>
+		public void SetRegion(string value)
+		{
+			region.M(value);
+			region.F();
+			bool matches = region.h() == 0;
+			if (matches)
+			{
+				region.M("us-east-1");
+			}
+			matches = region.W("eu");
+			if (matches)
+			{
+				region.M("eu-west-1");
+			}
+			UpdateBaseUrl();
+		}
+
+		public string GetAccessKey()
+		{
+			return accessKey.a();
+		}
+
+		public void SetAccessKey(string value)
+		{
+			accessKey.M(value);
+			accessKey.C();
+		}
+
+		public bool GetUseSsl()
+		{
+			return useSsl;
+		}
+
+		public void SetUseSsl(bool value)
+		{
+			useSsl = value;
+			UpdateBaseUrl();
+		}
+
+		public EntryList GetVaults()
+		{
+			return vaults;
+		}
+
+		public string GetVaultMarker()
+		{
+			return vaultMarker.a();
+		}
+
+		public void SetVaultMarker(string value)
+		{
+			vaultMarker.M(value);
+		}
+
+		//Constructors/Finalizers
+		public GlacierClient(object owner, object context) : base(owner, context)
+		{
+			if(owner is GlacierEventListener) listener = (GlacierEventListener)owner;
+			signer = new SignatureBuilder(context);
+			xmlReader = new XmlPathReader(null, this);
+			jsonReader = new JsonPathReader(null, this);
+			Reset();
+		}
+		//Methods
+		private GlacierEventListener listener = null;
+
+		public override void cU()
+		{
+			base.cU();
+			Reset();
+		}
+
+		/// <summary>
+		/// By default SSL is on, the region is us-east-1, each page holds up to 1000 items, and the
+		/// part size is 1 MB. Calling SetRegion here also rebuilds the base URL.
+		/// </summary>
+		private void Reset()
+		{
+			statusFilter = 0;
+			completionFilter = 0;
+			operation = 0;
+			jobType = 0;
+			partNumber = 0;
+			maxVaultResults = 1000;
+			maxJobResults = 1000;
+			maxPartResults = 1000;
+			maxUploadResults = 1000;
+			inventoryFormat = 0;
+			partSizeMb = 1;
+			archiveSize = 0;
+			useSsl = true;
+			isJson = false;
+			jobs.Clear();
+			uploads.Clear();
+			parts.Clear();
+			vaults.Clear();
+			notificationConfig.V();
+			requestId.x();
+			payload.t();
+			responseText.x();
+			vaultMarker.x();
+			jobMarker.x();
+			partMarker.x();
+			uploadMarker.x();
+			archiveId.x();
+			snsTopic.x();
+			vaultName.x();
+			archiveDescription.x();
+			treeHash.x();
+			uploadId.x();
+			jobId.x();
+			retrievalByteRange.x();
+			outputByteRange.x();
+			jobDescription.x();
+			location.x();
+			rawHeaders.x();
+			accountId.x();
+			accessKey.x();
+			SetRegion("us-east-1");
+			WB(64000);
+			bn(1);
+			ResetSigner();
+		}
+
+		/// <summary>
+		/// The read-only entries answer only reads. A write to them falls through to base.F.
+		/// Settable entries return an empty string after a write.
+		/// </summary>
+		protected internal override string F(ConfigProperty property)
+		{
+			if(property.i("RequestId") && property.W())
+			{
+				return requestId.a();
+			}
+			if(property.i("LocationURI") && property.W())
+			{
+				return location.a();
+			}
+			if(property.i("IsVaultPaged") && property.W())
+			{
+				return (HasVaults() ? "True" : "False");
+			}
+			if(property.i("IsJobPaged") && property.W())
+			{
+				return (HasJobs() ? "True" : "False");
+			}
+			if(property.i("IsPartPaged") && property.W())
+			{
+				return (HasParts() ? "True" : "False");
+			}
+			if(property.i("IsMultipartUploadPaged") && property.W())
+			{
+				return (HasMultipartUploads() ? "True" : "False");
+			}
+			if(property.i("MaxListVaultResults"))
+			{
+				if(property.W()) return "" + maxVaultResults;
+				maxVaultResults = property.u();
+				return "";
+			}
+			if(property.i("MaxListJobResults"))
+			{
+				if(property.W()) return "" + maxJobResults;
+				maxJobResults = property.u();
+				return "";
+			}
+			if(property.i("MaxListPartResults"))
+			{
+				if(property.W()) return "" + maxPartResults;
+				maxPartResults = property.u();
+				return "";
+			}
+			if(property.i("MaxListMultipartUploadResults"))
+			{
+				if(property.W()) return "" + maxUploadResults;
+				maxUploadResults = property.u();
+				return "";
+			}
+			if(property.i("JobRetrievalByteRange"))
+			{
+				if(property.W()) return retrievalByteRange.a();
+				retrievalByteRange.M(property.y());
+				return "";
+			}
+			if(property.i("JobOutputByteRange"))
+			{
+				if(property.W()) return outputByteRange.a();
+				outputByteRange.M(property.y());
+				return "";
+			}
+			if(property.i("JobDescription"))
+			{
+				if(property.W()) return jobDescription.a();
+				jobDescription.M(property.y());
+				return "";
+			}
+			if(property.i("JobInventoryFormat"))
+			{
+				if(property.W()) return "" + inventoryFormat;
+				inventoryFormat = property.u();
+				return "";
+			}
+			if(property.i("PartSize"))
+			{
+				if(property.W()) return "" + partSizeMb;
+				partSizeMb = property.u();
+				return "";
+			}
+			if(property.i("JobCompletionFilter"))
+			{
+				if(property.W()) return "" + completionFilter;
+				completionFilter = property.u();
+				return "";
+			}
+			if(property.i("JobStatusFilter"))
+			{
+				if(property.W()) return "" + statusFilter;
+				statusFilter = property.u();
+				return "";
+			}
+			if(property.i("URL"))
+			{
+				if(property.W()) return GetBaseUrl();
+				SetBaseUrl(property.y());
+				return "";
+			}
+			if(property.i("RawRequest") || property.i("FullRequest"))
+			{
+				// The raw request can be read only after TransferredRequest is turned on.
+				// Otherwise error 602 is thrown.
+				if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+				if(property.W()) return Codec.cF(ayy) + Codec.cF(ayz.S());
+				return "";
+			}
+			if(property.i("RawResponse") || property.i("FullResponse"))
+			{
+				if(property.W()) return Lv() + "\r\n" + yg() + "\r\n" + Codec.cx(yo());
+				return "";
+			}
+			if(property.i("LastCanonicalRequest") && property.W())
+			{
+				return signer.C();
+			}
+			if(property.i("LastStringToSign") && property.W())
+			{
+				return signer.d();
+			}
+
+			return base.F(property);
+		}
+
+		public void AbortMultipartUpload(string vault, string multipartUploadId)
+		{
+			operation = 16;
+			vaultName.M(vault);
+			uploadId.M(multipartUploadId);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public string CompleteMultipartUpload(string vault, string multipartUploadId)
+		{
+			string result = "";
+			operation = 15;
+			vaultName.M(vault);
+			uploadId.M(multipartUploadId);
+			ValidateVaultName(vault);
+			CollectPartHashes();
+			SendRequest();
+			result = archiveId.a();
+			return result;
+		}
+
+		public string InitiateJob(string vault, int type, string archive, string topic)
+		{
+			string result = "";
+			operation = 10;
+			jobType = type;
+			vaultName.M(vault);
+			archiveId.M(archive);
+			snsTopic.M(topic);
+			ValidateVaultName(vault);
+			SendRequest();
+			result = jobId.a();
+			return result;
+		}
+
+		public void CreateVault(string vault)
+		{
+			operation = 1;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void DeleteArchive(string vault, string archive)
+		{
+			operation = 9;
+			vaultName.M(vault);
+			archiveId.M(archive);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void DeleteVaultNotifications(string vault)
+		{
+			operation = 7;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void DeleteVault(string vault)
+		{
+			operation = 2;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void DescribeJob(string vault, string job)
+		{
+			operation = 11;
+			vaultName.M(vault);
+			jobId.M(job);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		/// <summary>
+		/// The payload is emptied before the request and wI() runs even if the request throws.
+		/// After the request, a binary output keeps the payload and drops the text, and any other
+		/// output does the reverse.
+		/// </summary>
+		public void GetJobOutput(string vault, string job)
+		{
+			operation = 12;
+			vaultName.M(vault);
+			jobId.M(job);
+			ValidateVaultName(vault);
+			UB(true);
+			payload.t();
+			try
+			{
+				SendRequest();
+			}
+			finally
+			{
+				wI();
+			}
+			TextBuilder contentType = new TextBuilder();
+			contentType.M(Ug("Content-Type"));
+			bool isBinary = contentType.Jq("application/octet-stream");
+			if(isBinary)
+			{
+				treeHash.M(Ug("x-amz-sha256-tree-hash"));
+			}
+			if(false == (bdy.h() > 0 || ben != null))
+			{
+				if(base.E.H() > 0)
+				{
+					wX();
+					if(isBinary)
+					{
+						responseText.x();
+					}
+					else
+					{
+						payload.t();
+					}
+				}
+			}
+			// When bdy is set, the result goes to that target rather than staying in memory. It is
+			// then cleared so the next call does not reuse it.
+			if(bdy.h() > 0)
+			{
+				payload.t();
+				responseText.x();
+				t(bdy.a(), false, payload, null);
+				Ue(bdy.a());
+				bdy.x();
+			}
+		}
+
+		public void GetVaultNotifications(string vault)
+		{
+			operation = 6;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void DescribeVault(string vault)
+		{
+			operation = 3;
+			vaultName.M(vault);
+			SendRequest();
+		}
+
+		public void ListJobs(string vault)
+		{
+			operation = 13;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void ListMultipartUploads(string vault)
+		{
+			operation = 18;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void ListParts(string vault, string multipartUploadId)
+		{
+			operation = 17;
+			vaultName.M(vault);
+			uploadId.M(multipartUploadId);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		public void ListVaults()
+		{
+			operation = 4;
+			SendRequest();
+		}
+
+		public void SetVaultNotifications(string vault)
+		{
+			operation = 5;
+			vaultName.M(vault);
+			ValidateVaultName(vault);
+			ValidateSnsTopic();
+			SendRequest();
+		}
+
+		/// <summary>
+		/// The size and the part hashes are reset so a new upload does not carry over totals from
+		/// an earlier one.
+		/// </summary>
+		public string InitiateMultipartUpload(string vault, string description)
+		{
+			string result = "";
+			operation = 14;
+			archiveSize = 0;
+			partHashes.o();
+			vaultName.M(vault);
+			archiveDescription.M(description);
+			ValidateVaultName(vault);
+			SendRequest();
+			result = uploadId.a();
+			return result;
+		}
+
+		public string UploadArchive(string vault, string description)
+		{
+			string result = "";
+			operation = 8;
+			vaultName.M(vault);
+			archiveDescription.M(description);
+			ValidateVaultName(vault);
+			SendRequest();
+			result = archiveId.a();
+			return result;
+		}
+
+		/// <summary>
+		/// As its message states, this is refused with code 601 when wy() holds, before any request
+		/// state is changed.
+		/// </summary>
+		public void UploadMultipartPart(string vault, string multipartUploadId, int part)
+		{
+			if(wy())
+			{
+				throw new ProviderException(601, "Encryption is not supported for multipart " + "uploads.");
+			}
+			operation = 19;
+			partNumber = part;
+			vaultName.M(vault);
+			uploadId.M(multipartUploadId);
+			ValidateVaultName(vault);
+			SendRequest();
+		}
+
+		private string UrlEncode(string value)
+		{
+			bev.x();
+			SignatureBuilder.j(value, bev);
+			return bev.a();
+		}
+
+		private void ComputeTreeHashFromParts(TextBuilder output)
+		{
+			TextBuilder hashes = new TextBuilder();
+			for(int i = 0; i < partHashes.A(); i++)
+			{
+				hashes.v(partHashes.O(i), partHashes.P(i));
+			}
+			this.CombineHashes(hashes, output, true);
+		}
+
+		/// <summary>
+		/// The data is split into 1048576-byte chunks and each chunk is hashed on its own. The
+		/// digests are joined end to end and then folded into one by CombineHashes. For example,
+		/// 2.5 MiB of data gives three chunk digests, 96 bytes in all. Empty data gives no chunk
+		/// digests, so CombineHashes gets empty input.
+		/// </summary>
+		private void ComputeTreeHash(TextBuilder data, TextBuilder output, bool encode)
+		{
+			TextBuilder remaining = new TextBuilder();
+			TextBuilder chunkHashes = new TextBuilder();
+			TextBuilder chunk = new TextBuilder();
+
+			int chunkSize = 1048576;
+			remaining.y(data.a(), data.h());
+			while(remaining.h() > 0)
+			{
+				int length = remaining.h() > chunkSize ? chunkSize : remaining.h();
+				chunk.y(remaining.a(), length);
+				SignatureBuilder.P(chunk, output);
+				chunkHashes.v(output.a(), output.h());
+				if(length == remaining.h())
+				{
+					remaining.x();
+				}
+				else
+				{
+					remaining.H(length);
+				}
+			}
+			this.CombineHashes(chunkHashes, output, encode);
+		}
+
+		/// <summary>
+		/// This folds one tree level per pass of the outer loop. Each pair of 64 bytes, that is two
+		/// 32-byte digests, is hashed into one. An odd digest left at the end is carried up to the
+		/// next level unchanged. For example, 96 bytes becomes a 32-byte pair hash plus the 32-byte
+		/// leftover, 64 bytes in all, and the next pass gives 32 bytes. The loop stops once 32
+		/// bytes or fewer remain. So it assumes every digest from SignatureBuilder.P is 32 bytes
+		/// long.
+		/// </summary>
+		private void CombineHashes(TextBuilder hashes, TextBuilder output, bool encode)
+		{
+			TextBuilder level = new TextBuilder();
+			TextBuilder current = new TextBuilder();
+			TextBuilder pair = new TextBuilder();
+
+			output.x();
+			current.y(hashes.a(), hashes.h());
+			while(current.h() > 32)
+			{
+				level.y(current.a(), current.h());
+				current.x();
+				while(level.h() >= 64)
+				{
+					pair.y(level.a(), 64);
+					SignatureBuilder.P(pair, output);
+					current.v(output.a(), output.h());
+					if(64 == level.h())
+					{
+						level.x();
+					}
+					else
+					{
+						level.H(64);
+					}
+				}
+				current.v(level.a(), level.h());
+			}
+			// When encode is false the raw 32-byte root is kept. That is the form stored in
+			// partHashes, so the part roots can later be combined into the whole-archive hash.
+			if(encode)
+			{
+				SignatureBuilder.N(current, output);
+			}
+			else
+			{
+				output.y(current.a(), current.h());
+			}
+		}
+
+		/// <summary>
+		/// If a part list has been loaded, for example by ListParts, the size and hashes are
+		/// rebuilt from it in list order. If the list is empty, the values gathered by
+		/// UploadMultipartPart in this session are used unchanged.
+		/// </summary>
+		private void CollectPartHashes()
+		{
+			if(parts.N() == 0)
+			{
+				return;
+			}
+			archiveSize = 0;
+			partHashes.o();
+
+			for(int i = 0; i < parts.N(); i++)
+			{
+				PartInfo part = (PartInfo)parts.k(i);
+				TextBuilder hash = new TextBuilder();
+				TextBuilder hexHash = new TextBuilder();
+				archiveSize += part.u();
+				hexHash.M(part.f());
+				SignatureBuilder.i(hexHash, hash);
+				partHashes.v(hash.a(), hash.h());
+			}
+		}
+
+		/// <summary>
+		/// The check ignores case because the topic is lowered first. It is a prefix test only, not
+		/// a full validation of the ARN.
+		/// </summary>
+		private void ValidateSnsTopic()
+		{
+            TextBuilder topic = new TextBuilder();
+            topic.M(notificationConfig.l());
+            topic.F();
+            if (!topic.JJ("arn:aws:sns"))
+            {
+                throw new ProviderException(202, "A valid SNS Topic must be set before attempting this operation.");
+            }
+        }
+
+		/// <summary>
+		/// The name must be 1 to 255 characters long. Only ASCII letters, digits, '.', '-' and '_'
+		/// are allowed, and the first bad character is named in the error.
+		/// </summary>
+		private void ValidateVaultName(string vault)
+		{
+			if((vault == null) || (M(vault) == 0))
+				throw new ProviderException(202, "Vault name cannot be empty.");
+			if(M(vault) > 255)
+				throw new ProviderException(202, "Vault name is too long (must be <= 255).");
+
+			TextBuilder name = new TextBuilder();
+			name.M(vault);
+			for(int index = 0; index < name.h(); index++)
+			{
+				char c = name.JM(index);
+				bool isNum = '0' <= c && c <= '9';
+				bool isAlpha = ('a' <= c && c <= 'z') || ('A' <= c && c <= 'Z');
+				if(!(c == '.' || c == '-' || c == '_' || isNum || isAlpha))
+				{
+					TextBuilder message = new TextBuilder();
+					message.g("Invalid character '");
+					message.N(c);
+					message.g("' present in vault name.");
+					throw new ProviderException(202, message.a());
+				}
+			}
+		}
+
+		private void UpdateBaseUrl()
+		{
+			TextBuilder url = new TextBuilder();
+			url.M("http");
+			if (useSsl) url.N('s');
+			url.g("://glacier.");
+			if (region.h() == 0) region.M("us-east-1");
+			url.g(region.a());
+			url.g(".amazonaws.com");
+			SetBaseUrl(url.a());
+		}
+
+		private string GetCompletionFilterValue()
+		{
+			if(completionFilter == 1) return "true";
+			if(completionFilter == 2) return "false";
+			return "";
+		}
+
+		private string GetInventoryFormatName()
+		{
+			if(inventoryFormat == 0) return "JSON";
+			if(inventoryFormat == 1) return "CSV";
+			return "";
+		}
+
+		/// <summary>
+		/// An unknown or missing status maps to 0.
+		/// </summary>
+		private int ParseStatusCode(string status)
+		{
+			if(T(status, "InProgress") == 0) return 1;
+			if(T(status, "Succeeded") == 0) return 2;
+			if(T(status, "Failed") == 0) return 3;
+			return 0;
+		}
+
+		private string GetStatusFilterValue()
+		{
+			if(statusFilter == 1) return "InProgress";
+			if(statusFilter == 2) return "Succeeded";
+			if(statusFilter == 3) return "Failed";
+			return "";
+		}
+
+		/// <summary>
+		/// An unknown action maps to 0, the same value as ArchiveRetrieval.
+		/// </summary>
+		private int ParseJobAction(string action)
+		{
+			if(T(action, "ArchiveRetrieval") == 0) return 0;
+			if(T(action, "InventoryRetrieval") == 0) return 1;
+			return 0;
+		}
+
+		/// <summary>
+		/// Both events, or neither, give 0, and FormatEvents writes 0 as both events. So a
+		/// configuration with no events is read back as one with both.
+		/// </summary>
+		private int ParseEvents(string events)
+		{
+			TextBuilder text = new TextBuilder();
+			text.M(events);
+			text.F();
+
+			bool hasArc = text.Jq("archiveretrievalcompleted");
+			bool hasInv = text.Jq("inventoryretrievalcompleted");
+
+			if(hasArc && !hasInv) return 1;
+			if(!hasArc && hasInv) return 2;
+			if(hasArc && hasInv) return 0;
+			return 0;
+		}
+
+		private string FormatEvents(int events)
+		{
+			switch(events)
+			{
+				case 1: return "[\"ArchiveRetrievalCompleted\"]";
+				case 2: return "[\"InventoryRetrievalCompleted\"]";
+				case 0:
+				default: return "[\"ArchiveRetrievalCompleted\", \"InventoryRetrievalCompleted\"]";
+			}
+		}
+
+		/// <summary>
+		/// The length is end minus start plus one. For example, "0-1048575" gives 1048576. With no
+		/// dash, both ends parse the same text, so the length is 1.
+		/// </summary>
+		private long GetRangeLength(string range)
+		{
+			TextBuilder text = new TextBuilder();
+			text.M(range);
+			int dash = text.JI("-");
+			if(dash > 0) text.H(dash + 1);
+			long end = text.Y();
+			long start = GetRangeStart(range);
+
+			return end - start + 1;
+		}
+
+		private long GetRangeStart(string range)
+		{
+			TextBuilder text = new TextBuilder();
+			text.M(range);
+			int dash = text.JI("-");
+			if(dash > 0) text.h(0, dash);
+			return text.Y();
+		}
+
+		private void ResetSigner()
+		{
+			signer.a();
+			signer.l(AccountId(), GetAccessKey(), "glacier");
+		}
+
+		public bool HasJobs()
+		{
+			return jobMarker.h() > 0;
+		}
+		public bool HasMultipartUploads()
+		{
+			return uploadMarker.h() > 0;
+		}
+		public bool HasParts()
+		{
+			return partMarker.h() > 0;
+		}
+		public bool HasVaults()
+		{
+			return vaultMarker.h() > 0;
+		}
+
+		private void ParseJobList()
+		{
+			TextBuilder path = new TextBuilder();
+			// The marker is stored on every page. When the last page comes back without one,
+			// HasJobs becomes false, which ends paging.
+			ReadValue("/json/Marker", jobMarker);
+
+			int count = CountItems("/json/JobList");
+			for(int i = 0; i < count; i++)
+			{
+				path.M("/json/JobList/");
+				path.g("[");
+				path.O(i + 1);
+				path.g("]/");
+				ParseJob(path.a(), false, true);
+			}
+		}
+
+		private void ParseJob(string path, bool clear, bool raiseEvent)
+		{
+			if(clear) jobs.Clear();
+
+			JobInfo job = new JobInfo();
+			TextBuilder action = new TextBuilder();
+			TextBuilder archive = new TextBuilder();
+			TextBuilder archiveSizeText = new TextBuilder();
+			TextBuilder archiveTreeHash = new TextBuilder();
+			TextBuilder completed = new TextBuilder();
+			TextBuilder completionDate = new TextBuilder();
+			TextBuilder creationDate = new TextBuilder();
+			TextBuilder inventorySize = new TextBuilder();
+			TextBuilder description = new TextBuilder();
+			TextBuilder id = new TextBuilder();
+			TextBuilder byteRange = new TextBuilder();
+			TextBuilder sha256TreeHash = new TextBuilder();
+			TextBuilder topic = new TextBuilder();
+			TextBuilder statusCode = new TextBuilder();
+			TextBuilder statusMessage = new TextBuilder();
+			TextBuilder vaultArn = new TextBuilder();
+
+			ReadField(path, "Action", action);
+			ReadField(path, "ArchiveId", archive);
+			ReadField(path, "ArchiveSizeInBytes", archiveSizeText);
+			ReadField(path, "ArchiveSHA256TreeHash", archiveTreeHash);
+			ReadField(path, "Completed", completed);
+			ReadField(path, "CompletionDate", completionDate);
+			ReadField(path, "CreationDate", creationDate);
+			ReadField(path, "InventorySizeInBytes", inventorySize);
+			ReadField(path, "JobDescription", description);
+			ReadField(path, "JobId", id);
+			ReadField(path, "RetrievalByteRange", byteRange);
+			ReadField(path, "SHA256TreeHash", sha256TreeHash);
+			ReadField(path, "SNSTopic", topic);
+			ReadField(path, "StatusCode", statusCode);
+			ReadField(path, "StatusMessage", statusMessage);
+			ReadField(path, "VaultARN", vaultArn);
+
+			job.k(ParseJobAction(action.a()));
+			job.V(archive.a());
+			job.wV(archiveSizeText.Y());
+			job.l(archiveTreeHash.a());
+			job.wF(completed.z("true"));
+			job.S(completionDate.a());
+			job.N(creationDate.a());
+			job.wT(inventorySize.Y());
+			job.r(description.a());
+			job.H(id.a());
+			job.d(sha256TreeHash.a());
+			job.b(topic.a());
+			job.e(ParseStatusCode(statusCode.a()));
+			job.P(statusMessage.a());
+			job.m(vaultArn.a());
+			jobs.Add(job);
+
+			if(raiseEvent)
+			{
+				RaiseJobListed(
+				  job.sQ(),
+				  job.j(),
+				  job.sG(),
+				  job.a(),
+				  job.ss(),
+				  job.b(),
+				  job.m(),
+				  job.H(),
+				  job.X(),
+				  job.o(),
+				  job.C(),
+				  job.f(),
+				  job.W(),
+				  job.u(),
+				  job.sY()
+				);
+			}
+		}
+
+		private void ReadArray(string path, TextBuilder output)
+		{
+			StringList items = new StringList();
+			TextBuilder itemPath = new TextBuilder();
+
+			int count = CountItems(path);
+			// The values are read one by one into output and then joined as a bracketed,
+			// comma-separated list, so output only holds that joined list at the end.
+			for(int i = 1; i <= count; i++)
+			{
+				itemPath.M(path);
+				itemPath.N('[');
+				itemPath.O(i);
+				itemPath.N(']');
+				itemPath.N('/');
+				ReadValue(itemPath.a(), output);
+				items.C(output.a());
+			}
+			TextBuilder joined = new TextBuilder();
+			H(items, ",", joined);
+			output.M("[");
+			output.g(joined.a());
+			output.g("]");
+		}
+
+		private void ParseUploadList()
+		{
+			TextBuilder description = new TextBuilder();
+			TextBuilder creationDate = new TextBuilder();
+			TextBuilder id = new TextBuilder();
+			TextBuilder partSize = new TextBuilder();
+			TextBuilder vaultArn = new TextBuilder();
+			TextBuilder path = new TextBuilder();
+
+			ReadValue("/json/Marker", uploadMarker);
+
+			int count = CountItems("/json/UploadsList");
+			for(int i = 0; i < count; i++)
+			{
+				UploadInfo upload = new UploadInfo();
+				path.M("/json/UploadsList/");
+				path.g("[");
+				path.O(i + 1);
+				path.g("]/");
+				ReadField(path.a(), "ArchiveDescription", description);
+				ReadField(path.a(), "CreationDate", creationDate);
+				ReadField(path.a(), "MultipartUploadId", id);
+				ReadField(path.a(), "PartSizeInBytes", partSize);
+				ReadField(path.a(), "VaultARN", vaultArn);
+				upload.r(description.a());
+				upload.l(creationDate.a());
+				upload.g(id.a());
+				upload.q(vaultArn.a());
+				// Bytes become whole megabytes, rounded down. For example, 8388608 gives 8.
+				upload.u((int)(partSize.Y() / 1024 / 1024));
+				uploads.Add(upload);
+
+				RaiseMultipartUploadListed(upload.e(), upload.g(), upload.q(), upload.H(), upload.d());
+			}
+		}
+
+		private void ParseNotificationConfig()
+		{
+			TextBuilder events = new TextBuilder();
+			TextBuilder topic = new TextBuilder();
+
+			ReadValue("/json/SNSTopic", topic);
+			ReadArray("/json/Events", events);
+			notificationConfig.j(topic.a());
+			notificationConfig.S(ParseEvents(events.a()));
+		}
+
+		private void ParsePartList()
+		{
+			TextBuilder description = new TextBuilder();
+			TextBuilder creationDate = new TextBuilder();
+			TextBuilder id = new TextBuilder();
+			TextBuilder partSize = new TextBuilder();
+			TextBuilder vaultArn = new TextBuilder();
+			TextBuilder range = new TextBuilder();
+			TextBuilder hash = new TextBuilder();
+			TextBuilder path = new TextBuilder();
+
+			ReadValue("/json/ArchiveDescription", description);
+			ReadValue("/json/CreationDate", creationDate);
+			ReadValue("/json/MultipartUploadId", id);
+			ReadValue("/json/Marker", partMarker);
+			ReadValue("/json/PartSizeInBytes", partSize);
+			ReadValue("/json/VaultARN", vaultArn);
+			// The part size in bytes becomes whole megabytes with integer division. For example,
+			// 4194304 gives 4. Sizes that are not a multiple of 1 MiB are rounded down.
+			partSizeMb = partSize.d() / 1024 / 1024;
+
+			int count = CountItems("/json/Parts");
+			for(int i = 0; i < count; i++)
+			{
+				PartInfo part = new PartInfo();
+				path.M("/json/Parts/");
+				path.g("[");
+				path.O(i + 1);
+				path.g("]/");
+				ReadField(path.a(), "RangeInBytes", range);
+				ReadField(path.a(), "SHA256TreeHash", hash);
+				part.q(description.a());
+				part.o(creationDate.a());
+				part.r(id.a());
+				part.a(GetRangeLength(range.a()));
+				part.P(GetRangeStart(range.a()));
+				part.f(vaultArn.a());
+				part.l(hash.a());
+				parts.Add(part);
+
+				RaisePartListed(
+				  part.o(),
+				  part.r(),
+				  part.l(),
+				  part.a(),
+				  part.u(),
+				  part.f(),
+				  part.P()
+				);
+			}
+		}
+
+		private void ParseVaultList()
+		{
+			TextBuilder path = new TextBuilder();
+
+			ReadValue("/json/Marker", vaultMarker);
+			int count = CountItems("/json/VaultList");
+			for(int i = 0; i < count; i++)
+			{
+				path.M("/json/VaultList/");
+				path.g("[");
+				path.O(i + 1);
+				path.g("]/");
+				ParseVault(path.a(), false, true);
+			}
+		}
+
+		private void ParseVault(string path, bool clear, bool raiseEvent)
+		{
+			if(clear) vaults.Clear();
+			VaultInfo vault = new VaultInfo();
+			TextBuilder creationDate = new TextBuilder();
+			TextBuilder lastInventoryDate = new TextBuilder();
+			TextBuilder archiveCount = new TextBuilder();
+			TextBuilder size = new TextBuilder();
+			TextBuilder vaultArn = new TextBuilder();
+			TextBuilder name = new TextBuilder();
+
+			ReadField(path, "CreationDate", creationDate);
+			ReadField(path, "LastInventoryDate", lastInventoryDate);
+			ReadField(path, "NumberOfArchives", archiveCount);
+			ReadField(path, "SizeInBytes", size);
+			ReadField(path, "VaultARN", vaultArn);
+			ReadField(path, "VaultName", name);
+
+			vault.e(creationDate.a());
+			vault.o(lastInventoryDate.a());
+			vault.b(archiveCount.d());
+			vault.W(size.Y());
+			vault.i(vaultArn.a());
+			vault.y(name.a());
+			vaults.Add(vault);
+
+			if(raiseEvent)
+			{
+				RaiseVaultListed(
+				  vault.i(),
+				  vault.H(),
+				  vault.k(),
+				  vault.a(),
+				  vault.g(),
+				  vault.W()
+				);
+			}
+		}
+
+		/// <summary>
+		/// Only a stream opened here is closed here. beo belongs to the caller and stays open. Any
+		/// read error is reported as code 2801, and errors while closing are ignored.
+		/// </summary>
+		private int ReadEncryptedData(TextBuilder output, string fileName)
+		{
+			TransferStream stream = beo;
+			bool ownsStream = false;
+			try
+			{
+				if(M(fileName) > 0)
+				{
+					stream = new EncryptStream(fileName);
+					ownsStream = true;
+				}
+				else if(null == stream && base.E.H() > 0)
+				{
+					stream = new EncryptStream(d());
+					ownsStream = true;
+				}
+
+				byte[] buffer = new byte[65536];
+				int count;
+				while((count = stream.cJ(buffer)) > 0)
+				{
+					output.E(buffer, count);
+				}
+			}
+			catch(Exception)
+			{
+				throw new ProviderException(2801, "Error encrypting object.");
+			}
+			finally
+			{
+				if(ownsStream && null != stream)
+				{
+					try
+					{
+						stream.s();
+					}
+					catch(Exception)
+					{
+					}
+				}
+			}
+			return 0;
+		}
+
+		private void BuildHeaders()
+		{
+			TextBuilder value = new TextBuilder();
+			bep.Clear();
+
+			// bep was just emptied, so this version header is always the first entry.
+			t("x-amz-glacier-version", "2012-06-01");
+
+			if(operation == 8)
+			{
+				t("x-amz-archive-description", archiveDescription.a());
+			}
+			else if(operation == 12)
+			{
+				if(outputByteRange.h() > 0)
+				{
+					value.M("bytes=");
+					value.g(outputByteRange.a());
+					t("Range", value.a());
+				}
+			}
+			else if(operation == 14)
+			{
+				// The part size in MB becomes bytes for the header. For example, 1 gives
+				// "1048576", and 4 gives "4194304".
+				value.O(partSizeMb * 1024 * 1024);
+				t("x-amz-archive-description", archiveDescription.a());
+				t("x-amz-part-size", value.a());
+			}
+			else if(operation == 19)
+			{
+				t("Content-Type", "application/octet-stream");
+			}
+			else if(operation == 15)
+			{
+				TextBuilder hash = new TextBuilder();
+				value.Y(archiveSize);
+				ComputeTreeHashFromParts(hash);
+				t("x-amz-sha256-tree-hash", hash.a());
+				t("x-amz-archive-size", value.a());
+			}
+
+			LineReader lines = new LineReader();
+			HeaderEntry header = null;
+			// A line without a colon is a continuation line. It is added to the previous header
+			// after a space. A continuation line before any header is ignored.
+			lines.N(rawHeaders.a(), "\r\n");
+			lines.a(true);
+			while(lines.l())
+			{
+				value.M(lines.a());
+				int colon = value.JK(':');
+				if(colon >= 0)
+				{
+					header = new HeaderEntry();
+					header.H(value.a(), colon);
+					value.JA(colon + 1);
+					value.C();
+					header.j(value.a());
+					bep.Add(header);
+				}
+				else if(header != null)
+				{
+					value.C();
+					header.m(" ");
+					header.m(value.a());
+				}
+			}
+		}
+
+		private void GetHttpMethod(TextBuilder method)
+		{
+			switch(operation)
+			{
+				case 1:
+					method.M("PUT");
+					break;
+				case 2:
+					method.M("DELETE");
+					break;
+				case 3:
+					method.M("GET");
+					break;
+				case 4:
+					method.M("GET");
+					break;
+				case 5:
+					method.M("PUT");
+					break;
+				case 6:
+					method.M("GET");
+					break;
+				case 7:
+					method.M("DELETE");
+					break;
+				case 8:
+					method.M("POST");
+					break;
+				case 9:
+					method.M("DELETE");
+					break;
+				case 10:
+					method.M("POST");
+					break;
+				case 11:
+					method.M("GET");
+					break;
+				case 12:
+					method.M("GET");
+					break;
+				case 13:
+					method.M("GET");
+					break;
+				case 14:
+					method.M("POST");
+					break;
+				case 15:
+					method.M("POST");
+					break;
+				case 16:
+					method.M("DELETE");
+					break;
+				case 17:
+					method.M("GET");
+					break;
+				case 18:
+					method.M("GET");
+					break;
+				case 19:
+					method.M("PUT");
+					break;
+				default:
+					method.M("GET");
+					break;
+			}
+		}
+
+		private void WriteHeaders()
+		{
+			TextBuilder headers = new TextBuilder();
+			HeaderEntry header = null;
+
+			for(int i = 0; i < bep.N(); i++)
+			{
+				header = (HeaderEntry)bep.k(i);
+				headers.g(header.j());
+				headers.g(": ");
+				headers.g(header.m());
+				headers.g("\r\n");
+			}
+			bM(headers.a());
+		}
+
+		private void BuildBody()
+		{
+			TextBuilder body = new TextBuilder();
+			TextBuilder hash = new TextBuilder();
+			TextBuilder partHash = new TextBuilder();
+
+			switch(operation)
+			{
+				case 5:
+					body.g("{\r\n");
+					body.g("\"SNSTopic\":\"");
+					body.g(notificationConfig.l());
+					body.g("\",\r\n\"Events\":");
+					body.g(FormatEvents(notificationConfig.S()));
+					body.g("\r\n}");
+					break;
+				case 8:
+					ReadRequestData(body);
+					ComputeTreeHash(body, hash, true);
+					t("x-amz-sha256-tree-hash", hash.a());
+					break;
+				case 10:
+					if(jobType == 0)
+					{
+						body.g("{\r\n");
+						body.g("\"Type\":\"archive-retrieval\",\r\n");
+						body.g("\"ArchiveId\":\"");
+						body.g(archiveId.a());
+						body.g("\",\r\n\"Description\":\"");
+						body.g(jobDescription.a());
+						body.g("\",\r\n");
+						if(retrievalByteRange.h() > 0)
+						{
+							body.g("\"RetrievalByteRange\":\"");
+							body.g(retrievalByteRange.a());
+							body.g("\",\r\n");
+						}
+						body.g("\"SNSTopic\":\"");
+						body.g(snsTopic.a());
+						body.g("\"\r\n}");
+					}
+					else if(jobType == 1)
+					{
+						body.g("{\r\n");
+						body.g("\"Type\":\"inventory-retrieval\",\r\n");
+						body.g("\"Description\":\"");
+						body.g(jobDescription.a());
+						body.g("\",\r\n\"Format\":\"");
+						body.g(GetInventoryFormatName());
+						body.g("\",\r\n\"SNSTopic\":\"");
+						body.g(snsTopic.a());
+						body.g("\"\r\n}");
+					}
+					break;
+				case 19:
+					// Upload Multipart Part
+					ReadRequestData(body);
+
+					long partSize = partSizeMb * 1024 * 1024;
+					long rangeStart = partNumber * partSize;
+					long rangeEnd = body.h() + rangeStart - 1;
+
+					// The running size and the part hashes are kept in upload order. Without a
+					// part list, CompleteMultipartUpload sends exactly these values, so parts must
+					// be uploaded in sequence from the time InitiateMultipartUpload is called.
+					archiveSize += body.h();
+					ComputeTreeHash(body, partHash, false);
+					partHashes.v(partHash.a(), partHash.h());
+					SignatureBuilder.N(partHash, hash);
+					t("x-amz-sha256-tree-hash", hash.a());
+
+					partHash.M("bytes ");
+					partHash.Y(rangeStart);
+					partHash.g("-");
+					partHash.Y(rangeEnd);
+					partHash.g("/*");
+					t("Content-Range", partHash.a());
+					break;
+				case 9:
+				default:
+					break;
+			}
+			TV(Codec.cZ(body.a()));
+			SignatureBuilder.k(body, contentHash);
+			// Only the two upload operations send the body hash as its own header. The hash is
+			// still computed for every request because signing uses it.
+			if(operation == 8 || operation == 19)
+			{
+				t("x-amz-content-sha256", contentHash.a());
+			}
+		}
+
+		private void BuildUrl(TextBuilder url)
+		{
+			base.J.Clear();
+			url.M(GetBaseUrl());
+
+			// A query string in the base URL is split into parameters here, before the operation's
+			// own parameters are added. This way all of them are signed and written back in one
+			// place. A pair with no value, or one ending in "=", gets an empty value.
+			int queryStart = url.JK('?');
+			if(queryStart > -1)
+			{
+				StringList pairs = new StringList();
+				s(url.JE(queryStart + 1), "&", pairs);
+				url.h(0, queryStart);
+
+				TextBuilder name = new TextBuilder();
+				TextBuilder value = new TextBuilder();
+
+				for(int index = 0; index < pairs.A(); index++)
+				{
+					name.M(pairs.O(index));
+					int equals = name.JK('=');
+					if(equals > 0 && equals < name.h() - 1)
+					{
+						value.M(name.JE(equals + 1));
+					}
+					else
+					{
+						value.x();
+					}
+					name.h(0, equals);
+					Ey(name.a(), value.a());
+				}
+			}
+
+			switch(operation)
+			{
+				case 1:
+				case 2:
+				case 3:
+					url.g("/-/vaults/[VAULTNAME]");
+					break;
+				case 4:
+					url.g("/-/vaults");
+					EX("marker", vaultMarker.a());
+					// Only limits from 1 to 999 are sent. Any other value, including the default
+					// of 1000, leaves the limit to the service.
+					if(maxVaultResults > 0 && maxVaultResults < 1000)
+					{
+						EE("limit", maxVaultResults);
+					}
+					break;
+				case 5:
+				case 6:
+				case 7:
+					url.g("/-/vaults/[VAULTNAME]/notification-configuration");
+					break;
+				case 8:
+					url.g("/-/vaults/[VAULTNAME]/archives");
+					break;
+				case 9:
+					url.g("/-/vaults/[VAULTNAME]/archives/[ARCHIVEID]");
+					break;
+				case 10:
+					url.g("/-/vaults/[VAULTNAME]/jobs");
+					break;
+				case 13:
+					url.g("/-/vaults/[VAULTNAME]/jobs");
+					EX("completed", GetCompletionFilterValue());
+					EX("marker", jobMarker.a());
+					EX("statuscode", GetStatusFilterValue());
+					if(maxJobResults > 0 && maxJobResults < 1000)
+					{
+						EE("limit", maxJobResults);
+					}
+					break;
+				case 11:
+					url.g("/-/vaults/[VAULTNAME]/jobs/[JOBID]");
+					break;
+				case 12:
+					url.g("/-/vaults/[VAULTNAME]/jobs/[JOBID]/output");
+					break;
+				case 14:
+					url.g("/-/vaults/[VAULTNAME]/multipart-uploads");
+					break;
+				case 18:
+					url.g("/-/vaults/[VAULTNAME]/multipart-uploads");
+					EX("marker", uploadMarker.a());
+					if(maxUploadResults > 0 && maxUploadResults < 1000)
+					{
+						EE("limit", maxUploadResults);
+					}
+					break;
+				case 15:
+				case 16:
+				case 19:
+					url.g("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
+					break;
+				case 17:
+					url.g("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
+					EX("marker", partMarker.a());
+					if(maxPartResults > 0 && maxPartResults < 1000)
+					{
+						EE("limit", maxPartResults);
+					}
+					break;
+			}
+			// Placeholders are replaced only after the path is chosen. Each identifier is encoded
+			// first, so reserved characters in a vault, archive, job or upload id cannot change
+			// the path.
+			url.j("[VAULTNAME]", UrlEncode(vaultName.a()));
+			url.j("[ARCHIVEID]", UrlEncode(archiveId.a()));
+			url.j("[JOBID]", UrlEncode(jobId.a()));
+			url.j("[MULUPLOADID]", UrlEncode(uploadId.a()));
+
+			for(int i = 0; i < base.J.N(); i++)
+			{
+				HeaderEntry parameter = (HeaderEntry)base.J.k(i);
+				url.N(i > 0 ? '&' : '?');
+				url.JN(parameter.j());
+				url.N('=');
+				url.JN(parameter.m());
+			}
+		}
+
+		private void ReadRequestData(TextBuilder data)
+		{
+			TextBuilder tempFile = new TextBuilder();
+			if(wy())
+			{
+				UU(tempFile);
+				t(tempFile.a(), true, payload, beo);
+				ReadEncryptedData(data, tempFile.a());
+				Ue(tempFile.a());
+			}
+			else if(beo != null)
+			{
+				ReadEncryptedData(data, "");
+			}
+			else if(base.E.H() > 0)
+			{
+				// The file is checked first, so a missing file gives error 611 with its name
+				// instead of the generic code 2801.
+				if(false == new FileReader(d()).C())
+				{
+					throw new ProviderException(611, "Cannot open file \"" + d() + "\" for reading.");
+				}
+				ReadEncryptedData(data, "");
+			}
+			else data.d(payload.m());
+
+			UJ(data.h());
+		}
+
+		/// <summary>
+		/// Only the results of the current operation are cleared. Results left by other operations
+		/// stay until they are replaced.
+		/// </summary>
+		private void ClearResults()
+		{
+			switch(operation)
+			{
+				case 1: // Create vault
+					location.x();
+					break;
+				case 4: // List vaults
+					// Pages are added to the list only when base.U is set and a marker from the
+					// previous page is present. Otherwise each list call starts with an empty
+					// list.
+					if(!base.U || vaultMarker.h() == 0)
+					{
+						vaults.Clear();
+					}
+					break;
+				case 3: // Get vault description
+					vaults.Clear();
+					break;
+				case 6: // Get notification configuration
+				case 7: // Delete notification configuration
+					notificationConfig.V();
+					break;
+				case 8: // Upload archive
+					location.x();
+					archiveId.x();
+					break;
+				case 10: // Initiate job
+					location.x();
+					jobId.x();
+					break;
+				case 11: // Describe job
+					jobs.Clear();
+					break;
+				case 13: // List jobs
+					if(!base.U || jobMarker.h() == 0)
+					{
+						jobs.Clear();
+					}
+					break;
+				case 14: // Initiate multipart upload
+					location.x();
+					uploadId.x();
+					parts.Clear();
+					break;
+				case 17: // List parts
+					if(!base.U || partMarker.h() == 0)
+					{
+						parts.Clear();
+					}
+					break;
+				case 18: // List multipart uploads
+					if(!base.U || uploadMarker.h() == 0)
+					{
+						uploads.Clear();
+					}
+					break;
+				case 15: // Complete multipart upload
+					location.x();
+					archiveId.x();
+					break;
+			}
+			requestId.x();
+		}
+
+		private void ReadResponseText(TextBuilder output)
+		{
+			output.d(yo());
+		}
+
+		/// <summary>
+		/// This expects the host form that UpdateBaseUrl builds. If the region cannot be cut out of
+		/// the URL, any exception falls back to the configured region, or to us-east-1 if none is
+		/// set.
+		/// </summary>
+		private void GetRegionFromUrl(string url, TextBuilder output)
+		{
+			try
+			{
+				output.M(url);
+				output.F();
+				output.h(output.JI("glacier.") + 8, output.JI(".amazonaws.com"));
+			}
+			catch(Exception)
+			{
+				output.M(region.h() > 0 ? region.a() : "us-east-1");
+			}
+		}
+
+		private void SignRequest(string method, string url)
+		{
+			TextBuilder urlRegion = new TextBuilder();
+			TextBuilder authorization = new TextBuilder();
+			GetRegionFromUrl(url, urlRegion);
+			ResetSigner();
+			signer.e(false, method, urlRegion.a(), url, base.J, bep, contentHash.a(), authorization);
+			bO(authorization.a());
+		}
+
+		private void SendRequest()
+		{
+			TextBuilder contentType = new TextBuilder();
+			TextBuilder url = new TextBuilder();
+			TextBuilder method = new TextBuilder();
+
+			// The order of these steps matters. BuildHeaders empties bep, so BuildBody must run
+			// after it or the tree-hash and content-hash headers it adds would be lost. Signing
+			// must come after BuildBody because the signature uses contentHash and every header in
+			// bep. WriteHeaders comes after signing so the headers written are the ones that were
+			// signed.
+			ClearResults();
+
+			BuildUrl(url);
+			BuildHeaders();
+			BuildBody();
+			try
+			{
+				GetHttpMethod(method);
+				SignRequest(method.a(), url.a());
+				WriteHeaders();
+				Execute(method, url.a());
+			}
+			finally
+			{
+				wr();
+			}
+
+			requestId.M(Ug("x-amzn-RequestId"));
+
+			switch(operation)
+			{
+				case 1:
+					location.M(Ug("Location"));
+					break;
+				case 2:
+					break;
+				case 3:
+					ParseVault("/json/", true, false);
+					break;
+				case 4:
+					ParseVaultList();
+					break;
+				case 5:
+					break;
+				case 6:
+					ParseNotificationConfig();
+					break;
+				case 7:
+					break;
+				case 8:
+					location.M(Ug("Location"));
+					archiveId.M(Ug("x-amz-archive-id"));
+					break;
+				case 9:
+					break;
+				case 10:
+					location.M(Ug("Location"));
+					jobId.M(Ug("x-amz-job-id"));
+					break;
+				case 11:
+					ParseJob("/json/", true, false);
+					break;
+				case 12:
+					contentType.M(Ug("Content-Type"));
+					// When wy() holds, neither the payload nor the tree hash is stored here.
+					if(contentType.Jq("application/octet-stream"))
+					{
+						if(false == wy())
+						{
+							UW(payload);
+							responseText.x();
+							treeHash.M(Ug("x-amz-sha256-tree-hash"));
+						}
+					}
+					else
+					{
+						ReadResponseText(responseText);
+						payload.t();
+					}
+					break;
+				case 13:
+					ParseJobList();
+					break;
+				case 14:
+					location.M(Ug("Location"));
+					uploadId.M(Ug("x-amz-multipart-upload-id"));
+					break;
+				case 15:
+					location.M(Ug("Location"));
+					archiveId.M(Ug("x-amz-archive-id"));
+					break;
+				case 16:
+					break;
+				case 17:
+					ParsePartList();
+					break;
+				case 18:
+					ParseUploadList();
+					break;
+				case 19:
+					// Uploading multipart part
+					treeHash.M(Ug("x-amz-sha256-tree-hash"));
+					break;
+			}
+		}
+
+		private void Execute(TextBuilder method, string url)
+		{
+			isJson = false;
+			jsonReader.q();
+			jsonReader.H(true);
+			xmlReader.OU();
+			xmlReader.AU(true);
+
+			try
+			{
+				// The verb decides the call, and HEAD is handled even though no operation code
+				// maps to it.
+				if(method.W("GET")) ((IGlacierOperations)this).u(url);
+				else if(method.W("POST")) ((IGlacierOperations)this).y(url);
+				else if(method.W("PUT")) g(url);
+				else if(method.W("DELETE")) ((IGlacierOperations)this).r(url);
+				else if(method.W("HEAD")) d(url);
+			}
+			catch(ProviderException error)
+			{
+				// When a request fails, the error body is read as JSON or XML and turned into
+				// "code:message". If neither field is present, the original exception is rethrown
+				// unchanged. Otherwise a new exception with code 600 carries the message.
+				TextBuilder response = new TextBuilder();
+				TextBuilder message = new TextBuilder();
+				response.d(yo());
+				if(response.h() > 0)
+				{
+					isJson = IsJsonResponse();
+					if(isJson)
+					{
+						jsonReader.JR(response.a());
+						TextBuilder field = new TextBuilder();
+						ReadValue("/json/code", field);
+						if(field.h() > 0)
+						{
+							message.M(field.a());
+							message.N(':');
+						}
+						field.x();
+						ReadValue("/json/message", field);
+						message.g(field.a());
+					}
+					else if(IsXmlResponse())
+					{
+						xmlReader.X(response.a());
+						if(xmlReader.AW("/Code"))
+						{
+							xmlReader.Ar("/Code");
+							message.M(xmlReader.OA());
+							message.N(':');
+						}
+						if(xmlReader.AW("/Message"))
+						{
+							xmlReader.Ar("/Message");
+							message.g(xmlReader.OA());
+						}
+					}
+				}
+				if(message.h() == 0)
+				{
+					throw error;
+				}
+				throw new ProviderException(600, message.a());
+			}
+
+			isJson = IsJsonResponse();
+			if(isJson)
+			{
+				jsonReader.JR(Codec.cx(yo()));
+			}
+			else if(IsXmlResponse())
+			{
+				xmlReader.X(Codec.cx(yo()));
+			}
+		}
+
+		private bool IsJsonResponse()
+		{
+			TextBuilder contentType = new TextBuilder();
+			contentType.M(Ug("Content-Type"));
+			return contentType.Jq("/json");
+		}
+
+		private bool IsXmlResponse()
+		{
+			TextBuilder contentType = new TextBuilder();
+			contentType.M(Ug("Content-Type"));
+			return contentType.Jq("/xml");
+		}
+
+		private void ReadField(string path, string name, TextBuilder output)
+		{
+			TextBuilder fullPath = new TextBuilder();
+			fullPath.g(path);
+			fullPath.g(name);
+			ReadValue(fullPath.a(), output);
+		}
+
+		private void ReadValue(string path, TextBuilder output)
+		{
+			output.x();
+			if(isJson)
+			{
+				if(jsonReader.Jq(path))
+				{
+					jsonReader.JH(path);
+					output.M(jsonReader.Ja());
+					// A JSON literal null is returned as an empty string, so callers never see the
+					// text "null".
+					if(output.W("null"))
+					{
+						output.x();
+					}
+					output.JL('"');
+				}
+			}
+			else
+			{
+				if(xmlReader.AW(path))
+				{
+					xmlReader.Ar(path);
+					output.M(xmlReader.OA());
+				}
+			}
+		}
+		
+		/// <summary>
+		/// Both readers position on the path first. The count is the number of children at that
+		/// path, and list paths use 1-based indexes.
+		/// </summary>
+		private int CountItems(string path)
+		{
+			if(isJson)
+			{
+				jsonReader.JH(path);
+				return jsonReader.JE();
+			}
+			else
+			{
+				xmlReader.Ar(path);
+				return xmlReader.OY();
+			}
+		}
+
+		protected internal override void p(string name, int index, byte[] data, int length, bool last)
+		{
+		}
+
+		protected internal override void RM(TextBuilder value)
+		{
+		}
+
+		protected internal override void RZ(TextBuilder value)
+		{
+		}
+		public void RaiseJobListed(int action, string archiveId, long archiveSize, string archiveTreeHash, bool completed, string completionDate, string creationDate, string description, string jobId, string retrievalByteRange, string treeHash, int statusCode, string statusMessage, string vaultArn, long inventorySize)
+		{
+			if(listener != null) listener.FireJobList(action, archiveId, archiveSize, archiveTreeHash, completed, completionDate, creationDate, description, jobId, retrievalByteRange, treeHash, statusCode, statusMessage, vaultArn, inventorySize);
+		}
+		public void RaisePartListed(string creationDate, string uploadId, string treeHash, long length, long start, string vaultArn, string description)
+		{
+			if(listener != null) listener.FirePartList(creationDate, uploadId, treeHash, length, start, vaultArn, description);
+		}
+		public void RaiseVaultListed(string vaultArn, string vaultName, string creationDate, string lastInventoryDate, int archiveCount, long size)
+		{
+			if(listener != null) listener.FireVaultList(vaultArn, vaultName, creationDate, lastInventoryDate, archiveCount, size);
+		}
+		public void RaiseMultipartUploadListed(string description, string uploadId, string vaultArn, string creationDate, int partSizeMb)
+		{
+			if(listener != null) listener.FireMultipartUploadList(description, uploadId, vaultArn, creationDate, partSizeMb);
+		}
+	}
+}

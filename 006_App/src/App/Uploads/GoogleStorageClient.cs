@@ -1,0 +1,176 @@
+namespace App.Uploads {
+/// <summary>
+/// Paths are split into a bucket and an object name; the first segment is the bucket.
+/// </summary>
+internal sealed class GoogleStorageClient : GoogleStorageProvider
+{
+	private TransferController controller;
+	public GoogleStorageClient(object owner, object settings, TransferController transferController): base(owner, settings)
+	{
+		controller = transferController;
+	}
+	private
+	bool ObjectExists(string objectName)
+	{
+		try
+		{
+			GetObjectMetadata(objectName);
+			return true;
+		}
+		catch (ProviderException)
+		{
+		}
+		return false;
+	}
+
+	private
+	void SelectBucket(TextBuilder bucket)
+	{
+		// Any operation that needs a bucket fails with 604 when the path names none.
+		if (bucket.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+		this.SetBucketName(bucket.a());
+	}
+
+	public
+	void DeleteFile(string remotePath)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder objectName = new TextBuilder();
+		PathParser.b(remotePath, bucket, objectName, true);
+		SelectBucket(bucket);
+		DeleteObject(objectName.a());
+	}
+
+	public
+	void DeleteFolder(string remotePath)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder objectName = new TextBuilder();
+		PathParser.b(remotePath, bucket, objectName, true);
+		SelectBucket(bucket);
+		GetObject(objectName.a());
+	}
+
+	public
+	void UploadFolder(string remotePath, bool recursive)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder prefix = new TextBuilder();
+		PathParser.b(remotePath, bucket, prefix, true);
+		// Without a bucket, the call configures the service provider instead of listing.
+		if (bucket.h() == 0)
+		{
+			ConfigureServiceProvider();
+		}
+		else 
+		{
+			this.SetBucketName(bucket.a());
+			if (!recursive)
+			{
+				// A non-recursive listing sets "/" here, and the prefix gets a trailing slash; for
+				// example "docs" becomes "docs/".
+				SetIfMatch("/");
+			}
+			if (prefix.h() > 0)
+			{
+				if (!prefix.Jp("/"))
+				{
+					prefix.g("/");
+				}
+				SetMaxObjects(prefix.a());
+				SetStorePrefixList(true);
+			}
+			try
+			{
+				do
+				{
+					ListUploads();
+				}while (this.M(this.GetIncludeContentMd5()) > 0);
+			}
+			finally
+			{
+				SetIfMatch("");
+				SetMaxObjects("");
+				SetIncludeContentMd5("");
+				SetStorePrefixList(false);
+			}
+		}
+	}
+
+	public
+	void RemoveFolder(string remotePath)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder folder = new TextBuilder();
+		PathParser.b(remotePath, bucket, folder, true);
+		SelectBucket(bucket);
+		// An empty folder part creates the bucket itself; otherwise a placeholder object ending in
+		// "/" is written.
+		if (folder.h() == 0)
+		{
+			CreateBucket();
+		}
+		else 
+		{
+			if (!folder.Jp("/"))
+			{
+				folder.g("/");
+			}
+			PutObject(folder.a());
+		}
+	}
+
+	public
+	void ListObjects(string remotePath)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder folder = new TextBuilder();
+		PathParser.b(remotePath, bucket, folder, true);
+		SelectBucket(bucket);
+		if (folder.h() == 0)
+		{
+			// With no folder part, the listed objects are deleted first and then the bucket.
+			ListUploads();
+			for (int index = 0; index < this.ComposeObjects().N(); index++)
+			{
+				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).P());
+			}
+			DeleteBucket();
+		}
+		else 
+		{
+			if (!folder.Jp("/"))
+			{
+				folder.g("/");
+			}
+			DeleteObject(folder.a());
+		}
+	}
+
+	public
+	void RenameFile(string remoteFile, string newName)
+	{
+		throw new ProviderException(601, "RenameFile is not supported for GoogleStorage.");
+	}
+
+    public
+	void CopyFile(string remotePath, bool overwrite)
+	{
+		TextBuilder bucket = new TextBuilder();
+		TextBuilder objectName = new TextBuilder();
+		PathParser.b(remotePath, bucket, objectName, true);
+		SelectBucket(bucket);
+		// Without overwrite, an existing object raises 608; the existence check treats any
+		// provider error as "absent".
+		if (overwrite ? true : !this.ObjectExists(objectName.a()))
+		{
+			PutObject(objectName.a());
+		}
+		else 
+		{
+			throw new ProviderException(608, "Item with the same name already exists.");
+		}
+	}
+
+}
+}

@@ -1,0 +1,106 @@
+namespace App.Uploads {
+/// <summary>
+/// Object-storage provider; it supplies its own listing types and maps storage classes to numeric
+/// codes.
+/// </summary>
+internal class GoogleStorageProvider : StorageClientBase <ConfigSection, RequestContext, ResponseContext>
+{
+	internal static byte[] ChunkBuffer;
+	private EntryList objectListing = new EntryList();
+	private EntryList composeList = new EntryList();
+	private EntryList defaultList = new EntryList();
+	public GoogleStorageProvider(object owner, object settings): base(owner, settings, 2)
+	{
+	}
+	protected internal override ConfigSection CreateObjectInfo()
+	{
+		return new ConfigSection();
+	}
+	protected internal override RequestContext CreateObjectInfoFromListing()
+	{
+		return new RequestContext();
+	}
+	protected internal override ResponseContext CreatePartInfo()
+	{
+		return new ResponseContext();
+	}
+	protected internal override EntryList ObjectListing()
+	{
+		return objectListing;
+	}
+	protected internal override EntryList ComposeObjects()
+	{
+		return composeList;
+	}
+	protected internal override EntryList DefaultObjectList()
+	{
+		return defaultList;
+	}
+    protected internal override string GetConfigValue(ConfigProperty property)
+	{
+		if (property.i("AccessKey"))
+		{
+			// Each named property is read when it carries no value and written when it does; a
+			// write falls through to return an empty string.
+			if (!property.W()) return GetAccessKey();
+			SetAccessKey(property.y());
+		}
+		else if (property.i("SecretKey"))
+		{
+			if (!property.W()) return GetSessionToken();
+			SetSessionToken(property.y());
+		}
+		else if (property.i("StorageClass"))
+		{
+			if (!property.W()) return "" + GetStorageClass();
+			this.SetStorageClass(property.u());
+		}
+		else if (property.i("CopyPartRange") || property.i("EnableTransferAcceleration") || property.i("IncludePartMD5") || property.i("MaxParts") || property.i("PartNumberMarker") || property.i("ProductToken") || property.i("ResponseCacheControl") || property.i("ResponseContentDisposition") || property.i("ResponseContentEncoding") || property.i("ResponseContentLanguage") || property.i("ResponseContentType") || property.i("ResponseExpires") || property.i("SessionToken") || property.i("SimpleUploadLimit") || property.i("UserToken") || property.i("UseServerSideEncryption") || property.i("UseTransferAcceleration"))
+		{
+			throw new ProviderException(202, "Unknown config property name \"" + property.q() + "\".");
+		}
+		else
+		{
+			return base.GetConfigValue(property);
+		}
+		return "";
+	}
+	private
+	int GetStorageClass()
+	{
+		// Unrecognised or empty classes read as 1, matching the default branch of SetStorageClass,
+		// which clears the value.
+		if (RegionStore.W("MULTI_REGIONAL")) return 2;
+		if (RegionStore.W("REGIONAL")) return 3;
+		if (RegionStore.W("NEARLINE")) return 4;
+		if (RegionStore.W("COLDLINE")) return 5;
+		return 1;
+	}
+	private
+	void SetStorageClass(int storageClass)
+	{
+		switch (storageClass)
+		{
+			case 2:
+				RegionStore.M("MULTI_REGIONAL");
+				break;
+			case 3:
+				RegionStore.M("REGIONAL");
+				break;
+			case 4:
+				RegionStore.M("NEARLINE");
+				break;
+			case 5:
+				RegionStore.M("COLDLINE");
+				break;
+			default :
+				RegionStore.x();
+				break;
+		}
+	}
+	public override void FirePartList(int partNumber, string objectName, string eTag, long size, string lastModified, string uploadId, string checksum)
+	{
+	}
+
+}
+}

@@ -1,0 +1,955 @@
+using App.Uploads;
+using System;
+using System.IO;
+
+namespace App.Uploads
+{
+	internal class HdfsClientCore : JsonXPathAdapter, IResourceListener, IApiParameters, IFileTransferClient
+	{
+		private int authMechanism;
+
+		private long readLength;
+
+		private bool recursiveDelete;
+
+		private bool usingDataNodeUrl;
+
+		private ContentSummaryInfo contentSummary = new ContentSummaryInfo();
+
+		private EntryList customParams = new EntryList();
+
+		private EntryList fileStatuses = new EntryList();
+
+		private TextBuilder createPermission = new TextBuilder();
+
+		private TextBuilder authToken = new TextBuilder();
+
+		private TextBuilder authPassword = new TextBuilder();
+
+		private TextBuilder basePath = new TextBuilder();
+
+		private TextBuilder authUser = new TextBuilder();
+
+		private ByteBuffer dataBuffer = new ByteBuffer();
+
+		private IResourceListener listener = null;
+
+		public HdfsClientCore(object owner, object context) : base(owner, context)
+		{
+			if (owner is IResourceListener)
+			{
+				this.listener = (IResourceListener)owner;
+			}
+			this.InitializeState();
+		}
+
+		private void InitializeState()
+		{
+			this.usingDataNodeUrl = false;
+			this.authMechanism = 0;
+			this.readLength = -1;
+			this.recursiveDelete = true;
+			base.bq(3);
+			this.createPermission.x();
+			this.contentSummary.o();
+			this.authToken.x();
+			this.authPassword.x();
+			this.basePath.x();
+			this.authUser.x();
+			this.dataBuffer.t();
+			this.customParams.Clear();
+			this.fileStatuses.Clear();
+		}
+
+		public string GetNodes()
+		{
+			return this.authToken.a();
+		}
+
+		public void ContainsName(string value)
+		{
+			if (!this.authToken.W(value))
+			{
+				this.authToken.M(value);
+				this.ApplyAuthMechanism();
+			}
+		}
+
+		public int GetChildCount()
+		{
+			return this.authMechanism;
+		}
+
+		public void SetAuthMechanism(int value)
+		{
+			if (value < 0 || value > 5)
+			{
+				throw new ProviderException(202, "AuthMechanism must be set to 0, 1, 2, 3, 4, or 5.");
+			}
+			if (this.authMechanism != value)
+			{
+				this.authMechanism = value;
+				this.ApplyAuthMechanism();
+			}
+		}
+
+		public ContentSummaryInfo GetName()
+		{
+			return this.contentSummary;
+		}
+
+		public string GetParent()
+		{
+			return this.authPassword.a();
+		}
+
+		public void SetGroup(string value)
+		{
+			if (!this.authPassword.W(value))
+			{
+				this.authPassword.M(value);
+				this.ApplyAuthMechanism();
+			}
+		}
+
+		public EntryList GetPath()
+		{
+			return this.customParams;
+		}
+
+		public long GetSubTree()
+		{
+			return this.readLength;
+		}
+
+		public void SetReadLength(long value)
+		{
+			this.readLength = value;
+		}
+
+		public byte[] GetText()
+		{
+			return this.dataBuffer.m();
+		}
+
+		public void SetBuffer(byte[] value)
+		{
+			this.dataBuffer.a(value);
+		}
+
+		public EntryList IsJson()
+		{
+			return this.fileStatuses;
+		}
+
+		public string SetupWriter()
+		{
+			return this.basePath.a();
+		}
+
+		public void SetBasePath(string value)
+		{
+			this.basePath.M(value);
+			bool isEmpty = this.basePath.h() <= 0;
+			if (!isEmpty)
+			{
+				bool check = !this.basePath.Jp("/");
+				if (!check)
+				{
+					this.basePath.h(0, this.basePath.h() - 1);
+				}
+				check = this.basePath.Jq("");
+				if (!check)
+				{
+					this.basePath.g("");
+				}
+			}
+		}
+
+		public string SetupJsonWriter()
+		{
+			return this.authUser.a();
+		}
+
+		public void SetAuthUser(string value)
+		{
+			if (!this.authUser.W(value))
+			{
+				this.authUser.M(value);
+				this.ApplyAuthMechanism();
+			}
+		}
+
+		public override void Refresh()
+		{
+			base.Refresh();
+			this.InitializeState();
+		}
+
+		protected internal override string EvaluateFunction(ConfigProperty property)
+		{
+			bool skip = !property.i("CreatePermission");
+			if (!skip)
+			{
+				skip = !property.W();
+				if (!skip)
+				{
+					return this.createPermission.a();
+				}
+				this.createPermission.M(property.y());
+			}
+			else
+			{
+				skip = !property.i("HomeDir") || !property.W();
+				if (!skip)
+				{
+					this.ReadHomeDirectory(this.bev);
+					return this.bev.a();
+				}
+				skip = !property.i("RecursiveDelete");
+				if (!skip)
+				{
+					skip = !property.W();
+					if (!skip)
+					{
+						return this.recursiveDelete ? "True" : "False";
+					}
+					this.recursiveDelete = property.m();
+				}
+				else
+				{
+					return base.EvaluateFunction(property);
+				}
+			}
+			return "";
+		}
+
+		public void AddParam(string name, string value)
+		{
+			base.C(this.customParams, name, value, false);
+		}
+
+		public void AppendFile(string filePath)
+		{
+			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			this.UploadContent(filePath, true, false);
+		}
+
+		public void DeleteDirectory(string path)
+		{
+			this.F(path, "Path must be specified when calling this method.", true);
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("DELETE", path, url);
+			this.Ey("recursive", this.recursiveDelete ? "true" : "false");
+			base.C(url.a(), 6, "");
+		}
+
+		public void DownloadFile(string filePath)
+		{
+			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			FileStatusInfo status = new FileStatusInfo();
+			this.ResolveFileStatus(filePath, status);
+			if (status.i() == 1)
+			{
+				throw new ProviderException(607, "The specified resource is a folder and cannot be downloaded");
+			}
+			this.DownloadContent(filePath);
+		}
+
+		public void ExecuteOperation(string httpMethod, string path, string operation)
+		{
+			this.Eh(operation, "Op must be specified when calling this method.");
+			int method = this.y(httpMethod, 1);
+			bool isValid;
+			switch (method)
+			{
+				case 1:
+				case 2:
+				case 5:
+				case 6:
+					isValid = true;
+					break;
+				default:
+					isValid = false;
+					break;
+			}
+			if (!isValid)
+			{
+				throw new ProviderException(202, "HttpMethod must be GET, POST, PUT, or DELETE.");
+			}
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath(operation, path, url);
+			base.C(url.a(), method, "");
+			if (base.IsJson())
+			{
+				TextBuilder response = new TextBuilder();
+				base.UQ(response);
+				this.WriteContent(response);
+			}
+		}
+
+		public void FetchContentSummary(string path)
+		{
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("GETCONTENTSUMMARY", path, url);
+			base.C(url.a(), 1, "");
+			this.contentSummary.o();
+			this.ParseContentSummary(this.contentSummary);
+		}
+
+		public void GetFileStatus(string path)
+		{
+			this.fileStatuses.Clear();
+			FileStatusInfo status = new FileStatusInfo();
+			this.FetchFileStatus(path, status);
+			this.fileStatuses.Add(status);
+			this.FireResourceList(status.o(), status.H(), status.i(), status.m(), status.l(), status.a(), status.e(), status.d(), status.u(), status.t());
+		}
+
+		public void WriteRaw(string targetFilePath, string sourceFilePaths)
+		{
+			this.F(targetFilePath, "TargetFilePath must be specified when calling this method", true);
+			this.F(sourceFilePaths, "SourceFilePaths must be specified when calling this method", true);
+			TextBuilder target = new TextBuilder();
+			StringList sources = new StringList();
+			if (this.b("/", targetFilePath, 1) != 0)
+			{
+				target.N('/');
+			}
+			target.g(targetFilePath);
+			this.N(sourceFilePaths, ",", sources, true, false, true);
+			if (sources.A() == 0)
+			{
+				throw new ProviderException(202, "Invalid SourceFilePaths value; must contain at least one non-empty path.");
+			}
+			for (int i = 0; i < sources.A(); i++)
+			{
+				if (this.b("/", sources.O(i), 1) != 0)
+				{
+					this.bev.M("/");
+					this.bev.g(sources.O(i));
+					sources.E(i, this.bev.a());
+				}
+			}
+			this.H(sources, ",", this.bev);
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("CONCAT", target.a(), url);
+			this.Ey("sources", this.bev.a());
+			base.C(url.a(), 2, "");
+		}
+
+		public void ListDirectory(string path)
+		{
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("LISTSTATUS", path, url);
+			base.C(url.a(), 1, "");
+			this.fileStatuses.Clear();
+			this.ParseDirectoryListing(path);
+		}
+
+		public string CreateDirectory(string newDirPath)
+		{
+			this.F(newDirPath, "NewDirPath must be specified when calling this method.", true);
+			this.NormalizePath(newDirPath, this.bev);
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("MKDIRS", this.bev.a(), url);
+			this.EX("permission", this.createPermission.a());
+			base.C(url.a(), 5, "");
+			this.EnsureSuccess();
+			return this.bev.a();
+		}
+
+		public void RenameFile(string fromPath, string toPath)
+		{
+			this.F(fromPath, "FromPath must be specified when calling this method.", true);
+			this.F(toPath, "ToPath must be specified when calling this method.", true);
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("RENAME", fromPath, url);
+			this.Ey("destination", toPath);
+			base.C(url.a(), 5, "");
+			this.EnsureSuccess();
+		}
+
+		public void SetReplication(string filePath, int replication)
+		{
+			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			if (replication < 0 || replication > 32767)
+			{
+				throw new ProviderException(202, "Replication must be a value in the range 0-32767 (inclusive).");
+			}
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("SETREPLICATION", filePath, url);
+			if (replication > 0)
+			{
+				this.EE("replication", replication);
+			}
+			base.C(url.a(), 5, "");
+			this.EnsureSuccess();
+		}
+
+		public void SetOwnerGroup(string path, string owner, string group)
+		{
+			this.F(path, "Path must be specified when calling this method.", true);
+			if (this.M(owner) == 0 && this.M(group) == 0)
+			{
+				return;
+			}
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("SETOWNER", path, url);
+			this.EX("owner", owner);
+			this.EX("group", group);
+			base.C(url.a(), 5, "");
+		}
+
+		public void SetPermission(string path, string permission)
+		{
+			this.F(path, "Path must be specified when calling this method.", true);
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("SETPERMISSION", path, url);
+			this.EX("permission", permission);
+			base.C(url.a(), 5, "");
+		}
+
+		public void SetTimes(string path, long modificationTime, long accessTime)
+		{
+			this.F(path, "Path must be specified when calling this method.", true);
+			if (modificationTime < 0 && accessTime < 0)
+			{
+				return;
+			}
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("SETTIMES", path, url);
+			if (modificationTime >= 0)
+			{
+				this.EM("modificationtime", modificationTime);
+			}
+			if (accessTime >= 0)
+			{
+				this.EM("accesstime", accessTime);
+			}
+			base.C(url.a(), 5, "");
+		}
+
+		public bool Truncate(string filePath, long newSize)
+		{
+			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			if (newSize < 0)
+			{
+				throw new ProviderException(202, "NewSize must be greater than or equal to 0.");
+			}
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("TRUNCATE", filePath, url);
+			this.EM("newlength", newSize);
+			base.C(url.a(), 2, "");
+			base.SetPath("/json/boolean");
+			return base.IsTrueLiteral();
+		}
+
+		public string CreateFile(string newFilePath)
+		{
+			this.F(newFilePath, "NewFilePath must be specified when calling this method.", true);
+			this.NormalizePath(newFilePath, this.bev);
+			this.UploadContent(this.bev.a(), false, true);
+			return this.bev.a();
+		}
+
+		private void BuildOperationPath(string operation, string path, TextBuilder url)
+		{
+			TextBuilder encodedPath = new TextBuilder();
+			encodedPath.M(path);
+			url.M(this.basePath.a());
+			if (this.b("/", path, 1) != 0)
+			{
+				url.N('/');
+			}
+			url.JN(encodedPath.a());
+			url.j("%2F", "/");
+			this.Ey("op", operation);
+		}
+
+		private void NormalizePath(string path, TextBuilder result)
+		{
+			result.x();
+			if (this.b("/", path, 1) != 0)
+			{
+				result.N('/');
+			}
+			result.g(path);
+			if (result.h() > 1 && result.Jp("/"))
+			{
+				result.h(0, result.h() - 1);
+			}
+		}
+
+		private void DownloadContent(string path)
+		{
+			try
+			{
+				TextBuilder url = new TextBuilder();
+				this.BuildOperationPath("OPEN", path, url);
+				this.UN(true);
+				if (this.bej > 0)
+				{
+					this.EM("offset", this.bej);
+				}
+				if (this.readLength > -1)
+				{
+					this.EM("length", this.readLength);
+				}
+				this.UB(true);
+				this.bn(1);
+				this.M(url.a(), 1, "", false);
+			}
+			finally
+			{
+				this.wI();
+			}
+			this.a(this.dataBuffer, true);
+		}
+
+		private FileStatusInfo FindCachedStatus(string path)
+		{
+			for (int i = 0; i < this.fileStatuses.N(); i++)
+			{
+				FileStatusInfo status = (FileStatusInfo)this.fileStatuses.k(i);
+				if (this.T(path, status.H()) == 0)
+				{
+					return status;
+				}
+			}
+			return null;
+		}
+
+		private void ResolveFileStatus(string path, FileStatusInfo status)
+		{
+			FileStatusInfo cached = this.FindCachedStatus(path);
+			if (cached != null)
+			{
+				status.xI(cached);
+			}
+			else
+			{
+				this.FetchFileStatus(path, status);
+			}
+		}
+
+		private void ReadHomeDirectory(TextBuilder result)
+		{
+			TextBuilder url = new TextBuilder();
+			this.BuildOperationPath("GETHOMEDIRECTORY", "", url);
+			base.C(url.a(), 1, "");
+			base.SetPath("/json/Path");
+			result.M(base.GetText());
+		}
+
+		protected internal void FetchFileStatus(string path, FileStatusInfo status)
+		{
+			TextBuilder normalized = new TextBuilder();
+			TextBuilder url = new TextBuilder();
+			this.NormalizePath(path, normalized);
+			this.BuildOperationPath("GETFILESTATUS", normalized.a(), url);
+			base.C(url.a(), 1, "");
+			this.ParseFileStatus("/json/FileStatus", status);
+			status.o(normalized.a());
+			int separatorIndex = 0;
+			if (normalized.h() > 1 && (separatorIndex = normalized.JU('/')) > -1)
+			{
+				normalized.H(separatorIndex + 1);
+				status.g(normalized.a());
+			}
+		}
+
+		private void ParseContentSummary(ContentSummaryInfo summary)
+		{
+			if (this.IsDefined("/json/ContentSummary/directoryCount"))
+			{
+				summary.m(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/fileCount"))
+			{
+				summary.d(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/quota"))
+			{
+				summary.e(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/length"))
+			{
+				summary.P(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/spaceQuota"))
+			{
+				summary.C(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/spaceConsumed"))
+			{
+				summary.W(this.GetLongValue());
+			}
+			if (this.IsDefined("/json/ContentSummary/typeQuota"))
+			{
+				int count = base.GetChildCount();
+				for (int i = 1; i <= count; i++)
+				{
+					TextBuilder storageType = new TextBuilder();
+					this.WriteIndexed("/json/ContentSummary/typeQuota", i);
+					storageType.M(base.GetText());
+					this.WriteIndexedPath("/json/ContentSummary/typeQuota", i, "/quota");
+					long quota = this.GetLongValue();
+					this.WriteIndexedPath("/json/ContentSummary/typeQuota", i, "/consumed");
+					long consumed = this.GetLongValue();
+					summary.i(quota, storageType.a(), consumed);
+				}
+			}
+		}
+
+		private void ParseDirectoryListing(string path)
+		{
+			TextBuilder directory = new TextBuilder();
+			if (this.b("/", path, 1) != 0)
+			{
+				directory.N('/');
+			}
+			directory.g(path);
+			if (!directory.Jp("/"))
+			{
+				directory.N('/');
+			}
+			TextBuilder itemPath = new TextBuilder();
+			base.SetPath("/json/FileStatuses/FileStatus");
+			int count = base.GetChildCount();
+			for (int i = 1; i <= count; i++)
+			{
+				FileStatusInfo status = new FileStatusInfo();
+				itemPath.C("/json/FileStatuses/FileStatus/[%d]", new object[]
+				{
+					i
+				});
+				this.ParseFileStatus(itemPath.a(), status);
+				status.W(directory.a());
+				this.fileStatuses.Add(status);
+				this.FireResourceList(status.o(), status.H(), status.i(), status.m(), status.l(), status.a(), status.e(), status.d(), status.u(), status.t());
+			}
+		}
+
+		private void ParseFileStatus(string jsonPath, FileStatusInfo status)
+		{
+			if (this.IsDefinedPair(jsonPath, "/accessTime"))
+			{
+				status.k(this.GetLongValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/blockSize"))
+			{
+				status.j(this.GetLongValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/childrenNum"))
+			{
+				status.e(this.GetLongValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/group"))
+			{
+				status.u(base.GetText());
+			}
+			if (this.IsDefinedPair(jsonPath, "/modificationTime"))
+			{
+				status.r(this.GetLongValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/pathSuffix"))
+			{
+				TextBuilder suffix = new TextBuilder();
+				suffix.M(base.GetText());
+				status.g(suffix.a());
+			}
+			if (this.IsDefinedPair(jsonPath, "/owner"))
+			{
+				status.d(base.GetText());
+			}
+			if (this.IsDefinedPair(jsonPath, "/permission"))
+			{
+				status.f(base.GetText());
+			}
+			if (this.IsDefinedPair(jsonPath, "/replication"))
+			{
+				status.P(base.GetIntValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/length"))
+			{
+				status.xn(this.GetLongValue());
+			}
+			if (this.IsDefinedPair(jsonPath, "/symlink"))
+			{
+				status.xx(base.GetText());
+			}
+			if (this.IsDefinedPair(jsonPath, "/type"))
+			{
+				if (this.g("DIRECTORY", base.GetText()) == 0)
+				{
+					status.xA(1);
+				}
+				else if (this.g("SYMLINK", base.GetText()) == 0)
+				{
+					status.xA(2);
+				}
+				else
+				{
+					status.xA(0);
+				}
+			}
+		}
+
+		protected internal void GetWriteLocation(string path, string operation, TextBuilder location)
+		{
+			int method = 2;
+			if (this.T(operation, "CREATE") == 0)
+			{
+				method = 5;
+			}
+			else if (this.T(operation, "OPEN") == 0)
+			{
+				method = 1;
+			}
+			this.BuildOperationPath(operation, path, location);
+			if (this.T(operation, "CREATE") == 0)
+			{
+				this.Ey("overwrite", this.bee ? "true" : "false");
+				this.EX("permission", this.createPermission.a());
+			}
+			this.Ey("noredirect", "true");
+			base.C(location.a(), method, "");
+			if (!base.TryGetValue("/json/Location", location) || location.h() == 0)
+			{
+				throw new ProviderException(600, "Server didn't redirect to a data node.");
+			}
+		}
+
+		private void UploadContent(string path, bool append, bool isCreate)
+		{
+			this.wb();
+			TextBuilder tempFile = new TextBuilder();
+			bool usesTempFile = false;
+			long length = this.UH(this.dataBuffer);
+			if (isCreate && (length > 0 || this.beo != null) && this.wy())
+			{
+				this.UU(tempFile);
+				this.t(tempFile.a(), true, this.dataBuffer, this.beo);
+				usesTempFile = true;
+				length = this.US(tempFile.a());
+			}
+			try
+			{
+				this.beq = true;
+				TextBuilder location = new TextBuilder();
+				this.wt();
+				this.GetWriteLocation(path, append ? "APPEND" : "CREATE", location);
+				bool sendBuffer = this.Ui(tempFile.a());
+				int method = append ? 2 : 5;
+				this.usingDataNodeUrl = true;
+				this.UJ(length);
+				if (sendBuffer)
+				{
+					this.SendPayload(location.a(), method, this.dataBuffer.m(), this.dataBuffer.l(), true);
+				}
+				else
+				{
+					base.C(location.a(), method, "");
+				}
+			}
+			finally
+			{
+				this.beq = false;
+				this.wr();
+				if (usesTempFile)
+				{
+					this.Ue(tempFile.a());
+				}
+				this.ResetWriteState();
+			}
+		}
+
+		private void EnsureSuccess()
+		{
+			base.SetPath("/json/boolean");
+			if (!base.IsTrueLiteral())
+			{
+				throw new ProviderException(600, "The operation failed for an unspecified reason (the server returned 'false')");
+			}
+		}
+
+		private void ApplyAuthMechanism()
+		{
+			if (this.authMechanism == 0 || this.authMechanism == 1)
+			{
+				base.bq(3);
+			}
+			else
+			{
+				if (this.authMechanism == 5)
+				{
+					base.bq(6);
+					base.bO(this.authToken.a());
+				}
+				else
+				{
+					if (this.authMechanism == 2)
+					{
+						base.bq(0);
+					}
+					else
+					{
+						if (this.authMechanism == 3)
+						{
+							base.bq(4);
+						}
+						else
+						{
+							if (this.authMechanism == 4)
+							{
+								base.bq(5);
+							}
+							else
+							{
+								throw new ProviderException(202, "Unknown AuthMechanism.");
+							}
+						}
+					}
+					base.bs(this.authUser.a());
+					base.bK(this.authPassword.a());
+				}
+			}
+		}
+
+		private void AddCustomParams(bool skipExisting)
+		{
+			for (int i = 0; i < this.customParams.N(); i++)
+			{
+				HeaderEntry param = (HeaderEntry)this.customParams.k(i);
+				if (skipExisting && this.EC(this.J, param.j()))
+				{
+					continue;
+				}
+				this.Ey(param.j(), param.m());
+			}
+		}
+
+		private void BuildRequestUrl(string url, TextBuilder result)
+		{
+			result.M(url);
+			result.I();
+			if (this.usingDataNodeUrl)
+			{
+				return;
+			}
+			if (this.authMechanism == 1 && this.authUser.h() > 0)
+			{
+				this.Ey("user.name", this.authUser.a());
+			}
+			this.AddCustomParams(false);
+			int queryIndex = result.JK('?');
+			if (queryIndex > -1)
+			{
+				StringList pairs = new StringList();
+				this.s(result.JE(queryIndex + 1), "&", pairs);
+				result.h(0, queryIndex);
+				TextBuilder name = new TextBuilder();
+				TextBuilder value = new TextBuilder();
+				for (int i = 0; i < pairs.A(); i++)
+				{
+					name.M(pairs.O(i));
+					int separator = name.JK('=');
+					if (separator >= 0 && separator < name.h() - 1)
+					{
+						if (separator <= 0)
+						{
+							continue;
+						}
+						value.M(name.JE(separator + 1));
+						name.h(0, separator);
+					}
+					else
+					{
+						value.x();
+					}
+					this.Ey(name.a(), value.a());
+				}
+			}
+			for (int i = 0; i < this.J.N(); i++)
+			{
+				HeaderEntry param = (HeaderEntry)this.J.k(i);
+				result.N(i > 0 ? '&' : '?');
+				result.JN(param.j());
+				result.N('=');
+				result.JN(param.m());
+			}
+		}
+
+		protected internal override void SendPayload(string url, int method, byte[] data, int length, bool flag)
+		{
+			if (length < 0)
+			{
+				length = data.Length;
+			}
+			TextBuilder requestUrl = new TextBuilder();
+			try
+			{
+				this.BuildRequestUrl(url, requestUrl);
+				((StorageParser)this).i(Codec.QL(requestUrl.a()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
+				base.TJ(requestUrl.a());
+				this.k(data, 0, length);
+				this.N(method, flag);
+			}
+			finally
+			{
+				if (!this.beq)
+				{
+					this.wt();
+				}
+				this.wh();
+				this.ResetWriteState();
+			}
+		}
+
+		protected internal override void ResetWriteState()
+		{
+			this.usingDataNodeUrl = false;
+			this.bn(0);
+			base.ResetWriteState();
+		}
+
+		protected internal override void ThrowRemoteError(TextBuilder response)
+		{
+			TextBuilder message = new TextBuilder();
+			base.SetupJsonWriter();
+			try
+			{
+				this.jsonWriter.d(response.a());
+				this.jsonWriter.En();
+				this.jsonWriter.q("/json/RemoteException/exception");
+				message.C("Server Error [%s]", new object[]
+				{
+					base.GetText()
+				});
+				if (this.IsDefined("/json/RemoteException/message"))
+				{
+					message.g(": ");
+					message.g(base.GetText());
+				}
+			}
+			catch (System.Exception)
+			{
+				message.d(response.V());
+			}
+			if (message.Jq("SecurityException") || message.Jq("AccessControlException"))
+			{
+				throw new ProviderException(603, message.a());
+			}
+			throw new ProviderException(600, message.a());
+		}
+
+		public void FireResourceList(string name, string path, int resourceType, long size, long modifiedTime, long accessTime, string owner, string group, string permission, int replication)
+		{
+			if (this.listener != null)
+			{
+				this.listener.FireResourceList(name, path, resourceType, size, modifiedTime, accessTime, owner, group, permission, replication);
+			}
+		}
+	}
+}

@@ -1,0 +1,165 @@
+using App.Uploads;
+
+namespace App.Uploads
+{
+	internal sealed class IbmStorageClient : IbmStorageBase
+	{
+		private TransferController controller;
+
+		public IbmStorageClient(object owner, object context, TransferController controller) : base(owner, context)
+		{
+			this.controller = controller;
+		}
+
+		private bool ObjectExists(string objectName)
+		{
+			bool exists;
+			try
+			{
+				this.GetObjectMetadata(objectName);
+				exists = true;
+			}
+			catch (ProviderException)
+			{
+				exists = false;
+			}
+			return exists;
+		}
+
+		private void SelectBucket(TextBuilder bucket)
+		{
+			if (bucket.h() == 0)
+			{
+				throw new ProviderException(604, "RemotePath must be specified.");
+			}
+			this.SetBucketName(bucket.a());
+		}
+
+		public void SetIfMatch(string remotePath)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder objectName = new TextBuilder();
+			PathParser.b(remotePath, bucket, objectName, true);
+			this.SelectBucket(bucket);
+			this.DeleteObject(objectName.a());
+		}
+
+		public void SetAccessKey(string remotePath)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder objectName = new TextBuilder();
+			PathParser.b(remotePath, bucket, objectName, true);
+			this.SelectBucket(bucket);
+			this.GetObject(objectName.a());
+		}
+
+		public void MakeDirectories(string remotePath, bool recursive)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder prefix = new TextBuilder();
+			PathParser.b(remotePath, bucket, prefix, true);
+			if (bucket.h() == 0)
+			{
+				this.ConfigureServiceProvider();
+			}
+			else
+			{
+				this.SetBucketName(bucket.a());
+				if (!recursive)
+				{
+					base.SetIfMatch("/");
+				}
+				if (prefix.h() > 0)
+				{
+					if (!prefix.Jp("/"))
+					{
+						prefix.g("/");
+					}
+					this.SetMaxObjects(prefix.a());
+					this.SetStorePrefixList(true);
+				}
+				try
+				{
+					bool hasMore;
+					do
+					{
+						this.ListUploads();
+						hasMore = this.M(this.GetIncludeContentMd5()) > 0;
+					}
+					while (hasMore);
+				}
+				finally
+				{
+					base.SetIfMatch("");
+					this.SetMaxObjects("");
+					this.SetIncludeContentMd5("");
+					this.SetStorePrefixList(false);
+				}
+			}
+		}
+
+		public void RemoveEmptyFolder(string remotePath)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder objectName = new TextBuilder();
+			PathParser.b(remotePath, bucket, objectName, true);
+			this.SelectBucket(bucket);
+			if (objectName.h() == 0)
+			{
+				this.CreateBucket();
+			}
+			else
+			{
+				if (!objectName.Jp("/"))
+				{
+					objectName.g("/");
+				}
+				this.PutObject(objectName.a());
+			}
+		}
+
+		public void ClearFolder(string remotePath)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder objectName = new TextBuilder();
+			PathParser.b(remotePath, bucket, objectName, true);
+			this.SelectBucket(bucket);
+			if (objectName.h() == 0)
+			{
+				this.ListUploads();
+				for (int i = 0; i < this.ComposeObjects().N(); i++)
+				{
+					ListEntry entry = (ListEntry)this.ComposeObjects().k(i);
+					this.DeleteObject(entry.P());
+				}
+				this.DeleteBucket();
+			}
+			else
+			{
+				if (!objectName.Jp("/"))
+				{
+					objectName.g("/");
+				}
+				this.DeleteObject(objectName.a());
+			}
+		}
+
+		public void InitiateUpload(string fromPath, string toPath)
+		{
+			throw new ProviderException(601, "RenameFile is not supported for IBMStorage.");
+		}
+
+		public void CreateFileNoOverwrite(string remotePath, bool overwrite)
+		{
+			TextBuilder bucket = new TextBuilder();
+			TextBuilder objectName = new TextBuilder();
+			PathParser.b(remotePath, bucket, objectName, true);
+			this.SelectBucket(bucket);
+			if (!overwrite && this.ObjectExists(objectName.a()))
+			{
+				throw new ProviderException(608, "Item with the same name already exists.");
+			}
+			this.PutObject(objectName.a());
+		}
+	}
+}

@@ -1,0 +1,1687 @@
+using App.Uploads;
+using System;
+using System.IO;
+using System.Security.Cryptography;
+
+namespace App.Uploads
+{
+  internal abstract class PathParser : TransferEngine
+  {
+    protected internal bool AccumulatePages;
+    private bool allowTransferEventOnly;
+    protected internal long TransferredDataLimit;
+    protected internal int EncryptionAlgorithm;
+    protected internal int FragmentSize;
+    protected internal bool Overwrite;
+    protected internal bool ProgressAbsolute;
+    protected internal int ProgressStep;
+    protected internal long StartByte;
+    protected internal bool UsePlatformHash;
+    protected internal bool requestLogging;
+    protected internal bool LogRequests;
+    protected internal TextBuilder DownloadTempFile = new TextBuilder();
+    protected internal TextBuilder EncryptionIV = new TextBuilder();
+    protected internal TextBuilder EncryptionKey = new TextBuilder();
+    protected internal TextBuilder LocalFile = new TextBuilder();
+    protected internal LocalFileInfo Headers = new LocalFileInfo();
+    protected internal TextBuilder Range = new TextBuilder();
+    protected internal TextBuilder Request = new TextBuilder();
+    protected internal TextBuilder Response = new TextBuilder();
+    protected internal TextBuilder TempPath = new TextBuilder();
+    IApiParameters apiParameters = null;
+    protected internal TransferStream DownloadStream = null;
+    protected internal TransferStream UploadStream = null;
+    protected internal EntryList FormFields = new EntryList();
+    protected internal EntryList ExtraFields = new EntryList();
+    protected internal TextBuilder ScratchBuffer = new TextBuilder();
+    int totalFragments;
+    int currentFragment;
+    bool interrupted;
+    protected internal bool rangeApplied;
+    int progressState;
+    long progressBase;
+    int lastPercent;
+    long progressCurrent;
+    int progressDepth;
+    long progressTotal;
+
+    protected internal abstract void SendData(string name, int code, byte[] data, int length, bool last);
+    protected internal abstract void WriteRequestLog(TextBuilder text);
+    protected internal abstract void WriteResponseLog(TextBuilder text);
+
+    public PathParser(Object owner, Object context) : base(owner, context)
+    {
+      if (owner is IApiParameters)
+        apiParameters = (IApiParameters) owner;
+      this.InitializeDefaults();
+    }
+
+    private void InitializeDefaults()
+    {
+      AccumulatePages = true;
+      LogRequests = false;
+      DownloadStream = null;
+      TransferredDataLimit = 0;
+      EncryptionAlgorithm = 0;
+      totalFragments = 0;
+      currentFragment = 0;
+      FragmentSize = 10485760;
+      interrupted = false;
+      Overwrite = false;
+      ProgressAbsolute = true;
+      progressDepth = 0;
+      ProgressStep = 1;
+      rangeApplied = false;
+      StartByte = 0;
+      UploadStream = null;
+      UsePlatformHash = true;
+      requestLogging = false;
+      EndProgressScope();
+      ClearExchangeLogs();
+      WB(1048576);
+      DownloadTempFile.x();
+      EncryptionIV.x();
+      EncryptionKey.x();
+      LocalFile.x();
+      Headers.S();
+      FormFields.Clear();
+      ExtraFields.Clear();
+      Range.x();
+      ScratchBuffer.x();
+      TempPath.x();
+      ((TransferOptions)this).i("AlwaysFireStartTransfer=True");
+      allowTransferEventOnly = false;
+      un.V("utf-8");
+      un.S("utf-8");
+    }
+    public int GetNodeSet()
+    {
+      return EncryptionAlgorithm;
+    }
+
+    public void SetEncryptionAlgorithm(int value)
+    {
+      if (!(value >= 0 && value <= 12)) throw new ProviderException(202, "Invalid encryption algorithm.");
+      EncryptionAlgorithm = value;
+    }
+
+    public String IsXmlContent()
+    {
+      return EncryptionIV.a();
+    }
+
+    public void SetEncryptionIV(String value)
+    {
+      EncryptionIV.M(value);
+    }
+
+    public String GetEncryptionKey()
+    {
+      return EncryptionKey.a();
+    }
+
+    public void SetEncryptionKey(String value)
+    {
+      EncryptionKey.M(value);
+    }
+
+    public String GetParentPath()
+    {
+      return LocalFile.a();
+    }
+
+    public void SetLocalFile(String value)
+    {
+      LocalFile.M(value);
+    }
+
+    public int GetFragmentSize()
+    {
+      return FragmentSize;
+    }
+
+    public void SetFragmentSize(int value)
+    {
+      if (!(value >= 1 && value <= 2147483647)) throw new ProviderException(202, "Valid values for FragmentSize are 1 to 2147483647, inclusive.");
+      FragmentSize = value;
+    }
+
+    public String GetLocalPath()
+    {
+      return GetHeaderText();
+    }
+
+    /// <summary>
+    /// A local path and the streams exclude each other. Setting a non-empty path drops both
+    /// streams, and setting a stream clears the path.
+    /// </summary>
+    public void SetHeaderText(String value)
+    {
+      Headers.N(value);
+      if (Headers.H() != 0)
+      {
+        SetDownloadStream(null);
+        SetUploadStream(null);
+      }
+    }
+
+    public String GetHeaderText()
+    {
+      return Headers.u();
+    }
+
+    public LocalFileInfo GetHeaders()
+    {
+      return Headers;
+    }
+
+    public void SetHeaders(LocalFileInfo value)
+    {
+      Headers.j(value);
+      if (Headers.H() != 0)
+      {
+        SetDownloadStream(null);
+        SetUploadStream(null);
+      }
+    }
+
+    protected internal virtual void ApplyLocalFileInfo(LocalFileInfo info)
+    {
+    }
+
+    public bool GetOverwrite()
+    {
+      return Overwrite;
+    }
+
+    public void SetOverwrite(bool value)
+    {
+      Overwrite = value;
+    }
+
+    public int GetProgressStep()
+    {
+      return ProgressStep;
+    }
+
+    public void SetProgressStep(int value)
+    {
+      if (!(value >= 0 && value <= 99)) throw new ProviderException(202, "Valid values for ProgressStep are 0 to 99, inclusive.");
+      ProgressStep = value;
+    }
+
+    public long GetStartByte()
+    {
+      return StartByte;
+    }
+
+    /// <summary>
+    /// Negative values are clamped to 0, which means start from the beginning.
+    /// </summary>
+    public void SetStartByte(long value)
+    {
+      StartByte = value < 0 ? 0 : value;
+    }
+
+    public bool IsLogRequests()
+    {
+      return requestLogging;
+    }
+
+    public void SetLogRequests(bool value)
+    {
+      requestLogging = value;
+    }
+
+    public override void ResetTransfer()
+    {
+      base.ResetTransfer();
+      bF(0);
+      InitializeDefaults();
+    }
+
+    /// <summary>
+    /// One property both reads and writes. When W() is true the current value is returned;
+    /// otherwise the value is stored and "" is returned. Interrupt acts only on the read path.
+    /// </summary>
+    protected internal override String GetAttributeValue(ConfigProperty property)
+    {
+      if (property.i("AccumulatePages"))
+      {
+        if (property.W()) return AccumulatePages ? "True" : "False";
+        AccumulatePages = property.m();
+      }
+      else if (property.i("AllowTransferEventOnly"))
+      {
+        if (property.W()) return allowTransferEventOnly ? "True" : "False";
+        allowTransferEventOnly = property.m();
+      }
+      else if (property.i("DownloadTempFile"))
+      {
+        if (property.W()) return DownloadTempFile.a();
+        DownloadTempFile.M(property.y());
+      }
+      else if (property.i("EncryptionIV"))
+      {
+        if (property.W()) return IsXmlContent();
+        SetEncryptionIV(property.y());
+      }
+      else if (property.i("EncryptionKey"))
+      {
+        if (property.W()) return GetEncryptionKey();
+        SetEncryptionKey(property.y());
+      }
+      else if (property.i("FragmentSize"))
+      {
+        if (property.W()) return "" + GetFragmentSize();
+        SetFragmentSize(property.u());
+      }
+      else if (property.i("Interrupt"))
+      {
+        if (property.W()) base.Interrupt();
+      }
+      else if (property.i("ProgressAbsolute"))
+      {
+        if (property.W()) return ProgressAbsolute ? "True" : "False";
+        ProgressAbsolute = property.m();
+      }
+      else if (property.i("ProgressStep"))
+      {
+        if (property.W()) return "" + GetProgressStep();
+        SetProgressStep(property.u());
+      }
+      else if (property.i("RawRequest") || property.i("FullRequest"))
+      {
+        // The raw exchange text is kept only while the transfer log switch is on, so reading it
+        // earlier is an error.
+        if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+        if (property.W()) return Request.a();
+      }
+      else if (property.i("RawResponse") || property.i("FullResponse"))
+      {
+        if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+        if (property.W()) return Response.a();
+      }
+      else if (property.i("TempPath"))
+      {
+        if (property.W()) return TempPath.a();
+        TempPath.M(property.y());
+      }
+      else if (property.i("TransferredDataLimit"))
+      {
+        if (property.W()) return "" + TransferredDataLimit;
+        TransferredDataLimit = property.V();
+      }
+      else if (property.i("UsePlatformHash"))
+      {
+        if (property.W()) return UsePlatformHash ? "True" : "False";
+        UsePlatformHash = property.m();
+      }
+      else return base.GetAttributeValue(property);
+      return "";
+    }
+
+    public override void Interrupt()
+    {
+      interrupted = true;
+      base.Interrupt();
+    }
+
+    public void SetDownloadStream(TransferStream stream)
+    {
+      DownloadStream = stream;
+      if (DownloadStream != null)
+        Headers.S();
+    }
+
+    public void SetUploadStream(TransferStream stream)
+    {
+      UploadStream = stream;
+      if (UploadStream != null)
+        Headers.S();
+    }
+
+    /// <summary>
+    /// An interrupt is raised once. The flag is cleared before throwing, so the next transfer is
+    /// not cancelled too.
+    /// </summary>
+    protected internal void ThrowIfInterrupted()
+    {
+      if (interrupted)
+      {
+        interrupted = false;
+        throw new ProviderException(301, "Interrupted.");
+      }
+    }
+
+    /// <summary>
+    /// The codes returned here match GetHttpMethodName. Code 4 is unused, and unknown verbs fall
+    /// back to defaultValue.
+    /// </summary>
+    protected internal int ParseHttpMethod(String method, int defaultValue)
+    {
+      if (T("GET", method) == 0) return 1;
+      if (T("POST", method) == 0) return 2;
+      if (T("HEAD", method) == 0) return 3;
+      if (T("PUT", method) == 0) return 5;
+      if (T("DELETE", method) == 0) return 6;
+      if (T("PATCH", method) == 0) return 7;
+      if (T("MOVE", method) == 0) return 8;
+      return defaultValue;
+    }
+
+    protected internal void GetHttpMethodName(int action, TextBuilder name)
+    {
+      switch (action)
+      {
+        case 1:
+          name.M("GET");
+          break;
+        case 2:
+          name.M("POST");
+          break;
+        case 3:
+          name.M("HEAD");
+          break;
+        case 5:
+          name.M("PUT");
+          break;
+        case 6:
+          name.M("DELETE");
+          break;
+        case 7:
+          name.M("PATCH");
+          break;
+        case 8:
+          name.M("MOVE");
+          break;
+        default:
+          throw new ProviderException(202, "Invalid HTTP action.");
+      }
+    }
+
+    protected internal bool HasRange()
+    {
+      return progressState != 0;
+    }
+    protected internal void SeekUploadStream(long position)
+    {
+      if (UploadStream == null || position < 0)
+        return;
+      try
+      {
+        UploadStream.g.Seek(position, SeekOrigin.Begin);
+      }
+      catch (System.IO.IOException e)
+      {
+        throw new ProviderException(612, ProviderException.t(e));
+      }
+    }
+    protected internal long GetUploadPosition()
+    {
+      if (UploadStream == null)
+        return -1;
+      if (!UploadStream.I()) throw new ProviderException(612, "Upload stream must support seeking.");
+      return UploadStream.g.Position;
+    }
+
+    protected internal void ApplyTransferLimit(bool enabled)
+    {
+      bF(enabled ? TransferredDataLimit : 0);
+    }
+
+    protected internal bool HasEncryptionInput()
+    {
+      return LocalFile.h() > 0 || EncryptionIV.h() > 0 || EncryptionKey.h() > 0;
+    }
+
+    /// <summary>
+    /// encrypt=true writes target from a stream, from data or from the LocalFile path in Headers,
+    /// in that order. encrypt=false reads target and writes to the Headers path, or into data when
+    /// no path is set.
+    /// </summary>
+    protected internal void ProcessEncryption(String target, bool encrypt, ByteBuffer data, TransferStream stream)
+    {
+      if (data == null && M(GetHeaderText()) == 0)
+        throw new ProviderException(508, "Must provide either a file or data to encrypt/decrypt.");
+      EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
+      if (encrypt)
+      {
+        ((CryptoSettings)context).N(true);
+        context.o(target);
+        if (stream != null)
+        {
+          context.SC(Tx());
+          context.Sk(stream);
+        }
+        else if (data != null && data.l() > 0)
+        {
+          context.q(data.m());
+        }
+        else
+        {
+          context.d(GetHeaderText());
+        }
+      }
+      else
+      {
+        context.d(target);
+        if (M(GetHeaderText()) > 0)
+        {
+          ((CryptoSettings)context).N(GetOverwrite());
+          context.o(GetHeaderText());
+        }
+      }
+      context.N(EncryptionAlgorithm);
+      // When LocalFile is set it is used in place of the hex EncryptionKey and EncryptionIV.
+      if (LocalFile.h() > 0)
+      {
+        context.r(LocalFile.a());
+      }
+      else
+      {
+        TextBuilder iv = new TextBuilder();
+        TextBuilder key = new TextBuilder();
+        DecodeHex(EncryptionIV.V(), iv);
+        DecodeHex(EncryptionKey.V(), key);
+        context.H(iv.V());
+        context.S(key.V());
+      }
+      if (encrypt)
+      {
+        ((CryptoSettings)context).k();
+      }
+      else
+      {
+        context.r();
+        if (M(GetHeaderText()) == 0)
+        {
+          data.a(context.g());
+        }
+      }
+    }
+
+    /// <summary>
+    /// Finishing flushes the last decrypted block. A failure there, such as bad padding, is
+    /// reported as a decryption error.
+    /// </summary>
+    void FinishDecryption(TransferStream stream)
+    {
+      if (stream != null && stream is DecryptionStream && !Tx())
+      {
+        try
+        {
+          stream.F();
+        }
+        catch (Exception e)
+        {
+          throw new ProviderException(e, 2801, "Error during decryption.");
+        }
+      }
+    }
+
+    protected internal ICryptoTransform CreateDecryptor()
+    {
+      TextBuilder key = new TextBuilder();
+      TextBuilder iv = new TextBuilder();
+      GetKeyAndIV(key, iv);
+      SymmetricAlgorithm algorithm;
+      // In FIPS mode only algorithms 0 and 8 are accepted, through the platform providers. Errors
+      // are rethrown as ProviderException.
+      if (TransferOptions.h)
+      {
+        try
+        {
+          if (EncryptionAlgorithm == 0)
+          {
+            algorithm = CryptoProviderFactory.r("AES");
+            CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
+            CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
+            algorithm.FeedbackSize = 128;
+            return algorithm.CreateDecryptor(key.V(), iv.V());
+          }
+          else if (EncryptionAlgorithm == 8)
+          {
+            algorithm = CryptoProviderFactory.r("tripledes");
+            CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
+            CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
+            algorithm.FeedbackSize = 64;
+            return algorithm.CreateDecryptor(key.V(), iv.V());
+          }
+          else throw new ProviderException("FIPS does not support this algorithm.");
+        }
+        catch (System.Exception e)
+        {
+          throw new ProviderException(e.Message);
+        }
+      }
+      // Every cipher below runs in CBC mode with PKCS7 padding. The last argument is the feedback
+      // size used by that cipher type.
+      if (EncryptionAlgorithm == 0)
+        return new Decryptor(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
+      else if (EncryptionAlgorithm == 1)
+        return new TripleDesCipher192(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 2)
+        return new TripleDesCipher128(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 3)
+        return new DesCipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 4)
+        return new Rc2Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 5)
+        return new RijndaelCipher192(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 6)
+        return new RijndaelCipher256Legacy(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7);
+      else if (EncryptionAlgorithm == 7)
+        return new Camellia128Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 8)
+        return new Camellia256Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+      else if (EncryptionAlgorithm == 9)
+        return new Aes256Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
+      else if (EncryptionAlgorithm == 10)
+        return new SeedCipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 16, 128);
+      else if (EncryptionAlgorithm == 11)
+        return new ChaCha20Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0);
+      else if (EncryptionAlgorithm == 12)
+      {
+        try
+        {
+          return new Salsa20Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0, 20, 1);
+        }
+        catch (CryptographicException e)
+        {
+          throw new ProviderException(2801, ProviderException.t(e));
+        }
+      }
+      else throw new ProviderException(2801, "Error when creating decryptor.");
+    }
+
+    /// <summary>
+    /// The hex key and IV are used only when both are set. Otherwise both are derived from
+    /// LocalFile with a key length of the cipher's bit size / 8 bytes, e.g. 256 bits gives 32
+    /// bytes.
+    /// </summary>
+    protected internal void GetKeyAndIV(TextBuilder key, TextBuilder iv)
+    {
+      KeyDerivation derivation = new KeyDerivation();
+      byte[] keyBytes = null;
+      byte[] ivBytes = null;
+      if (EncryptionKey.h() > 0 && EncryptionIV.h() > 0)
+      {
+        DecodeHex(EncryptionKey.V(), key);
+        DecodeHex(EncryptionIV.V(), iv);
+      }
+      else
+      {
+        EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
+        context.N(EncryptionAlgorithm);
+        keyBytes = new byte[((CryptoSettings)context).j() / 8];
+        ivBytes = new byte[context.Sd(context.a())];
+        derivation.b(LocalFile.a());
+        try
+        {
+          derivation.L(10, keyBytes, ivBytes, false);
+          key.d(keyBytes);
+          iv.d(ivBytes);
+        }catch (System.Exception)
+        {
+          throw new ProviderException(2801, "Error when generating Key and IV.");
+        }
+      }
+    }
+    protected internal void DecodeHex(byte[] data, TextBuilder output)
+    {
+      ResponseDecoder decoder = new ResponseDecoder(null, ((TransferOptions)this).k);
+      decoder.t(false);
+      decoder.b(data);
+      decoder.j(8);
+      try
+      {
+        decoder.y();
+      }catch (ProviderException)
+      {
+        output.d(TransferOptions.G);
+      }
+      output.d(decoder.b());
+    }
+
+    protected internal void EnsureLocalFileExists()
+    {
+      if (((TransferStatus)this).w[1].O == 0)
+      {
+        try
+        {
+          new LocalFileHandle(GetHeaderText()).N();
+        }
+        catch (System.IO.IOException e)
+        {
+          throw new ProviderException(611, ProviderException.t(e));
+        }
+      }
+    }
+    protected internal void DeleteLocalFile(String path)
+    {
+      if (path == null || path.Length == 0)
+        return;
+      try
+      {
+        new LocalFileHandle(path).u();
+      }
+      catch (Exception) { }
+    }
+
+    protected internal void LoadTempFileText(TextBuilder path)
+    {
+      LocalFileHandle file = LocalFileHandle.l(TempPath.a());
+      string name = file.W();
+      path.M(name);
+    }
+
+    protected internal long GetRemoteFileSize(string path)
+    {
+      if (M(path) > 0)
+        return new LocalFileHandle(path).x();
+      return 0;
+    }
+
+    /// <summary>
+    /// Priority is the remaining length of the upload stream from its current position, then the
+    /// local file size, then the length of data. data must not be null when neither of the others
+    /// is set.
+    /// </summary>
+    protected internal long GetRemainingUploadLength(ByteBuffer data)
+    {
+      if (UploadStream != null)
+        return UploadStream.g.Length - UploadStream.g.Position;
+      else if (Headers.H() != 0)
+        return new LocalFileHandle(GetHeaderText()).x();
+      else if (data.l() != 0)
+        return data.l();
+      return 0;
+    }
+    protected internal void CheckLocalFileReadable()
+    {
+      if (Headers.H() <= 0) return;
+      if (!new LocalFileHandle(GetHeaderText()).C())
+        throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
+    }
+    protected internal void CheckOverwriteAllowed()
+    {
+      if (Headers.H() <= 0) return;
+      bool exists = new LocalFileHandle(GetHeaderText()).C();
+      // An existing file blocks the download only when it would be written from the start. A
+      // resumed or partial-range download may write into the existing file.
+      if ((!Overwrite && exists) && ((StartByte == 0) && (rangeApplied || Range.h() == 0 || Range.JJ("0-"))))
+      {
+        throw new ProviderException(608, "LocalFile exists and Overwrite is set to False.");
+      }
+    }
+
+    /// <summary>
+    /// Builds the Range header value, or leaves it empty when neither StartByte nor Range is set.
+    /// StartByte is added to the range's start. For example, StartByte 100 with Range "200-500"
+    /// gives "bytes=300-500", with Range "200-" gives "bytes=300-", and with no Range gives
+    /// "bytes=100-". StartByte 0 with Range "10-20" passes through as "bytes=10-20".
+    /// </summary>
+    protected internal void BuildRangeHeader(TextBuilder header)
+    {
+      header.x();
+      if (StartByte <= 0 && Range.h() > 0)
+      {
+        header.M("bytes=" + Range.a());
+      }
+      else if (StartByte > 0)
+      {
+        long first = StartByte;
+        long last = -1;
+        if (Range.h() > 0)
+        {
+          int dash = Range.JK('-');
+          // With StartByte set, Range must have a start before the dash, since StartByte is added
+          // to it.
+          if (dash <= 0) throw new ProviderException(202, "The Range property's value is not formatted correctly.");
+          header.JR(Range);
+          header.h(0, dash);
+          first = first + header.Y();
+          if (Range.h() > dash + 1)
+          {
+            header.M(Range.JE(dash + 1));
+            last = header.Y();
+            // The offset start must stay below the range end. For example, StartByte 400 with
+            // Range "200-500" gives 600, which is rejected.
+            if (first >= last) throw new ProviderException(202, "The StartByte property must be less than the size of the byte range specified by the Range property.");
+          }
+        }
+        header.M("bytes=");
+        header.Y(first);
+        header.N('-');
+        if (last > -1)
+        {
+          header.Y(last);
+        }
+      }
+    }
+
+    protected internal void CheckResumeDownload(bool decrypt)
+    {
+      // A download counts as resumed when StartByte is set, or when a Range other than "0-" has
+      // not yet been applied.
+      if (StartByte > 0 || (!rangeApplied && Range.h() > 0) && !Range.JJ("0-"))
+      {
+        // A plain resume appends to the local file. An encrypted resume appends to
+        // DownloadTempFile instead, because decryption runs only over the complete ciphertext.
+        if (!(decrypt && HasEncryptionInput()))
+        {
+          if (Headers.H() > 0)
+          {
+            q(true);
+          }
+        }
+        else if (DownloadStream != null)
+          throw new ProviderException(609, "Resuming a download of an encrypted file to a stream is not supported.");
+        else if (DownloadTempFile.h() > 0)
+        {
+          q(true);
+        }
+      }
+    }
+
+    protected internal void StartDownload(bool decrypt)
+    {
+      StartDownload(decrypt, -1);
+    }
+
+    protected internal void StartDownload(bool decrypt, long total)
+    {
+      StartDownload(decrypt, total, true);
+    }
+
+    /// <summary>
+    /// Order matters: the overwrite check runs before the target is opened, and the limit is set
+    /// before any data arrives.
+    /// </summary>
+    protected internal void StartDownload(bool decrypt, long total, bool beginProgress)
+    {
+      if (DownloadStream == null && Headers.H() > 0)
+      {
+        CheckOverwriteAllowed();
+      }
+      ApplyTransferLimit(true);
+      if (decrypt && HasEncryptionInput())
+      {
+        if (DownloadStream != null)
+          base.Ti(new DecryptionStream(DownloadStream, CreateDecryptor()));
+        else
+        {
+          // Without a resume, a temp file name is generated so the ciphertext can be gathered and
+          // decrypted once it is complete.
+          if (DownloadTempFile.h() == 0)
+          {
+            if (StartByte > 0 || (!rangeApplied && Range.h() > 0) && !Range.JJ("0-"))
+              throw new ProviderException(610, "DownloadTempFile must be specified when resuming download of an encrypted file.");
+            LoadTempFileText(DownloadTempFile);
+          }
+          base.o(DownloadTempFile.a());
+        }
+      }
+      else
+      {
+        if (DownloadStream != null)
+          base.Ti(DownloadStream);
+        else if (Headers.H() > 0)
+        {
+          base.o(GetLocalPath());
+        }
+      }
+      if (beginProgress)
+        BeginProgress(total);
+    }
+
+    protected internal void ResetForNewTransfer()
+    {
+      EndProgressScope();
+      q(false);
+      ApplyTransferLimit(false);
+      FinishTransfer();
+    }
+
+    /// <summary>
+    /// For an encrypted download to a temp file, the temp file is decrypted into the final target
+    /// on completion and then deleted. An unfinished download keeps the temp file for a later
+    /// resume.
+    /// </summary>
+    protected internal void CompleteDownload(ByteBuffer data, bool completed)
+    {
+      if ((!completed || DownloadTempFile.h() == 0) && DownloadStream == null)
+      {
+        // With no local file and no stream, the response body is copied into data.
+        if (Headers.H() == 0)
+        {
+          WriteTransferData(data);
+        }
+        else
+        {
+          EnsureLocalFileExists();
+        }
+      }
+      if (completed && DownloadTempFile.h() > 0)
+      {
+        ProcessEncryption(DownloadTempFile.a(), false, data, null);
+        DeleteLocalFile(DownloadTempFile.a());
+        DownloadTempFile.x();
+      }
+    }
+
+    /// <summary>
+    /// Returns true only when there is nothing to read from: no path, no stream and no local file.
+    /// </summary>
+    protected internal bool TryReadLocalFile(String path)
+    {
+      if (M(path) > 0)
+        ((TransferStatus)this).i(path);
+      else if (UploadStream != null)
+        base.z(UploadStream);
+      else if (Headers.H() > 0)
+        ((TransferStatus)this).i(GetHeaderText());
+      else 
+        return true;
+      return false;
+    }
+
+    void ReadFragment(TransferStream source, ByteBuffer data, bool fromFile, long total, ByteBuffer fragment)
+    {
+      // A fragment is FragmentSize bytes or whatever remains after StartByte, whichever is
+      // smaller. The int cast holds because the result never exceeds FragmentSize.
+      int length = (int) ((total - StartByte) > FragmentSize ? FragmentSize : (total - StartByte));
+      if (UploadStream != null || fromFile)
+      {
+        fragment.W(length);
+        int remaining = length;
+        // Reads repeat until the fragment is full, because one read may return fewer bytes than
+        // asked for.
+        while (remaining > 0)
+        {
+          try
+          {
+            remaining -= source.w(fragment.P(), length - remaining, remaining);
+          }
+          catch (System.IO.IOException e)
+          {
+            fragment.t();
+            if (fromFile)
+              throw new ProviderException(611, "Error when reading file: " + ProviderException.t(e));
+            else throw new ProviderException(612, "Error when reading stream: " + ProviderException.t(e));
+          }
+        }
+      }
+      else
+      {
+        // In-memory data is sliced from the current StartByte offset.
+        fragment.m(data.X((int) StartByte), length);
+      }
+    }
+
+    protected internal void UploadFragments(long total, ByteBuffer data, String path)
+    {
+      // An empty upload still raises a 0% and a 100% progress event. Errors from the handlers are
+      // ignored so the empty upload is not failed.
+      if (total == 0)
+      {
+        try
+        {
+          FireProgress(0, 0, 0, 0);
+        }
+        catch (System.Exception)
+        {
+        }
+        try
+        {
+          FireProgress(0, 0, 0, 100);
+        }
+        catch (System.Exception)
+        {
+        }
+      }
+      else
+      {
+        bool fromFile = false;
+        ReadStream file = null;
+        // An explicit path wins over UploadStream, and UploadStream wins over the LocalFile path
+        // in Headers.
+        if (M(path) > 0 || (UploadStream == null && Headers.H() > 0))
+        {
+          string fileName = M(path) > 0 ? path : GetHeaderText();
+          try
+          {
+            file = new ReadStream(fileName);
+            if (StartByte > 0)
+              file.Z(StartByte);
+          }
+          catch (System.Exception)
+          {
+            if (file != null)
+            {
+              try
+              {
+                file.s();
+              }
+              catch (System.IO.IOException) { }
+            }
+            throw new ProviderException(611, "Cannot open file \"" + fileName + "\" for reading.");
+          }
+          fromFile = true;
+        }
+        else if (UploadStream != null && StartByte > 0)
+        {
+          try
+          {
+            UploadStream.Z(StartByte);
+          }
+          catch (Exception)
+          {
+            throw new ProviderException(612, "Could not seek upload stream to StartByte.");
+          }
+        }
+        // The fragment count is the total divided by FragmentSize, rounded up. For example,
+        // 26214400 bytes in 10485760-byte fragments gives 3. The current index starts from the
+        // fragments already covered by StartByte.
+        totalFragments = (int) (total / FragmentSize) + (total % FragmentSize == 0 ? 0 : 1);
+        currentFragment = (int) (StartByte / FragmentSize);
+        // Nothing in this loop advances StartByte. The loop ends only when the OnFragmentWritten
+        // override moves StartByte forward past each fragment it sends.
+        if (StartByte < total)
+        {
+          BeginFragmentScope(total);
+          try
+          {
+            ByteBuffer fragment = new ByteBuffer();
+            do
+            {
+              ReadFragment(fromFile ? file : UploadStream, data, fromFile, total, fragment);
+              OnFragmentWritten(fragment, total);
+              currentFragment++;
+              // The handler gets a one-element array so it can set abort[0] to stop the upload
+              // after this fragment.
+              bool[] abort = new bool[] { false };
+              FireFragmentComplete(currentFragment, totalFragments, abort);
+              if (abort[0])
+              {
+                throw new ProviderException(606, "Upload was aborted by user.");
+              }
+            }
+            while (StartByte < total);
+          }
+          catch (ProviderException)
+          {
+            if (fromFile)
+            {
+              try
+              {
+                file.s();
+              }
+              catch (System.IO.IOException) { }
+            }
+            throw;
+          }
+          finally
+          {
+            EndProgressScope();
+          }
+        }
+        // StartByte and the fragment counters are reset only after a full pass, so a failed upload
+        // keeps StartByte for a resume.
+        StartByte = 0;
+        currentFragment = totalFragments = 0;
+        if (UploadStream != null && Tx())
+        {
+          try
+          {
+            UploadStream.s();
+          }
+          catch (System.Exception e)
+          {
+            throw new ProviderException(612, "Error when closing stream: " + ProviderException.t(e));
+          }
+        }
+        if (fromFile)
+        {
+          try
+          {
+            file.s();
+          }
+          catch (System.IO.IOException e)
+          {
+            throw new ProviderException(611, "Error when closing file: " + ProviderException.t(e));
+          }
+        }
+      }
+    }
+    protected internal virtual void OnFragmentWritten(ByteBuffer fragment, long total)
+    {
+        
+    }
+
+    /// <summary>
+    /// Returns -1 while the total is unknown. A finished empty transfer (total 0, state 2 or 4)
+    /// counts as 100. Otherwise the result is truncated, e.g. base 0, current 5 and total 20 give
+    /// 25.
+    /// </summary>
+    int GetPercentDone()
+    {
+      long done = progressBase + progressCurrent;
+      if (progressTotal == -1)
+        return -1;
+      if (done == 0)
+      {
+        if (progressTotal == 0 && (progressState == 2 || progressState == 4))
+          return 100;
+        else return 0;
+      }
+      else if (done == progressTotal)
+        return 100;
+      else return (int) ((done / (double) progressTotal) * 100);
+    }
+
+    /// <summary>
+    /// In absolute mode progress counts from StartByte; otherwise it counts from 0 with StartByte
+    /// taken off the total. A negative total leaves the total at -1 so it is filled in when the
+    /// first download event arrives.
+    /// </summary>
+    protected internal void BeginProgress(long total)
+    {
+      EndProgressScope();
+      progressBase = ProgressAbsolute ? StartByte : 0;
+      progressCurrent = 0;
+      if (total >= 0)
+      {
+        progressTotal = total;
+        if (!ProgressAbsolute) progressTotal -= StartByte;
+      }
+      progressState = 3;
+    }
+
+    /// <summary>
+    /// Only the outermost fragment scope sets the counters. Inner calls just deepen the nesting so
+    /// they do not restart progress midway through an upload.
+    /// </summary>
+    protected internal void BeginFragmentScope(long total)
+    {
+      if (progressDepth == 0)
+      {
+        EndProgressScope();
+        progressDepth++;
+        progressBase = ProgressAbsolute ? StartByte : 0;
+        progressCurrent = 0;
+        progressTotal = total;
+        if (!ProgressAbsolute) progressTotal -= StartByte;
+        progressState = 1;
+      }
+      else progressDepth++;
+    }
+
+    /// <summary>
+    /// Progress is raised only when it has moved at least ProgressStep percent since the last
+    /// report. An unknown total (-1) and completion (100) are always reported. lastPercent starts
+    /// at -1 after a scope ends, so with ProgressStep 1 the first 0% report passes (0 - -1 = 1).
+    /// </summary>
+    void FireProgressUpdate(int direction)
+    {
+      int percent = GetPercentDone();
+      if (percent != -1 && percent != 100 && percent - lastPercent < ProgressStep)
+        return;
+      lastPercent = percent;
+      FireProgress(direction, progressBase + progressCurrent, progressTotal, lastPercent);
+    }
+    protected internal void EndProgressScope()
+    {
+      EndProgressScope(false);
+    }
+
+    /// <summary>
+    /// Scopes nest. Only the outermost close, or a forced one, resets the counters to -1. Closing
+    /// at depth 0 (as InitializeDefaults does) drops the depth to -1 and then back to 0.
+    /// </summary>
+    void EndProgressScope(bool force)
+    {
+      progressDepth--;
+      if (!force && progressDepth > 0) 
+        return;
+      progressDepth = 0;
+      progressState = 0;
+      progressBase = progressCurrent = progressTotal = -1;
+      lastPercent = -1;
+    }
+
+    /// <summary>
+    /// Progress state machine. 0 is idle, 1 is an upload fragment scope begun, 2 is an upload
+    /// running, 3 is a download begun, 4 is a download running. bytes is -1 from FireStartTransfer
+    /// and -2 from FireEndTransfer; otherwise it is the running count.
+    /// </summary>
+    void UpdateProgress(int direction, long bytes)
+    {
+      // Upload states (1, 2) react only to direction 0 and download states (3, 4) only to
+      // direction 1, so events from the other direction of the same exchange leave the counters
+      // alone.
+      if ((progressState == 0 || (progressState < 3 && direction != 0) || (progressState > 2 && direction != 1)))
+        return;
+      switch (progressState)
+      {
+        case 1:
+          try
+          {
+            FireProgressUpdate(direction);
+          }
+          finally
+          {
+            progressState = 2;
+          }
+          break;
+        case 2:
+          if (bytes == -1)
+            return;
+          // An end-of-transfer event in the middle of an upload folds the bytes sent so far into
+          // progressBase, so the next request's count adds on top. With base 0, current 10485760
+          // and total 25 MB, the next fragment starts from base 10485760.
+          if (bytes == -2)
+          {
+            if (progressBase + progressCurrent == progressTotal)
+            {
+              bytes = 0;
+            }
+            else
+            {
+              progressBase = progressBase + progressCurrent;
+              progressCurrent = 0;
+              break;
+            }
+          }
+          else if (progressBase + bytes > progressTotal)
+          {
+            bytes = progressTotal - progressBase;
+          }
+          if (bytes >= 0)
+            progressCurrent = bytes;
+          try
+          {
+            FireProgressUpdate(direction);
+          }
+          finally
+          {
+            // Reaching the total closes the scope even if FireProgress threw, so the next transfer
+            // starts clean.
+            if (progressBase + progressCurrent == progressTotal)
+              EndProgressScope(true);
+          }
+          break;
+        case 3:
+          // A download begun without a known total takes it from the transfer status. In absolute
+          // mode StartByte is added, so the total covers the whole file and not just the resumed
+          // part.
+          if (progressTotal < 0)
+          {
+            if (W() == 2 && S() == 2)
+            {
+              progressTotal = -1;
+            }
+            else
+            {
+              progressTotal = ((TransferStatus)this).w[1].O;
+              if (ProgressAbsolute) progressTotal += StartByte;
+            }
+          }
+          try
+          {
+            FireProgressUpdate(direction);
+          }
+          finally
+          {
+            progressState = 4;
+          }
+          break;
+        case 4:
+          if (bytes == -2)
+          {
+            if (progressBase + progressCurrent == progressTotal)
+            {
+              bytes = 0;
+            }
+            else if (progressTotal == -1)
+            {
+              EndProgressScope(true);
+              break;
+            }
+          }
+          if (bytes >= 0)
+            progressCurrent = bytes;
+          try
+          {
+            FireProgressUpdate(direction);
+          }
+          finally
+          {
+            if (progressBase + progressCurrent == progressTotal)
+              EndProgressScope(true);
+          }
+          break;
+      }
+    }
+
+    protected internal void SendText(String name, int code, String text)
+    {
+      SendText(name, code, text, true);
+    }
+
+    protected internal void SendText(String name, int code, String text, bool last)
+    {
+      SendData(name, code, un.j(text), -1, last);
+    }
+    /// <summary>
+    /// The current stream is read before the targets are detached, so a decryption stream can still
+    /// be finished afterwards.
+    /// </summary>
+    protected internal virtual void FinishTransfer()
+    {
+      FormFields.Clear();
+      ExtraFields.Clear();
+      base.o("");
+      ((TransferStatus)this).i("");
+      TransferStream stream = ((TransferStatus)this).y();
+      base.Ti(null);
+      base.z((TransferStream)null);
+      FinishDecryption(stream);
+    }
+
+    /// <summary>
+    /// A leading UTF-8 byte order mark is dropped before decoding.
+    /// </summary>
+    protected internal void GetResponseText(TextBuilder text)
+    {
+      byte[] data = yo();
+      if (ByteUtil.i(data, Utf8Bom))
+        text.M(un.p(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
+      else
+        text.M(un.P(data));
+    }
+    protected internal virtual void OnErrorResponse() { }
+    protected internal void WriteTransferData(ByteBuffer data)
+    {
+      byte[] bytes = yo();
+      data.a(bytes);
+    }
+
+    /// <summary>
+    /// PATCH and MOVE go out as action 5 with the verb name overridden. The override is cleared in
+    /// finally so it never leaks into the next request.
+    /// </summary>
+    protected internal void SendRequest(int action, bool logResponse)
+    {
+      ProviderException error = null;
+      try
+      {
+        if (action == 7)
+        {
+          by("PATCH");
+          action = 5;
+        }
+        else if (action == 8)
+        {
+          by("MOVE");
+          action = 5;
+        }
+        Th(action);
+      }
+      catch (ProviderException e)
+      {
+        error = e;
+      }
+      finally
+      {
+        by("");
+      }
+      TextBuilder text = new TextBuilder();
+      if (error != null)
+      {
+        GetResponseText(text);
+        // An error with a response body, other than 301 (interrupted) or 201, is written to the
+        // request log and not thrown. Errors without a body are rethrown. Because PATCH and MOVE
+        // were remapped to 5, only a real HEAD (3) calls OnErrorResponse.
+        if (text.h() > 0 && error.j() != 301 && error.j() != 201)
+        {
+          WriteRequestLog(text);
+        }
+        else
+        {
+          if (action == 3)
+          {
+            OnErrorResponse();
+          }
+          throw error;
+        }
+      }
+      if (logResponse)
+      {
+        GetResponseText(text);
+        WriteResponseLog(text);
+      }
+    }
+    void AppendRequestLog(TextBuilder text)
+    {
+      if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
+      text.g((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.S()));
+    }
+
+    void AppendResponseLog(TextBuilder text)
+    {
+      if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
+      text.g(Lv() + "\r\n" + yg() + "\r\n" + Codec.cF(yo()));
+    }
+
+    protected internal String FindHeaderValue(String name)
+    {
+      EntryList headers = yy();
+      for (int i = 0; i < headers.N();i++ )
+      {
+        NamedValue item = (NamedValue) headers.k(i);
+        if (item.g(name))
+          return item.m();
+      }
+      return "";
+    }
+
+    /// <summary>
+    /// Exchange logs are added only while the transfer log switch is on. Logging errors are
+    /// swallowed so they never fail the request. The BEGIN/END markers are added only when
+    /// LogRequests is set.
+    /// </summary>
+    protected internal void LogExchange()
+    {
+      if (LT())
+      {
+        try
+        {
+          if (LogRequests)
+            Request.g("*********BEGIN REQUEST*********\r\n");
+          AppendRequestLog(Request);
+          if (LogRequests)
+          {
+            Request.g("\r\n*********END REQUEST*********\r\n");
+            Response.g("*********BEGIN RESPONSE*********\r\n");
+          }
+          AppendResponseLog(Response);
+          if (LogRequests)
+            Response.g("\r\n*********END RESPONSE*********\r\n");
+        }
+        catch (Exception) { }
+      }
+    }
+    protected internal void ClearExchangeLogs()
+    {
+      Request.x();
+      Response.x();
+    }
+
+    protected internal void AddFormField(String name, String value)
+    {
+      AddEntry(FormFields, name, value, true);
+    }
+
+    protected internal void AddFormField(String name, int value)
+    {
+      HeaderEntry entry = new HeaderEntry();
+      entry.e(name);
+      entry.a(value);
+      AddEntry(FormFields, entry, true);
+    }
+
+    protected internal void AddFormField(String name, long value)
+    {
+      HeaderEntry entry = new HeaderEntry();
+      entry.e(name);
+      entry.b(value);
+      AddEntry(FormFields, entry, true);
+    }
+
+    protected internal void AddFormFieldIfSet(String name, String value)
+    {
+      if (!(value == null || M(value) <= 0)) AddFormField(name, value);
+    }
+
+    protected internal void SetExtraField(String name, int value)
+    {
+      HeaderEntry entry = new HeaderEntry();
+      entry.e(name);
+      entry.a(value);
+      AddEntry(ExtraFields, entry, false);
+    }
+
+    protected internal void SetExtraField(String name, long value)
+    {
+      HeaderEntry entry = new HeaderEntry();
+      entry.e(name);
+      entry.b(value);
+      AddEntry(ExtraFields, entry, false);
+    }
+
+    protected internal void SetExtraField(String name, String value)
+    {
+      AddEntry(ExtraFields, name, value, false);
+    }
+
+    protected internal void AddEntry(EntryList list, String name, String value, bool allowDuplicates)
+    {
+      HeaderEntry entry = new HeaderEntry();
+      entry.e(name);
+      entry.j(value);
+      AddEntry(list, entry, allowDuplicates);
+    }
+
+    /// <summary>
+    /// Entries with an empty key are skipped. Without allowDuplicates, an entry matching an
+    /// existing key replaces its value in place, so ExtraFields stays one-per-name while FormFields
+    /// may repeat.
+    /// </summary>
+    void AddEntry(EntryList list, HeaderEntry entry, bool allowDuplicates)
+    {
+      if (M(entry.j()) == 0)
+        return;
+      int index = allowDuplicates ? -1 : IndexOfEntry(list, entry.j());
+      if (index >= 0) ((HeaderEntry) list.k(index)).j(entry.m()); else list.Add(entry);
+    }
+
+    protected internal void SetExtraFieldIf(bool condition, String name, int value)
+    {
+      if (condition)
+        SetExtraField(name, value);
+    }
+
+    protected internal void SetExtraFieldIf(bool condition, String name, String value)
+    {
+      if (condition)
+        SetExtraField(name, value);
+    }
+
+    protected internal void SetExtraFieldIfSet(String name, String value)
+    {
+      SetExtraFieldIf(value != null && M(value) > 0, name, value);
+    }
+
+    protected internal bool ContainsEntry(EntryList list, String name)
+    {
+      return IndexOfEntry(list, name) >= 0;
+    }
+
+    protected internal int IndexOfEntry(EntryList list, String name)
+    {
+      for (int i = 0; i < list.N(); i++)
+      {
+        HeaderEntry entry = (HeaderEntry) list.k(i);
+        if (g(name, entry.j()) == 0)
+        {
+          return i;
+        }
+      }
+      return -1;
+    }
+    protected internal bool HasFlags(int value, int flags)
+    {
+          return (((value) & (flags)) == (flags));
+    }
+
+    protected internal void SetDefaultHeader(TextBuilder header)
+    {
+      header.M(Codec.V());
+    }
+
+    protected internal void JoinList(StringList list, String separator, TextBuilder output)
+    {
+      output.x();
+      if (list.A() == 0)
+        return;
+      for (int i = 0; i < list.A(); i++)
+      {
+        if (i > 0)
+          output.g(separator);
+        output.g(list.O(i));
+      }
+    }
+
+    protected internal void SplitList(String text, String separator, StringList list)
+    {
+      SplitList(text, separator, list, true, false, false);
+    }
+
+    /// <summary>
+    /// The list is cleared only for non-empty text, so empty input leaves it unchanged. By default
+    /// items are trimmed, empties dropped and repeats skipped.
+    /// </summary>
+    protected internal void SplitList(String text, String separator, StringList list, bool trim, bool keepEmpty, bool allowDuplicates)
+    {
+      if (M(text) == 0)
+        return;
+      LineReader reader = new LineReader(text, separator, false);
+      reader.a(!keepEmpty);
+      list.o();
+      TextBuilder item = new TextBuilder();
+      while (reader.l())
+      {
+        item.M(reader.a());
+        if (trim)
+        {
+          item.I();
+          if (!keepEmpty && item.h() == 0)
+            continue;
+        }
+        if (allowDuplicates || list.t(item.a()) < 0)
+        {
+          list.C(item.a());
+        }
+      }
+    }
+
+    protected internal void NormalizeList(String text, String separator, TextBuilder output)
+    {
+      if (M(text) == 0)
+        return;
+      StringList list = new StringList();
+      SplitList(text, separator, list);
+      JoinList(list, separator, output);
+    }
+    /// <summary>
+    /// Splits at the first slash when fromStart is true, otherwise at the last. For example,
+    /// "a/b/c" gives "a" and "b/c" from the start, or "a/b" and "c" from the end. A leading slash
+    /// is dropped when fromStart is true. A trailing slash leaves tail untouched. With no slash,
+    /// fromStart keeps the whole path as head; otherwise it moves the whole path to tail and
+    /// empties head.
+    /// </summary>
+    public static void SplitPath(String path, TextBuilder head, TextBuilder tail, bool fromStart)
+    {
+      head.M(path);
+      if (fromStart && head.JJ("/"))
+      {
+        head.H(1);
+      }
+      int index = fromStart ? head.JI("/") : head.JT("/");
+      if (index > -1)
+      {
+        if (index < head.h() - 1)
+        {
+          tail.M(head.JE(index + 1));
+        }
+        head.h(0, index);
+      }
+      else if (!fromStart)
+      {
+        tail.M(head.a());
+        head.M("");
+      }
+    }
+
+    protected internal void RequireNonEmpty(String value, String message)
+    {
+      RequireNonEmpty(value, message, false);
+    }
+
+    /// <summary>
+    /// Code 604 marks a missing argument and 202 an invalid value.
+    /// </summary>
+    protected internal void RequireNonEmpty(String value, String message, bool missingArgument)
+    {
+      if (value == null || (M(value) == 0))
+        throw new ProviderException(missingArgument ? 604 : 202, message);
+    }
+    public override void FireEndTransfer(int direction)
+    {
+      if (apiParameters != null)
+        apiParameters.FireEndTransfer(direction);
+      UpdateProgress(direction, -2);
+    }
+
+    public override void FireError(int errorCode, String description)
+    {
+      if (apiParameters != null)
+        apiParameters.FireError(errorCode, description);
+    }
+    public virtual void FireFragmentComplete(int fragmentNumber, int fragmentCount, bool[] abort)
+    {
+        
+    }
+
+    public override void FireHeader(String field, String value)
+    {
+      if (apiParameters != null)
+        apiParameters.FireHeader(field, value);
+    }
+
+    public override void FireLog(int logLevel, String message, String logType)
+    {
+      if (apiParameters != null)
+        apiParameters.FireLog(logLevel, message, logType);
+    }
+    public void FireProgress(int direction, long bytesTransferred, long totalBytes, int percentDone)
+    {
+      if (apiParameters != null)
+        apiParameters.FireProgress(direction, bytesTransferred, totalBytes, percentDone);
+    }
+
+    public override void FireStartTransfer(int direction)
+    {
+      if (apiParameters != null)
+        apiParameters.FireStartTransfer(direction);
+      UpdateProgress(direction, -1);
+    }
+
+
+    /// <summary>
+    /// Each transfer event also feeds the progress state machine with the running byte count.
+    /// </summary>
+    public override void FireTransfer(int direction, long bytesTransferred, int percentDone, byte[] text)
+    {
+      if (allowTransferEventOnly)
+        yK();
+      if (apiParameters != null)
+        apiParameters.FireTransfer(direction, bytesTransferred, percentDone, text);
+      UpdateProgress(direction, g());
+    }
+
+    public static byte[] Utf8Bom = new byte[] { 239, 187, 191 };
+  }
+}

@@ -1,0 +1,313 @@
+namespace App.Uploads {
+/// <summary>
+/// Maps slash-separated paths to item ids, keeping two parallel lists where a path and its id share
+/// one index; every add and remove touches both lists to keep them aligned.
+/// </summary>
+internal sealed class RemotePathResolver : DriveResourceClient
+{
+	private TransferController controller;
+	public bool Resolving;
+	private StringList idCache = new StringList();
+    private StringList pathCache = new StringList();
+    public RemotePathResolver(object owner, object settings, TransferController transferController): base(owner, settings)
+	{
+		controller = transferController;
+		Resolving = false;
+	}
+	protected internal override void HandleEvent(LocalFileInfo file)
+	{
+		if (controller != null) controller.SetLocalFile(file);
+	}
+
+	private
+	void ResetCache()
+	{
+		// Clearing and then reseeding the root ensures "/" is always at index 0 after a reset, so
+		// lookups of the root never go to the service.
+		idCache.o();
+		pathCache.o();
+		RemoteItem root = new RemoteItem();
+		this.LoadResourceMetadata("root", "id", root);
+		idCache.C(root.o());
+		pathCache.C("/");
+	}
+
+	private
+	void CachePath(string path, string id)
+	{
+		// An already cached path is not added again, so a duplicate listing never creates a second
+		// entry and the first id stays.
+		if (pathCache.t(path) < 0)
+		{
+			pathCache.C(path);
+			idCache.C(id);
+		}
+	}
+
+	private
+	void RemoveCachedPath(string path, bool withChildren)
+	{
+		if (withChildren)
+		{
+			TextBuilder cachedPath = new TextBuilder();
+			for (int index = 0; index < pathCache.A(); index++)
+			{
+				cachedPath.M(pathCache.O(index));
+				// The index is stepped back after a removal because the following entry moves into
+				// this slot; without it, adjacent matches would be skipped.
+				if (cachedPath.JJ(path))
+				{
+					pathCache.l(index);
+					idCache.l(index);
+					index--;
+				}
+			}
+		}
+		else
+		{
+			int position = pathCache.t(path);
+			if (position > -1)
+			{
+				pathCache.l(position);
+				idCache.l(position);
+			}
+		}
+	}
+
+	private
+	void LookupCachedId(string path, TextBuilder id)
+	{
+		// An empty path is treated as the root.
+		if (this.M(path) == 0) path = "/";
+		int position = pathCache.t(path);
+		if (position > -1)
+		{
+			id.M(idCache.O(position));
+		}
+	}
+
+	private
+	void ResolvePath(string path, TextBuilder id, bool refresh)
+	{
+		// The cache is rebuilt on request or when it is empty, so the first call always seeds the
+		// root.
+		if (refresh ? true : pathCache.A() == 0)
+		{
+			try
+			{
+				ResetCache();
+			}
+			finally
+			{
+			}
+		}
+		this.LookupCachedId(path, id);
+		if (id.h() == 0)
+		{
+			TextBuilder parentPath = new TextBuilder();
+			TextBuilder fileName = new TextBuilder();
+			TextBuilder childPath = new TextBuilder();
+			PathParser.b(path, parentPath, fileName, false);
+			// Resolves the parent recursively, down to the root, before listing its children;
+			// every level reached is cached on the way.
+			ResolvePath(parentPath.a(), id, false);
+			if (id.h() > 0)
+			{
+				TextBuilder query = new TextBuilder();
+				this.GetQueryParameters().Clear();
+				query.N('\'');
+				query.g(id.a());
+				query.g("' in parents");
+				base.SetQueryParameter("q", query.a());
+				bool found = false;
+				do
+				{
+					try
+					{
+						this.ListNextResources();
+					}
+					finally
+					{
+					}
+					for (int index = 0; index < GetResourceItems().N(); index++)
+					{
+						RemoteItem item = (RemoteItem)GetResourceItems().k(index);
+						childPath.M(parentPath.a());
+						childPath.N('/');
+						childPath.g(item.V());
+						// Each listed child is cached, not just the match, so later lookups of
+						// siblings need no request.
+						CachePath(childPath.a(), item.o());
+						if (childPath.W(path))
+						{
+							id.M(item.o());
+							found = true;
+							break;
+						}
+					}
+				}while (this.M(this.GetFileListPageToken()) > 0);
+				if (!found)
+				{
+					// The id is cleared before throwing so the caller's builder does not hold a
+					// stale parent id.
+					id.x();
+					TextBuilder message = new TextBuilder();
+					message.M("File not found: ");
+					message.g(path);
+					throw new ProviderException(604, message.a());
+				}
+			}
+		}
+	}
+
+	public
+	void Delete(string path)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			DeleteFile(id.a());
+			this.RemoveCachedPath(path, false);
+		}
+	}
+
+	public
+	void SetParentIds(string path)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			WriteRaw(id.a(), "");
+		}
+	}
+
+	public
+	bool SetResumeUrl(string path)
+	{
+		TextBuilder id = new TextBuilder();
+		try
+		{
+			// A missing path becomes false here instead of an exception.
+			ResolvePath(path, id, false);
+		}
+		catch (ProviderException)
+		{
+		}
+		return id.h() > 0;
+	}
+
+	public
+	void VerifyParents(string path)
+	{
+		TextBuilder id = new TextBuilder();
+		try
+		{
+			// The flag is reset in finally so a failed lookup never leaves it set.
+			Resolving = true;
+			ResolvePath(path, id, false);
+		}
+		finally
+		{
+			Resolving = false;
+		}
+		if (id.h() > 0)
+		{
+			TextBuilder query = new TextBuilder();
+			this.GetQueryParameters().Clear();
+			query.N('\'');
+			query.g(id.a());
+			query.g("' in parents");
+			base.SetQueryParameter("q", query.a());
+			do
+			{
+				this.ListNextResources();
+			}while (this.M(this.GetFileListPageToken()) > 0);
+		}
+	}
+
+	public
+	void Rename(string path, string folderName)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			RemoteItem folder = new RemoteItem();
+			TextBuilder folderPath = new TextBuilder();
+			string folderId;
+			// The new folder is created under the resolved item, and its path is cached as the
+			// given path plus the name the service reports.
+			folderId = CreateFolder(folderName, id.a());
+			this.LoadResourceMetadata(folderId, "*", folder);
+			folderPath.M(path);
+			folderPath.N('/');
+			folderPath.g(folder.V());
+			CachePath(folderPath.a(), folder.o());
+		}
+	}
+
+	public
+	void Trash(string path)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			DeleteFile(id.a());
+			this.RemoveCachedPath(path, true);
+		}
+	}
+
+	public
+	void IsDefinedPair(string path, string newName)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			RemoteItem item = new RemoteItem();
+			TextBuilder parentPath = new TextBuilder();
+			TextBuilder fileName = new TextBuilder();
+			this.LoadResourceMetadata(id.a(), "*", item);
+			item.C(newName);
+			GetResourceItems().Clear();
+			GetResourceItems().Add(item);
+			UploadExistingResource(item.o());
+			// The old path is dropped before the renamed one is cached; otherwise the stale entry
+			// would still resolve to the same id.
+			this.RemoveCachedPath(path, false);
+			PathParser.b(path, parentPath, fileName, false);
+			parentPath.N('/');
+			parentPath.g(item.V());
+			CachePath(parentPath.a(), item.o());
+		}
+	}
+
+	public
+	void SetQueryParameter(string path, string target)
+	{
+		TextBuilder id = new TextBuilder();
+		ResolvePath(path, id, false);
+		if (id.h() > 0)
+		{
+			RemoteItem source = new RemoteItem();
+			RemoteItem created = new RemoteItem();
+			TextBuilder createdPath = new TextBuilder();
+			GetResourceItems().Clear();
+			source.OO(id.a());
+			GetResourceItems().Add(source);
+			string createdId;
+			createdId = CreateResource(target, "");
+			GetResourceItems().Clear();
+			this.LoadResourceMetadata(createdId, "*", created);
+			createdPath.M(path);
+			createdPath.N('/');
+			createdPath.g(created.V());
+			CachePath(createdPath.a(), created.o());
+		}
+	}
+
+}
+}

@@ -1,0 +1,2641 @@
+using System;
+namespace App.Uploads {
+ internal abstract class StorageClientBase<TBucket, TEntry, TPart> : ClientBase where TBucket : RequestOptions where TEntry : ListEntry where TPart : ResponseContext {
+   private EntryList metadataItems, queryParams;
+   private TextBuilder accessKeyBuffer, profileBuffer, profileDirBuffer;
+   protected internal TextBuilder bucketBuffer;
+   private TextBuilder contentDispositionBuffer, contentRangeBuffer, contentTypeBuffer, copyPartRangeBuffer;
+   protected internal TextBuilder customHttpMethodBuffer, serviceUrlBuffer;
+   private bool enforceBucketNameRestrictions;
+   private TextBuilder etagBuffer;
+   protected internal bool forceDeleteNonEmptyBuckets;
+   private TextBuilder secretKeyBuffer, ifMatchBuffer;
+   private bool includeContentMd5;
+   protected internal bool includeObjectMd5;
+   private bool includePartMd5;
+   private int aclLevel, maxObjects, maxParts;
+   protected internal ByteBuffer contentBuffer;
+   private TextBuilder prefixBuffer, markerBuffer, listPrefixBuffer, oracleNamespaceBuffer, partNumberMarkerBuffer;
+   private StringList prefixList;
+   private TextBuilder productTokenBuffer, projectIdBuffer;
+   protected internal TextBuilder regionBuffer;
+   private TextBuilder responseCacheControlBuffer, responseContentDispositionBuffer, responseContentEncodingBuffer, responseContentLanguageBuffer, responseContentTypeBuffer, responseExpiresBuffer, signingKeyBuffer;
+   private bool sendObjectAcls;
+   private TextBuilder sessionTokenBuffer;
+   protected internal bool signCustomRequest;
+   private long signingTime;
+   protected internal long simpleUploadLimit;
+   protected internal TextBuilder storageClassBuffer;
+   private bool autoDetectSigningRegion, storePrefixList;
+   private TextBuilder uploadIdBuffer;
+   private bool useEc2RoleCredentials, useFirewallForEc2Credentials;
+   private TextBuilder extraHeadersBuffer, userTokenBuffer;
+   protected internal bool useLegacyListObjectsApi;
+   private bool useServerSideEncryption;
+   protected internal bool useHttps;
+   private bool useTransferAcceleration;
+   protected internal bool useVirtualHosting;
+   private bool encodeSlashInObjectName;
+   private TextBuilder versionIdBuffer, versionMarkerBuffer, resumeUploadIdBuffer;
+   private bool skipSigning;
+   private int resumePartNumber;
+   private BucketListener listener;
+   private System.Security.Cryptography.HashAlgorithm hashAlgorithm;
+   private int hashAlgorithmId;
+   private SignatureBuilder signer;
+   private RequestContext2 digestContext;
+   protected internal TextBuilder payloadHashBuffer;
+   private bool includePayloadMd5;
+   protected internal bool useCustomUrlTemplate;
+   private int lastListType;
+   protected internal StringList subresourceNames;
+   private TextBuilder partObjectNameBuffer;
+   private bool profileCredentialsLoaded;
+   private int provider;
+   protected internal TextBuilder resumableUrlBuffer;
+    protected internal abstract TBucket CreateObjectInfo();
+    protected internal abstract TEntry CreateObjectInfoFromListing();
+    protected internal abstract TPart CreatePartInfo();
+    protected internal abstract EntryList ObjectListing();
+    protected internal abstract EntryList ComposeObjects();
+    protected internal abstract EntryList DefaultObjectList();
+    public abstract void FirePartList(int p, string a, string b, long c,
+     string d, string e, string f);
+   public StorageClientBase(object a, object b, int c) : base(a, b) {
+    metadataItems = new EntryList(); 
+    queryParams = new EntryList();
+    accessKeyBuffer = new TextBuilder();
+    profileBuffer = new TextBuilder(); 
+    profileDirBuffer = new TextBuilder();
+    bucketBuffer = new TextBuilder();
+    contentDispositionBuffer = new TextBuilder(); 
+    contentRangeBuffer = new TextBuilder();
+    contentTypeBuffer = new TextBuilder();
+    copyPartRangeBuffer = new TextBuilder();
+    customHttpMethodBuffer = new TextBuilder();
+    serviceUrlBuffer = new TextBuilder();
+    etagBuffer = new TextBuilder();
+    secretKeyBuffer = new TextBuilder();
+    ifMatchBuffer = new TextBuilder();
+    contentBuffer = new ByteBuffer();
+    prefixBuffer = new TextBuilder();
+    markerBuffer = new TextBuilder();
+    listPrefixBuffer = new TextBuilder();
+    oracleNamespaceBuffer = new TextBuilder();
+    partNumberMarkerBuffer = new TextBuilder();
+    prefixList = new StringList();
+    productTokenBuffer = new TextBuilder();
+    projectIdBuffer = new TextBuilder();
+    regionBuffer = new TextBuilder();
+    responseCacheControlBuffer = new TextBuilder();
+    responseContentDispositionBuffer = new TextBuilder();
+    responseContentEncodingBuffer = new TextBuilder();
+    responseContentLanguageBuffer = new TextBuilder();
+    responseContentTypeBuffer = new TextBuilder();
+    responseExpiresBuffer = new TextBuilder();
+    signingKeyBuffer = new TextBuilder();
+    sessionTokenBuffer = new TextBuilder();
+    storageClassBuffer = new TextBuilder();
+    uploadIdBuffer = new TextBuilder();
+    extraHeadersBuffer = new TextBuilder();
+    userTokenBuffer = new TextBuilder();
+    versionIdBuffer = new TextBuilder();
+    versionMarkerBuffer = new TextBuilder();
+    resumeUploadIdBuffer = new TextBuilder();
+    listener = null; 
+    hashAlgorithm = null; 
+    payloadHashBuffer = new TextBuilder(); 
+    resumableUrlBuffer = new TextBuilder();
+    if (a is BucketListener) listener = (BucketListener) a; 
+    signer = new SignatureBuilder(b);
+    digestContext = new RequestContext2(a, b);
+    subresourceNames = new StringList(); 
+    partObjectNameBuffer = new TextBuilder();
+    provider = c;
+    useCustomUrlTemplate = false;
+    // ResetFields reads provider, signer and the buffers, so it has to run after they are all
+    // assigned.
+    this.ResetFields();
+   }
+   private void ResetFields() {
+    aclLevel = 0; 
+    autoDetectSigningRegion = true; 
+    includePayloadMd5 = false; 
+    this.enforceBucketNameRestrictions = false;
+    forceDeleteNonEmptyBuckets = true; 
+    fragmentSize = 26214400;
+    includeContentMd5 = false; 
+    includeObjectMd5 = false; 
+    includePartMd5 = false;
+    lastListType = -1; 
+    maxObjects = -1; 
+    maxParts = -1;
+    resumePartNumber = 0; 
+    prefixList.o();
+    profileCredentialsLoaded = false; 
+    beu = true;
+    sendObjectAcls = true; 
+    signCustomRequest = true; 
+    signingTime = 0;
+    simpleUploadLimit = 104857600; 
+    skipSigning = false;
+    storePrefixList = false; 
+    useEc2RoleCredentials = false; 
+    useFirewallForEc2Credentials = false;
+    useLegacyListObjectsApi = UsesLegacyListing(); 
+    useServerSideEncryption = false; 
+    useHttps = true;
+    useTransferAcceleration = false; 
+    useVirtualHosting = DefaultVirtualHosting(); 
+    encodeSlashInObjectName = true;
+    hashAlgorithmId = -1; 
+    ClearState();
+    ObjectListing().Clear(); 
+    ComposeObjects().Clear(); 
+    DefaultObjectList().Clear();
+    // The region is set before the signer is configured so that the endpoint and signing both use
+    // the provider default.
+    SetRegion(GetDefaultRegion()); 
+    accessKeyBuffer.x(); 
+    resumeUploadIdBuffer.x(); 
+    profileBuffer.x(); 
+    profileDirBuffer.x();
+    signer.V(); 
+    payloadHashBuffer.x(); 
+    bucketBuffer.x(); 
+    contentDispositionBuffer.x(); 
+    contentRangeBuffer.x(); 
+    contentTypeBuffer.x();
+    copyPartRangeBuffer.x(); 
+    customHttpMethodBuffer.x(); 
+    etagBuffer.x(); 
+    secretKeyBuffer.x(); 
+    digestContext.j();
+    ifMatchBuffer.x(); 
+    contentBuffer.t(); 
+    prefixBuffer.x(); 
+    markerBuffer.x(); 
+    listPrefixBuffer.x(); 
+    oracleNamespaceBuffer.x(); 
+    partNumberMarkerBuffer.x();
+    partObjectNameBuffer.x(); 
+    productTokenBuffer.x(); 
+    projectIdBuffer.x(); 
+    beh.x(); 
+    responseCacheControlBuffer.x(); 
+    responseContentDispositionBuffer.x(); 
+    responseContentEncodingBuffer.x();
+    responseContentLanguageBuffer.x(); 
+    responseContentTypeBuffer.x(); 
+    responseExpiresBuffer.x(); 
+    signingKeyBuffer.x(); 
+    sessionTokenBuffer.x(); 
+    storageClassBuffer.x(); 
+    uploadIdBuffer.x();
+    userTokenBuffer.x(); 
+    versionIdBuffer.x(); 
+    versionMarkerBuffer.x(); 
+    this.InitSubresources(); 
+    ConfigureSigner();
+   }
+    public string GetAccessKey() {
+    return accessKeyBuffer.a();
+   }
+    public void SetAccessKey (string a) {
+     accessKeyBuffer.M(a);
+     accessKeyBuffer.C();
+   }
+    public int GetAclLevel() {
+    return aclLevel;
+   }
+    public void SetAclLevel (int a) {
+     aclLevel = a;
+   }
+    public string GetSecretKeyBuffer() {
+    return secretKeyBuffer.a();
+   }
+    public void SetSecretKeyBuffer (string a) {
+    secretKeyBuffer.M(a);
+   }
+    public string GetUploadIdBuffer() {
+    return profileBuffer.a();
+   }
+    public void SetProfile (string a) {
+     LoadProfile(a);
+     profileBuffer.M(a);
+   }
+    public string GetBucketName() {
+    return bucketBuffer.a();
+   }
+    public void SetBucketName(string a) {
+     if (a == null || M(a) == 0) {
+      bucketBuffer.M("");
+     }
+     else {
+      if (enforceBucketNameRestrictions) {
+       var vb = new TextBuilder();
+       vb.M(a);
+       if (vb.JI(".-")>=0||vb.JI("-.")>=0)
+        throw new ProviderException(604, "Bucket names cannot contain dashes next to periods.");
+       if (vb.Jp("-"))
+        throw new ProviderException(604, "Bucket names should not end with a dash.");
+       if (vb.h()>63||vb.h()<3)
+        throw new ProviderException(604, "Bucket names should be between 3 and 63 characters long.");
+       // An underscore raises an error event instead of throwing, so the name is still accepted.
+       if (vb.JK('_')>=0)
+        FireError(604, "Bucket names should not contain underscores.");
+       if (vb.JI("..")>=0)
+        throw new ProviderException(604, "Bucket names should not contain two adjacent periods.");
+       if (vb.JK(' ')>=0)
+        throw new ProviderException(604, "Bucket names should not contain spaces.");
+       for(int i=0;i<vb.h();i++) {
+        char c=vb.JM(i);
+        if (c>='A'&&c<='Z') throw new ProviderException(604, "Bucket names should not contain upper-case characters.");
+        // Allows '-' '.' '/' and digits, '_' and lower-case letters; '/' lies in that range and
+        // '`' is excluded on its own.
+        if (!(((c>='-' && c<='9') || (c>='_' && c<='z')) && c!='`'))
+         throw new ProviderException(604, "Bucket names may contain only lower-case characters, numbers, periods, underscores, and dashes.");
+       }
+       switch (vb.JM(0)) {
+       case '_':
+       case '-':
+       case '.':
+       throw new ProviderException(604, "Bucket names must start with a letter or number.");
+       }
+       if (IsIpAddress(vb.a()))
+        throw new ProviderException(604, "Bucket names must not be formatted as an IP address (eg: 192.168.5.4).");
+       if (provider==2) {
+        if (vb.JJ("goog"))
+         throw new ProviderException(604, "Bucket names must not begin with the \"goog\" prefix.");
+        if (vb.Jq("google"))
+         throw new ProviderException(604, "Bucket names must not contain \"google\" or close misspellings (eg: \"g00gle\").");
+       }
+      }
+     }
+     bucketBuffer.M(a);
+   }
+   public EntryList GetObjectListing() {
+    return this.ObjectListing();
+   }
+   public string GetContentDisposition() {
+    return contentDispositionBuffer.a();
+   }
+    public void SetContentDisposition (string a)  {
+     contentDispositionBuffer.M(a);
+   }
+   public string GetContentType() {
+    return contentTypeBuffer.a();
+   }
+    public void SetContentType (string a)  {
+     contentTypeBuffer.M(a);
+   }
+   public string GetUrl() {
+    return useCustomUrlTemplate && provider==255 ? serviceUrlBuffer.a() : this.GetServiceUrl();
+   }
+    public void SetUrl (string a)  {
+     serviceUrlBuffer.M(a);
+     serviceUrlBuffer.I();
+     serviceUrlBuffer.JO('/');
+     // The placeholder is written back in lower case whatever case the user typed, so the later
+     // replace of "%region%" still matches.
+     int idx=serviceUrlBuffer.Jg("%region%");
+     if (idx>=0) {
+      for(int i=0;i<this.M("%region%");i++) {
+       serviceUrlBuffer.I(i+idx, "%region%"[i]);
+      }
+     }
+     UpdateServiceUrl();
+   }
+    public bool IsAccelerateEnabled() {
+    if (provider!=0) return false;
+    var vB=new TextBuilder(); 
+    useTransferAcceleration = false; 
+    RequireBucket();
+    BuildUrl(bucketBuffer.a(), "", false, vB);
+    Ey("accelerate", "");
+    C(vB.a(), 1, "");
+    // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
+    // only works with the bucket in the host.
+    if (C("/AccelerateConfiguration/Status") && T("Enabled", N())==0) { useTransferAcceleration = useVirtualHosting = true; }
+    return useTransferAcceleration;
+   }
+    public void SetAccelerateEnabled(bool a) {
+    if (provider!=0) return;
+    RequireBucket();
+    var vB=new TextBuilder();
+    var vC=new TextBuilder();
+    BuildUrl(bucketBuffer.a(), "", false, vB);
+    Ey("accelerate", "");
+    vC.C("<AccelerateConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></AccelerateConfiguration>", a?"Enabled":"Suspended");
+    C(vB.a(), 5, vC.a());
+    useTransferAcceleration = a; 
+    if(useTransferAcceleration) useVirtualHosting = true;
+   }
+   public int GetFragmentSize() {
+    return fragmentSize;
+   }
+   public void SetFragmentSize(int a) {
+    // Accepts 5242880 (5 MiB) up to Int32.MaxValue.
+    if (!(a>=0x500000 && a<=0x7fffffff))
+     throw new ProviderException(202, "Valid values for FragmentSize are 5242880 to 2147483647, inclusive");
+    fragmentSize = a;
+   }
+   public EntryList GetPendingObjects() {
+    return metadataItems;
+   }
+   public EntryList GetComposeObjects() {
+    return this.ComposeObjects();
+   }
+   public byte[] GetContentBytes() {
+    return contentBuffer.m();
+   }
+   public void SetContentBytes(byte [] a){
+    contentBuffer.a(a);
+   }
+   public string GetIfMatch() {
+    return prefixBuffer.a();
+   }
+    public void SetIfMatch (string a)  {
+     prefixBuffer.M(a);
+   }
+   public string GetIncludeContentMd5() {
+    return markerBuffer.a();
+   }
+    public void SetIncludeContentMd5(string a) {
+     markerBuffer.M(a);
+   }
+   public string GetMaxObjects() {
+    return listPrefixBuffer.a();
+   }
+    public void SetMaxObjects (string a)  {
+     listPrefixBuffer.M(a);
+   }
+   public string GetOracleNamespace() {
+    return oracleNamespaceBuffer.a();
+   }
+    ///<summary>
+    ///<para>
+    ///Specifies the namespace containing the bucket. Oracle Object Storage
+    ///requires this namespace.
+    ///</para>
+    ///</summary>
+    public void SetOracleNamespace (string a)  {
+     oracleNamespaceBuffer.M(a);
+     oracleNamespaceBuffer.I();
+     UpdateServiceUrl();
+   }
+   public string GetPrefixCountBuffer() {
+    return extraHeadersBuffer.a();
+   }
+    public void SetPrefixCountBuffer (string a)  {
+     extraHeadersBuffer.M(a);
+   }
+   public EntryList GetPartList() {
+    return DefaultObjectList();
+   }
+   public string GetProductTokenBuffer() {
+    return partNumberMarkerBuffer.a();
+   }
+    public void SetProductTokenBuffer (string a)  {
+     partNumberMarkerBuffer.M(a);
+   }
+   public string GetResponseCacheControl() {
+    return projectIdBuffer.a();
+   }
+    ///<summary>
+    ///The ID of the current project.  Required when using the default Google Cloud Storage provider.
+    ///</summary>
+    public void SetResponseCacheControl (string a)  {
+     projectIdBuffer.M(a);
+   }
+   public EntryList GetPendingObjectList() {
+    return queryParams;
+   }
+   public string GetSessionName() {
+    return beh.a();
+   }
+    public void SetSessionName (string a) {
+     beh.M(a);
+   }
+   public string GetRegion() {
+    return regionBuffer.a();
+   }
+    ///<summary>
+    ///Specifies the region to use for constructing a known endpoint url, and for signature calculations.
+    ///</summary>
+    public virtual void SetRegion (string a)  {
+     regionBuffer.M(a);
+     regionBuffer.F();
+     // An empty or blank region returns to the provider default; for Amazon, "eu" becomes
+     // "eu-west-1".
+     if (regionBuffer.h()==0) {
+      regionBuffer.M(GetDefaultRegion());
+     } else if (provider==0 && regionBuffer.W("eu")) {
+      regionBuffer.M("eu-west-1");
+     }
+     // Changing the region rebuilds the endpoint, so it must run after the region buffer holds its
+     // final value.
+     UpdateServiceUrl();
+   }
+   public string GetResumableUploadState() {
+    // Returns empty unless an upload is in progress, which keeps a finished or unstarted upload
+    // from being resumed.
+    if (resumePartNumber<=0 || resumeUploadIdBuffer.h()==0) return "";
+    bev.JR(resumeUploadIdBuffer);
+    bev.g("<#[|]#>");
+    bev.O(resumePartNumber);
+    return bev.a();
+   }
+    public void SetResumableUploadState (string a)  {
+     var l=new StringList();
+     s(a, "<#[|]#>", l);
+     // The state must have exactly two parts, an upload id and a part number above zero, as
+     // GetResumableUploadState writes them, e.g. "abc<#[|]#>4".
+     if (l.A()!=2)
+      throw new ProviderException(202, "Invalid ResumableUploadState value.");
+     resumeUploadIdBuffer.M(l.O(0));
+     resumePartNumber = l.m(1);
+     if (resumePartNumber<=0)
+      throw new ProviderException(202, "Invalid ResumableUploadState value.");
+   }
+   public string GetServiceUrl() {
+    return resumableUrlBuffer.a();
+   }
+    ///<summary>
+    ///The service endpoint URL.
+    ///</summary>
+    public void SetServiceUrl (string a)  {
+     resumableUrlBuffer.M(a);
+     resumableUrlBuffer.I();
+     // A single trailing slash is removed so that BuildUrl can add exactly one slash itself.
+     if (resumableUrlBuffer.Jp("/")) {
+      resumableUrlBuffer.h(0, resumableUrlBuffer.h()-1);
+     }
+   }
+   public string GetSessionToken() {
+    return signingKeyBuffer.a();
+   }
+    public void SetSessionToken (string a) {
+     signingKeyBuffer.M(a);
+     signingKeyBuffer.C();
+   }
+   public long GetSimpleUploadLimit() {
+    return simpleUploadLimit;
+   }
+    public void SetSimpleUploadLimit(long a) {
+     // -1 turns off automatic multipart switching; the top limit is 5368709120 bytes (5 GiB).
+     if (!(a>=-1l && a<=5368709120l))
+      throw new ProviderException(202, "SimpleUploadLimit must be a value in the range -1 to 5368709120, inclusive.");
+     simpleUploadLimit = a;
+   }
+   public bool GetStorePrefixList() {
+    return storePrefixList;
+   }
+    ///<summary>
+    ///Whether to store the full list of bucket object prefixes when they are encountered during ListObjects processing.
+    ///</summary>
+    public void SetStorePrefixList(bool a) {
+     storePrefixList = a;
+   }
+   public bool GetUseServerSideEncryption() {
+    return useServerSideEncryption;
+   }
+    public void SetUseServerSideEncryption (bool a) {
+     useServerSideEncryption = a;
+   }
+   public bool GetUseHttps() {
+    return useHttps;
+   }
+    ///<summary>
+    ///Whether HTTPS or HTTP is used for requests.
+    ///</summary>
+    public void SetUseHttps(bool a) {
+     // Providers that require HTTPS ignore this setting, so the endpoint always stays on https.
+     if (RequiresHttps()) return;
+     useHttps = a;
+     UpdateServiceUrl();
+   }
+   public bool GetUseVirtualHosting() {
+    return useVirtualHosting;
+   }
+    public void SetUseVirtualHosting (bool a) {
+     useVirtualHosting = a;
+   }
+   public void SetUseTransferAcceleration(bool a) {
+    useTransferAcceleration = a;
+    if (useTransferAcceleration) useVirtualHosting = true;
+   }
+   public string GetUserToken() {
+    return versionIdBuffer.a();
+   }
+    public void SetUserToken (string a)  {
+     versionIdBuffer.M(a);
+   }
+   public string GetVersionBuffer() {
+    return versionMarkerBuffer.a();
+   }
+    public void SetVersionBuffer (string a)  {
+     versionMarkerBuffer.M(a);
+   }
+   public bool CheckVersioningEnabled() {
+    if (bucketBuffer.h()==0) return false;
+    if (provider==4) return true;
+    try {
+     var vB=new TextBuilder();
+     BuildUrl(bucketBuffer.a(), "", false, vB);
+     Ey("versioning", "");
+     C(vB.a(), 1, "");
+     return C("/VersioningConfiguration/Status") && T("Enabled", N())== 0;
+    }
+    catch (System.Exception) { return false; }
+   }
+    ///<summary>
+    ///Specifies whether to turn versioning on or off for the specified bucket.
+    ///</summary>
+    public void SetVersioningEnabled(bool a) {
+    RequireBucket();
+    var uc=new TextBuilder();
+    var ud=new TextBuilder();
+    BuildUrl(bucketBuffer.a(),"",false,uc);
+    Ey("versioning", "");
+    ud.C("<VersioningConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></VersioningConfiguration>", a?"Enabled":"Suspended");
+    C(uc.a(), 5, ud.a());
+   }
+   public override void ResetState() { base.ResetState(); this.ResetFields(); }
+   public void ClearState() {
+    base.E.S(); 
+    metadataItems.Clear();
+    queryParams.Clear(); 
+    extraHeadersBuffer.x();
+    this.e();
+   }
+   protected internal override string GetConfigValue(ConfigProperty a) {
+   int no;
+    if (a.i("AWSProfile")) {
+     if (!a.W()) {
+      SetProfile(a.y());
+     } else {
+      return GetUploadIdBuffer(); 
+     }
+    }
+    else if (a.i("AWSProfileDir")) {
+     if (!a.W()) {
+      profileDirBuffer.M(a.y());
+     } else {
+      return profileDirBuffer.a(); 
+     }
+    }
+    else if (a.i("AutoDetectSigningRegion")) {
+     if (!a.W()) {
+      autoDetectSigningRegion = a.m();
+     } else {
+      return autoDetectSigningRegion ? "True" : "False"; 
+     }
+    }
+    else if (a.i("ContentDisposition")) {
+     if (!a.W()) {
+      SetContentDisposition(a.y());
+     } else {
+      return GetContentDisposition(); 
+     }
+    }
+    else if (a.i("ContentRange") && a.W()) {
+     return contentRangeBuffer.a();
+   }
+   else if (a.i("ContentType")) {
+    if (!a.W()) {
+     SetContentType(a.y());
+    } else {
+     return GetContentType(); 
+    }
+   }
+   else if (a.i("CopyPartRange")) {
+    if (!a.W()) {
+     copyPartRangeBuffer.M(a.y());
+    } else {
+     return copyPartRangeBuffer.a()!=null ? copyPartRangeBuffer.a() : ""; 
+    }
+   }
+   else if (a.i("CustomHTTPMethod")) {
+    if (!a.W()) {
+     customHttpMethodBuffer.M(a.y());
+    } else {
+     return customHttpMethodBuffer.a(); 
+    }
+   }
+   else if (a.i("EnableTransferAcceleration")) {
+    if (!a.W()) {
+     SetAccelerateEnabled(a.m());
+    } else {
+     return IsAccelerateEnabled() ? "True" : "False"; 
+    }
+   }
+   else if (a.i("EnforceBucketNameRestrictions")) {
+    if (!a.W()) {
+     enforceBucketNameRestrictions = a.m();
+    } else {
+     return enforceBucketNameRestrictions ? "True" : "False"; 
+    }
+   }
+   else if (a.i("ETag") && a.W()) {
+     return etagBuffer.a();
+   }
+   else if (a.i("ForceDeleteNonEmptyBuckets")) {
+    if (!a.W()) {
+     forceDeleteNonEmptyBuckets = a.m();
+    } else {
+     return Convert.ToString(forceDeleteNonEmptyBuckets); 
+    }
+   }
+   else if (a.i("FragmentSize")) {
+    if (!a.W()) {
+     SetFragmentSize(a.u());
+    } else {
+     return Convert.ToString(GetFragmentSize()); 
+    }
+   }
+   else if (a.i("IfMatch")) {
+    if (!a.W()) {
+     ifMatchBuffer.M(a.y());
+    } else {
+     return ifMatchBuffer.a(); 
+    }
+   }
+   else if (a.i("IncludeContentMD5")) {
+    if (!a.W()) {
+     includeContentMd5 = a.m();
+    } else {
+     return includeContentMd5 ? "True" : "False"; 
+    }
+   }
+   else if (a.i("IncludeObjectMD5")) {
+    if (!a.W()) {
+     includeObjectMd5 = a.m();
+    } else {
+     return includeObjectMd5 ? "True" : "False"; 
+    }
+   }
+   else if (a.i("IncludePartMD5")) {
+    if (!a.W()) {
+     includePartMd5 = a.m();
+    } else {
+     return includePartMd5 ? "True" : "False"; 
+    }
+   }
+   else if (a.i("LastCanonicalRequest") && a.W()) {
+     return signer.C();
+   }
+   else if (a.i("LastStringToSign") && a.W()) {
+     return signer.d();
+   }
+   else if (a.i("MaxObjects")) {
+    if (!a.W()) {
+     maxObjects = a.u();
+    } else {
+     return Convert.ToString(maxObjects); 
+    }
+   }
+   else if (a.i("MaxParts")) {
+    if (!a.W()) {
+     maxParts = a.u();
+    } else {
+     return Convert.ToString(maxParts); 
+    }
+   }
+   else if (a.i("OracleNamespace")) {
+    if (!a.W()) {
+     SetOracleNamespace(a.y());
+    } else {
+     return GetOracleNamespace(); 
+    }
+   }
+   else if (a.i("PrefixCount") && a.W()) {
+     return Convert.ToString(prefixList.A());
+   }
+   else if (a.i("Prefix") && a.W()) {
+     no=a.H();
+     if(no>=0 && no<prefixList.A()) return prefixList.O(no);
+   }
+   else if (a.i("ProductToken")) {
+    if (!a.W()) {
+     productTokenBuffer.M(a.y());
+    } else {
+     return productTokenBuffer.a(); 
+    }
+   }
+   else if (a.i("Region")) {
+    if (!a.W()) {
+     SetRegion(a.y());
+    } else {
+     return GetRegion(); 
+    }
+   }
+   else if (a.i("ResponseCacheControl")) {
+    if (!a.W()) {
+     responseCacheControlBuffer.M(a.y());
+    } else {
+     return responseCacheControlBuffer.a(); 
+    }
+   }
+   else if (a.i("ResponseContentDisposition")) {
+    if (!a.W()) {
+     responseContentDispositionBuffer.M(a.y());
+    } else {
+     return responseContentDispositionBuffer.a(); 
+    }
+   }
+   else if (a.i("ResponseContentEncoding")) {
+    if (!a.W()) {
+     responseContentEncodingBuffer.M(a.y());
+    } else {
+     return responseContentEncodingBuffer.a(); 
+    }
+   }
+   else if (a.i("ResponseContentLanguage")) {
+    if (!a.W()) {
+     responseContentLanguageBuffer.M(a.y());
+    } else {
+     return responseContentLanguageBuffer.a(); 
+    }
+   }
+   else if (a.i("ResponseContentType")) {
+    if (!a.W()) {
+     responseContentTypeBuffer.M(a.y());
+    } else {
+     return responseContentTypeBuffer.a(); 
+    }
+   }
+   else if (a.i("ResponseExpires")) {
+    if (!a.W()) {
+     responseExpiresBuffer.M(a.y());
+    } else {
+     return responseExpiresBuffer.a(); 
+    }
+   }
+   else if (a.i("ResumableUploadState")) {
+    if (!a.W()) {
+     SetResumableUploadState(a.y());
+    } else {
+     return GetResumableUploadState(); 
+    }
+   }
+   else if (a.i("SendObjectACLs")) {
+    if (!a.W()) {
+     sendObjectAcls = a.m();
+    } else {
+     return sendObjectAcls ? "True" : "False"; 
+    }
+   }
+   else if (a.i("SessionToken")) {
+    if (!a.W()) {
+     sessionTokenBuffer.M(a.y());
+    } else {
+     return sessionTokenBuffer.a(); 
+    }
+   }
+   else if (a.i("SignCustomRequest")) {
+    if (!a.W()) {
+     signCustomRequest = a.m();
+    } else {
+     return signCustomRequest ? "True" : "False"; 
+    }
+   }
+   else if (a.i("SigningTime")) {
+    if (!a.W()) {
+     signingTime = a.V();
+    } else {
+     return Convert.ToString(signingTime); 
+    }
+   }
+   else if (a.i("SimpleUploadLimit")) {
+    if (!a.W()) {
+     SetSimpleUploadLimit(a.V());
+    } else {
+     return Convert.ToString(GetSimpleUploadLimit()); 
+    }
+   }
+   else if (a.i("StorageClass")) {
+    if (!a.W()) {
+     storageClassBuffer.M(a.y());
+    } else {
+     return storageClassBuffer.a(); 
+    }
+   }
+   else if (a.i("StorePrefixList")) {
+    if (!a.W()) {
+     SetStorePrefixList(a.m());
+    } else {
+     return GetStorePrefixList() ? "True" : "False"; 
+    }
+   }
+   else if (a.i("URL")) {
+    if (!a.W()) {
+     SetUrl(a.y());
+    } else {
+     return GetUrl(); 
+    }
+   }
+   else if (a.i("UseEC2RoleCreds") || 
+    a.i("UseEC2RoleCredentials")) {
+     if (!a.W()) {
+      useEc2RoleCredentials = a.m();
+     } else {
+      return useEc2RoleCredentials ? "True" : "False"; 
+     }
+    }
+    else if (a.i("UseFirewallForEC2CredsRetrieval")) {
+     if (!a.W()) {
+      useFirewallForEc2Credentials = a.m();
+     } else {
+      return useFirewallForEc2Credentials ? "True" : "False"; 
+     }
+    }
+    else if (a.i("UseLegacyListObjectsAPI")) {
+     if (!a.W()) {
+      useLegacyListObjectsApi = a.m();
+     } else {
+      return useLegacyListObjectsApi ? "True" : "False"; 
+     }
+    }
+    else if (a.i("UseServerSideEncryption")) {
+     if (!a.W()) {
+      SetUseServerSideEncryption(a.m());
+     } else {
+      return GetUseServerSideEncryption() ? "True" : "False"; 
+     }
+    }
+    else if (a.i("UserToken")) {
+     if (!a.W()) {
+      userTokenBuffer.M(a.y());
+     } else {
+      return userTokenBuffer.a(); 
+     }
+    }
+    else if (a.i("UseTransferAcceleration")) {
+     if (!a.W()) {
+      SetUseTransferAcceleration(a.m());
+     } else {
+      return useTransferAcceleration ? "True" : "False"; 
+     }
+    }
+    else if (a.i("UseVirtualHosting")) {
+     if (!a.W()) {
+      SetUseVirtualHosting(a.m());
+     } else {
+      return GetUseVirtualHosting() ? "True" : "False"; 
+     }
+    }
+    else if (a.i("EncodeSlashInObjectName")) {
+     if (!a.W()) {
+      encodeSlashInObjectName = a.m();
+     } else {
+      return encodeSlashInObjectName ? "True" : "False"; 
+     }
+    }
+    else {
+     return base.GetConfigValue(a);
+    }
+    return "";
+   }
+    public void InitiateUpload (string a, string b) {
+     CheckProviderSupported(2);
+     RequireBucket();
+     Eh(b, "UploadId must be specified when calling this method.");
+     var url = new TextBuilder();
+     BuildObjectUrl(bucketBuffer.a(), a, url);
+     Ey("uploadId", b);
+     C(url.a(), 6, "");
+   }
+
+    public void AddMetadata (string a, string b) {
+      Eh(a, "Name must be specified when calling this method.");
+      GG item=new GG();
+      item.j(a);
+      item.S(b);
+      metadataItems.Add(item);
+   }
+
+    public void SendRequest (string a, string b) {
+      C(queryParams, a, b, false);
+   }
+
+    public bool CheckBucketExists () {
+    RequireBucket();
+    var url = new TextBuilder();
+    BuildUrl(bucketBuffer.a(), "", false, url);
+    try {
+     C(url.a(), 3, "");
+    }
+    catch (ProviderException e) {
+     // A HEAD error with a status code is read as a status instead of being thrown again, so a 404
+     // returns false.
+     if (M(Lv())== 0) throw e;
+    }
+    return ((StorageParser) this).f (Tr(Lv())) == 200;
+   }
+
+    public void CompleteUpload (string a, string b) {
+    CheckProviderSupported(2);
+    RequireBucket();
+    Eh(a, "ObjectName must be specified when calling this method.");
+    Eh(b, "UploadId must be specified when calling this method.");
+    try {
+     beq = true;
+     base.wt();
+     var ctx = new EntryList();
+     bev.x();
+     // All pages of parts are collected first, because the completion document has to name every
+     // uploaded part with its ETag.
+     do {
+      ListPartsPage(a,b,-1,false,ctx,bev);
+     } while (bev.h()>0);
+     var url = new TextBuilder();
+     var doc = new TextBuilder();
+     BuildObjectUrl(bucketBuffer.a(), a, url);
+     Ey("uploadId", b);
+     doc.M("<CompleteMultipartUpload>");
+     for(int i=0;i<ctx.N();i++) {
+      var item=(TPart) ctx.k(i);
+      doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.t(), item.a());
+     }
+     doc.g("</CompleteMultipartUpload>");
+     C(url.a(), 2, doc.a());
+     // A completion request can fail and still return 200, so the XML body is checked for an Error
+     // element before the ETag is read.
+     CheckErrorResponse();
+     base.Q.C("/CompleteMultipartUploadResult/ETag");
+     etagBuffer.M(base.Q.j());
+    }
+    finally {
+     beq = false;
+     this.ww();
+    }
+   }
+    public void ComposeObject (string a) {
+    // Only Google Storage and Wasabi support compose; any other provider throws the
+    // unsupported-method error.
+    if (provider!=2 && provider!=3)
+     CheckProviderSupported(provider);
+    RequireBucket();
+    if (this.ComposeObjects().N()==0)
+     throw new ProviderException(700, "You must supply the names of the Objects to compose together when calling this method.");
+    var url = new TextBuilder();
+    var doc = new ek();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    Ey("compose", "");
+    if (provider==2) {
+     if (metadataItems.N()>0) {
+      t("x-amz-metadata-directive", "REPLACE");
+     }
+     if (sendObjectAcls) {
+      AddAclHeader();
+     }
+     AddObjectHeaders();
+    }
+    doc.M("<ComposeRequest>");
+    for(int i=0;i<ComposeObjects().N();i++) {
+     TEntry item=(TEntry) ComposeObjects().k(i);
+     if (provider==2) {
+      doc.M("<Component><Name>%s</Name></Component>", item.P());
+     }
+     else {
+      doc.M("<Component><Key>%s</Key></Component>", item.P());
+     }
+    }
+    doc.g("</ComposeRequest>");
+    C(url.a(), 5, doc.a());
+   }
+    public void CopyObject (string a, string b, string c) {
+    RequireBucket();
+    F(c, "DestObjectName must be specified when calling this method.", true);
+    if (M(b)==0) b = bucketBuffer.a();
+    var src = new TextBuilder();
+    var dest = new TextBuilder();
+    BuildObjectUrl(b, c, src);
+    dest.M("/");
+    dest.JN(bucketBuffer.a());
+    dest.N('/');
+    dest.JN(a);
+    if (versionIdBuffer.h()>0) {
+     if (provider!=2) {
+      dest.g("?versionId=");
+      dest.JN(versionIdBuffer.a());
+     }
+     else {
+      t("x-goog-copy-source-generation", versionIdBuffer.a());
+     }
+    }
+    if (sendObjectAcls && provider!=4) {
+     AddAclHeader();
+    }
+    t("x-amz-copy-source", dest.a());
+    if (storageClassBuffer.h()>0 && provider!=7) {
+     t("x-amz-storage-class", storageClassBuffer.a());
+    }
+    if (metadataItems.N()>0) {
+     t("x-amz-metadata-directive", "REPLACE");
+     AddMetadataHeaders();
+    }
+    if (useServerSideEncryption && provider==0) {
+     t("x-amz-server-side-encryption", "AES256");
+    }
+    C(src.a(), 5, "");
+    CheckErrorResponse();
+   }
+    public void CopyPart (string a, string b, string c, int d, string e) {
+    CheckProviderSupported(2);
+    RequireBucket();
+    F(a, "SrcObjectName must be specified when calling this method.", true);
+    F(b, "DestBucket must be specified when calling this method.", true);
+    F(c, "DestObjectName must be specified when calling this method.", true);
+    Eh(e, "DestUploadId must be specified when calling this method.");
+    var url = new TextBuilder();
+    var src = new TextBuilder();
+    BuildObjectUrl(b, c, url);
+    EE("partNumber", d);
+    Ey("uploadId", e);
+    src.M("/");
+    src.JN(bucketBuffer.a());
+    src.N('/');
+    src.JN(a);
+    t("x-amz-copy-source", src.a());
+    if (copyPartRangeBuffer.h()>0) {
+     src.M("bytes=");
+     src.g(copyPartRangeBuffer.a());
+     t("x-amz-copy-source-range", src.a());
+    }
+    if (metadataItems.N()>0) {
+     t("x-amz-metadata-directive", "REPLACE");
+    }
+    C(url.a(), 5, "");
+   }
+    public void CreateBucket () {
+    RequireBucket();
+    var url = new TextBuilder();
+    var doc = new TextBuilder();
+    BuildUrl(bucketBuffer.a(), "", false, url);
+    AddAclHeader();
+    if (provider==7) {
+     // IBM buckets take the location constraint from the region's last dotted label plus "-" and
+     // the storage class, and only when a storage class is set.
+     if (storageClassBuffer.h()>0) {
+      bev.M(regionBuffer.a());
+      var d=bev.JU('.');
+      if (d>=0) { 
+       bev.H(d+1);
+      }
+      bev.N('-');
+      bev.g(storageClassBuffer.a());
+      doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", bev.a());
+     }
+    }
+    else if ((provider!=1 && regionBuffer.h()>0) && !regionBuffer.W(GetDefaultRegion())) {
+     doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", regionBuffer.a());
+    }
+    C(url.a(), 5, doc.a());
+   }
+    public void PutObject (string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    // Bodies bigger than the simple limit are sent as a multipart upload instead; Google Storage
+    // is always sent in one request.
+    if (simpleUploadLimit!=-1 && provider!=2) {
+     base.wb();
+     var l = UH(contentBuffer);
+     if (l>simpleUploadLimit) {
+      UploadMultipart(a, l);
+      return;
+     }
+    }
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    base.Tz(contentTypeBuffer.a());
+    AddObjectHeaders();
+    if (sendObjectAcls && provider!=4) {
+     AddAclHeader();
+    }
+    if (storageClassBuffer.h()>0 && provider!=7) {
+     t("x-amz-storage-class", storageClassBuffer.a());
+    }
+    SendPayload(url.a(), 5, includeObjectMd5);
+    etagBuffer.M(Ug("ETag"));
+   }
+    public void DeleteBucket () {
+    RequireBucket();
+    var url = new TextBuilder();
+    BuildUrl(bucketBuffer.a(), "", false, url);
+    if (provider==3 && forceDeleteNonEmptyBuckets) {
+     Ey("force_delete", "true");
+    }
+    C(url.a(), 6, "");
+   }
+    public void DeleteObject(string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    EX(this.GetVersionParam(), versionIdBuffer.a());
+    C(url.a(), 6, "");
+   }
+    public string GetBucketLocation () {
+    RequireBucket();
+    if (provider!=7) {
+     var url = new TextBuilder();
+     BuildObjectUrl(bucketBuffer.a(), "", url);
+     Ey("location", "");
+     C(url.a(), 1, "");
+     base.j(provider!=5 ?
+      "/LocationConstraint" : "/CreateBucketConfiguration/LocationConstraint"
+     );
+     bev.M(N());
+     bev.F();
+     // For Linode an empty location means the bucket does not exist; otherwise the configured
+     // region is returned instead of the one parsed.
+     if (provider==9) {
+      if (bev.h()==0)
+       throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
+      bev.M(regionBuffer.a());
+     }
+     return bev.a();
+    }
+    else {
+     Ey("extended", "");
+     C(GetServiceUrl(), 1, "");
+     base.j("/ListAllMyBucketsResult/Buckets");
+     var owner=q();
+     for(int i=1;i<=owner;i++) {
+      N("/ListAllMyBucketsResult/Buckets", i, "/Name");
+      if (bucketBuffer.W(N())) {
+       N("/ListAllMyBucketsResult/Buckets", i, "/LocationConstraint");
+       bev.M(N());
+       // IBM location constraints have the storage class added after a dash; cutting at the last
+       // dash gives the region.
+       bev.h(0, bev.JU('-'));
+       return bev.a();
+      }
+     }
+     throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
+    }
+   }
+    public string GetObjectUrl (string a, int b) {
+    CheckProviderSupported(2);
+    CheckProviderSupported(8);
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    bev.x();
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    try {
+     var da = new TextBuilder();
+     EX(this.GetVersionParam(), versionIdBuffer.a());
+     EX("response-cache-control", responseCacheControlBuffer.a());
+     EX("response-content-disposition", responseContentDispositionBuffer.a());
+     EX("response-content-encoding", responseContentEncodingBuffer.a());
+     EX("response-content-language", responseContentLanguageBuffer.a());
+     EX("response-content-type", responseContentTypeBuffer.a());
+     EX("response-expires", responseExpiresBuffer.a());
+     AddQueryParams(true);
+     DetectSigningRegion(url.a(), da);
+     ConfigureSigner();
+     signer.k(b);
+     signer.e(true, "GET", da.a(), url.a(), base.J, bep, "UNSIGNED-PAYLOAD", bev);
+     BuildRequestUrl(url.a(), bev);
+    }
+    finally {
+     this.ww();
+    }
+    return bev.a();
+   }
+    public void GetObject (string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var url = new TextBuilder();
+    var range = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    EX(this.GetVersionParam(), versionIdBuffer.a());
+    Ev("If-Match", ifMatchBuffer.a());
+    UP(range);
+    Ev("Range", range.a());
+    try {
+     UN(true);
+     UB(true);
+     this.M(url.a(), 1, "", false);
+    }
+    finally {
+     base.wI();
+    }
+    a(contentBuffer, true);
+    etagBuffer.M(Ug("ETag"));
+    contentRangeBuffer.M(Ug("Content-Range"));
+    if (contentRangeBuffer.h()>0) {
+     // Keeps only the range part of the header, e.g. "bytes 0-99/200" becomes "0-99/200".
+     var idx=contentRangeBuffer.JI("bytes ");
+     if (idx>=0) {
+      contentRangeBuffer.H(idx+6);
+     }
+    }
+   }
+    public void GetObjectMetadata (string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var tx=this.CreateObjectInfoFromListing();
+    this.FetchObjectHead(a, versionIdBuffer.a(), tx);
+    this.ComposeObjects().Clear();
+    this.ComposeObjects().Add(tx);
+    metadataItems.Clear();
+    this.ReadMetadataHeaders();
+    FireObjectListEntry(bucketBuffer.a(), tx.P(), tx.l(), tx.N(), tx.i(), tx.V(), tx.W(), tx.b(), tx.Yk(), tx.X(), tx.a());
+    for (int i=0;i<metadataItems.N();i++) {
+     var meta=(GG)metadataItems.k(i);
+     this.FireMetadataList(meta.g(), meta.V());
+    }
+   }
+    public void GetTorrent (string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    try {
+     Ey("torrent", "");
+     UB(false);
+     C(url.a(), 1, "");
+    }
+    finally {
+     base.wI();
+    }
+    // Torrent content is copied into the buffer only when no output file or stream is set.
+    if (base.E.H()==0&&ben==null)
+     UW(contentBuffer);
+   }
+    public void ConfigureServiceProvider () {
+    if (provider==255 && serviceUrlBuffer.h()==0) {
+     throw new ProviderException(202, "The URL config must be set when the custom service provider is selected.");
+    }
+    if (provider==8 && oracleNamespaceBuffer.h()==0) {
+     throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
+    }
+    var tx=new TextBuilder();
+    if (provider==10) {
+     tx.M("service.cos.myqcloud.com");
+    }
+    else {
+     tx.M(this.GetServiceUrl());
+    }
+    C(tx.a(), 1, "");
+    this.ObjectListing().Clear();
+    this.ParseBucketList();
+   }
+    public void AbortUploads () {
+    CheckProviderSupported(2);
+    RequireBucket();
+    ListItems(1);
+   }
+    public void ListUploads () {
+    RequireBucket();
+    ListItems(0);
+   }
+    public void ListParts (string a, string b) {
+    CheckProviderSupported(2);
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    Eh(b, "UploadId must be specified when calling this method");
+    ListPartsPage(a, b, maxParts, true, DefaultObjectList(), partNumberMarkerBuffer);
+   }
+
+    public void ListVersions () {
+    RequireBucket();
+    ListItems(2);
+   }
+    public void PutObjectRequest (string a, string b, string c) {
+    int no;
+    if (bucketBuffer.h()==0 && M(b)>0)
+     throw new ProviderException(202, "The Bucket property must be set if ObjectName is non-empty.");
+    no=base.y(a,1);
+    switch (no) {
+    case 1: case 3: case 2: case 5: case 6: break;
+    default: throw new ProviderException(202, "HttpMethod must be GET, HEAD, POST, PUT, or DELETE.");
+    }
+    var url = new TextBuilder();
+    try {
+     if (bucketBuffer.h()==0) {
+      url.M(this.GetServiceUrl());
+     }
+     else {
+      BuildObjectUrl(bucketBuffer.a(), b, url);
+     }
+     if (M(b)>0) {
+      EX(this.GetVersionParam(), versionIdBuffer.a());
+     }
+     Ev("Content-Disposition", contentDispositionBuffer.a());
+     base.Tz(contentTypeBuffer.a());
+     // An unsigned custom request sets skipSigning, and the finally block clears it so that later
+     // requests are signed again.
+     if (signCustomRequest) {
+      if (includeContentMd5) includePayloadMd5 = true;
+     } else skipSigning = true;
+     j(true, -1, false);
+     C(url.a(), no, c);
+    }
+    finally {
+     skipSigning = false;
+     this.ww();
+    }
+    a(contentBuffer, true);
+    etagBuffer.M(Ug("ETag"));
+    contentRangeBuffer.M(Ug("Content-Range"));
+    if (contentRangeBuffer.h()>0) {
+     var idx=contentRangeBuffer.JI("bytes ");
+     if (idx>=0) {
+      contentRangeBuffer.H(idx+6);
+     }
+    }
+    if (base.y()) {
+     var h = new TextBuilder();
+     UQ(h);
+     this.RZ(h);
+    }
+   }
+    public string InitiateMultipartUpload (string a) {
+    CheckProviderSupported(2);
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    Ey("uploads", "");
+    base.Tz(contentTypeBuffer.a());
+    AddObjectHeaders();
+    if (sendObjectAcls && provider!=4) {
+     AddAclHeader();
+    }
+    if (storageClassBuffer.h()>0 && provider!=7) {
+     t ("x-amz-storage-class", storageClassBuffer.a());
+    }
+    C(url.a(), 2, "");
+    base.j("/InitiateMultipartUploadResult/UploadId");
+    uploadIdBuffer.M(N());
+    return uploadIdBuffer.a();
+   }
+    public void GetBucketAcl () {
+    RequireBucket();
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), "", url);
+    Ey("acl", "");
+    AddAclHeader();
+    C(url.a(), 5, "");
+   }
+    public void SetObjectAcl (string a) {
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    EX(this.GetVersionParam(), versionIdBuffer.a());
+    Ey("acl", "");
+    AddAclHeader();
+    C(url.a(), 5, "");
+   }
+    public void UploadPart (string a, int b, string c) {
+    CheckProviderSupported(2);
+    RequireBucket();
+    F(a, "ObjectName must be specified when calling this method", true);
+    Eh(c, "UploadId must be specified when calling this method");
+    if (base.wy()) throw new ProviderException(601, "Encryption is not supported for multipart uploads.");
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    EE("partNumber", b);
+    Ey("uploadId", c);
+    SendPayload(url.a(), 5, includePartMd5);
+   }
+   private string GetDefaultRegion() {
+    switch (provider) {
+    case 6: return "oss-cn-beijing";
+    case 4: return "us-west-000";
+    case 1: return "nyc3";
+    case 2: case 7: return "us";
+    case 5: return "cn-north-1";
+    case 8: return "us-ashburn-1";
+    case 10: return "ap-beijing";
+    case 255: return "";
+    case 3: case 9: default: 
+     return "us-east-1";
+    }
+   }
+    public static string GetProviderName (int a) {
+    switch (a) {
+    case 6: return "Alibaba";
+    case 4: return "BackblazeB2";
+    case 1: return "DigitalOcean";
+    case 2: return "GoogleStorage";
+    case 5: return "Huawei";
+    case 7: return "IBM";
+    case 9: return "Linode";
+    case 8: return "Oracle";
+    case 10: return "Tencent";
+    case 255: return "Custom";
+    default: return "AmazonS3";
+    }
+   }
+   private string GetProviderHostSuffix(int a) {
+    switch (a) {
+    case 6:
+     return ".aliyuncs.com";
+    case 4:
+     return ".backblazeb2.com";
+    case 1:
+     return ".digitaloceanspaces.com";
+    case 2:
+     return "storage.googleapis.com";
+    case 5:
+     return ".myhuaweicloud.com";
+    case 7: return ".cloud-object-storage.appdomain.cloud";
+    case 9: return ".linodeobjects.com";
+    case 8: return ".oraclecloud.com";
+    case 3: return ".wasabisys.com";
+    case 10: return ".myqcloud.com";
+    case 255: return "";
+    case 0: default:
+     return ".amazonaws.com";
+    }
+   }
+   private string GetServicePrefix() {
+    switch (provider) {
+    case 0: case 3: case 4: case 7: return "s3.";
+    case 5: return "obs.";
+    case 8: return ".compat.objectstorage.";
+    case 10: return "cos.";
+    default: return "";
+    }
+   }
+   private bool RequiresHttps() {
+    return provider==1 || provider==4 || provider==8;
+   }
+   private bool UsesLegacyListing() {
+    return provider==6 || provider==1 || provider==2 || provider==5 || provider==10;
+   }
+   private void CheckProviderSupported(int a) {
+    if (provider==a) {
+     var vB=bev;
+     vB.C("This method is not supported by the %s provider.", GetProviderName(a));
+     throw new ProviderException(601, bev.a());
+    }
+   }
+   private bool UseBucketInHost() {
+    // Alibaba always puts the bucket in the host, and Oracle never does, whatever the setting.
+    return (useVirtualHosting || provider==6) && provider!=8;
+   }
+   private bool DefaultVirtualHosting() {
+    // DigitalOcean, Google and Wasabi default to path-style URLs unless a custom URL template is
+    // used.
+    return useCustomUrlTemplate || !(provider==1 || provider==2 || provider==3);
+   }
+   private void AddAclHeader() {
+    // A negative level or one of 6 and above means no x-amz-acl header is sent, which leaves the
+    // provider's default ACL in place.
+    if (aclLevel<0 || aclLevel>=6) return;
+    switch (aclLevel) {
+    case 1:
+     t("x-amz-acl", "public-read");
+     break;
+    case 2:
+     t("x-amz-acl", "public-read-write");
+     break;
+    case 3:
+     t("x-amz-acl", "authenticated-read");
+     break;
+    // Header values for the ACL levels 1 to 5; level 0 and anything outside 0 to 5 falls through
+    // to "private", though values below 0 or above 5 return earlier and send no header at all.
+    case 4:
+     t("x-amz-acl", "bucket-owner-read");
+     break;
+    case 5:
+     t("x-amz-acl", "bucket-owner-full-control");
+     break;
+    default:
+     t("x-amz-acl", "private");
+     break;
+    }
+   }
+   private void AddObjectHeaders () {
+    if (contentDispositionBuffer.h()>0) {
+     t("Content-Disposition", contentDispositionBuffer.a());
+    }
+    AddMetadataHeaders();
+    if (useServerSideEncryption && provider==0) {
+     t("x-amz-server-side-encryption", "AES256");
+    }
+   }
+   private void AddMetadataHeaders () {
+    var tx=new TextBuilder();
+    for(int i=0;i<metadataItems.N();i++) {
+     var item=(GG) metadataItems.k(i);
+     tx.M("x-amz-meta-");
+     tx.g(item.g());
+     t(tx.a(), item.V());
+    }
+   }
+   protected internal void BuildObjectUrl(string a, string b, TextBuilder c){
+    BuildUrl(a, b, useTransferAcceleration, c);
+   }
+   private void BuildUrl(string a, string b, bool c, TextBuilder d){
+    if (provider==255 && serviceUrlBuffer.h()==0) {
+     throw new ProviderException(202, "The URL config must be set when the custom service provider is selected.");
+    }
+    if (provider==8 && oracleNamespaceBuffer.h()==0) {
+     throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
+    }
+    if (M(a)==0) {
+     throw new ProviderException(508, "Virtual hosting is enabled, but no bucket name provided!");
+    }
+    var tx = new TextBuilder();
+    tx.M(this.GetServiceUrl());
+    if (UseBucketInHost()) {
+     var bucket=new TextBuilder();
+     int pos=tx.JI("://")+3;
+     bucket.g(a);
+     bucket.N('.');
+     // The accelerate host is used only for Amazon and only when the URL is for the configured
+     // bucket; any other bucket keeps the normal endpoint.
+     if (provider==0 && c && bucketBuffer.h()>0 && bucketBuffer.W(a)) {
+      bucket.F();
+      bucket.g("s3-accelerate.amazonaws.com");
+     }
+     else {
+      bucket.g(tx.JE(pos));
+     }
+     tx.h(0, pos);
+     tx.g(bucket.a());
+    }
+    else {
+     // In path-style URLs the bucket becomes the first path segment, with exactly one slash before
+     // it.
+     if (!tx.Jp("/")) {
+      tx.N('/');
+     }
+     tx.JN(a);
+    }
+    if (!tx.Jp("/")) {
+     tx.N('/');
+    }
+    d.M(tx.a());
+    if (M(b)>0) {
+     // For these providers, or when slash encoding is off, "%2F" is turned back into "/" after
+     // encoding so that object names keep their path separators.
+     if (provider==5 || provider==10 || provider==1 || !encodeSlashInObjectName) {
+      var url=new TextBuilder();
+      url.JN(b);
+      url.j("%2F","/");
+      d.q(url.V());
+     }
+     else {
+      d.JN(b);
+     }
+    }
+   }
+   private void UpdateServiceUrl () {
+    var url=new TextBuilder();
+    if (serviceUrlBuffer.h()>0) {
+     int pos=0;
+     // With a custom template the scheme is replaced to follow useHttps; "%region%" is then
+     // swapped for the current region.
+     if (useCustomUrlTemplate) {
+      pos=serviceUrlBuffer.JI("://");
+      if (pos>=0) pos+=3;
+      url.M(useHttps ? "https://" : "http://");
+     }
+     url.g(serviceUrlBuffer.JE(pos));
+     url.j("%region%", regionBuffer.a());
+     SetServiceUrl(url.a());
+    }
+    else {
+     url.C("http%s://%s%s%s%s",
+      useHttps ? "s" : "",
+      provider==8 ? oracleNamespaceBuffer.a() : "",
+      GetServicePrefix(),
+      provider!=2 ? (regionBuffer.h()>0 ? regionBuffer.a() : GetDefaultRegion()) : "",
+      GetProviderHostSuffix(provider)
+     );
+     // Amazon China regions use a ".cn" domain, e.g. "s3.cn-north-1.amazonaws.com.cn".
+     if (provider==0 && regionBuffer.JJ("cn-"))
+      url.g(".cn");
+     SetServiceUrl(url.a());
+    }
+   }
+   private void FetchObjectHead (string a, string b, TEntry c) {
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    EX(this.GetVersionParam(), b);
+    C(url.a(), 3, "");
+    this.FillEntryFromHeaders(a, b, c);
+   }
+   private void ComputeDigest(int a, string b, ByteBuffer c, bool d, TextBuilder e) {
+    // Without base.L the hash is computed locally; with it, the digest context is used and the
+    // stream position is put back afterward.
+    if (!base.L) {
+     ComputeLocalDigest(a, b, c, d, e);
+     return;
+    }
+    digestContext.j();
+    digestContext.k(base.L);
+    digestContext.i(a);
+    digestContext.u(!d);
+    digestContext.i("CloseInputStreamAfterProcessing=False");
+    long len=-1;
+    if (c!=null) {
+     digestContext.N(c.m());
+    }
+    else if (M(b)>0) {
+     digestContext.S(b);
+    }
+    else if (beo!=null) {
+     len=base.wF();
+     digestContext.o(beo);
+    }
+    else if (base.E.H()>0) {
+     digestContext.S(base.d());
+    }
+    else {
+     digestContext.N(contentBuffer.m());
+    }
+    digestContext.C();
+    C(len);
+    // d selects a base64-encoded digest, as Content-MD5 needs; otherwise a lower-case hex string,
+    // as x-amz-content-sha256 needs.
+    if (d) e.M(Codec.cF(Codec.j(digestContext.y(), false))); else {
+     e.d(digestContext.y());
+     e.F();
+    }
+    digestContext.j();
+   }
+   private void ComputeLocalDigest(int a, string b, ByteBuffer c, bool d, TextBuilder e) {
+    try {
+     // The hash object is reused only for the same algorithm and reset before use; a different id
+     // makes a new one.
+     if (!(hashAlgorithm != null && a==hashAlgorithmId)) {
+      hashAlgorithm=RandomSource.w(GetAlgorithmName(a), 3);
+      hashAlgorithmId=a;
+     }
+     else {
+      hashAlgorithm.Initialize();
+     }
+    }
+    catch (System.Security.Cryptography.CryptographicException ce) {
+     throw new ProviderException(ce.Message);
+    }
+    byte[] digest=null;
+    TransferStream stream=null;
+    try {
+     if (c!=null) {
+      digest=hashAlgorithm.ComputeHash(c.P(), 0, c.l());
+     }
+     else if (b.Length>0) {
+      stream=new EncryptStream(b);
+      digest=hashAlgorithm.ComputeHash(stream);
+     }
+     else if (beo!=null) {
+      var offset=base.wF();
+      digest=hashAlgorithm.ComputeHash(beo);
+      C(offset);
+     }
+     else if (base.E.H()>0) {
+      stream=new EncryptStream(base.d());
+      digest=hashAlgorithm.ComputeHash(stream);
+     }
+     else {
+      digest=hashAlgorithm.ComputeHash(contentBuffer.P(), 0, contentBuffer.l());
+     }
+    }
+    catch (System.Exception e1) {
+     throw new ProviderException(e1);
+    }
+    finally {
+     if (stream!=null) {
+      try {
+       stream.s();
+      }
+      catch(System.Exception) { }
+     }
+    }
+    if (d) {
+     e.M(Codec.cF(Codec.j(digest, false)));
+    }
+    else {
+     e.x();
+     e.JH(digest);
+     e.F();
+    }
+   }
+   private string GetAlgorithmName(int a) {
+    switch (a) {
+    case 0: return "sha1";
+    case 1: return "sha224";
+    case 2: return "sha256";
+    case 3: return "sha384";
+    case 4: return "sha512";
+    case 21: return "sha512/224";
+    case 22: return "sha512/256";
+    case 5: return "md2";
+    case 6: return "md4";
+    case 7: return "md5";
+    case 8: return "ripemd160";
+    case 9: return "md5sha1";
+    case 10: return "hmacmd5";
+    case 16: return "hmacripemd160";
+    case 11: return "hmacsha1";
+    case 12: return "hmacsha224";
+    case 13: return "hmacsha256";
+    case 14: return "hmacsha384";
+    case 15: return "hmacsha512";
+    case 17: return "sha3_224";
+    case 18: return "sha3_256";
+    case 19: return "sha3_384";
+    case 20: return "sha3_512";
+    }
+    throw new ProviderException("Unsupported algorithm");
+   }
+   private void ConfigureSigner() {
+    signer.a();
+    signer.l (GetAccessKey(), GetSessionToken(), "s3");
+    signer.H(provider==1 || provider==2);
+    signer.q(provider!=2);
+    signer.C(signingTime);
+   }
+   private void InitSubresources () {
+    subresourceNames.o();
+    subresourceNames.C("acl");
+    subresourceNames.C("versions");
+    subresourceNames.C("versioning");
+    switch (provider) {
+    case 7:
+     subresourceNames.C("extended");
+     break;
+    case 8:
+     subresourceNames.C("delete");
+     subresourceNames.C("location");
+     subresourceNames.C("restore");
+     subresourceNames.C("tagging");
+     subresourceNames.C("uploads");
+     break;
+    case 3:
+     subresourceNames.C("append");
+     subresourceNames.C("compliance");
+     subresourceNames.C("compose");
+     break;
+    case 5: case 6: case 10:
+     subresourceNames.C("location");
+     break;
+    }
+   }
+   private bool IsIpAddress(string s) {
+    var label=new LineReader();
+    label.a(false);
+    label.N(s, ".");
+    string item;
+    if (!label.l()) return false;
+    item=label.X();
+    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!label.l()) return false;
+    item=label.X();
+    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!label.l()) return false;
+    item=label.X();
+    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!label.l()) return false;
+    item=label.X();
+    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (label.l()) return false;
+    return true;
+   }
+   private bool IsNumeric (string s) {
+    if (M(s)==0) return false;
+    for(int i=0;i<M(s);i++) {
+     char c=s[i];
+     if (!(c>='0' && c<='9')) return false;
+    }
+    return true;
+   }
+    private void ListItems (int a) {
+    var url=new TextBuilder();
+    // The stored marker is sent only when the same kind of listing is repeated; switching list
+    // type starts again from the first page.
+    bool doSimple = lastListType==a && (
+     (a==2 && versionMarkerBuffer.h()>0) ||
+     markerBuffer.h()>0 );
+    BuildObjectUrl(bucketBuffer.a(), "", url);
+    EX("delimiter", prefixBuffer.a());
+    EX("prefix", listPrefixBuffer.a());
+    StringList temp;
+    TEntry item;
+    switch (a) {
+     case 0:
+     if (doSimple) {
+      Ey(useLegacyListObjectsApi ? "marker" : "continuation-token", markerBuffer.a());
+     }
+     if (!useLegacyListObjectsApi) {
+      Ey("fetch-owner", "true");
+      EE("list-type", 2);
+     }
+     W(maxObjects>0, "max-keys", maxObjects);
+     break;
+    case 1:
+     if (doSimple) {
+      temp=new StringList();
+      // If the marker holds no separator, the whole value is sent as the key marker alone.
+      s(markerBuffer.a(), "<#[|]#>", temp);
+      if (temp.A()>1) {
+       Ey("key-marker", temp.O(0));
+       Ey("upload-id-marker", temp.O(1));
+      }
+      else {
+       Ey("key-marker", markerBuffer.a());
+      }
+     }
+     W(maxObjects>0, "max-uploads", maxObjects);
+     Ey("uploads", "");
+     break;
+    case 2:
+     if (doSimple) {
+      temp=new StringList();
+      s(versionMarkerBuffer.a(), "<#[|]#>", temp);
+      if (temp.A()>1) {
+       // Google Storage uses marker and generation-marker for version paging, where the other
+       // providers use key-marker and version-id-marker.
+       Ey(provider!=2 ? "key-marker" : "marker", temp.O(0));
+       Ey(provider!=2 ? "version-id-marker" : "generation-marker", temp.O(1));
+      }
+      else {
+       Ey(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.a());
+      }
+     }
+     W(maxObjects>0, "max-keys", maxObjects);
+     Ey("versions", "");
+     break;
+    }
+    C(url.a(), 1, "");
+    // Entries from the previous page are kept only for a continued listing of the same type, so
+    // repeated calls add up the results instead of replacing them.
+    if (!(base.U && lastListType==a && doSimple)) {
+     this.ComposeObjects().Clear();
+    }
+    switch (a) {
+    case 0:
+     if (storePrefixList) prefixList.o();
+     ParseListResult("/ListBucketResult", true);
+     if (C("/ListBucketResult/IsTruncated") && JB()) {
+      // The legacy API may leave out NextMarker, and in that case the last key returned becomes
+      // the marker for the next page.
+      if (useLegacyListObjectsApi) {
+       if (C("/ListBucketResult/NextMarker")) {
+        markerBuffer.M(N());
+       }
+       else {
+        if (this.ComposeObjects().N()>0) {
+         item=(TEntry) this.ComposeObjects().k(this.ComposeObjects().N()-1);
+         markerBuffer.M(item.P());
+        }
+        else
+         markerBuffer.x();
+       }
+      }
+      else {
+       base.j("/ListBucketResult/NextContinuationToken");
+       markerBuffer.M(N());
+      }
+     }
+     else
+      markerBuffer.x();
+     break;
+    case 1:
+     ParseListResult("/ListMultipartUploadsResult", false);
+     if (C("/ListMultipartUploadsResult/IsTruncated") && JB()) {
+      base.j("/ListMultipartUploadsResult/NextKeyMarker");
+      markerBuffer.M(N());
+      // Key marker and upload id marker are kept in one string, split by the "<#[|]#>" separator;
+      // the next call splits them back apart.
+      markerBuffer.g("<#[|]#>");
+      base.j("/ListMultipartUploadsResult/NextUploadIdMarker");
+      markerBuffer.g(N());
+     }
+     else
+      markerBuffer.x();
+     break;
+    case 2:
+     ParseListResult(provider!=2 ? "/ListVersionsResult" : "/ListBucketResult", true);
+     if (C(provider!=2 ? "/ListVersionsResult/IsTruncated" : "/ListBucketResult/IsTruncated")
+      && JB()) {
+      base.j(provider!=2 ? "/ListVersionsResult/NextKeyMarker" : "/ListBucketResult/NextMarker");
+      versionMarkerBuffer.M(N());
+      versionMarkerBuffer.g("<#[|]#>");
+      base.j(provider!=2 ? "/ListVersionsResult/NextVersionIdMarker" : "/ListBucketResult/NextGenerationMarker");
+      versionMarkerBuffer.g(N());
+     }
+     else
+      versionMarkerBuffer.x();
+     break;
+    }
+    lastListType = a;
+   }
+   private void ListPartsPage (string a, string b, int c, bool d, EntryList e, TextBuilder f) {
+    var url = new TextBuilder();
+    BuildObjectUrl(bucketBuffer.a(), a, url);
+    Ey("uploadId", b);
+    W(c>0, "max-parts", c);
+    EX("part-number-marker", f.a());
+    C(url.a(), 1, "");
+    if (f.h()==0) {
+     e.Clear();
+    }
+    // ParseParts is run on every page, and the list is cleared only when the marker is empty, so
+    // pages add up in order across calls.
+    this.ParseParts(e, d);
+    // The marker is cleared whenever the result is not truncated or carries no next marker, which
+    // ends the do-while loops that page through parts.
+    if (!C("/ListPartsResult/IsTruncated") || !JB() ||
+     !r("/ListPartsResult/NextPartNumberMarker", f)
+    ) {
+     f.x();
+    }
+   }
+   private void LoadProfile(string a) {
+    signer.b(a, profileDirBuffer.a());
+    // Profile credentials count as loaded only when the profile gives an access key; this decides
+    // whether EC2 instance credentials are used instead.
+    profileCredentialsLoaded = M(signer.k())>0;
+    if (profileCredentialsLoaded) {
+     SetAccessKey(signer.k());
+     SetSessionToken(signer.m());
+     if (M(signer.pa())>0) {
+      sessionTokenBuffer.M(signer.pa());
+     }
+    }
+    if (M(signer.t())>0) {
+     SetRegion(signer.t());
+    }
+   }
+   private void LoadInstanceCredentials () {
+    var url=new TextBuilder();
+    IGlacierOperations http=new IGlacierOperations(null, this);
+    JsonPathReader json=new JsonPathReader(null, this);
+    if (useFirewallForEc2Credentials) {
+     http.Wp(this.bb());
+     http.Tp(this.Le());
+    }
+    try {
+     json.H(true);
+     json.a(3);
+     url.M("http://169.254.169.254/latest/meta-data/iam/security-credentials/");
+     http.u(url.a());
+     url.q(http.yo());
+     http.u(url.a());
+     url.d(http.yo());
+     json.JR(url.a());
+     json.JH("/json/AccessKeyId");
+     SetAccessKey(json.Ja());
+     json.JH("/json/SecretAccessKey");
+     SetSessionToken(json.Ja());
+     json.JH("/json/Token");
+     sessionTokenBuffer.M(json.Ja());
+    }
+    catch (System.Exception) {
+     throw new ProviderException(202, "Failed to retrieve temporary security credentials from EC2 instance.");
+    }
+   }
+   private void ParseBucketList () {
+    var owner=C("/ListAllMyBucketsResult/Owner/ID") ? N() : "";
+    var dispName=C("/ListAllMyBucketsResult/Owner/DisplayName") ? N() : "";
+    var ctx=new TextBuilder();
+    base.j("/ListAllMyBucketsResult/Buckets");
+    for(int i=1, l=q();i<=l;i++) {
+     TBucket item=CreateObjectInfo();
+     ctx.C("/ListAllMyBucketsResult/Buckets/[%d]", i);
+     FillBucket(ctx.a(), owner, dispName, item);
+     this.ObjectListing().Add(item);
+     this.FireBucketList(item.i(), item.b(), item.q(), item.r());
+     base.wo();
+    }
+   }
+   private void FillBucket(string a, string b, string c, TBucket d){
+    if (u(a, "/CreationDate")) {
+     d.S(N());
+    }
+    if (u(a, "/Name")) {
+     d.H(N());
+    }
+    d.C(c);
+    d.u(b);
+   }
+   private void ReadMetadataHeaders() {
+    var ctx = yy();
+    for(int i=0;i<ctx.N();i++) {
+     var pair=(KeyValueItem) ctx.k(i);
+     var key = pair.j();
+     // Only x-amz-meta- and x-goog-meta- response headers are collected as user metadata.
+     if (b("x-amz-meta-", key, 11)==0 || b("x-goog-meta-", key, 12)==0) {
+      AddMetadata(key, pair.m());
+     }
+    }
+   }
+   private void ParseListResult(string a, bool b) {
+    var url=new TextBuilder();
+    base.j(a);
+    for(int idx=1, l=q();idx<=l;idx++) {
+     url.C("%s/[%d]", a, idx);
+     base.j(url.a());
+     if (q(url.a(), "/Key")) {
+      TEntry tx=CreateObjectInfoFromListing();
+      FillListEntry(url.a(), tx);
+      this.ComposeObjects().Add(tx);
+      FireObjectListEntry(bucketBuffer.a(), tx.P(), tx.l(), tx.N(), tx.i(), tx.V(), tx.W(), tx.b(), tx.Yk(), tx.X(), tx.a());
+      base.wo();
+     }
+     else if (b && T("CommonPrefixes", H())==0) {
+      for(int kdx=q(), pdx=1;pdx<=kdx;pdx++) {
+       b(url.a(), pdx);
+       RenameFile(bucketBuffer.a(), N());
+       if (storePrefixList) prefixList.C(N());
+      }
+     }
+    }
+   }
+   private void FillListEntry(string a, TEntry b) {
+    base.j(a);
+    var doVersion = T("Version", H())==0;
+    var version = "";
+    if (!doVersion) {
+     version=Ug("x-amz-version-id");
+     if (M(version)>0) doVersion = true;
+    }
+    bool notDeleted;
+    // An entry is marked deleted when it carries no version data and is not a DeleteMarker, or
+    // when it has a non-empty DeletedTime.
+    if (doVersion || T("DeleteMarker", H())!=0) {
+     if (doVersion && u(a, "/DeletedTime")) {
+      notDeleted = M(N())<=0;
+     }
+     else {
+      notDeleted = true;
+     }
+    }
+    else {
+     notDeleted = false;
+    }
+    if (!notDeleted) {
+     doVersion = true;
+     b.f(true);
+    }
+    if (u(a, "/ETag")) {
+     b.y(N());
+    }
+    if (u(a, "/LastModified")) {
+     b.N(N());
+    }
+    if (u(a, "/Key")) {
+     b.b(N());
+    }
+    if (u(a, "/Owner/DisplayName")) {
+     b.W(N());
+    }
+    if (u(a, "/Owner/ID")) {
+     b.i(N());
+    }
+    if (u(a, "/Size")) {
+     b.o(JM());
+    }
+    if (u(a, "/StorageClass")) {
+     b.j(N());
+    }
+    if (u(a, "/UploadId")) {
+     b.k(N());
+    }
+    if (doVersion) {
+     if (u(a, "/IsLatest")) {
+      b.C(JB());
+     }
+     if (u(a, provider==2 ? "/Generation" : "/VersionId")) {
+      b.t(N());
+     }
+     // When the XML has no version id, the x-amz-version-id response header is used instead.
+     if (M(b.Yk())==0) {
+      b.t(version);
+     }
+    }
+   }
+   private void FillEntryFromHeaders(string a, string b, TEntry c){
+    c.f(g("true", Ug("x-amz-delete-marker"))==0);
+    c.y(Ug("ETag"));
+    c.N(Ug("Last-Modified"));
+    c.b(a);
+    c.o(base.e(Ug("Content-Length")));
+    c.j(Ug(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
+    c.t(M(b)!=0 ? b : Ug("x-amz-version-id"));
+    // An object with no storage-class header is reported as STANDARD.
+    if (M(c.S())==0) {
+     c.j("STANDARD");
+    }
+   }
+   private void ParseParts(EntryList a, bool b) {
+    var owner=C("/ListPartsResult/Key") ? N() : "";
+    var id=C("/ListPartsResult/Owner/ID") ? N() : "";
+    var dispName=C("/ListPartsResult/Owner/DisplayName") ? N() : "";
+    var ctx=new TextBuilder();
+    base.j("/ListPartsResult");
+    for(int idx=1, l=q();idx<=l;idx++) {
+     ctx.C("/ListPartsResult/[%d]", idx);
+     base.j(ctx.a());
+     if (T("Part", H())!=0) {
+      continue;
+     }
+     TPart p=CreatePartInfo();
+     FillPart(ctx.a(), owner, id, dispName, p);
+     a.Add(p);
+     if (b) FirePartList(p.t(), p.V(), p.C(), p.m(), p.a(), p.k(), p.d());
+    }
+   }
+   private void FillPart(string a, string b, string c, string d, TPart e) {
+    if (u(a, "/ETag")) {
+     e.g(N());
+    }
+    if (u(a, "/LastModified")) {
+     e.S(N());
+    }
+    e.V(b);
+    e.t(d);
+    e.N(c);
+    if (u(a, "/PartNumber")) {
+     e.k(JC());
+    }
+    if (u(a, "/Size")) {
+     e.P(JM());
+    }
+   }
+   private void UploadMultipart(string a, long b) {
+    var id = new TextBuilder();
+    bool mustAbort = false;
+    try {
+     beq = true;
+     base.wt();
+     // An empty resume id starts a new multipart upload at part 1; a non-empty one, from
+     // SetResumableUploadState, carries on the existing upload from resumePartNumber.
+     if (resumeUploadIdBuffer.h()==0) {
+      resumeUploadIdBuffer.M(InitiateMultipartUpload(a));
+      resumePartNumber = 1;
+     }
+     // bej counts the bytes already sent in earlier parts, so a resumed upload only sends the
+     // rest; when every byte has gone it goes straight to completion.
+     if (bej<b) {
+      if ((b>0 || beo!=null) && base.wy()) {
+       UU(id);
+       t(id.a(), true, contentBuffer, beo);
+       mustAbort = true;
+       b=US(id.a());
+      }
+      partObjectNameBuffer.M(a);
+      m(b, contentBuffer, id.a());
+     }
+     // The counters are cleared only after completion succeeds, so if an exception is thrown,
+     // GetResumableUploadState still returns a state that can resume the upload.
+     CompleteUpload(a, resumeUploadIdBuffer.a());
+     bej = 0;
+     resumePartNumber = 0;
+     resumeUploadIdBuffer.x();
+    }
+    finally {
+     beq = false;
+     partObjectNameBuffer.x();
+     if (mustAbort) Ue(id.a());
+     this.ww();
+    }
+   }
+   protected internal void SendPayload (string a, int b, bool c) {
+    base.wb();
+    var id = new TextBuilder();
+    bool mustAbort = false;
+    var l = UH(contentBuffer);
+    // For encrypted content the payload is written to a temporary store first, so its length and
+    // hashes match the bytes actually sent; the store is dropped in finally.
+    if ((l>0 || beo!=null) && base.wy()) {
+     UU(id);
+     t (id.a(), true, contentBuffer, beo);
+     mustAbort = true;
+     l = US(id.a());
+    }
+    try {
+     UJ(l);
+     if (c) {
+      var s = new TextBuilder();
+      ComputeDigest(7, id.a(), null, true, s);
+      t("Content-MD5", s.a());
+     }
+     // The SHA-256 payload hash is computed before sending because signing needs it;
+     // AddContentHashHeaders computes it only when it is still empty.
+     ComputeDigest(2, id.a(), null, false, payloadHashBuffer);
+     var hasData = Ui(id.a());
+     if (hasData) {
+      p(a, b, contentBuffer.P(), contentBuffer.l(), true);
+     }
+     else {
+      C(a, b, "");
+     }
+    }
+    finally {
+     base.wr();
+     if (mustAbort) Ue(id.a());
+     beq = false;
+     this.ww();
+    }
+   }
+   protected internal void RequireBucket() {
+    if (bucketBuffer.h()==0)
+     throw new ProviderException(604, "Bucket must be set before attempting this action.");
+   }
+   /// <summary>
+   /// Called once per fragment during a multipart upload; it sends the buffer as the current part
+   /// number, then moves on the byte count and the part number so the next fragment becomes the
+   /// next part.
+   /// </summary>
+   protected internal override void cQ(ByteBuffer a, long b) {
+    try {
+     var url = new TextBuilder();
+     BuildObjectUrl(bucketBuffer.a(), partObjectNameBuffer.a(), url);
+     EE("partNumber", resumePartNumber);
+     Ey("uploadId", resumeUploadIdBuffer.a());
+     if (includeObjectMd5) {
+      var s = new TextBuilder();
+      ComputeDigest(7, "", a, true, s);
+      t("Content-MD5", s.a());
+     }
+     ComputeDigest(2, "", a, false, payloadHashBuffer);
+     p(url.a(), 5, a.m(), a.l(), true);
+     // Both counters advance only after the part request returns, so a failed part is not counted
+     // and gets resent on resume.
+     bej += a.l();
+     resumePartNumber++;
+    }
+    finally {
+     this.ww();
+    }
+   }
+   private string GetVersionParam() {
+    return provider!=2 ? "versionId" : "generation";
+   }
+   private void AddQueryParams(bool a) {
+    for(int i=0;i<queryParams.N();i++) {
+     HeaderEntry pair=(HeaderEntry) queryParams.k(i);
+     // For presigned URLs, query parameters already added are not added twice.
+     if (a && EC(base.J, pair.j())) continue;
+     Ey (pair.j(), pair.m());
+    }
+   }
+   private void BuildRequestUrl (string a, TextBuilder b) {
+    b.M(a);
+    b.I();
+    int pos=b.JK('?');
+    if (pos>-1) {
+     var e1=new StringList();
+     s(b.JE(pos+1), "&", e1);
+     b.h(0, pos);
+     var item=new TextBuilder();
+     var data=new TextBuilder();
+     for(int j=0;j<e1.A();j++) {
+      item.M(e1.O(j));
+      int k=item.JK('=');
+      // "key" and "key=" get an empty value; "=value" with no key is dropped.
+      if (k<0 || k>=(item.h()-1)) {
+       data.x();
+      }
+      else if (k>0) {
+       data.M(item.JE(k+1));
+       item.h(0, k);
+      }
+      else
+       continue;
+      Ey(item.a(), data.a());
+     }
+    }
+
+    // DigitalOcean upload ids are sent with "~" unescaped so the query string matches the one that
+    // was signed.
+    if (provider==1) {
+     int i=EI(base.J, "uploadId");
+     if (i>-1) {
+      var field=(HeaderEntry) base.J.k(i);
+      var n=new TextBuilder();
+      n.M(field.m());
+      n.j("%7E","~");
+      field.j(n.a());
+     }
+    }
+
+    for(int i=0;i<base.J.N();i++) {
+     var field=(HeaderEntry) base.J.k(i);
+     b.N ( i>0 ? '&' : '?' );
+     b.JN(field.j());
+     // Subresource names such as "acl" are written without "=value".
+     if(subresourceNames.t(field.j())<0) {
+      b.N('=');
+      b.JN(field.m());
+     }
+    }
+   }
+   private void AddContentHashHeaders (byte[] a, int b) {
+    if (includePayloadMd5) {
+     var stream=new ByteBuffer();
+     stream.m(a, b);
+     ComputeDigest(7, "", stream, true, bev);
+     t("Content-MD5", bev.a());
+    }
+    // ww empties payloadHashBuffer after each request, so each request either reuses a hash
+    // computed earlier or hashes its own body here.
+    if (payloadHashBuffer.h()==0) {
+     var h = new TextBuilder();
+     h.X(a, b);
+     SignatureBuilder.k(h, payloadHashBuffer);
+    }
+    t("x-amz-content-sha256", payloadHashBuffer.a());
+   }
+   private void AddRequestHeaders () {
+    var v = new TextBuilder();
+    if (this.profileBuffer.h()>0) {
+     LoadProfile(profileBuffer.a());
+    }
+    // EC2 instance credentials are used only for Amazon and only when no profile supplied
+    // credentials.
+    if (useEc2RoleCredentials && provider==0 && !profileCredentialsLoaded) {
+     LoadInstanceCredentials();
+    }
+    t("x-amz-s3-version", "2009-02-01");
+    if (userTokenBuffer.h()>0 && provider==0) {
+     v.C("{UserToken}%s", userTokenBuffer.a());
+     t("x-amz-security-token", v.a());
+    }
+    if (productTokenBuffer.h()>0 && provider==0) {
+     v.C("{ProductToken}%s", productTokenBuffer.a());
+     t("x-amz-security-token", v.a());
+    }
+    // A session token replaces any user or product token header set above, because t is called for
+    // the same header name again.
+    if (sessionTokenBuffer.h()>0 && provider!=2) {
+     t("x-amz-security-token", sessionTokenBuffer.a());
+    }
+    var h = new LineReader();
+    HeaderEntry item = null;
+    h.N(extraHeadersBuffer.a(), "\r\n");
+    h.a(true);
+    // A line without a colon is a folded continuation of the previous header and is joined with a
+    // space.
+    while (h.l()) {
+     v.M(h.a());
+     int pos=v.JK(':');
+     if (pos>=0) {
+      item=new HeaderEntry();
+      item.H(v.a(), pos);
+      v.JA(pos+1);
+      v.C();
+      item.j(v.a());
+      this.bep.Add(item);
+     }
+     else if (item!=null) {
+      v.C();
+      item.m(" ");
+      item.m(v.a());
+     }
+    }
+    // For Google Storage with HMAC project credentials, x-amz- headers are renamed to x-goog-.
+    if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
+     for(int i=0;i<this.bep.N();i++) {
+      item=(HeaderEntry) this.bep.k(i);
+      item.S("x-amz-", "x-goog-");
+     }
+    }
+   }
+   private void DetectSigningRegion (string a, TextBuilder b) {
+    TextBuilder h;
+    int pos;
+    // With auto-detection off, a configured region is used directly; an empty region still falls
+    // through to detection.
+    if (!autoDetectSigningRegion && regionBuffer.h()>0) {
+     b.M(regionBuffer.a());
+     return;
+    }
+    h=new TextBuilder();
+    // When the region is set in the URL template, or the provider is Google Storage, the
+    // configured region is signed as is instead of being parsed from the host.
+    if (provider==2 || (provider==255 && serviceUrlBuffer.Jq("%region%"))) {
+     b.M(regionBuffer.a());
+     return;
+    }
+    h.M(a);
+    h.F();
+    pos=h.JI("://");
+    if (pos>=0) {
+     h.H(pos+3);
+    }
+    b.x();
+    // Accelerate and global hosts carry no region, so the configured region or the provider
+    // default is used.
+    if (h.Jq("s3-accelerate.amazonaws.com")) {
+     b.M(regionBuffer.h()>0 ? regionBuffer.a() : "us-east-1");
+    }
+    else if (h.Jq("s3.amazonaws.com")||h.Jq("s3.wasabisys.com")) {
+     b.M(GetDefaultRegion());
+    }
+    else {
+     // The bucket label is cut off the front only when it is followed by a dot, so a bucket name
+     // that appears elsewhere in the host is left alone.
+     if (UseBucketInHost() && bucketBuffer.h()>0 && (pos=h.JI(bucketBuffer.a()))>=0 && h.JM(pos+bucketBuffer.h())=='.') {
+      h.H(pos+bucketBuffer.h()+1);
+     }
+     // Amazon host forms are trimmed to begin at the region, e.g.
+     // "bucket.s3-fips.us-west-2.amazonaws.com" becomes "us-west-2.amazonaws.com".
+     if (provider==0) {
+      if ((pos=h.JI("s3.dualstack."))>=0) {
+       h.H(pos+13);
+      }
+      else if ((pos=h.JI("s3-accesspoint."))>=0) {
+       h.H(pos+15);
+      }
+      else if ((pos=h.JI("s3-website-"))>=0) {
+       h.H(pos+11);
+      }
+      else if ((pos=h.JI("s3-website."))>=0) {
+       h.H(pos+11);
+      }
+      else if ((pos=h.JI("s3-fips-"))>=0) {
+       h.H(pos+8);
+      }
+      else if ((pos=h.JI("s3-fips."))>=0) {
+       h.H(pos+8);
+      }
+      else if ((pos=h.JI("s3-"))>=0) {
+       h.H(pos+3);
+      }
+     }
+     if (M(GetServicePrefix())>0 && (pos=h.JI(GetServicePrefix()))>=0) {
+      h.H(pos+M(GetServicePrefix()));
+     }
+     // The region is whatever lies before the provider suffix, e.g. "us-west-2.amazonaws.com"
+     // gives "us-west-2"; "external-1" is mapped to us-east-1.
+     if(M(GetProviderHostSuffix(provider))>0&&((pos=h.JI(GetProviderHostSuffix(provider)))>0)) {
+      h.h(0, pos);
+      b.M(h.a());
+      if (provider==0&&b.W("external-1")) {
+       b.M("us-east-1");
+      }
+     }
+     else {
+      if ((pos=h.JI("s3."))>=0) {
+       h.H(pos+3);
+      }
+      pos=h.JK('.');
+      // For an unknown host the first label is used only when the host has more than one dot, so
+      // "region.host.com" gives "region" but "host.com" gives nothing.
+      if ((pos>=0) && pos!=h.JU('.')) {
+       h.h(0, pos);
+       b.M(h.a());
+      }
+     }
+     // Falls back to the configured region or the provider default, and throws only when both are
+     // empty, as with the custom provider.
+     if (b.h()==0) b.M(regionBuffer.h()>0 ? regionBuffer.a() : GetDefaultRegion());
+     if (b.h()==0) throw new ProviderException(202, "Unable to detect region string to use for signature calculation; please set the Region property.");
+    }
+   }
+   private void SignRequest (int a, string b) {
+    // Google project credentials skip SigV4 and pass the secret directly; skipSigning only affects
+    // the SigV4 path.
+    if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
+     t("x-goog-project-id", projectIdBuffer.a());
+     bO(secretKeyBuffer.a());
+    }
+    else {
+     if (skipSigning) return;
+     var doc = new TextBuilder();
+     var host = new TextBuilder();
+     var signature = new TextBuilder();
+     X(a, doc);
+     DetectSigningRegion(b, host);
+     ConfigureSigner();
+     signer.e(false, doc.a(), host.a(), b, base.J, bep, payloadHashBuffer.a(), signature);
+     bO(signature.a());
+    }
+   }
+   private void ApplyHeaders () {
+    var doc = new TextBuilder();
+    HeaderEntry item = null;
+    for (int i=0;i<this.bep.N();i++) {
+     item=(HeaderEntry) this.bep.k(i);
+     doc.g(item.j());
+     doc.g(": ");
+     doc.g(item.m());
+     doc.g("\r\n");
+    }
+    base.bM(doc.a());
+   }
+   protected internal override void p(string a, int b, byte[] c, int d, bool g) {
+    if (d<0) d=c.Length;
+    try {
+     var doc = new TextBuilder();
+     // Order matters: the query and hash headers must be in place before signing, and the signed
+     // headers must be applied before the request is sent.
+     this.AddQueryParams(false);
+     this.BuildRequestUrl(a, doc);
+     this.AddContentHashHeaders(c, d);
+     this.AddRequestHeaders();
+     this.SignRequest(b, doc.a());
+     this.ApplyHeaders();
+     base.TJ(doc.a());
+     if (d>0) {
+      this.u(new Lx(c,0,d));
+     }
+     else {
+      this.TV(StorageParser.G);
+     }
+     this.N(b, g);
+    }
+    finally {
+     // During multipart work beq is set so that per-part requests do not reset the shared upload
+     // state.
+     if (!beq) base.wt();
+     base.wh();
+     this.ww();
+    }
+   }
+   protected internal override void ww() {
+    base.ww();
+    payloadHashBuffer.x();
+    includePayloadMd5 = false;
+    bO("");
+    base.Tz("");
+    base.bM("");
+    base.i("");
+   }
+   protected internal override void ThrowResponseError (TextBuilder a) {
+    var msg = new TextBuilder();
+    this.JJ();
+    try {
+     base.Q.V(a.a());
+     base.Q.d();
+     base.j("/Error/Code");
+     msg.M(this.N());
+     if (base.C("/Error/Message")) {
+      msg.g(": ");
+      msg.g(this.N());
+     }
+     if (base.C("/Error/Details")) {
+      msg.g(" (Details: ");
+      msg.g(this.N());
+      msg.N(')');
+     }
+     if (base.C("/Error/Endpoint")) {
+      msg.M(" (Endpoint: %s)", this.N());
+     }
+    }
+    catch(System.Exception) {
+     msg.d(a.V());
+    }
+    throw new ProviderException(600, msg.a());
+   }
+   private void CheckErrorResponse () {
+   // AWS can return a 200 status code, even if the request failed. It will send the
+   // error in XML though.
+    if (base.m("/Error/Code")) {
+     bev.x();
+     this.UQ(bev);
+     bev.C();
+     this.ThrowResponseError(bev);
+    }
+   }
+    protected internal override string MaskAccessKey (string a) {
+     if (this.TO() && M(this.accessKeyBuffer.a())>0) return a.Replace(this.accessKeyBuffer.a(), "******");
+     else return a;
+    }
+   public virtual void FireBucketList (string a, string b, string c, string d) {
+    if (listener != null) {
+     listener.FireBucketList (a, b, c, d);
+    }
+ }
+   public virtual void FireMetadataList (string a, string b) {
+    if (listener != null) {
+     listener.FireMetadataList (a, b);
+    }
+   }
+   public virtual void FireObjectListEntry (string Bucket, string Key, string a, long b,
+    string c, string d, string e, string f, string g,
+    bool h, bool ij) {
+     this.FireObjectList(Key, a, b, c, d, e, f, g, h, ij);
+    }
+   public virtual void FireObjectList (string Bucket, string Key, long a, string b,
+    string c, string d, string e, string f,
+    bool g, bool h) {
+      if (listener != null) {
+       listener.FireObjectList (Bucket, Key, a, b, c, d, e, f, g, h);
+      }
+   }
+   public virtual void RenameFile (string a, string b) {
+    this.FirePrefixList(b);
+   }
+   public virtual void FirePrefixList (string a) {
+    if (listener != null) {
+     listener.FirePrefixList (a);
+    }
+   }
+  }
+}

@@ -1,0 +1,1776 @@
+using System;
+
+namespace App.Uploads {
+  /// <summary>
+  /// Single front end over every storage provider. Each action goes through one provider client
+  /// chosen by the serviceProvider code. Client events come back through the Notify* methods and
+  /// are passed on to the owner's ITransferEvents sink.
+  /// </summary>
+  internal sealed class TransferController:HttpClientBase,ITransferEvents,IFileTransferClient {
+    /// <summary>
+    /// When true, a download may run with no local file and no download stream, and every
+    /// NotifyTransfer call also calls yK on the active client.
+    /// </summary>
+    private bool allowTransferEventOnly=false;
+    private int timeout=0;
+    private bool ignoreFileMaskCasing=true;
+    private bool newVersionOnOverwrite=false;
+    private bool overwrite=false;
+    /// <summary>
+    /// Read by AddDirListItem indirectly through the listing calls. For the bucket-style providers,
+    /// non-recursive listing is the only case where SetIfMatch gets the "/" value.
+    /// </summary>
+    protected internal bool recursiveDirList=false;
+    /// <summary>
+    /// Provider code. SetServiceProvider accepts 0 to 14, excluding 5. Each accepted value has a
+    /// client field below and a case in every switch of this class.
+    /// </summary>
+    private int serviceProvider=0;
+    /// <summary>
+    /// Only passed to the client in PrepareProvider. UploadRemoteFile overrides it with V(0) for
+    /// every provider, so a nonzero StartByte takes effect on the download path only.
+    /// </summary>
+    private long startByte=0;
+    private NativeCloudStorageAccount settings=new NativeCloudStorageAccount();
+    private EntryList dirList=new EntryList();
+    private TextBuilder localPath=new TextBuilder();
+    private TextBuilder dateFormat=new TextBuilder();
+    private TextBuilder accessKey=new TextBuilder();
+    private TextBuilder encryptionIv=new TextBuilder();
+    private TextBuilder encryptionKey=new TextBuilder();
+    private LocalFileInfo localFile=new LocalFileInfo();
+    private TextBuilder localHost=new TextBuilder();
+    private TextBuilder remoteFile=new TextBuilder();
+    private TextBuilder remoteDirectory=new TextBuilder();
+    private StringList remotePathParts=new StringList();
+    private ProxySettings proxy;
+    private FirewallSettings firewall;
+    private SslSettings sslSettings;
+    private SslSettings sslProvider;
+    private SslSettings remoteInfo;
+    /// <summary>
+    /// The provider clients are created lazily, on first use in PrepareProvider or
+    /// GetConfigurationValue. After that they are reused across actions until ResetState clears
+    /// them.
+    /// </summary>
+    private PartUploadHandler s3Client=null;
+    private AzureBlobStore azureBlobClient=null;
+    private AzureFileStore azureFileClient=null;
+    private BucketStore b2Client=null;
+    private wI cloudDriveClient=null;
+    private GV digitalOceanClient=null;
+    private wa cloudSyncClient=null;
+    private RemotePathResolver googleDriveClient=null;
+    private GoogleStorageClient googleStorageClient=null;
+    private HdfsSyncClient hdfsClient=null;
+    private IbmStorageClient ibmClient=null;
+    private LinodeStorageClient linodeClient=null;
+    private SessionCommand sessionClient=null;
+    private ZN objectStorageClient=null;
+    /// <summary>
+    /// Zero means idle. RunAction sets this to the running action code, and AddDirListItem accepts
+    /// entries only while it equals 7.
+    /// </summary>
+    private int currentAction=0;
+    private TransferStream downloadStream=null;
+    private TransferStream uploadStream=null;
+    private ITransferEvents eventSink=null;
+#pragma warning disable 67
+    /// <summary>
+    /// The owner gets events only if it implements ITransferEvents. Otherwise eventSink stays null
+    /// and every Fire* method returns without doing anything.
+    /// </summary>
+    public TransferController(object owner,object component):base(component){
+      if (owner is ITransferEvents) {
+        eventSink=(ITransferEvents)owner;
+      }
+      // Proxy and firewall objects are created here and not in ResetState, so Reset keeps the
+      // caller's proxy, firewall and SSL settings.
+      proxy=(ProxySettings)new ProxySettings();
+      firewall=(FirewallSettings)new FirewallSettings();
+      this.ResetState();
+    }
+
+    /// <summary>
+    /// Returns every per-action setting to its default and drops all provider clients. The next
+    /// action therefore builds a new client with new event wiring. Proxy, firewall, sslSettings and
+    /// sslProvider are left as they are.
+    /// </summary>
+    private void ResetState(){
+      this.allowTransferEventOnly=false;
+      currentAction=0;
+      downloadStream=null;
+      timeout=0;
+      ignoreFileMaskCasing=true;
+      newVersionOnOverwrite=false;
+      overwrite=false;
+      recursiveDirList=false;
+      remotePathParts.o();
+      serviceProvider=0;
+      startByte=0;
+      uploadStream=null;
+      s3Client=null;
+      azureBlobClient=null;
+      azureFileClient=null;
+      cloudDriveClient=null;
+      b2Client=null;
+      digitalOceanClient=null;
+      cloudSyncClient=null;
+      googleDriveClient=null;
+      googleStorageClient=null;
+      hdfsClient=null;
+      ibmClient=null;
+      linodeClient=null;
+      sessionClient=null;
+      objectStorageClient=null;
+      settings.H();
+      localPath.x();
+      // Default output pattern for listing times. An empty DateFormat makes FormatDate leave
+      // provider times unchanged.
+      dateFormat.M("yyyy-MM-dd'T'HH:mm:ss");
+      dirList.Clear();
+      accessKey.x();
+      encryptionIv.x();
+      encryptionKey.x();
+      localFile.S();
+      this.localHost.x();
+      remoteFile.x();
+      remoteDirectory.x();
+    }
+    public string GetLocalPath(){
+      return localPath.a();
+    }
+    public void SetLocalPath(string value){
+      localPath.M(value);
+    }
+    public int GetTimeout(){
+      return timeout;
+    }
+    public void SetTimeout(int value){
+      timeout=value;
+    }
+    public string GetEncryptionIv(){
+      return encryptionIv.a();
+    }
+    public void SetEncryptionIv(string value){
+      encryptionIv.M(value);
+    }
+    public string GetEncryptionKey(){
+      return encryptionKey.a();
+    }
+    public void SetEncryptionKey(string value){
+      encryptionKey.M(value);
+    }
+    public string GetAccessKey(){
+      return accessKey.a();
+    }
+    public void SetAccessKey(string value){
+      accessKey.M(value);
+    }
+    public bool IsIdle(){
+      return currentAction==0;
+    }
+    public string GetLocalFile(){
+      return GetLocalFilePath();
+    }
+    public void SetLocalFilePath(string value){
+      localFile.N(value);
+    }
+    public string GetLocalFilePath(){
+      return localFile.u();
+    }
+    /// <summary>
+    /// Same backing object as SetLocalFilePath. Both setters write through localFile.
+    /// </summary>
+    public void SetLocalFile(LocalFileInfo value){
+      localFile.j(value);
+    }
+    public string GetLocalHost(){
+      return this.localHost.a();
+    }
+    public void SetLocalHost(string value){
+      this.localHost.M(value);
+    }
+    public bool GetOverwrite(){
+      return overwrite;
+    }
+    public void SetOverwrite(bool value){
+      overwrite=value;
+    }
+    public string GetRemoteFile(){
+      return remoteFile.a();
+    }
+    public void SetRemoteFile(string value){
+      remoteFile.M(value);
+      remoteFile.j("\\","/");
+    }
+    public string GetRemoteDirectory(){
+      return remoteDirectory.a();
+    }
+    /// <summary>
+    /// Refuses to run during an action (error 143). The result is kept in two forms: the segment
+    /// list remotePathParts and the rebuilt string remoteDirectory. Both are updated together, so
+    /// they never disagree after this method returns.
+    /// </summary>
+    public void ChangeRemoteDirectory(string directory){
+      TextBuilder path=new TextBuilder();
+      this.EnsureIdle();
+      path.M(directory);
+      path.j("\\","/");
+      // Any other input takes the else branch, which resets to the root: empty string and both
+      // fields cleared.
+      if (path.h()>0 && !path.W("/")) {
+        StringList parts=new StringList();
+        bool isAbsolute=path.JJ("/");
+        // SplitPath drops empty segments, so repeated separators add no empty parts.
+        this.SplitPath(path.a(),"/",parts);
+        // An absolute path replaces the current segments completely. A relative path is applied on
+        // top of them.
+        if (isAbsolute) {
+          remotePathParts.o();
+          for (int i=0; i<parts.A(); i++) {
+            remotePathParts.C(parts.O(i));
+          }
+        } else {
+          for (int i=0; i<parts.A(); i++) {
+            // "." leaves the position unchanged. ".." removes the last segment, and at the root it
+            // throws 604 without changing the stored directory for the remaining segments.
+            if (T(".",parts.O(i))==0) {
+            } else if (T("..",parts.O(i))==0) {
+              if (remotePathParts.A()>0) {
+                remotePathParts.l(remotePathParts.A() - 1);
+              } else {
+                throw new ProviderException(604,"Cannot change to parent directory. The current directory is the root.");
+              }
+            } else {
+              remotePathParts.C(parts.O(i));
+            }
+          }
+        }
+        // Rebuilt from the segment list, so each segment gets a leading "/". With no segments left
+        // the directory is empty, meaning the root.
+        remoteDirectory.x();
+        for (int i=0; i<remotePathParts.A(); i++) {
+          remoteDirectory.g("/");
+          remoteDirectory.g(remotePathParts.O(i));
+        }
+      } else {
+        remoteDirectory.M("");
+        remotePathParts.o();
+      }
+    }
+    public int GetServiceProvider(){
+      return serviceProvider;
+    }
+    public void SetServiceProvider(int value){
+      // 5 is rejected along with anything outside 0 to 14 (error 202). Every provider switch in
+      // this class has no case for it.
+      if (!((value>=0 && value!=5) && value<15)) throw new ProviderException(202,"Invalid service provider.");
+      serviceProvider=value;
+    }
+    public long GetStartByte(){
+      return startByte;
+    }
+    public void SetStartByte(long value){
+      startByte=value;
+    }
+    public NativeCloudStorageAccount GetSettings(){
+      return settings;
+    }
+    public void SetSettings(NativeCloudStorageAccount value){
+      settings=value;
+    }
+    public EntryList GetDirList(){
+      return dirList;
+    }
+    public ProxySettings GetProxySettings(){
+      return proxy;
+    }
+    public void SetProxySettings(ProxySettings value){
+      proxy=value;
+    }
+    public FirewallSettings GetFirewallSettings(){
+      return firewall;
+    }
+    public void SetFirewallSettings(FirewallSettings value){
+      firewall=value;
+    }
+    public SslSettings GetSslSettings(){
+      return sslSettings;
+    }
+    public void SetSslSettings(SslSettings value){
+      sslSettings=value;
+    }
+    public SslSettings GetSslProvider(){
+      return sslProvider;
+    }
+    public void SetSslProvider(SslSettings value){
+      sslProvider=value;
+    }
+    public SslSettings GetRemoteInfo(){
+      return remoteInfo;
+    }
+    public void Reset(){
+      this.ResetState();
+    }
+    /// <summary>
+    /// A "get" or "set" on named configuration values. When property.W() is true the current value
+    /// is returned; otherwise the value is stored and "" returned. Names not handled here go to the
+    /// current provider's client.
+    /// </summary>
+    protected internal override string GetConfigurationValue(ConfigProperty property){
+      if (property.i("AllowTransferEventOnly")) {
+        if (property.W()) {
+          // Concatenating a bool with "" gives "True" or "False", the same text the
+          // NewVersionOnOverwrite branch returns explicitly.
+          return this.allowTransferEventOnly+"";
+        }
+        this.allowTransferEventOnly=property.m();
+        return "";
+      }
+      if (property.i("DateFormat")) {
+        if (property.W()) {
+          return dateFormat.a();
+        }
+        dateFormat.M(property.y());
+        return "";
+      }
+      if (property.i("EncryptionIV")) {
+        if (property.W()) {
+          return GetEncryptionIv();
+        }
+        SetEncryptionIv(property.y());
+        return "";
+      }
+      if (property.i("EncryptionKey")) {
+        if (property.W()) {
+          return this.GetEncryptionKey();
+        }
+        this.SetEncryptionKey(property.y());
+        return "";
+      }
+      if (property.i("IgnoreFileMaskCasing")) {
+        if (property.W()) {
+          return ignoreFileMaskCasing+"";
+        }
+        ignoreFileMaskCasing=property.m();
+        return "";
+      }
+      if (property.i("NewVersionOnOverwrite")) {
+        if (property.W()) {
+          return newVersionOnOverwrite?"True":"False";
+        }
+        newVersionOnOverwrite=property.m();
+        return "";
+      }
+      // Read-only and valid only for provider 3, where it throws 601 otherwise. property.H() is
+      // treated as an index into dirList. An index outside the list returns "" instead of
+      // throwing.
+      if (property.i("NormalizedFileName") && property.W()) {
+        if (serviceProvider!=3) throw new ProviderException(601,"NormalizedFileName can only be used with the GoogleDrive provider.");
+        int index=property.H();
+        if (index >= 0 && index < dirList.N()) {
+          return ((DirListItem)dirList.k(index)).W();
+        }
+        return "";
+      }
+      if (property.i("RecursiveDirList")) {
+        if (property.W()) {
+          return recursiveDirList+"";
+        }
+        recursiveDirList=property.m();
+        return "";
+      }
+      // Creates the provider client here with the same event wiring as PrepareProvider, so
+      // provider-specific values can be set before the first action. The client instance is then
+      // reused by PrepareProvider. Unknown provider codes fall back to the base class.
+      switch (serviceProvider) {
+        case 0:if (s3Client==null) {yI events=new yI(this); s3Client=new PartUploadHandler((Pj)events,k); events.H(s3Client);}
+return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {yf events=new yf(this); azureBlobClient=new AzureBlobStore((Pj)events,k); events.g(azureBlobClient);}
+return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {ya events=new ya(this); azureFileClient=new AzureFileStore((Pj)events,k); events.wn(azureFileClient);}
+return azureFileClient.F(property); case 12:if (b2Client==null) {yJ events=new yJ(this); b2Client=new BucketStore((Pj)events,k); events.a(b2Client);}
+return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {yq events=new yq(this); cloudDriveClient=new wI((Pj)events,k); events.q(cloudDriveClient);}
+return cloudDriveClient.F(property); case 8:if (digitalOceanClient==null) {yx events=new yx(this); digitalOceanClient=new GV((Pj)events,k); events.H(digitalOceanClient);}
+return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {yb events=new yb(this); cloudSyncClient=new wa((Pj)events,k,this); events.H(cloudSyncClient);}
+return cloudSyncClient.F(property); case 3:if (googleDriveClient==null) {ye events=new ye(this); googleDriveClient=new RemotePathResolver((Pj)events,k,this); events.m(googleDriveClient);}
+return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {yT events=new yT(this); googleStorageClient=new GoogleStorageClient((Pj)events,k,this); events.H(googleStorageClient);}
+return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {yw events=new yw(this); hdfsClient=new HdfsSyncClient((Pj)events,k,this); events.C(hdfsClient);}
+return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {yZ events=new yZ(this); ibmClient=new IbmStorageClient((Pj)events,k,this); events.H(ibmClient);}
+return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {wS events=new wS(this); linodeClient=new LinodeStorageClient((Pj)events,k,this); events.H(linodeClient);}
+return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {wD events=new wD(this); sessionClient=new SessionCommand((Pj)events,k,this); events.o(sessionClient);}
+return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {wk events=new wk(this); objectStorageClient=new ZN((Pj)events,k); events.H(objectStorageClient);}
+return objectStorageClient.GetConfigValue(property); default:return base.GetConfigurationValue(property);}
+    }
+    public void MakeDirectory(string name){
+      RunAction(6,name);
+    }
+    public void DownloadFile(){
+      RunAction(4,"");
+    }
+    /// <summary>
+    /// Only reaches a client that already exists. Cancel before any action, or after Reset, does
+    /// nothing.
+    /// </summary>
+    public override void Cancel(){
+      switch (serviceProvider) {
+        case 0:if (s3Client!=null) {s3Client.cG();} break;
+        case 6:if (azureBlobClient!=null) {azureBlobClient.cG();} break;
+        case 11:if (azureFileClient!=null) {azureFileClient.cG();} break;
+        case 12:if (b2Client!=null) {b2Client.cG();} break;
+        case 1:if (cloudDriveClient!=null) {cloudDriveClient.cG();} break;
+        case 8:if (digitalOceanClient!=null) {digitalOceanClient.cG();} break;
+        case 2:if (cloudSyncClient!=null) {cloudSyncClient.cG();} break;
+        case 3:if (googleDriveClient!=null) {googleDriveClient.cG();} break;
+        case 9:if (googleStorageClient!=null) {googleStorageClient.cG();} break;
+        case 10:if (hdfsClient!=null) {hdfsClient.cG();} break;
+        case 13:if (ibmClient!=null) {ibmClient.cG();} break;
+        case 14:if (linodeClient!=null) {linodeClient.cG();} break;
+        case 4:if (sessionClient!=null) {sessionClient.cG();} break;
+        case 7:if (objectStorageClient!=null) {objectStorageClient.cG();} break;
+      }
+    }
+    public void DeleteFile(){
+      RunAction(7,"");
+    }
+    public void ChangeRemoteFile(string name){
+      RunAction(1,name);
+    }
+    public void ListDirectory(string name){
+      RunAction(2,name);
+    }
+    public void RenameFile(string name){
+      RunAction(5,name);
+    }
+    /// <summary>
+    /// A non-null stream clears the local file path, so the stream is the only download target.
+    /// Setting null leaves the path untouched.
+    /// </summary>
+    public void SetDownloadStream(TransferStream value){
+      downloadStream=value;
+      if (value!=null) SetLocalFilePath("");
+    }
+    /// <summary>
+    /// Same rule as SetDownloadStream: a non-null upload stream clears the local file path.
+    /// </summary>
+    public void SetUploadStream(TransferStream value){
+      uploadStream=value;
+      if (value!=null) SetLocalFilePath("");
+    }
+    public void UploadFile(){
+      RunAction(3,"");
+    }
+    /// <summary>
+    /// Throws 143 while another action is running. currentAction is set before PrepareProvider, so
+    /// IsIdle is false during client setup. The finally block returns to idle even when setup or
+    /// the provider call throws.
+    /// </summary>
+    private void RunAction(int action,string argument){
+      this.EnsureIdle();
+      currentAction=action;
+      this.PrepareProvider();
+      try {
+        // Dispatch is by the action code passed from the public methods. Action 7 is the one
+        // AddDirListItem checks for.
+        switch (currentAction) {
+          case 6:DeleteRemoteFile(argument); break;
+          case 4:DownloadRemoteFile(); break;
+          case 7:ListRemoteDirectory(); break;
+          case 1:CreateRemoteDirectory(argument); break;
+          case 2:RemoveRemoteDirectory(argument); break;
+          case 5:RenameRemoteFile(argument); break;
+          case 3:UploadRemoteFile(); break;
+        }} finally {
+        currentAction=0;
+      }
+    }
+    /// <summary>
+    /// Creates the client for the current provider if needed, then re-applies every setting on each
+    /// action. Changes made between actions (timeout, keys, overwrite, local file, proxy, local
+    /// host) reach the reused client. remoteInfo is refreshed from the client each time.
+    /// Unsupported codes throw 601.
+    /// </summary>
+    private void PrepareProvider(){
+      switch (serviceProvider) {
+        case 0:
+          if (s3Client==null) {
+            yI events=new yI(this);
+            s3Client=new PartUploadHandler((Pj)events,k);
+            events.H(s3Client);
+          }
+          // Proxy and local host go through helpers that may drop the client's current connection
+          // when the change is refused with code 211.
+          ApplyProxySettings((IGlacierOperations)s3Client);
+          s3Client.Tp(firewall);
+          s3Client.cB(sslProvider);
+          s3Client.pA(sslSettings);
+          remoteInfo=s3Client.TV();
+          s3Client.SetAccessKey(settings.e());
+          s3Client.SetSessionToken(settings.UG());
+          s3Client.e(timeout);
+          s3Client.P(accessKey.a());
+          s3Client.S(encryptionIv.a());
+          s3Client.H(encryptionKey.a());
+          s3Client.W(overwrite);
+          ApplyLocalHost(s3Client);
+          s3Client.l(localFile);
+          s3Client.V(startByte);
+          s3Client.cG(d());
+          break;
+        case 6:
+          if (azureBlobClient==null) {
+            yf events=new yf(this);
+            azureBlobClient=new AzureBlobStore((Pj)events,k);
+            events.g(azureBlobClient);
+          }
+          ApplyProxySettings((IGlacierOperations)azureBlobClient);
+          azureBlobClient.Tp(firewall);
+          azureBlobClient.cB(sslProvider);
+          azureBlobClient.pA(sslSettings);
+          remoteInfo=azureBlobClient.TV();
+          azureBlobClient.SetAccessKey(settings.e());
+          azureBlobClient.SetAccountName(settings.i());
+          ((PathParser)azureBlobClient).e(timeout);
+          ((PathParser)azureBlobClient).P(accessKey.a());
+          azureBlobClient.S(encryptionIv.a());
+          ((PathParser)azureBlobClient).H(encryptionKey.a());
+          azureBlobClient.W(overwrite);
+          ApplyLocalHost(azureBlobClient);
+          azureBlobClient.l(localFile);
+          azureBlobClient.SetPrefix("");
+          azureBlobClient.V(startByte);
+          azureBlobClient.cG(d());
+          break;
+        case 11:
+          if (azureFileClient==null) {
+            ya events=new ya(this);
+            azureFileClient=new AzureFileStore((Pj)events,k);
+            events.wn(azureFileClient);
+          }
+          ApplyProxySettings((IGlacierOperations)azureFileClient);
+          azureFileClient.Tp(firewall);
+          azureFileClient.cB(sslProvider);
+          azureFileClient.pA(sslSettings);
+          remoteInfo=azureFileClient.TV();
+          ((FileStoreBase)azureFileClient).o(settings.e());
+          azureFileClient.k(settings.i());
+          azureFileClient.e(timeout);
+          azureFileClient.P(accessKey.a());
+          ((PathParser)azureFileClient).S(encryptionIv.a());
+          azureFileClient.H(encryptionKey.a());
+          azureFileClient.W(overwrite);
+          ApplyLocalHost(azureFileClient);
+          azureFileClient.l(localFile);
+          azureFileClient.V(startByte);
+          azureFileClient.cG(d());
+          break;
+        case 12:
+          if (b2Client==null) {
+            yJ events=new yJ(this);
+            b2Client=new BucketStore((Pj)events,k);
+            events.a(b2Client);
+          }
+          ApplyProxySettings((IGlacierOperations)b2Client);
+          b2Client.Tp(firewall);
+          b2Client.cB(sslProvider);
+          b2Client.pA(sslSettings);
+          remoteInfo=b2Client.TV();
+          ((B2Client)b2Client).SetApplicationKeyId(settings.m());
+          b2Client.SetApplicationKey(settings.V());
+          b2Client.e(timeout);
+          b2Client.P(accessKey.a());
+          b2Client.S(encryptionIv.a());
+          ((PathParser)b2Client).H(encryptionKey.a());
+          ((PathParser)b2Client).W(overwrite);
+          b2Client.l(localFile);
+          ApplyLocalHost(b2Client);
+          b2Client.V(startByte);
+          b2Client.cG(d());
+          break;
+        case 1:
+          if (cloudDriveClient==null) {
+            yq events=new yq(this);
+            cloudDriveClient=new wI((Pj)events,k);
+            events.q(cloudDriveClient);
+          }
+          ApplyProxySettings((IGlacierOperations)cloudDriveClient);
+          cloudDriveClient.Tp(firewall);
+          cloudDriveClient.cB(sslProvider);
+          cloudDriveClient.pA(sslSettings);
+          remoteInfo=cloudDriveClient.TV();
+          cloudDriveClient.bO(localPath.a());
+          cloudDriveClient.e(timeout);
+          cloudDriveClient.P(accessKey.a());
+          cloudDriveClient.S(encryptionIv.a());
+          ((PathParser)cloudDriveClient).H(encryptionKey.a());
+          cloudDriveClient.W(overwrite);
+          cloudDriveClient.l(localFile);
+          ApplyLocalHost(cloudDriveClient);
+          cloudDriveClient.V(startByte);
+          cloudDriveClient.cG(d());
+          break;
+        case 8:
+          if (digitalOceanClient==null) {
+            yx events=new yx(this);
+            digitalOceanClient=new GV((Pj)events,k);
+            events.H(digitalOceanClient);
+          }
+          ApplyProxySettings((IGlacierOperations)digitalOceanClient);
+          digitalOceanClient.Tp(firewall);
+          digitalOceanClient.cB(sslProvider);
+          digitalOceanClient.pA(sslSettings);
+          remoteInfo=digitalOceanClient.TV();
+          digitalOceanClient.SetAccessKey(settings.e());
+          digitalOceanClient.SetSessionToken(settings.UG());
+          digitalOceanClient.e(timeout);
+          digitalOceanClient.P(accessKey.a());
+          digitalOceanClient.S(encryptionIv.a());
+          digitalOceanClient.H(encryptionKey.a());
+          digitalOceanClient.W(overwrite);
+          ApplyLocalHost(digitalOceanClient);
+          digitalOceanClient.l(localFile);
+          digitalOceanClient.V(startByte);
+          digitalOceanClient.cG(d());
+          break;
+        case 2:
+          if (cloudSyncClient==null) {
+            yb events=new yb(this);
+            cloudSyncClient=new wa((Pj)events,k,this);
+            events.H(cloudSyncClient);
+          }
+          ApplyProxySettings((IGlacierOperations)cloudSyncClient);
+          cloudSyncClient.Tp(firewall);
+          cloudSyncClient.cB(sslProvider);
+          cloudSyncClient.pA(sslSettings);
+          remoteInfo=cloudSyncClient.TV();
+          cloudSyncClient.bO(localPath.a());
+          cloudSyncClient.e(timeout);
+          cloudSyncClient.P(accessKey.a());
+          cloudSyncClient.S(encryptionIv.a());
+          ((PathParser)cloudSyncClient).H(encryptionKey.a());
+          cloudSyncClient.l(localFile);
+          ApplyLocalHost(cloudSyncClient);
+          cloudSyncClient.W(overwrite);
+          cloudSyncClient.V(startByte);
+          cloudSyncClient.cG(d());
+          break;
+        case 3:
+          if (googleDriveClient==null) {
+            ye events=new ye(this);
+            googleDriveClient=new RemotePathResolver((Pj)events,k,this);
+            events.m(googleDriveClient);
+          }
+          ApplyProxySettings((IGlacierOperations)googleDriveClient);
+          googleDriveClient.Tp(firewall);
+          googleDriveClient.cB(sslProvider);
+          googleDriveClient.pA(sslSettings);
+          remoteInfo=googleDriveClient.TV();
+          googleDriveClient.bO(localPath.a());
+          googleDriveClient.e(timeout);
+          googleDriveClient.P(accessKey.a());
+          ((PathParser)googleDriveClient).S(encryptionIv.a());
+          ((PathParser)googleDriveClient).H(encryptionKey.a());
+          googleDriveClient.l(localFile);
+          ApplyLocalHost(googleDriveClient);
+          googleDriveClient.W(overwrite);
+          googleDriveClient.V(startByte);
+          googleDriveClient.cG(d());
+          break;
+        case 9:
+          if (googleStorageClient==null) {
+            yT events=new yT(this);
+            googleStorageClient=new GoogleStorageClient((Pj)events,k,this);
+            events.H(googleStorageClient);
+          }
+          ApplyProxySettings((IGlacierOperations)googleStorageClient);
+          googleStorageClient.Tp(firewall);
+          googleStorageClient.cB(sslProvider);
+          googleStorageClient.pA(sslSettings);
+          remoteInfo=googleStorageClient.TV();
+          googleStorageClient.SetAccessKey(settings.e());
+          googleStorageClient.SetSecretKeyBuffer(localPath.a());
+          googleStorageClient.SetSessionToken(settings.UG());
+          googleStorageClient.e(timeout);
+          ((PathParser)googleStorageClient).P(accessKey.a());
+          googleStorageClient.S(encryptionIv.a());
+          googleStorageClient.H(encryptionKey.a());
+          googleStorageClient.W(overwrite);
+          ApplyLocalHost(googleStorageClient);
+          googleStorageClient.l(localFile);
+          googleStorageClient.SetResponseCacheControl(settings.W());
+          googleStorageClient.V(startByte);
+          googleStorageClient.cG(d());
+          break;
+        case 10:
+          if (hdfsClient==null) {
+            yw events=new yw(this);
+            hdfsClient=new HdfsSyncClient((Pj)events,k,this);
+            events.C(hdfsClient);
+          }
+          ApplyProxySettings((IGlacierOperations)hdfsClient);
+          hdfsClient.Tp(firewall);
+          hdfsClient.cB(sslProvider);
+          hdfsClient.pA(sslSettings);
+          remoteInfo=hdfsClient.TV();
+          hdfsClient.SetAuthMechanism(settings.b());
+          ((HdfsClientCore)hdfsClient).ContainsName(localPath.a());
+          hdfsClient.e(timeout);
+          hdfsClient.P(accessKey.a());
+          ((PathParser)hdfsClient).S(encryptionIv.a());
+          ((PathParser)hdfsClient).H(encryptionKey.a());
+          hdfsClient.W(overwrite);
+          ApplyLocalHost(hdfsClient);
+          hdfsClient.l(localFile);
+          hdfsClient.SetGroup(settings.r());
+          hdfsClient.V(startByte);
+          hdfsClient.SetBasePath(settings.f());
+          ((HdfsClientCore)hdfsClient).SetAuthUser(settings.UU());
+          hdfsClient.cG(d());
+          break;
+        case 13:
+          if (ibmClient==null) {
+            yZ events=new yZ(this);
+            ibmClient=new IbmStorageClient((Pj)events,k,this);
+            events.H(ibmClient);
+          }
+          ApplyProxySettings((IGlacierOperations)ibmClient);
+          ibmClient.Tp(firewall);
+          ibmClient.cB(sslProvider);
+          ibmClient.pA(sslSettings);
+          remoteInfo=ibmClient.TV();
+          ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.e());
+          ibmClient.SetSessionToken(settings.UG());
+          ibmClient.e(timeout);
+          ibmClient.P(accessKey.a());
+          ibmClient.S(encryptionIv.a());
+          ibmClient.H(encryptionKey.a());
+          ibmClient.W(overwrite);
+          ApplyLocalHost(ibmClient);
+          ibmClient.l(localFile);
+          ibmClient.V(startByte);
+          ibmClient.cG(d());
+          break;
+        case 14:
+          if (linodeClient==null) {
+            wS events=new wS(this);
+            linodeClient=new LinodeStorageClient((Pj)events,k,this);
+            events.H(linodeClient);
+          }
+          ApplyProxySettings((IGlacierOperations)linodeClient);
+          linodeClient.Tp(firewall);
+          linodeClient.cB(sslProvider);
+          linodeClient.pA(sslSettings);
+          remoteInfo=linodeClient.TV();
+          linodeClient.SetAccessKey(settings.e());
+          linodeClient.SetSessionToken(settings.UG());
+          linodeClient.e(timeout);
+          linodeClient.P(accessKey.a());
+          linodeClient.S(encryptionIv.a());
+          linodeClient.H(encryptionKey.a());
+          linodeClient.W(overwrite);
+          ApplyLocalHost(linodeClient);
+          linodeClient.l(localFile);
+          linodeClient.V(startByte);
+          linodeClient.cG(d());
+          break;
+        case 4:
+          if (sessionClient==null) {
+            wD events=new wD(this);
+            sessionClient=new SessionCommand((Pj)events,k,this);
+            events.o(sessionClient);
+          }
+          ApplyProxySettings((IGlacierOperations)sessionClient);
+          sessionClient.Tp(firewall);
+          sessionClient.cB(sslProvider);
+          sessionClient.pA(sslSettings);
+          remoteInfo=sessionClient.TV();
+          sessionClient.bO(localPath.a());
+          sessionClient.e(timeout);
+          sessionClient.P(accessKey.a());
+          sessionClient.S(encryptionIv.a());
+          ((PathParser)sessionClient).H(encryptionKey.a());
+          sessionClient.l(localFile);
+          ApplyLocalHost(sessionClient);
+          ((PathParser)sessionClient).W(overwrite);
+          sessionClient.V(startByte);
+          sessionClient.cG(d());
+          break;
+        case 7:
+          if (objectStorageClient==null) {
+            wk events=new wk(this);
+            objectStorageClient=new ZN((Pj)events,k);
+            events.H(objectStorageClient);
+          }
+          ApplyProxySettings((IGlacierOperations)objectStorageClient);
+          objectStorageClient.Tp(firewall);
+          objectStorageClient.cB(sslProvider);
+          objectStorageClient.pA(sslSettings);
+          remoteInfo=objectStorageClient.TV();
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.e());
+          objectStorageClient.SetSessionToken(settings.UG());
+          objectStorageClient.e(timeout);
+          objectStorageClient.P(accessKey.a());
+          objectStorageClient.S(encryptionIv.a());
+          objectStorageClient.H(encryptionKey.a());
+          objectStorageClient.W(overwrite);
+          ApplyLocalHost(objectStorageClient);
+          objectStorageClient.l(localFile);
+          objectStorageClient.V(startByte);
+          objectStorageClient.cG(d());
+          break;
+        default:throw new ProviderException(601,"The specified ServiceProvider is not supported.");
+      }
+    }
+    /// <summary>
+    /// Calls r on the client's bb() with proxy.g() first, then compares. Wp is called only when the
+    /// client's settings still differ from this proxy.
+    /// </summary>
+    private void ApplyProxySettings(IGlacierOperations client){
+      client.bb().r(proxy.g());
+      if (!client.bb().Equals(proxy)) {
+        try {
+          client.Wp(proxy);
+        } catch (ProviderException ex) {
+          // Code 211 triggers a log entry, bT on the client, and one retry of Wp. A
+          // ProviderException with any other code is caught and not rethrown, so the action
+          // continues.
+          if (ex.j()==211) {
+		    FireLog(1,"Firewall changed, disconnect the current connection","Info");
+            client.bT();
+            client.Wp(proxy);
+          }
+        }
+      }
+    }
+    private void ApplyLocalHost(IGlacierOperations client){
+      // Reads the client's c field by casting to PR, so every client passed here must be a PR.
+      // Nothing is applied when the value already matches.
+      if (!((PR)client).c.Equals(this.localHost.a())) {
+        try {
+          client.cT(this.localHost.a());
+        } catch (ProviderException ex) {
+          // Same 211 handling as ApplyProxySettings: log, bT, then one retry. Other
+          // ProviderException codes are caught and not rethrown.
+          if (ex.j()==211) {
+		    FireLog(1,"LocalHost changed, disconnect the current connection","Info");
+            client.bT();
+            client.cT(this.localHost.a());
+          }
+        }
+      }
+    }
+    /// <summary>
+    /// The name is resolved against the current remote directory. For bucket-style providers (0, 8,
+    /// 7), the result is split by PathParser.b into bucket and key, and an empty bucket throws 604.
+    /// </summary>
+    private void DeleteRemoteFile(string fileName){
+      TextBuilder path=new TextBuilder();
+      ResolveRemotePath(fileName,remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Key=new TextBuilder();
+          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          RequireRemotePath(s3Bucket);
+          s3Client.SetBucketName(s3Bucket.a());
+          s3Client.DeleteObject(s3Key.a());
+          break;
+        case 6:
+          azureBlobClient.SetClientRequestId(path.a());
+          break;
+        case 11:
+          azureFileClient.DeleteFileObject(path.a());
+          break;
+        case 12:
+          b2Client.IsDefined(path.a());
+          break;
+        case 1:
+          cloudDriveClient.i(path.a());
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanKey=new TextBuilder();
+          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          RequireRemotePath(oceanBucket);
+          digitalOceanClient.SetBucketName(oceanBucket.a());
+          digitalOceanClient.DeleteObject(oceanKey.a());
+          break;
+        case 2:
+          cloudSyncClient.i(path.a());
+          break;
+        case 3:
+          googleDriveClient.Delete(path.a());
+          break;
+        case 9:
+          googleStorageClient.DeleteFile(path.a());
+          break;
+        case 10:
+          hdfsClient.AppendFile(path.a());
+          break;
+        case 13:
+          ibmClient.SetIfMatch(path.a());
+          break;
+        case 14:
+          linodeClient.RemoveItem(path.a());
+          break;
+        case 4:
+          sessionClient.WriteEmptyValue(path.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          RequireRemotePath(storeBucket);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          objectStorageClient.DeleteObject(storeKey.a());
+          break;
+      }
+    }
+    /// <summary>
+    /// Checks run before any network call. The order fixes which error a caller sees first: remote
+    /// file (604), then target (611), then overwrite (608), then resume (611).
+    /// </summary>
+    private void DownloadRemoteFile(){
+      TextBuilder path=new TextBuilder();
+      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for download.");
+      // A target is required unless AllowTransferEventOnly is set or a download stream is given.
+      if ((!this.allowTransferEventOnly && localFile.H()==0) && downloadStream==null) throw new ProviderException(611,"Please specify a local file for download");
+      // An existing local file blocks only a download from byte 0 with Overwrite false. With
+      // StartByte above 0 the existing file is expected.
+      if ((startByte==0 && localFile.H()>0 && LocalFileExists(localFile)) && !overwrite) throw new ProviderException(608,"LocalFile already exists and Overwrite is False.");
+      // Resuming requires the local file to exist, unless any of AccessKey, EncryptionKey or
+      // EncryptionIV is set. In that case this check is skipped.
+      if ((startByte>0 && ((accessKey.h()==0 && encryptionKey.h()==0) && encryptionIv.h()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
+      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Key=new TextBuilder();
+          // The stream is passed even when null, so a client reused from an earlier stream
+          // download gets the current value.
+          s3Client.o(downloadStream);
+          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          RequireRemotePath(s3Bucket);
+          s3Client.SetBucketName(s3Bucket.a());
+          s3Client.GetObject(s3Key.a());
+          break;
+        case 6:
+          azureBlobClient.o(downloadStream);
+          azureBlobClient.SetMarker(path.a());
+          break;
+        case 11:
+          azureFileClient.o(downloadStream);
+          azureFileClient.RemoveFileObject(path.a());
+          break;
+        case 12:
+          b2Client.o(downloadStream);
+          b2Client.DeleteObject(path.a());
+          break;
+        case 1:
+          cloudDriveClient.o(downloadStream);
+          cloudDriveClient.e(path.a());
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanKey=new TextBuilder();
+          digitalOceanClient.o(downloadStream);
+          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          RequireRemotePath(oceanBucket);
+          digitalOceanClient.SetBucketName(oceanBucket.a());
+          digitalOceanClient.GetObject(oceanKey.a());
+          break;
+        case 2:
+          cloudSyncClient.o(downloadStream);
+          cloudSyncClient.b(path.a());
+          break;
+        case 3:
+          googleDriveClient.o(downloadStream);
+          googleDriveClient.SetParentIds(path.a());
+          break;
+        case 9:
+          googleStorageClient.o(downloadStream);
+          googleStorageClient.DeleteFolder(path.a());
+          break;
+        case 10:
+          hdfsClient.o(downloadStream);
+          hdfsClient.ContainsName(path.a());
+          break;
+        case 13:
+          ibmClient.o(downloadStream);
+          ibmClient.SetAccessKey(path.a());
+          break;
+        case 14:
+          linodeClient.o(downloadStream);
+          linodeClient.SetContentDisposition(path.a());
+          break;
+        case 4:
+          sessionClient.o(downloadStream);
+          sessionClient.ReplaceHistory(path.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          objectStorageClient.o(downloadStream);
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          RequireRemotePath(storeBucket);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          objectStorageClient.GetObject(storeKey.a());
+          break;
+      }
+    }
+    private void ListRemoteDirectory(){
+      TextBuilder path=new TextBuilder();
+      // Results are rebuilt from scratch. Entries arrive through AddDirListItem while
+      // currentAction is 7.
+      dirList.Clear();
+      path.g(remoteDirectory.a());
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Prefix=new TextBuilder();
+          PathParser.b(path.a(),s3Bucket,s3Prefix,true);
+          // An empty bucket part lists at account level through ConfigureServiceProvider, with no
+          // prefix handling.
+          if (s3Bucket.h()==0) {
+            s3Client.ConfigureServiceProvider();
+          } else {
+            s3Client.SetBucketName(s3Bucket.a());
+            if (!recursiveDirList) {
+              s3Client.SetIfMatch("/");
+            }
+            // A non-empty prefix gets a trailing "/" when Jp("/") is false. The prefix is passed
+            // through SetMaxObjects, with SetStorePrefixList(true).
+            if (s3Prefix.h()>0) {
+              if (!s3Prefix.Jp("/")) {
+                s3Prefix.g("/");
+              }
+              s3Client.SetMaxObjects(s3Prefix.a());
+              s3Client.SetStorePrefixList(true);
+            }
+            try {
+              // Repeats ListUploads while M of GetIncludeContentMd5() is positive. The list is
+              // built from several successive calls.
+              do {
+                s3Client.ListUploads();
+              } while (M(s3Client.GetIncludeContentMd5())>0);
+            } finally {
+              s3Client.SetMaxObjects("");
+              s3Client.SetStorePrefixList(false);
+              s3Client.SetIfMatch("");
+            }
+          }
+          break;
+        case 6:
+          azureBlobClient.PurgeDirectory(path.a(),recursiveDirList);
+          break;
+        case 11:
+          azureFileClient.PurgeShareDirectory(path.a());
+          break;
+        case 12:
+          b2Client.PurgeContainer(path.a(),recursiveDirList);
+          break;
+        case 1:
+          cloudDriveClient.q(path.a());
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanPrefix=new TextBuilder();
+          PathParser.b(path.a(),oceanBucket,oceanPrefix,true);
+          if (oceanBucket.h()==0) {
+            digitalOceanClient.ConfigureServiceProvider();
+          } else {
+            digitalOceanClient.SetBucketName(oceanBucket.a());
+            if (!recursiveDirList) {
+              digitalOceanClient.SetIfMatch("/");
+            }
+            if (oceanPrefix.h()>0) {
+              if (!oceanPrefix.Jp("/")) {
+                oceanPrefix.g("/");
+              }
+              digitalOceanClient.SetMaxObjects(oceanPrefix.a());
+              digitalOceanClient.SetStorePrefixList(true);
+            }
+            try {
+              do {
+                digitalOceanClient.ListUploads();
+              } while (M(digitalOceanClient.GetIncludeContentMd5())>0);
+            } finally {
+              digitalOceanClient.SetMaxObjects("");
+              digitalOceanClient.SetStorePrefixList(false);
+              digitalOceanClient.SetIfMatch("");
+            }
+          }
+          break;
+        case 2:
+          cloudSyncClient.r(path.a());
+          break;
+        case 3:
+          googleDriveClient.VerifyParents(path.a());
+          break;
+        case 9:
+          googleStorageClient.UploadFolder(path.a(),recursiveDirList);
+          break;
+        case 10:
+          hdfsClient.SetAuthUser(path.a());
+          break;
+        case 13:
+          ibmClient.MakeDirectories(path.a(),recursiveDirList);
+          break;
+        case 14:
+          linodeClient.MakeDirectories(path.a(),recursiveDirList);
+          break;
+        case 4:
+          sessionClient.PollUntilIdle(path.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storePrefix=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storePrefix,true);
+          if (storeBucket.h()==0) {
+            objectStorageClient.ConfigureServiceProvider();
+          } else {
+            ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+            if (!recursiveDirList) {
+              objectStorageClient.SetIfMatch("/");
+            }
+            if (storePrefix.h()>0) {
+              if (!storePrefix.Jp("/")) {
+                storePrefix.g("/");
+              }
+              objectStorageClient.SetMaxObjects(storePrefix.a());
+              objectStorageClient.SetStorePrefixList(true);
+            }
+            try {
+              do {
+                objectStorageClient.ListUploads();
+              } while (M(objectStorageClient.GetIncludeContentMd5())>0);
+            } finally {
+              objectStorageClient.SetMaxObjects("");
+              objectStorageClient.SetStorePrefixList(false);
+              objectStorageClient.SetIfMatch("");
+            }
+          }
+          break;
+      }
+    }
+    /// <summary>
+    /// Bucket-style providers: an empty key part calls CreateBucket, and otherwise the key is
+    /// stored with a trailing "/" through PutObject. Providers 1, 3 and 4 are split into parent and
+    /// name (last argument false).
+    /// </summary>
+    private void CreateRemoteDirectory(string directory){
+      TextBuilder path=new TextBuilder();
+      ResolveRemotePath(directory,remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Key=new TextBuilder();
+          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          s3Client.SetBucketName(s3Bucket.a());
+          if (s3Key.h()==0) {
+            s3Client.CreateBucket();
+          } else {
+            if (!s3Key.Jp("/")) {
+              s3Key.g("/");
+            }
+            s3Client.PutObject(s3Key.a());
+          }
+          break;
+        case 6:
+          azureBlobClient.ClearDirectory(path.a());
+          break;
+        case 11:
+          azureFileClient.DeleteItem(path.a());
+          break;
+        case 12:
+          b2Client.SetRawResponseHeaders(path.a());
+          break;
+        case 1:
+          TextBuilder cloudParent=new TextBuilder();
+          TextBuilder cloudName=new TextBuilder();
+          PathParser.b(path.a(),cloudParent,cloudName,false);
+          cloudDriveClient.u(cloudParent.a(),cloudName.a());
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanKey=new TextBuilder();
+          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          digitalOceanClient.SetBucketName(oceanBucket.a());
+          if (oceanKey.h()==0) {
+            digitalOceanClient.CreateBucket();
+          } else {
+            if (!oceanKey.Jp("/")) {
+              oceanKey.g("/");
+            }
+            digitalOceanClient.PutObject(oceanKey.a());
+          }
+          break;
+        case 2:
+          cloudSyncClient.u(path.a());
+          break;
+        case 3:
+          TextBuilder driveParent=new TextBuilder();
+          TextBuilder driveName=new TextBuilder();
+          PathParser.b(path.a(),driveParent,driveName,false);
+          googleDriveClient.Rename(driveParent.a(),driveName.a());
+          break;
+        case 9:
+          googleStorageClient.RemoveFolder(path.a());
+          break;
+        case 10:
+          hdfsClient.IsDefined(path.a());
+          break;
+        case 13:
+          ibmClient.RemoveEmptyFolder(path.a());
+          break;
+        case 14:
+          linodeClient.RemoveEmptyFolder(path.a());
+          break;
+        case 4:
+          TextBuilder sessionParent=new TextBuilder();
+          TextBuilder sessionName=new TextBuilder();
+          PathParser.b(path.a(),sessionParent,sessionName,false);
+          sessionClient.SelectItem(sessionParent.a(),sessionName.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          if (storeKey.h()==0) {
+            objectStorageClient.CreateBucket();
+          } else {
+            if (!storeKey.Jp("/")) {
+              storeKey.g("/");
+            }
+            objectStorageClient.PutObject(storeKey.a());
+          }
+          break;
+      }
+      // The resolved path is stored in RemoteFile after the provider call succeeds. A failed call
+      // leaves RemoteFile unchanged.
+      remoteFile.M(path.a());
+    }
+    private void RemoveRemoteDirectory(string directory){
+      TextBuilder path=new TextBuilder();
+      ResolveRemotePath(directory,remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Key=new TextBuilder();
+          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          s3Client.SetBucketName(s3Bucket.a());
+          // An empty key part for provider 0 deletes every entry returned by one ListUploads call
+          // through GetComposeObjects, then calls DeleteBucket.
+          if (s3Key.h()==0) {
+            s3Client.ListUploads();
+            for (int i=0; i<s3Client.GetComposeObjects().N(); i++) {
+              s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).P());
+            }
+            s3Client.DeleteBucket();
+          } else {
+            if (!s3Key.Jp("/")) {
+              s3Key.g("/");
+            }
+            s3Client.DeleteObject(s3Key.a());
+          }
+          break;
+        case 6:
+          azureBlobClient.DeleteDirectoryRecursive(path.a());
+          break;
+        case 11:
+          azureFileClient.DeleteFolder(path.a());
+          break;
+        case 12:
+          b2Client.SetApplicationKeyId(path.a());
+          break;
+        case 1:
+          cloudDriveClient.H(path.a());
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanKey=new TextBuilder();
+          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          digitalOceanClient.SetBucketName(oceanBucket.a());
+          if (oceanKey.h()==0) {
+            digitalOceanClient.ListUploads();
+            for (int i=0; i<digitalOceanClient.GetComposeObjects().N(); i++) {
+              digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).P());
+            }
+            digitalOceanClient.DeleteBucket();
+          } else {
+            if (!oceanKey.Jp("/")) {
+              oceanKey.g("/");
+            }
+            digitalOceanClient.DeleteObject(oceanKey.a());
+          }
+          break;
+        case 2:
+          cloudSyncClient.d(path.a());
+          break;
+        case 3:
+          googleDriveClient.Trash(path.a());
+          break;
+        case 9:
+          googleStorageClient.ListObjects(path.a());
+          break;
+        case 10:
+          hdfsClient.AppendToFile(path.a());
+          break;
+        case 13:
+          ibmClient.ClearFolder(path.a());
+          break;
+        case 14:
+          linodeClient.ClearFolder(path.a());
+          break;
+        case 4:
+          sessionClient.Reload(path.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          // Provider 7 calls DeleteBucket directly, without the per-entry deletes done for
+          // providers 0 and 8.
+          if (storeKey.h()==0) {
+            objectStorageClient.DeleteBucket();
+          } else {
+            if (!storeKey.Jp("/")) {
+              storeKey.g("/");
+            }
+            objectStorageClient.DeleteObject(storeKey.a());
+          }
+          break;
+      }
+    }
+    /// <summary>
+    /// The old name comes from RemoteFile and the current directory. newName is passed to the
+    /// client as given, without path resolution.
+    /// </summary>
+    private void RenameRemoteFile(string newName){
+      TextBuilder path=new TextBuilder();
+      path.M(newName);
+      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for rename.");
+      // Checked before path is cleared and reused for the resolved source path.
+      if (path.Jq("/")) throw new ProviderException(601,"Renaming a file to a different path is not supported.");
+      path.x();
+      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        // Providers 0, 6, 11, 12 and 8 always throw 601 here, after path resolution but before any
+        // client call.
+        case 0:
+          throw new ProviderException(601,"RenameFile is not supported for AmazonS3.");
+        case 6:
+          throw new ProviderException(601,"RenameFile is not supported for AzureBlob.");
+        case 11:
+          throw new ProviderException(601,"RenameFile is not supported for AzureFile.");
+        case 12:
+          throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
+        case 1:
+          ((PathParser)cloudDriveClient).r().S();
+          cloudDriveClient.r(path.a(),newName);
+          break;
+        case 8:
+          throw new ProviderException(601,"RenameFile is not supported for DigitalOcean.");
+        case 2:
+          cloudSyncClient.r().S();
+          cloudSyncClient.C(path.a(),newName);
+          break;
+        case 3:
+          ((PathParser)googleDriveClient).r().S();
+          googleDriveClient.IsDefinedPair(path.a(),newName);
+          break;
+        case 9:
+          googleStorageClient.RenameFile(path.a(),newName);
+          break;
+        case 10:
+          hdfsClient.r().S();
+          hdfsClient.RenameFile(path.a(),newName);
+          break;
+        case 13:
+          ibmClient.InitiateUpload(path.a(),newName);
+          break;
+        case 14:
+          linodeClient.ListParts(path.a(),newName);
+          break;
+        case 4:
+          ((PathParser)sessionClient).r().S();
+          sessionClient.AppendWithValue(path.a(),newName);
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          RequireRemotePath(storeBucket);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          objectStorageClient.AddMetadata(storeKey.a(),newName);
+          break;
+      }
+    }
+    /// <summary>
+    /// RemoteFile is required (604). A local file or an upload stream is also required (611).
+    /// </summary>
+    private void UploadRemoteFile(){
+      TextBuilder path=new TextBuilder();
+      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for upload.");
+      if ((localFile.H()==0) && uploadStream==null) throw new ProviderException(611,"Please specify a local file for upload.");
+      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      switch (serviceProvider) {
+        case 0:
+          TextBuilder s3Bucket=new TextBuilder();
+          TextBuilder s3Key=new TextBuilder();
+          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          RequireRemotePath(s3Bucket);
+          // Every provider gets V(0) before uploading, whatever StartByte holds.
+          s3Client.V(0);
+          s3Client.SetBucketName(s3Bucket.a());
+          // Existence probe. Any ProviderException from GetObjectMetadata counts as "not found",
+          // and success throws 608.
+          if (!overwrite) {
+            bool exists=false;
+            try {
+              s3Client.GetObjectMetadata(s3Key.a());
+              exists=true;
+            } catch (ProviderException) {
+            }
+            if (exists) throw new ProviderException(608,"Item with the same name already exists.");
+          }
+          s3Client.m(uploadStream);
+          s3Client.PutObject(s3Key.a());
+          break;
+        case 6:
+          azureBlobClient.m(uploadStream);
+          azureBlobClient.V(0);
+          azureBlobClient.UploadFile(path.a());
+          break;
+        case 11:
+          azureFileClient.m(uploadStream);
+          azureFileClient.V(0);
+          azureFileClient.UploadFileObject(path.a());
+          break;
+        case 12:
+          b2Client.m(uploadStream);
+          b2Client.V(0);
+          b2Client.MoveItem(path.a(),overwrite);
+          break;
+        case 1:
+          TextBuilder cloudParent=new TextBuilder();
+          TextBuilder cloudName=new TextBuilder();
+          bool createNewVersion=false;
+          // If the item exists, Overwrite false throws 608. With Overwrite and
+          // NewVersionOnOverwrite, the upload goes through d on the existing path. With Overwrite
+          // only, the item is removed with i and then uploaded as new through g.
+          if (cloudDriveClient.g(path.a())) {
+            if (overwrite) {
+              if (newVersionOnOverwrite) {
+                createNewVersion=true;
+              } else {
+                cloudDriveClient.i(path.a());
+              }
+            } else throw new ProviderException(608,"Item with the same name already exists.");
+          }
+          cloudDriveClient.m(uploadStream);
+          cloudDriveClient.V(0);
+          if (createNewVersion) {
+            cloudDriveClient.d(path.a());
+          } else {
+            PathParser.b(path.a(),cloudParent,cloudName,false);
+            cloudDriveClient.g(cloudParent.a(),cloudName.a());
+          }
+          break;
+        case 8:
+          TextBuilder oceanBucket=new TextBuilder();
+          TextBuilder oceanKey=new TextBuilder();
+          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          RequireRemotePath(oceanBucket);
+          digitalOceanClient.V(0);
+          digitalOceanClient.SetBucketName(oceanBucket.a());
+          if (!overwrite) {
+            bool exists=false;
+            try {
+              digitalOceanClient.GetObjectMetadata(oceanKey.a());
+              exists=true;
+            } catch (ProviderException) {
+            }
+            if (exists) throw new ProviderException(608,"Item with the same name already exists.");
+          }
+          digitalOceanClient.m(uploadStream);
+          digitalOceanClient.PutObject(oceanKey.a());
+          break;
+        case 2:
+          if ((!overwrite && cloudSyncClient.q(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          ((PathParser)cloudSyncClient).m(uploadStream);
+          cloudSyncClient.V(0);
+          cloudSyncClient.y(path.a());
+          break;
+        case 3:
+          TextBuilder driveParent=new TextBuilder();
+          TextBuilder driveName=new TextBuilder();
+          // With Overwrite, the existing item is deleted before the new upload starts. If the
+          // upload then fails, the earlier item is already gone.
+          if (googleDriveClient.SetResumeUrl(path.a())) {
+            if (overwrite) {
+              googleDriveClient.Delete(path.a());
+            } else throw new ProviderException(608,"Item with the same name already exists.");
+          }
+          googleDriveClient.m(uploadStream);
+          googleDriveClient.V(0);
+          PathParser.b(path.a(),driveParent,driveName,false);
+          googleDriveClient.SetQueryParameter(driveParent.a(),driveName.a());
+          break;
+        case 9:
+          googleStorageClient.m(uploadStream);
+          googleStorageClient.V(0);
+          googleStorageClient.CopyFile(path.a(),overwrite);
+          break;
+        case 10:
+          if ((!overwrite && hdfsClient.CreateFile(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          hdfsClient.m(uploadStream);
+          hdfsClient.V(0);
+          hdfsClient.CreateFileFromPath(path.a());
+          break;
+        case 13:
+          ibmClient.m(uploadStream);
+          ibmClient.V(0);
+          ibmClient.CreateFileNoOverwrite(path.a(),overwrite);
+          break;
+        case 14:
+          linodeClient.m(uploadStream);
+          linodeClient.V(0);
+          linodeClient.CreateFileNoOverwrite(path.a(),overwrite);
+          break;
+        case 4:
+          TextBuilder sessionParent=new TextBuilder();
+          TextBuilder sessionName=new TextBuilder();
+          if ((!overwrite && sessionClient.TryExecute(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          sessionClient.m(uploadStream);
+          sessionClient.V(0);
+          PathParser.b(path.a(),sessionParent,sessionName,false);
+          sessionClient.ActivateWith(sessionParent.a(),sessionName.a());
+          break;
+        case 7:
+          TextBuilder storeBucket=new TextBuilder();
+          TextBuilder storeKey=new TextBuilder();
+          PathParser.b(path.a(),storeBucket,storeKey,true);
+          RequireRemotePath(storeBucket);
+          objectStorageClient.V(0);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          if (!overwrite) {
+            bool exists=false;
+            try {
+              objectStorageClient.GetObjectMetadata(storeKey.a());
+              exists=true;
+            } catch (ProviderException) {
+            }
+            if (exists) throw new ProviderException(608,"Item with the same name already exists.");
+          }
+          objectStorageClient.m(uploadStream);
+          objectStorageClient.PutObject(storeKey.a());
+          break;
+      }
+    }
+    private void EnsureIdle(){
+      if (currentAction!=0) throw new ProviderException(143,"Busy performing current action");
+    }
+    private void RequireRemotePath(TextBuilder bucket){
+      if (bucket.h()==0) throw new ProviderException(604,"RemotePath must be specified.");
+    }
+    /// <summary>
+    /// An empty name leaves result empty. A name for which result.JJ("/") is true is returned
+    /// unchanged. Otherwise the directory, given a leading "/" when it lacks one, is joined to the
+    /// name with "/". An empty directory gives "/" plus the name.
+    /// </summary>
+    private void ResolveRemotePath(string name,string directory,TextBuilder result){
+      result.M(name);
+      if (result.h()>0) {
+        if (result.JJ("/")) {
+          return;
+        }
+        result.M(directory);
+        if (result.h()>0 && !result.JJ("/")) {
+          result.M("/");
+          result.g(directory);
+        }
+        result.g("/");
+        result.g(name);
+      }
+    }
+    /// <summary>
+    /// Checks existence through FileReader.C() on localFile.u(). An empty path is passed through as
+    /// it is.
+    /// </summary>
+    private bool LocalFileExists(LocalFileInfo file){
+      bool exists=false;
+      FileReader reader=new FileReader(file.u());
+      if (reader.C()) {
+        exists=true;
+      }
+      return exists;
+    }
+    /// <summary>
+    /// Patterns tried in order when parsing provider time strings. Keep the more specific
+    /// fractional-second forms ahead of the shorter ones.
+    /// </summary>
+    public static string[] DateFormats={"yyyy-MM-dd'T'HH:mm:ss.SSS'Z'","yyyy-MM-dd'T'HH:mm:ss.fff'Z'","yyyy-MM-dd'T'HH:mm:ss.SS'Z'","yyyy-MM-dd'T'HH:mm:ss.ff'Z'","yyyy-MM-dd'T'HH:mm:ss.S'Z'","yyyy-MM-dd'T'HH:mm:ss.f'Z'","yyyy-MM-dd'T'HH:mm:ss'Z'","yyyy-MM-dd'T'HH:mm:sszzzz","yyyy-MM-dd HH:mm:ss","yyyyMMdd HH:mm:ss","E, dd MMM yyyy HH:mm:ss z","ddd, dd MMM yyyy HH':'mm':'ss 'GMT'"};
+    /// <summary>
+    /// Leaves the value unchanged when either the date or DateFormat is empty. A value ending in
+    /// "Z" gets its offset applied through X(N()) for every provider except 1.
+    /// </summary>
+    private void FormatDate(TextBuilder date){
+      TextBuilder format=new TextBuilder();
+      format.M(dateFormat.a());
+      if (date.h()>0 && format.h()>0) {
+        fV parsed=new fV(fV.H(date.a(),DateFormats,true));
+        if (serviceProvider!=1) {
+          if (date.Jp("Z")) {
+            int offset=parsed.N();
+            parsed.X(offset);
+          }
+        }
+        date.M(parsed.e(dateFormat.a()));
+      }
+    }
+    private bool MatchesMask(TextBuilder name,TextBuilder mask,bool ignoreCase){
+      return bD.N(name.a(),mask.a(),ignoreCase);
+    }
+    private void SplitPath(string path,string separator,StringList result){
+      result.o();
+      string[] parts=Codec.y(path,separator);
+      for (int i=0; i<parts.Length; i++) {
+        if (parts[i].Length>0) {
+          result.C(parts[i]);
+        }
+      }
+    }
+	/// <summary>
+	/// Ignored outside a listing action. A non-empty RemoteFile acts as a name mask, using
+	/// IgnoreFileMaskCasing. A null fileName is matched as empty text, but the original value is
+	/// stored and sent.
+	/// </summary>
+	public void AddDirListItem(string fileName,bool isDir,long fileSize,string fileTime,string fileId){
+      TextBuilder name=new TextBuilder();
+      if (fileName!=null) name.M(fileName);
+      if (currentAction==7) {
+        if (remoteFile.h()==0 || MatchesMask(name,remoteFile,ignoreFileMaskCasing)) {
+          TextBuilder time=new TextBuilder();
+          time.M(fileTime);
+          // The time is reformatted before both the stored item and the DirList event, so they
+          // carry the same text.
+          FormatDate(time);
+          fileTime=time.a();
+          DirListItem item=new DirListItem(fileName,fileTime,isDir,fileSize,fileId);
+		  dirList.S(item);
+          FireDirList(fileName,isDir,fileSize,fileTime);
+        }
+      }
+    }
+    public void NotifyEndTransfer(int direction){
+      FireEndTransfer(direction);
+    }
+    public void NotifyError(int code,string description){
+      FireError(code,description);
+    }
+    public void NotifyLog(int level,string message,string type){
+      FireLog(level,message,type);
+    }
+    public void NotifyProgress(int direction,long bytesTransferred,long totalBytes,int percentDone){
+      FireProgress(direction,bytesTransferred,totalBytes,percentDone);
+    }
+    public void NotifySslServerAuthentication(byte[] certEncoded,string certSubject,string certIssuer,string status,bool[] accept){
+      FireSSLServerAuthentication(certEncoded,certSubject,certIssuer,status,accept);
+    }
+    public void NotifySslStatus(string message){
+      FireSSLStatus(message);
+    }
+    public void NotifyStartTransfer(int direction){
+      FireStartTransfer(direction);
+    }
+    /// <summary>
+    /// When AllowTransferEventOnly is set, yK is called on the current provider's client before the
+    /// event fires. This assumes the client was already created by the running action.
+    /// </summary>
+    public void NotifyTransfer(int direction,long bytesTransferred,int percentDone,byte[] text){
+      if (allowTransferEventOnly) {
+        switch (serviceProvider) {
+          case 0:
+            s3Client.yK();
+            break;
+          case 6:
+            azureBlobClient.yK();
+            break;
+          case 11:
+            azureFileClient.yK();
+            break;
+          case 12:
+            b2Client.yK();
+            break;
+          case 1:
+            cloudDriveClient.yK();
+            break;
+          case 8:
+            digitalOceanClient.yK();
+            break;
+          case 2:
+            cloudSyncClient.yK();
+            break;
+          case 3:
+            googleDriveClient.yK();
+            break;
+          case 9:
+            googleStorageClient.yK();
+            break;
+          case 10:
+            hdfsClient.yK();
+            break;
+          case 13:
+            ibmClient.yK();
+            break;
+          case 14:
+            linodeClient.yK();
+            break;
+          case 4:
+            sessionClient.yK();
+            break;
+          case 7:
+            objectStorageClient.yK();
+            break;
+        }
+      }
+      FireTransfer(direction,bytesTransferred,percentDone,text);
+    }
+    /// <summary>
+    /// Each Fire* method forwards to the owner only when it implements ITransferEvents. Otherwise
+    /// the event is dropped.
+    /// </summary>
+    public void FireDirList(string fileName,bool isDir,long fileSize,string fileTime){
+      if (eventSink!=null) eventSink.FireDirList(fileName,isDir,fileSize,fileTime);
+    }
+    public void FireEndTransfer(int direction){
+      if (eventSink!=null) eventSink.FireEndTransfer(direction);
+    }
+    public override void FireError(int code,string description){
+      if (eventSink!=null) eventSink.FireError(code,description);
+    }
+    public void FireLog(int level,string message,string type){
+      if (eventSink!=null) eventSink.FireLog(level,message,type);
+    }
+    public void FireProgress(int direction,long bytesTransferred,long totalBytes,int percentDone){
+      if (eventSink!=null) eventSink.FireProgress(direction,bytesTransferred,totalBytes,percentDone);
+    }
+    public void FireSSLServerAuthentication(byte[] certEncoded,string certSubject,string certIssuer,string status,bool[] accept){
+      if (eventSink!=null) eventSink.FireSSLServerAuthentication(certEncoded,certSubject,certIssuer,status,accept);
+    }
+    public void FireSSLStatus(string message){
+      if (eventSink!=null) eventSink.FireSSLStatus(message);
+    }
+    public void FireStartTransfer(int direction){
+      if (eventSink!=null) eventSink.FireStartTransfer(direction);
+    }
+    public void FireTransfer(int direction,long bytesTransferred,int percentDone,byte[] text){
+      if (eventSink!=null) eventSink.FireTransfer(direction,bytesTransferred,percentDone,text);
+    }
+#pragma warning restore 67
+
+  }
+
+}
