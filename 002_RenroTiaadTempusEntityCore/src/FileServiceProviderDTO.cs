@@ -12,7 +12,7 @@ namespace RenroTia.adTempus.EntityCore
   /// only settings whose flag is true are written to XML. This lets a partial update be told apart
   /// from an explicit default. The secret fields also carry a HasValue flag.
   /// </summary>
-  public class FileServiceProviderDTO : RenroTia.adTempus.Shared.ADTObjectDTO, System.Xml.Serialization.IXmlSerializable
+  public class FileServiceProviderDTO : ADTObjectDTO, System.Xml.Serialization.IXmlSerializable
   {
     private string m_ServerAddress;
     /// <summary>

@@ -228,7 +228,7 @@ namespace RenroTia.adTempus.EntityCore
 		/// Base class elements are tried first. Unknown element names go to CustomReadXml, so an
 		/// element this class does not list is not reported as unread here.
 		/// </summary>
-		protected override bool TryReadXml(ADTObjectDTO.DTOSerializationContext context, System.Xml.XmlReader reader)
+		protected override bool TryReadXml(DTOSerializationContext context, System.Xml.XmlReader reader)
 		{
 			if (base.TryReadXml(context, reader))
 				return true;

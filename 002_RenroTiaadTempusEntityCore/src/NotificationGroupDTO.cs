@@ -46,7 +46,7 @@ namespace RenroTia.adTempus.EntityCore
 		DTOCollection<NotificationGroupMemberDTO> m_Members;
 		public bool MembersSet = false;
 
-		protected override bool TryReadXml(ADTObjectDTO.DTOSerializationContext context, System.Xml.XmlReader reader)
+		protected override bool TryReadXml(DTOSerializationContext context, System.Xml.XmlReader reader)
 		{
 			if (base.TryReadXml(context, reader))
 				return true;

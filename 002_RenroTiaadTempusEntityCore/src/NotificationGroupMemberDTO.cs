@@ -163,7 +163,7 @@ namespace RenroTia.adTempus.EntityCore
 		NotificationRecipientDTO m_Recipient;
 		public bool RecipientSet = false;
 	
-		protected override bool TryReadXml(ADTObjectDTO.DTOSerializationContext context, System.Xml.XmlReader reader)
+		protected override bool TryReadXml(DTOSerializationContext context, System.Xml.XmlReader reader)
         {
             if (base.TryReadXml(context, reader))
                 return true;

@@ -45,7 +45,7 @@ namespace RenroTia.adTempus.EntityCore
 		DTOCollection<NotificationAddressDTO> m_Addresses;
 		public bool AddressesSet = false;
 
-		protected override bool TryReadXml(ADTObjectDTO.DTOSerializationContext context, System.Xml.XmlReader reader)
+		protected override bool TryReadXml(DTOSerializationContext context, System.Xml.XmlReader reader)
 		{
 			if (base.TryReadXml(context, reader))
 				return true;

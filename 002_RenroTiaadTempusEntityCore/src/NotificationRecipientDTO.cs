@@ -89,7 +89,7 @@ namespace RenroTia.adTempus.EntityCore
 		/// Derived TryReadXml overrides call this first, so the Name, Enabled and severity elements
 		/// are matched here before any subclass element.
 		/// </summary>
-		protected override bool TryReadXml(ADTObjectDTO.DTOSerializationContext context, System.Xml.XmlReader reader)
+		protected override bool TryReadXml(DTOSerializationContext context, System.Xml.XmlReader reader)
 		{
 			if (base.TryReadXml(context, reader))
 				return true;
