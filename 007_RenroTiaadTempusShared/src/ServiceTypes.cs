@@ -129,6 +129,17 @@ namespace RenroTia.adTempus.Shared
     [DataContract]
     public class InstanceQueryParameters
     {
+        /// <summary>
+        /// The earliest start time of the instances selected; null for no lower bound.
+        /// </summary>
+        [DataMember]
+        public DateTime? StartTime { get; set; }
+
+        /// <summary>
+        /// The latest start time of the instances selected; null for no upper bound.
+        /// </summary>
+        [DataMember]
+        public DateTime? EndTime { get; set; }
     }
 
     /// <summary>
