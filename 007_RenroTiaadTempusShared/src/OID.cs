@@ -10,10 +10,10 @@ namespace RenroTia.adTempus.Shared
     [DataContract]
     public sealed class OID : IEquatable<OID>
     {
-        [DataMember]
+        [DataMember(Name = "ClassID")]
         private ClassID m_ClassID;
 
-        [DataMember]
+        [DataMember(Name = "ObjectID")]
         private Guid m_ObjectID;
 
         /// <summary>
