@@ -29,6 +29,14 @@ namespace RenroTia.adTempus.Transport
 		}
 
 		/// <summary>
+		/// The overload Mono's runtime asks for; builds the same serializer as the one above.
+		/// </summary>
+		public override XmlObjectSerializer CreateSerializer(Type type, string name, string ns, IList<Type> knownTypes)
+		{
+			return new DataContractSerializer(type, name, ns, knownTypes, DefaultMaxItemsInObjectGraph, false, true, DataContractSurrogate, DataContractResolver);
+		}
+
+		/// <summary>
 		/// Call before the resolver is attached, since the replaced behavior loses any resolver set
 		/// on the old one.
 		/// </summary>
