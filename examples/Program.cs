@@ -12,6 +12,7 @@ namespace Examples
             string part = args.Length > 0 ? args[0] : "";
             switch (part)
             {
+                case "transport": return TransportExample.Run();
                 default:
                     Console.Error.WriteLine("usage: Examples <part>");
                     return 1;
