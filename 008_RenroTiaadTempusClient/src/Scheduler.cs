@@ -103,7 +103,8 @@ namespace RenroTia.adTempus.Client
                 return;
             try
             {
-                services.Logoff(SessionID);
+                if (SessionProperties != null)
+                    services.Logoff(SessionID);
                 factory.Close();
             }
             catch (CommunicationException)
