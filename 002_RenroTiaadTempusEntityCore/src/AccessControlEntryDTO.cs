@@ -1,5 +1,7 @@
 using System;
 using RenroTia.adTempus.Shared;
+using RenroTia.adTempus.Internal;
+using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Serialization;
 using System.Xml;
@@ -12,7 +14,7 @@ namespace RenroTia.adTempus.EntityCore
 	/// flag, and only flagged fields are written to XML, so an unflagged field is left out rather
 	/// than sent as its default.
 	/// </summary>
-	public class AccessControlEntryDTO : ADTObjectDTO, IXmlSerializable
+	public class AccessControlEntryDTO : ADTObjectDTO, IXmlSerializable, IRightsHolder
     {
         private SecurityInheritanceOptions m_InheritanceOptions;
         public bool InheritanceOptionsSet = false;
@@ -75,6 +77,22 @@ namespace RenroTia.adTempus.EntityCore
             }
         }
         public AccessControlEntryDTO() { }
+        /// <summary>
+        /// The granted rights as a new list, read from GrantedRightsString.
+        /// </summary>
+        public IList<int> GetGrantedRights() { return RightsHelper.BuildCache(GrantedRightsString); }
+        /// <summary>
+        /// The denied rights as a new list, read from DeniedRightsString.
+        /// </summary>
+        public IList<int> GetDeniedRights() { return RightsHelper.BuildCache(DeniedRightsString); }
+        /// <summary>
+        /// Stores the granted rights in GrantedRightsString.
+        /// </summary>
+        public void SetGrantedRights(IList<int> rights) { GrantedRightsString = RightsHelper.RightsToString(rights); }
+        /// <summary>
+        /// Stores the denied rights in DeniedRightsString.
+        /// </summary>
+        public void SetDeniedRights(IList<int> rights) { DeniedRightsString = RightsHelper.RightsToString(rights); }
         public override string ClassKeyName
         {
             get { return "AccessControlEntry"; }

@@ -202,7 +202,6 @@ namespace RenroTia.adTempus.EntityCore
             if (JobStepSet)
                 WriteRelatedDTO(context, writer, "JobStep", JobStep);
 
-            CustomWriteXml(context, writer);
         }
     }
 }

@@ -134,8 +134,8 @@ namespace RenroTia.adTempus.EntityCore
             writer.WriteAttributeString("id", UniqueID.ToString());
             writer.WriteAttributeString("Class", ClassKeyName);
             writer.WriteAttributeString("State", ((int)State).ToString());
-            // Writes DTOVersion, not TargetDTOVersion, as the Version attribute.
-            writer.WriteAttributeString("Version", DTOVersion.ToString());
+            // The Version attribute names the layout the body is written in.
+            writer.WriteAttributeString("Version", TargetDTOVersion.ToString());
             if (IsStub)
             {
                 XmlUtil.WriteValue(writer, TargetDTOVersion, "StubDescription", StubDescription);
@@ -153,12 +153,6 @@ namespace RenroTia.adTempus.EntityCore
 
         public virtual void ReadXml(DTOSerializationContext context, XmlReader reader)
         {
-            // An empty element leaves the default values in place and only moves past the element.
-            if (reader.IsEmptyElement)
-            {
-                reader.Read();
-                return;
-            }
             IsDeserializing = true;
             try
             {
@@ -184,7 +178,8 @@ namespace RenroTia.adTempus.EntityCore
                     // the Schedule read, follow the layout of that version.
                     TargetDTOVersion = DTOVersion = int.Parse(versionValue);
                 }
-            
+                // An empty element keeps the identity read above and leaves the fields at their defaults.
+                if (reader.IsEmptyElement) { reader.Read(); return; }
                 reader.Read();
                 // Reads each child element in turn; the first non-start node, normally the end
                 // tag, is consumed and ends the loop.
@@ -279,7 +274,7 @@ namespace RenroTia.adTempus.EntityCore
 
             // If the Class name is unknown to the factory, the element is skipped and the relation
             // is read as null.
-            DTOBase relation = DTOFactory.CreateDTO(classValue);
+            DTOBase relation; try { relation = DTOFactory.CreateDTO(classValue); } catch (ArgumentOutOfRangeException) { relation = null; }
             if (relation == null)
             {
                 XmlUtil.SkipCurrentElement(reader);

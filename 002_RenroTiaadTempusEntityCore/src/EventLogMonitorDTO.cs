@@ -122,7 +122,7 @@ namespace RenroTia.adTempus.EntityCore
 		[IgnoreDataMember, XmlIgnore]
 		public override ClassID CID
 		{
-			get { return ClassID.EventLogMonitorDTO; }
+			get { return ClassID.EventLogMonitor; }
 		}
 
 		/// <summary>

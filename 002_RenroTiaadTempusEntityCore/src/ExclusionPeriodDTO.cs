@@ -153,7 +153,7 @@ namespace RenroTia.adTempus.EntityCore
 		[IgnoreDataMember, XmlIgnore]
 		public override ClassID CID
 		{
-			get { return ClassID.ExclusionPeriodDTO; }
+			get { return ClassID.ExclusionPeriod; }
 		}
 
 		/// <summary>

@@ -948,7 +948,7 @@ namespace RenroTia.adTempus.EntityCore
 		[IgnoreDataMember, System.Xml.Serialization.XmlIgnore]
 		public override ClassID CID
 		{
-			get { return ClassID.cidExecutionHistoryItem; }
+			get { return ClassID.ExecutionHistoryItem; }
 		}
 
 		/// <summary>Collection of captured files, one element for each file</summary>

@@ -107,7 +107,7 @@ namespace RenroTia.adTempus.EntityCore
 		[XmlIgnore]
 		public override ClassID CID 
 		{ 
-			get { return Shared.ClassID.ClassFileOperationTask; }
+			get { return Shared.ClassID.FileOperationTask; }
 		}
 		#endregion
 

@@ -944,10 +944,10 @@ namespace RenroTia.adTempus.EntityCore
     protected override void CustomWriteXml(DTOSerializationContext context, System.Xml.XmlWriter writer)
     {
       base.CustomWriteXml(context, writer);
-      // The serialized definition is added only when this object's DTOVersion is below 500. From
+      // The serialized definition is added only when TargetDTOVersion is below 500. From
       // 500 on, the individual elements written by WriteXml are the only form. Below 500 both
       // forms are written, and the reader applies the definition last.
-      if (this.DTOVersion < 500)
+      if (this.TargetDTOVersion < 500)
       {
         FileServiceProviderDefinition def = this.WriteToServiceDefinition();
         if (def != null)

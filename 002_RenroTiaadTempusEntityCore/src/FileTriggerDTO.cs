@@ -88,7 +88,7 @@ namespace RenroTia.adTempus.EntityCore
 		[XmlIgnore]
 		public override ClassID CID 
 		{ 
-			get { return Shared.ClassID.ClassFileTrigger; }
+			get { return Shared.ClassID.FileTrigger; }
 		}
 		#endregion
 

@@ -337,7 +337,7 @@ namespace RenroTia.adTempus.EntityCore
 		[XmlIgnore]
 		public override ClassID CID 
 		{ 
-			get { return Shared.ClassID.ClassJobAgentJoin; }
+			get { return Shared.ClassID.JobAgentJoin; }
 		}
 		#endregion
 

@@ -399,7 +399,7 @@ namespace RenroTia.adTempus.EntityCore
 		{
 			// CID is excluded from both data-contract and XML serialization. It is used only when
 			// the XML carries no class key.
-			get{ return ClassID.JobStatusDTO;}
+			get{ return ClassID.JobStatus;}
 		}
 
 		/// <summary>Populates a property or a tag based on a xml node.</summary>

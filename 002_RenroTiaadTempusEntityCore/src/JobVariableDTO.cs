@@ -291,7 +291,7 @@ namespace RenroTia.adTempus.EntityCore
 		{
 			get
 			{
-				return ClassID.CID_JobVariable;
+				return ClassID.JobVariable;
 			}
 		}
 

@@ -141,7 +141,6 @@ namespace RenroTia.adTempus.EntityCore
 				if (this.UseForSeverityComparisonSet)
 					XmlUtil.WriteValue(writer, TargetDTOVersion, "UseForSeverityComparison", this.UseForSeverityComparison);
 			
-				CustomWriteXml(context, writer);
 			}
 		}
 	}

@@ -38,7 +38,7 @@ namespace RenroTia.adTempus.EntityCore
 
 		[IgnoreDataMember]
 		[XmlIgnore()]
-		public override ClassID CID => ClassID.cidProcessTrigger;
+		public override ClassID CID => ClassID.ProcessTrigger;
         private DTOCollection<ProcessTriggerProcessDTO> m_Processes;
 		public bool ProcessesSet;
         public DTOCollection<ProcessTriggerProcessDTO> Processes

@@ -159,7 +159,7 @@ namespace RenroTia.adTempus.EntityCore
 
 		[IgnoreDataMember]
 		[XmlIgnore()]
-		public override ClassID CID => ClassID.cidProgramExecutionTask;
+		public override ClassID CID => ClassID.ProgramExecutionTask;
         /// <summary>
         /// The related script DTOs go through ReadRelatedDTO and WriteRelatedDTO, not XmlUtil, so
         /// shared instances can come out as references.

@@ -56,7 +56,7 @@ namespace RenroTia.adTempus.EntityCore
 
 		[IgnoreDataMember]
 		[XmlIgnore()]
-		public override ClassID CID => ClassID.cidQueueAgentJoin;
+		public override ClassID CID => ClassID.QueueAgentJoin;
         private JobQueueDTO m_JobQueue;
 		public bool JobQueueSet;
         private RemoteAgentDTO m_Agent;

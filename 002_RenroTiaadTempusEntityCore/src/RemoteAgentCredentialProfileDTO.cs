@@ -49,7 +49,7 @@ namespace RenroTia.adTempus.EntityCore
 
 		[IgnoreDataMember]
 		[XmlIgnore()]
-		public override ClassID CID => ClassID.cidRemoteAgentCredentialProfile;
+		public override ClassID CID => ClassID.RemoteAgentCredentialProfile;
         private CredentialProfileDTO m_CredentialProfile;
 		public bool CredentialProfileSet;
         private RemoteAgentDTO m_RemoteAgent;

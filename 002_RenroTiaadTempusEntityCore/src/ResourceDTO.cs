@@ -88,7 +88,6 @@ public abstract partial class ResourceDTO : ADTObjectDTO, IXmlSerializable
             WriteRelatedDTO(context, writer, "Job", Job);
         #endregion
 
-        CustomWriteXml(context, writer);
     }
     #endregion
     #endregion

@@ -262,7 +262,6 @@ public abstract partial class ResponseActionDTO : ADTObjectDTO, IXmlSerializable
             WriteRelatedDTO(context, writer, "Response", Response);
         #endregion
 
-        CustomWriteXml(context, writer);
     }
     #endregion
     #endregion

@@ -191,7 +191,6 @@ namespace RenroTia.adTempus.EntityCore
 			{
 				WriteRelatedCollection<SecurityRoleDTO>(context, writer, "Roles", Roles);
 			}
-			CustomWriteXml(context, writer);
 		}
 
 		#endregion

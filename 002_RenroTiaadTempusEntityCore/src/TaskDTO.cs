@@ -163,7 +163,6 @@ namespace RenroTia.adTempus.EntityCore
                 this.WriteRelatedDTO(context, writer, "JobStep", this.JobStep);
             }
 
-            CustomWriteXml(context, writer);
         }
 
     }

@@ -187,7 +187,6 @@ namespace RenroTia.adTempus.EntityCore
 			{
                 this.WriteRelatedCollection<JobVariableDTO>(context, writer, "JobVariables", this.JobVariables);
 			}
-			CustomWriteXml(context, writer);
 		}
 		#endregion
         

@@ -1,8 +1,7 @@
 namespace RenroTia.adTempus.Shared
 {
     /// <summary>
-    /// Identifies the class of a stored object; each member is named like the class's key. The
-    /// second group holds other spellings the code uses for twelve of them, with the same values.
+    /// Identifies the class of a stored object; each member is named like the class's key.
     /// </summary>
     public enum ClassID
     {
@@ -87,18 +86,5 @@ namespace RenroTia.adTempus.Shared
         VariableUpdateTask = 79,
         WebRequestTask = 80,
         WMITrigger = 81,
-
-        EventLogMonitorDTO = EventLogMonitor,
-        ExclusionPeriodDTO = ExclusionPeriod,
-        cidExecutionHistoryItem = ExecutionHistoryItem,
-        ClassFileOperationTask = FileOperationTask,
-        ClassFileTrigger = FileTrigger,
-        ClassJobAgentJoin = JobAgentJoin,
-        JobStatusDTO = JobStatus,
-        CID_JobVariable = JobVariable,
-        cidProcessTrigger = ProcessTrigger,
-        cidProgramExecutionTask = ProgramExecutionTask,
-        cidQueueAgentJoin = QueueAgentJoin,
-        cidRemoteAgentCredentialProfile = RemoteAgentCredentialProfile,
     }
 }
