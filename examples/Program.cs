@@ -12,7 +12,9 @@ namespace Examples
             string part = args.Length > 0 ? args[0] : "";
             switch (part)
             {
+                case "scripts": return ScriptsExample.Run();
                 case "transport": return TransportExample.Run();
+                case "reports": return ReportsExample.Run();
                 default:
                     Console.Error.WriteLine("usage: Examples <part>");
                     return 1;
