@@ -58,7 +58,13 @@ Public Class ReportBase
     End Sub
 
     Protected Overrides Function SetDataSource(newSource As Object) As Object
-        DataSource = newSource
+        ' The detail reports are bound to the designer's BindingSource, so the rows go into it.
+        Dim bs As BindingSource = TryCast(DataSource, BindingSource)
+        If bs Is Nothing Then
+            DataSource = newSource
+        Else
+            bs.DataSource = newSource
+        End If
         Return Nothing
     End Function
 

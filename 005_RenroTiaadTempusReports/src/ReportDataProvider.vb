@@ -64,20 +64,19 @@ Public MustInherit Class ReportDataProvider
 
 #Region " Parameters "
 
-    Private m_Parameters As New ReportParameterCollection
+    Private m_Parameters As ReportParameterCollection
 
     Public ReadOnly Property Parameters As ReportParameterCollection
         Get
+            If (m_Parameters Is Nothing) Then
+                m_Parameters = New ReportParameterCollection
+                Me.DefineParameterFields(m_Parameters)
+            End If
             Return m_Parameters
         End Get
     End Property
 
     Friend Sub AddParameterFields(ByVal report As ReportBase)
-        If (m_Parameters Is Nothing) Then
-            m_Parameters = New ReportParameterCollection
-            Me.DefineParameterFields(Me.Parameters)
-        End If
-
         ' Each provider parameter becomes a hidden report parameter. A name that already exists on
         ' the report is left as it is.
         For Each param As ReportParameter In Me.Parameters.Values

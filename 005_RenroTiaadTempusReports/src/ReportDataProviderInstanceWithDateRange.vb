@@ -11,18 +11,18 @@ Public MustInherit Class ReportDataProviderInstanceWithDateRange
 
 
     Public Overrides Function PrepareReport(report As ReportBase) As Boolean
-        ' If base preparation fails, the range is never copied to the report.
-        If Not MyBase.PrepareReport(report) Then
-            Return False
-
-        End If
-
         ' Reports that don't show a date range still prepare successfully; only a
         ' ReportWithDateTimeRange receives the bounds.
         Dim reportWithDatetimeRange = TryCast(report, ReportWithDateTimeRange)
         If reportWithDatetimeRange IsNot Nothing Then
             reportWithDatetimeRange.StartDateTime = StartDateTime
             reportWithDatetimeRange.EndDateTime = EndDateTime
+        End If
+
+        ' The range is copied first, so the document the base preparation builds shows it.
+        If Not MyBase.PrepareReport(report) Then
+            Return False
+
         End If
 
         Return True
