@@ -14,7 +14,6 @@ namespace Examples
             {
                 case "scripts": return ScriptsExample.Run();
                 case "transport": return TransportExample.Run();
-                case "reports": return ReportsExample.Run();
                 default:
                     Console.Error.WriteLine("usage: Examples <part>");
                     return 1;
