@@ -1,0 +1,460 @@
+// Stands in for the Box content API (api.box.com/2.0 and upload.box.com/api/2.0): the folder and
+// file routes that 006_App's Box client sends (list a folder's items, folder and file info, create,
+// rename, delete folders and files, download a file with Range, upload a new file or a new version
+// as multipart/form-data), over HttpListener on a free 127.0.0.1 port. Items and their contents are
+// kept in memory; folder "0" is the root. Requests must carry "Authorization: Bearer <token>" when a
+// token is given. Errors answer with Box's JSON error object.
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
+using System.Web.Script.Serialization;
+
+namespace BoxStandIn
+{
+    /// <summary>
+    /// A Box content API on 127.0.0.1: create it, point the client at <see cref="Url"/>, dispose it.
+    /// </summary>
+    public sealed class BoxServer : IDisposable
+    {
+        private sealed class Item
+        {
+            public string Id;
+            public string Name;
+            public string ParentId;
+            public bool IsFolder;
+            public byte[] Content = new byte[0];
+            public DateTime Modified = DateTime.UtcNow;
+            public int Version = 1;
+        }
+
+        private sealed class BoxError : Exception
+        {
+            public readonly int Status;
+            public readonly string Code;
+
+            public BoxError(int status, string code, string message) : base(message)
+            {
+                Status = status;
+                Code = code;
+            }
+        }
+
+        private readonly Dictionary<string, Item> items = new Dictionary<string, Item>();
+        private readonly JavaScriptSerializer json = new JavaScriptSerializer();
+        private readonly HttpListener listener = new HttpListener();
+        private readonly Thread loop;
+        private readonly string token;
+        private int nextId = 1000;
+
+        /// <summary>
+        /// Starts the server on a free loopback port; a non-empty token is required as bearer token.
+        /// </summary>
+        public BoxServer(string token)
+        {
+            this.token = token;
+            items["0"] = new Item { Id = "0", Name = "All Files", IsFolder = true };
+            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            Port = ((IPEndPoint)probe.LocalEndpoint).Port;
+            probe.Stop();
+            listener.Prefixes.Add(Url + "/");
+            listener.Start();
+            loop = new Thread(Serve) { IsBackground = true };
+            loop.Start();
+        }
+
+        /// <summary>
+        /// The port the server listens on.
+        /// </summary>
+        public int Port { get; private set; }
+
+        /// <summary>
+        /// The server's base URL (API routes under /2.0, uploads under /api/2.0).
+        /// </summary>
+        public string Url
+        {
+            get { return "http://127.0.0.1:" + Port; }
+        }
+
+        /// <summary>
+        /// Stops the server.
+        /// </summary>
+        public void Dispose()
+        {
+            listener.Close();
+        }
+
+        private void Serve()
+        {
+            while (listener.IsListening)
+            {
+                HttpListenerContext context;
+                try
+                {
+                    context = listener.GetContext();
+                }
+                catch (Exception)
+                {
+                    return;
+                }
+                lock (items)
+                {
+                    Handle(context);
+                }
+            }
+        }
+
+        private void Handle(HttpListenerContext context)
+        {
+            HttpListenerResponse response = context.Response;
+            try
+            {
+                if (!string.IsNullOrEmpty(token) && context.Request.Headers["Authorization"] != "Bearer " + token)
+                {
+                    throw new BoxError(401, "unauthorized", "Missing or wrong bearer token.");
+                }
+                Route(context.Request, response);
+            }
+            catch (BoxError e)
+            {
+                WriteJson(response, e.Status, new Dictionary<string, object>
+                {
+                    { "type", "error" }, { "status", e.Status }, { "code", e.Code }, { "message", e.Message }
+                });
+            }
+            catch (Exception e)
+            {
+                WriteJson(response, 500, new Dictionary<string, object>
+                {
+                    { "type", "error" }, { "status", 500 }, { "code", "internal_server_error" }, { "message", e.Message }
+                });
+            }
+            try
+            {
+                response.Close();
+            }
+            catch (Exception)
+            {
+            }
+        }
+
+        private void Route(HttpListenerRequest request, HttpListenerResponse response)
+        {
+            string[] parts = request.Url.AbsolutePath.Trim('/').Split('/');
+            string method = request.HttpMethod;
+            int n = parts.Length;
+            if (n >= 4 && parts[0] == "api" && parts[1] == "2.0" && parts[2] == "files" && method == "POST")
+            {
+                Upload(request, response, n == 4 && parts[3] == "content" ? null : parts[3]);
+                return;
+            }
+            if (n < 2 || parts[0] != "2.0")
+            {
+                throw new BoxError(404, "not_found", "No such route.");
+            }
+            bool folders = parts[1] == "folders";
+            if (!folders && parts[1] != "files")
+            {
+                throw new BoxError(404, "not_found", "No such route.");
+            }
+            if (n == 2 && folders && method == "POST")
+            {
+                Dictionary<string, object> body = ReadJson(request);
+                Item parent = Find(ParentId(body), true);
+                Item folder = Add(parent, (string)body["name"], true);
+                WriteJson(response, 201, Describe(folder));
+                return;
+            }
+            if (n < 3)
+            {
+                throw new BoxError(405, "method_not_allowed", "Method not allowed.");
+            }
+            Item item = Find(parts[2], folders);
+            if (n == 4 && folders && parts[3] == "items" && method == "GET")
+            {
+                ListItems(request, response, item);
+            }
+            else if (n == 4 && !folders && parts[3] == "content" && method == "GET")
+            {
+                Download(request, response, item);
+            }
+            else if (n == 3 && method == "GET")
+            {
+                WriteJson(response, 200, Describe(item));
+            }
+            else if (n == 3 && method == "PUT")
+            {
+                Dictionary<string, object> body = ReadJson(request);
+                if (body.ContainsKey("name"))
+                {
+                    string name = (string)body["name"];
+                    CheckName(name);
+                    CheckFree(item.ParentId, name, item.Id);
+                    item.Name = name;
+                    item.Modified = DateTime.UtcNow;
+                }
+                WriteJson(response, 200, Describe(item));
+            }
+            else if (n == 3 && method == "DELETE")
+            {
+                if (item.Id == "0")
+                {
+                    throw new BoxError(403, "access_denied_insufficient_permissions", "The root folder cannot be deleted.");
+                }
+                bool children = items.Values.Any(i => i.ParentId == item.Id);
+                if (children && request.QueryString["recursive"] != "true")
+                {
+                    throw new BoxError(400, "folder_not_empty", "The folder is not empty.");
+                }
+                Remove(item);
+                response.StatusCode = 204;
+            }
+            else
+            {
+                throw new BoxError(405, "method_not_allowed", "Method not allowed.");
+            }
+        }
+
+        private void ListItems(HttpListenerRequest request, HttpListenerResponse response, Item folder)
+        {
+            int offset = ParseInt(request.QueryString["offset"], 0);
+            int limit = Math.Min(ParseInt(request.QueryString["limit"], 100), 1000);
+            List<Item> children = items.Values.Where(i => i.ParentId == folder.Id)
+                .OrderBy(i => i.IsFolder ? 0 : 1).ThenBy(i => i.Name, StringComparer.Ordinal).ToList();
+            WriteJson(response, 200, new Dictionary<string, object>
+            {
+                { "total_count", children.Count },
+                { "entries", children.Skip(offset).Take(limit).Select(Describe).ToArray() },
+                { "offset", offset },
+                { "limit", limit }
+            });
+        }
+
+        private void Download(HttpListenerRequest request, HttpListenerResponse response, Item file)
+        {
+            byte[] data = file.Content;
+            long start = 0;
+            long end = data.Length - 1;
+            string range = request.Headers["Range"];
+            if (!string.IsNullOrEmpty(range) && range.StartsWith("bytes="))
+            {
+                string[] bounds = range.Substring(6).Split('-');
+                start = long.Parse(bounds[0], CultureInfo.InvariantCulture);
+                if (bounds.Length > 1 && bounds[1].Length > 0)
+                {
+                    end = Math.Min(end, long.Parse(bounds[1], CultureInfo.InvariantCulture));
+                }
+                if (start > end)
+                {
+                    throw new BoxError(416, "requested_range_not_satisfiable", "The range is past the end of the file.");
+                }
+                response.StatusCode = 206;
+                response.AddHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
+            }
+            response.ContentType = "application/octet-stream";
+            response.ContentLength64 = end - start + 1;
+            response.OutputStream.Write(data, (int)start, (int)(end - start + 1));
+        }
+
+        private void Upload(HttpListenerRequest request, HttpListenerResponse response, string fileId)
+        {
+            Dictionary<string, object> attributes = null;
+            byte[] content = null;
+            foreach (KeyValuePair<string, byte[]> part in ReadMultipart(request))
+            {
+                if (part.Key == "attributes")
+                {
+                    attributes = json.Deserialize<Dictionary<string, object>>(Encoding.UTF8.GetString(part.Value));
+                }
+                else if (part.Key == "file")
+                {
+                    content = part.Value;
+                }
+            }
+            if (content == null)
+            {
+                throw new BoxError(400, "bad_request", "The file part is missing.");
+            }
+            Item file;
+            if (fileId != null)
+            {
+                file = Find(fileId, false);
+                file.Version++;
+            }
+            else
+            {
+                if (attributes == null || !attributes.ContainsKey("name"))
+                {
+                    throw new BoxError(400, "bad_request", "The attributes part is missing.");
+                }
+                file = Add(Find(ParentId(attributes), true), (string)attributes["name"], false);
+            }
+            file.Content = content;
+            file.Modified = DateTime.UtcNow;
+            WriteJson(response, 201, new Dictionary<string, object>
+            {
+                { "total_count", 1 }, { "entries", new object[] { Describe(file) } }
+            });
+        }
+
+        private Item Find(string id, bool folder)
+        {
+            Item item;
+            if (!items.TryGetValue(id, out item) || item.IsFolder != folder)
+            {
+                throw new BoxError(404, "not_found", "Item " + id + " not found.");
+            }
+            return item;
+        }
+
+        private Item Add(Item parent, string name, bool folder)
+        {
+            CheckName(name);
+            CheckFree(parent.Id, name, null);
+            Item item = new Item { Id = (nextId++).ToString(CultureInfo.InvariantCulture), Name = name, ParentId = parent.Id, IsFolder = folder };
+            items[item.Id] = item;
+            return item;
+        }
+
+        private void Remove(Item item)
+        {
+            foreach (Item child in items.Values.Where(i => i.ParentId == item.Id).ToList())
+            {
+                Remove(child);
+            }
+            items.Remove(item.Id);
+        }
+
+        private static void CheckName(string name)
+        {
+            if (string.IsNullOrEmpty(name) || name.Contains("/") || name.Contains("\\") || name == "." || name == "..")
+            {
+                throw new BoxError(400, "item_name_invalid", "Item name invalid.");
+            }
+        }
+
+        private void CheckFree(string parentId, string name, string exceptId)
+        {
+            Item other = items.Values.FirstOrDefault(i => i.ParentId == parentId && i.Id != exceptId
+                && string.Equals(i.Name, name, StringComparison.OrdinalIgnoreCase));
+            if (other != null)
+            {
+                throw new BoxError(409, "item_name_in_use", "Item with the same name already exists.");
+            }
+        }
+
+        private static string ParentId(Dictionary<string, object> body)
+        {
+            Dictionary<string, object> parent = body.ContainsKey("parent") ? body["parent"] as Dictionary<string, object> : null;
+            if (parent == null || !parent.ContainsKey("id"))
+            {
+                throw new BoxError(400, "bad_request", "parent.id is required.");
+            }
+            return Convert.ToString(parent["id"], CultureInfo.InvariantCulture);
+        }
+
+        private Dictionary<string, object> Describe(Item item)
+        {
+            Dictionary<string, object> result = new Dictionary<string, object>
+            {
+                { "type", item.IsFolder ? "folder" : "file" },
+                { "id", item.Id },
+                { "etag", item.Version.ToString(CultureInfo.InvariantCulture) },
+                { "name", item.Name },
+                { "size", item.IsFolder ? items.Values.Where(i => i.ParentId == item.Id).Sum(i => (long)i.Content.Length) : item.Content.Length },
+                { "modified_at", item.Modified.ToString("yyyy-MM-dd'T'HH:mm:ss'+00:00'", CultureInfo.InvariantCulture) }
+            };
+            if (item.ParentId != null)
+            {
+                result["parent"] = new Dictionary<string, object> { { "type", "folder" }, { "id", item.ParentId } };
+            }
+            return result;
+        }
+
+        private Dictionary<string, object> ReadJson(HttpListenerRequest request)
+        {
+            using (StreamReader reader = new StreamReader(request.InputStream, Encoding.UTF8))
+            {
+                Dictionary<string, object> body = json.Deserialize<Dictionary<string, object>>(reader.ReadToEnd());
+                if (body == null)
+                {
+                    throw new BoxError(400, "bad_request", "A JSON body is required.");
+                }
+                return body;
+            }
+        }
+
+        private void WriteJson(HttpListenerResponse response, int status, object value)
+        {
+            byte[] data = Encoding.UTF8.GetBytes(json.Serialize(value));
+            response.StatusCode = status;
+            response.ContentType = "application/json";
+            response.ContentLength64 = data.Length;
+            response.OutputStream.Write(data, 0, data.Length);
+        }
+
+        private static List<KeyValuePair<string, byte[]>> ReadMultipart(HttpListenerRequest request)
+        {
+            string type = request.ContentType ?? "";
+            int at = type.IndexOf("boundary=", StringComparison.OrdinalIgnoreCase);
+            if (!type.StartsWith("multipart/form-data", StringComparison.OrdinalIgnoreCase) || at < 0)
+            {
+                throw new BoxError(400, "bad_request", "multipart/form-data is required.");
+            }
+            byte[] boundary = Encoding.ASCII.GetBytes("--" + type.Substring(at + 9).Trim('"'));
+            MemoryStream buffer = new MemoryStream();
+            request.InputStream.CopyTo(buffer);
+            byte[] body = buffer.ToArray();
+            List<KeyValuePair<string, byte[]>> parts = new List<KeyValuePair<string, byte[]>>();
+            int start = IndexOf(body, boundary, 0);
+            while (start >= 0)
+            {
+                int headersStart = start + boundary.Length + 2;
+                int next = IndexOf(body, boundary, headersStart);
+                if (next < 0)
+                {
+                    break;
+                }
+                int headersEnd = IndexOf(body, Encoding.ASCII.GetBytes("\r\n\r\n"), headersStart);
+                string headers = Encoding.UTF8.GetString(body, headersStart, headersEnd - headersStart);
+                int nameAt = headers.IndexOf("name=\"", StringComparison.OrdinalIgnoreCase);
+                string name = nameAt < 0 ? "" : headers.Substring(nameAt + 6, headers.IndexOf('"', nameAt + 6) - nameAt - 6);
+                int dataStart = headersEnd + 4;
+                byte[] data = new byte[next - 2 - dataStart];
+                Array.Copy(body, dataStart, data, 0, data.Length);
+                parts.Add(new KeyValuePair<string, byte[]>(name, data));
+                start = next;
+            }
+            return parts;
+        }
+
+        private static int IndexOf(byte[] data, byte[] pattern, int from)
+        {
+            for (int i = from; i <= data.Length - pattern.Length; i++)
+            {
+                int j = 0;
+                while (j < pattern.Length && data[i + j] == pattern[j])
+                {
+                    j++;
+                }
+                if (j == pattern.Length)
+                {
+                    return i;
+                }
+            }
+            return -1;
+        }
+
+        private static int ParseInt(string text, int fallback)
+        {
+            int value;
+            return int.TryParse(text, NumberStyles.Integer, CultureInfo.InvariantCulture, out value) ? value : fallback;
+        }
+    }
+}
