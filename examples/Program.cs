@@ -15,6 +15,7 @@ namespace Examples
                 case "scripts": return ScriptsExample.Run();
                 case "transport": return TransportExample.Run();
                 case "reports": return ReportsExample.Run();
+                case "dto": return DtoExample.Run();
                 default:
                     Console.Error.WriteLine("usage: Examples <part>");
                     return 1;
