@@ -1,0 +1,157 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports RenroTia.adTempus.Client
+Imports RenroTia.adTempus.EntityCore
+Imports RenroTia.adTempus.Reports
+Imports RenroTia.adTempus.Shared
+Imports RenroTia.adTempus.UIShared
+Imports SchedulerServer
+Imports Xunit
+
+''' <summary>
+''' The stand-in server with two jobs in a group, three runs on Day and one later, a login in a
+''' role with a permission, and a scheduler connected to it.
+''' </summary>
+Public Class ServerFixture
+    Implements IDisposable
+
+    Public Shared ReadOnly Day As New Date(2026, 3, 1)
+    Public ReadOnly Server As New StandInServer
+    Public ReadOnly Scheduler As Scheduler
+
+    Public Sub New()
+        Server.Start()
+        Dim group As New JobGroupDTO With {.Name = "Nightly"}
+        Dim backup As New JobDTO With {.Name = "Backup", .Group = group}
+        backup.Steps.Add(New JobStepDTO With {.StepNumber = 1, .Description = "Copy"})
+        Dim report As New JobDTO With {.Name = "Report", .Group = group}
+        report.Conditions.Add(New JobConditionDTO With {.TargetJobOID = backup.OID, .Description = "Backup succeeded"})
+        Server.Store(group, backup, report, Run(backup, 1, 1, Day.AddHours(1), 75, 20, 5), Run(backup, 2, 2, Day.AddHours(2), 40, 12, 3),
+                     Run(report, 1, 1, Day.AddHours(3), 30, 4, 1), Run(report, 2, 1, Day.AddDays(5), 10, 1, 1))
+        Dim operators As New SecurityRoleDTO With {.Name = "Operators"}
+        Dim alice As New SecurityLoginDTO With {.Name = "alice"}
+        alice.Roles.Add(operators)
+        Server.Store(operators, alice, New AccessControlEntryDTO With {.SecurityEntity = alice, .SecuredObject = backup, .GrantedRightsString = "View", .DeniedRightsString = "Delete"})
+        Scheduler = New Scheduler With {.HostName = "127.0.0.1", .Port = Server.Port}
+        Scheduler.Connect()
+    End Sub
+
+    Private Shared Function Run(job As JobDTO, instance As Integer, status As Integer, start As Date, seconds As Integer, userTime As Integer, kernelTime As Integer) As ExecutionHistoryItemDTO
+        Dim started As DateTimeOffset = start
+        Dim item As New ExecutionHistoryItemDTO With {.Job = job, .InstanceID = instance, .Status = CType(status, JobState), .ExecutionStart = started,
+            .ExecutionFinish = started.AddSeconds(seconds), .UserModeTime = userTime, .KernelModeTime = kernelTime}
+        item.Steps.Add(New ExecutionHistoryStepDTO With {.StepNumber = 1, .ExecutionStart = started, .ExecutionFinish = started.AddSeconds(seconds)})
+        Return item
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Scheduler.Dispose()
+        Server.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Each report prepared through its provider, as the console does, from the stand-in server.
+''' </summary>
+Public Class ReportTests
+    Implements IClassFixture(Of ServerFixture)
+
+    Private ReadOnly fixture As ServerFixture
+
+    Public Sub New(fixture As ServerFixture)
+        Me.fixture = fixture
+    End Sub
+
+    Private Function Prepare(provider As ReportDataProvider, Optional report As ReportBase = Nothing) As ReportBase
+        report = If(report, provider.CreateReport())
+        Dim instance As ReportDataProviderInstance = provider.CreateInstance(New ClientContext(fixture.Scheduler.DataContext))
+        Dim ranged = TryCast(instance, ReportDataProviderInstanceWithDateRange)
+        If ranged IsNot Nothing Then
+            ranged.StartDateTime = ServerFixture.Day
+            ranged.EndDateTime = ServerFixture.Day.AddDays(1)
+        End If
+        Assert.True(instance.PrepareReport(report))
+        Return report
+    End Function
+
+    Private Shared Function Lines(report As ReportBase) As String()
+        Return report.PrintingSystem.Document.ToString().Split({Environment.NewLine}, StringSplitOptions.None).Select(Function(l) l.Trim()).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub JobHistoryShowsTheRunsWithinTheRange()
+        Dim shown = Lines(Prepare(New JobHistoryReportDataProvider))
+        Assert.Contains("2026-03-01 00:00:00 to 2026-03-02 00:00:00", shown)
+        Assert.Equal(2, shown.Count(Function(l) l.StartsWith("Backup ")))
+        Assert.Equal(1, shown.Count(Function(l) l.StartsWith("Report ")))
+        Assert.Contains("Total instances: 3", shown)
+    End Sub
+
+    <Fact>
+    Public Sub JobHistoryGroupsByGroupJobAndStatusWithCounts()
+        Dim report As New JobHistoryReport
+        report.SetGrouping(JobHistoryReport.ReportGroupingCombination.GroupJobStatus)
+        Dim shown = Lines(Prepare(New JobHistoryReportDataProvider, report)).Where(Function(l) Regex.IsMatch(l, "^((Group|Job|Status): .*|\d+)$"))
+        Assert.Equal({"Group: Nightly", "Job: Backup", "Status: 1", "1", "Status: 2", "1", "2", "Job: Report", "Status: 1", "1", "1", "3"}, shown)
+    End Sub
+
+    <Fact>
+    Public Sub JobAccountingSumsElapsedAndCpuTimePerJobAndShowsTheSteps()
+        Dim shown = Lines(Prepare(New JobAccountingReportDataProvider))
+        Assert.Matches("^Total instances: 2\s+115\s+40$", shown.Single(Function(l) l.StartsWith("Total instances: 2")))
+        Assert.Matches("^Total instances: 1\s+30\s+5$", shown.Single(Function(l) l.StartsWith("Total instances: 1")))
+        Assert.Equal(2, shown.Count(Function(l) l.Contains("2026-03-01 01:00:00")))
+    End Sub
+
+    <Fact>
+    Public Sub JobInventoryListsEachJobWithItsStepsAndTheJobsReferringToIt()
+        Dim shown = Lines(Prepare(New JobInventoryReportDataProvider))
+        Assert.Contains("Group Nightly", shown)
+        Assert.Equal({"Backup", "Report"}, shown.Where(Function(l) l = "Backup" OrElse l = "Report"))
+        Assert.Contains("Copy", shown)
+        Assert.Contains(shown, Function(l) Regex.IsMatch(l, "^Report\s+Backup succeeded$"))
+    End Sub
+
+    <Fact>
+    Public Sub SecurityConfigurationShowsEachLoginWithItsRolesAndPermissions()
+        Dim shown = Lines(Prepare(New SecurityConfigurationReportDataProvider))
+        Assert.Contains("alice", shown)
+        Assert.Contains("Operators", shown)
+        Assert.Contains("Job Backup", shown)
+        Assert.Contains("Grant: View", shown)
+        Assert.Contains("Deny:  Delete", shown)
+    End Sub
+
+    <Fact>
+    Public Sub PrepareReportReturnsFalseWhenThereIsNoData()
+        Dim provider As New JobHistoryReportDataProvider
+        Dim instance = CType(provider.CreateInstance(New ClientContext(fixture.Scheduler.DataContext)), ReportDataProviderInstanceWithDateRange)
+        instance.StartDateTime = New Date(1990, 1, 1)
+        instance.EndDateTime = New Date(1990, 1, 2)
+        Assert.False(instance.PrepareReport(provider.CreateReport()))
+    End Sub
+
+    <Fact>
+    Public Sub ProviderParametersReachTheReport()
+        Dim report = Prepare(New JobHistoryReportDataProvider)
+        Assert.Equal(fixture.Scheduler.ServerAddress, report.Parameters("ConnectedServerName").Value)
+        Assert.Equal(CObj(ServerFixture.Day), report.Parameters("StartDateTime").Value)
+    End Sub
+
+    <Fact>
+    Public Sub SavedDefinitionInstantiatesItsReport()
+        Dim definition As New ReportDefinition("history", "History", "Runs of jobs", "JobHistory")
+        definition.StoreLayout(New JobHistoryReport)
+        Dim fileName = Path.GetTempFileName()
+        Try
+            definition.Save(fileName)
+            Dim loaded = ReportDefinition.Load(fileName)
+            loaded.Provider = New JobHistoryReportDataProvider
+            Dim report = loaded.InstantiateReport()
+            Assert.IsType(Of JobHistoryReport)(report)
+            Assert.True(report.HasParameterField("EndDateTime"))
+        Finally
+            File.Delete(fileName)
+        End Try
+    End Sub
+End Class
