@@ -58,13 +58,25 @@ namespace EntityCoreTests
             if (type == typeof(DateTimeOffset)) return new DateTimeOffset(2024, 5, 6, 7, 8, 9, TimeSpan.FromHours(2));
             if (type == typeof(int[])) return new[] { 3, 4 };
             if (type.IsEnum) return Enum.ToObject(type, 1);
+            if (typeof(DTOBase).IsAssignableFrom(type)) return Concrete(type);
+            if (typeof(IDTOList).IsAssignableFrom(type))
+            {
+                var items = (IDTOList)Activator.CreateInstance(type);
+                items.Add(Concrete(type.GetGenericArguments()[0]));
+                return items;
+            }
             if (typeof(System.Collections.IList).IsAssignableFrom(type) && !type.IsArray) return Activator.CreateInstance(type);
             return null;
         }
 
+        private static object Concrete(Type type)
+        {
+            return Activator.CreateInstance(type.Assembly.GetTypes().First(t => type.IsAssignableFrom(t) && !t.IsAbstract));
+        }
+
         /// <summary>
         /// Every class the factory creates reads back to the same XML, empty and with each settable
-        /// property and field set (relations to null, lists empty), and writes no element twice.
+        /// property and field set (relations to an empty object, DTO lists to one, other lists empty), and writes no element twice.
         /// </summary>
         [Theory]
         [MemberData(nameof(ClassKeys))]
