@@ -332,12 +332,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   /// <summary>
   /// Resets this client's settings and cached results after the base state is reset.
   /// </summary>
-  public override void Refresh() {
-    base.Refresh();
+  public override void ResetTransfer() {
+    base.ResetTransfer();
     ResetState();
   }
 
-  protected internal override String EvaluateFunction(ConfigProperty oew) {
+  protected internal override String GetAttributeValue(ConfigProperty oew) {
     bool nfv = !oew.i("APIURL") || !oew.W();
     if (!nfv) {
       return apiUrl.a();
@@ -456,7 +456,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
                           }
                           else {
-                            return base.EvaluateFunction(oew);
+                            return base.GetAttributeValue(oew);
                           }
                         }
                       }
@@ -1964,7 +1964,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
   }
 
-  protected internal override void UploadStream(ByteBuffer sourceStream, long sourceStreamLength) {
+  protected internal override void OnFragmentWritten(ByteBuffer sourceStream, long sourceStreamLength) {
     TextBuilder nx = new TextBuilder();
 
     try {
@@ -2109,7 +2109,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bM(cvar.a());
   }
 
-  protected internal override void SendUploadPart(string url, int method, byte[] postData, int count, bool closeAfter) {
+  protected internal override void SendData(string url, int method, byte[] postData, int count, bool closeAfter) {
     // A negative count sends the whole array.
     bool nfv = count >= 0;
     if (!nfv) count = postData.Length;
@@ -2140,7 +2140,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
   }
 
-  protected internal override void ClearRequestState() {
+  protected internal override void FinishTransfer() {
     requestKind = 0;
 
     // During a part retry only header lists are cleared, not the base state the retry still needs.
@@ -2148,7 +2148,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       bep.Clear();
       customHeaders.Clear();
     }
-    else base.ClearRequestState();
+    else base.FinishTransfer();
 
     bs("");
     bK("");
@@ -2158,7 +2158,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     ((IGlacierOperations) this).i("");
   }
 
-  protected internal override void ThrowResponseError(TextBuilder result) {
+  protected internal override void WriteRequestLog(TextBuilder result) {
     TextBuilder cvar = new TextBuilder();
     SetupJsonWriter();
 

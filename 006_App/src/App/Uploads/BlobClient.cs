@@ -219,10 +219,10 @@ storePrefixList=value;}
 public bool GetUseHttps(){
 return useHttps;}
 public void SetUseHttps(bool value){
-useHttps=value;}public override void Reset(){
-base.Reset();
+useHttps=value;}public override void ResetTransfer(){
+base.ResetTransfer();
 this.ResetState();}
-protected internal override string GetPropertyValue(ConfigProperty property){
+protected internal override string GetAttributeValue(ConfigProperty property){
 int index;ListingItem item;
 if(property.NameIs("APIVersion")&&property.IsGet()){
 return "2019-02-02";}
@@ -364,7 +364,7 @@ if((property.NameIs("StorePrefixList"))){
 if((property.IsGet()))return GetStorePrefixList()? "True" : "False";
 SetStorePrefixList(property.GetBool());
 return "";}
-return base.GetPropertyValue(property);}
+return base.GetAttributeValue(property);}
 public void AbortCopyBlob(string destBlob,string copyIdValue){
 this.CheckContainer();
 ValidateName(destBlob,"DestBlob must be specified when calling this method.",true);
@@ -1417,7 +1417,7 @@ if(usedTempFile)DeleteTempFile(tempFile.Value());
 ResetRequest();}}
 private void CheckContainer(){
 if(containerName.Length()==0)throw new ProviderException(604,"The Container property must be set before calling this method.");}
-protected internal override void WriteBlockStream(ByteBuffer data,long offset){
+protected internal override void OnFragmentWritten(ByteBuffer data,long offset){
 bool savedAutoAdd=autoAddBlocks;
 bool savedEncode=encodeBlockIds;
 // Each fragment is added and id-encoded regardless of the caller's settings, so the final commit
@@ -1527,7 +1527,7 @@ text.Append(": ");
 text.Append(entry.GetValue());
 text.Append("\r\n");}
 base.SetRequestHeaderText(text.Value());}
-protected internal override void SendRequest(string url,int method,byte[] body,int length,bool flag){
+protected internal override void SendData(string url,int method,byte[] body,int length,bool flag){
 // A negative length means the whole body array.
 if(!(length>=0))length=body.Length;
 try{
@@ -1547,13 +1547,13 @@ Transmit(method,flag);}finally{
 if(!(inBlockUpload))ResetProgress();
 ClearRequestData();
 ResetRequest();}}
-protected internal override void ResetRequest(){
-base.ResetRequest();
+protected internal override void FinishTransfer(){
+base.FinishTransfer();
 SetAuthorization("");
 base.SetResponseStatus("");
 base.SetRequestHeaderText("");
 ((IGlacierOperations)this).SetOperation("");}
-protected internal override void CheckServiceError(){
+protected internal override void OnErrorResponse(){
 string errorCode=GetResponseHeader("x-ms-error-code");
 // Only responses carrying x-ms-error-code raise an error here. Errors raised while building the
 // message are ignored.
@@ -1567,7 +1567,7 @@ if(!(message.Length()<=0)){
 if(message.Contains("AuthenticationFailed")){
 throw new ProviderException(603,message.Value());}
 throw new ProviderException(600,message.Value());}}
-protected internal override void ParseErrorResponse(TextBuilder response){
+protected internal override void WriteRequestLog(TextBuilder response){
 TextBuilder message=new TextBuilder();
 ResetXmlReader();
 try{

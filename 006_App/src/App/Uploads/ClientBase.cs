@@ -2,7 +2,7 @@ using System;
 
 namespace App.Uploads {
   /// <exclude/>
-  internal abstract class ClientBase: PathParser
+  internal abstract partial class ClientBase: PathParser
   {
     TextBuilder textBuffer = new TextBuilder();
     protected internal XPathCursor SetupNavigator;

@@ -277,13 +277,13 @@ namespace App.Uploads
 			return sharedDriveItems;
 		}
 
-		public override void Refresh()
+		public override void ResetTransfer()
 		{
-			base.Refresh();
+			base.ResetTransfer();
 			this.InitializeFields();
 		}
 
-		protected internal override string EvaluateFunction(ConfigProperty property)
+		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
 			int index;
 			TextBuilder fileName;
@@ -399,7 +399,7 @@ namespace App.Uploads
 			}
 			else
 			{
-				return base.EvaluateFunction(property);
+				return base.GetAttributeValue(property);
 			}
 			return "";
 		}
@@ -2134,7 +2134,7 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void UploadChunk(ByteBuffer chunk, long totalLength)
+		protected internal override void OnFragmentWritten(ByteBuffer chunk, long totalLength)
 		{
 			useAbsoluteUrl = true;
 			this.SetContentRangeHeaders((long)chunk.GetLength(), transferOffset, transferOffset + chunk.GetLength() - 1L, totalLength);
@@ -2275,7 +2275,7 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void SendRequestWithContent(string path, int method, byte[] content, int length, bool readResponse)
+		protected internal override void SendData(string path, int method, byte[] content, int length, bool readResponse)
 		{
 			TextBuilder url;
 			if (length < 0)
@@ -2297,16 +2297,16 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void EndRequest()
+		protected internal override void FinishTransfer()
 		{
 			if (!keepRequestOpen)
 			{
 				useAbsoluteUrl = false;
-				base.EndRequest();
+				base.FinishTransfer();
 			}
 		}
 
-		protected internal override void ParseErrorResponse(TextBuilder response)
+		protected internal override void WriteRequestLog(TextBuilder response)
 		{
 			TextBuilder message = new TextBuilder();
 			SetupJsonWriter();

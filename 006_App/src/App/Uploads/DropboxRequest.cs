@@ -229,14 +229,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            uploadSessionId.M(s);
        }
 
-       public override void Refresh() {
-           base.Refresh();
+       public override void ResetTransfer() {
+           base.ResetTransfer();
            // ResetState runs after the base refresh, so every setting, cursor and stored result
            // goes back to its default.
            ResetState();
        }
 
-       protected internal override string EvaluateFunction(ConfigProperty ln) {
+       protected internal override string GetAttributeValue(ConfigProperty ln) {
             // Each branch below returns the current value when its W() check holds. Otherwise it
             // stores the new value and falls through to the empty return. The three account
             // entries are read-only.
@@ -334,7 +334,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                 SetThumbnailSize(ln.u());
             }
             else {
-                return base.EvaluateFunction(ln);
+                return base.GetAttributeValue(ln);
             }
             return "";
        }
@@ -1750,7 +1750,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param b data chunk to be sent
 //* @param totalLength total length of the upload
 //***************************************************************************
-       protected internal override void UploadChunk(ByteBuffer b, long totalLength) {
+       protected internal override void OnFragmentWritten(ByteBuffer b, long totalLength) {
            // The first chunk opens a session and carries no arg header. Every later chunk is
            // appended under the stored session id at offset bej.
            if (uploadSessionId.h() != 0) {
@@ -1845,7 +1845,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param bLength length of byte array
 //* @param WebRequest is this a webrequest?
 //***************************************************************************
-       protected internal override void SendRequestBody(string m, int rType, byte[] s, int bLength, bool WebRequest) {
+       protected internal override void SendData(string m, int rType, byte[] s, int bLength, bool WebRequest) {
            TextBuilder temp=new TextBuilder(), temp2=new TextBuilder(), tempType=new TextBuilder();
 
            // A negative length means the whole array is sent.
@@ -1890,19 +1890,19 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        //Resets the per-request flags... called with every API call
-       protected internal override void Cleanup() {
+       protected internal override void FinishTransfer() {
            noAuthorization = false;
            noContentType = false;
            skipHeaders = false;
 
-           base.Cleanup();
+           base.FinishTransfer();
        }
 
        //*************************************************************************
        //* Overridden Error handler which grabs the correct error information from
        //* the associated json response
        //*************************************************************************
-       protected internal override void ThrowServerError(TextBuilder resBody) {
+       protected internal override void WriteRequestLog(TextBuilder resBody) {
            TextBuilder errorMessage=new TextBuilder();
 
            SetupJsonWriter();

@@ -243,9 +243,9 @@ namespace App.Uploads
 		//Methods
 		private GlacierEventListener listener = null;
 
-		public override void cU()
+		public override void ResetTransfer()
 		{
-			base.cU();
+			base.ResetTransfer();
 			Reset();
 		}
 
@@ -305,7 +305,7 @@ namespace App.Uploads
 		/// The read-only entries answer only reads. A write to them falls through to base.F.
 		/// Settable entries return an empty string after a write.
 		/// </summary>
-		protected internal override string F(ConfigProperty property)
+		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
 			if(property.i("RequestId") && property.W())
 			{
@@ -418,14 +418,14 @@ namespace App.Uploads
 			}
 			if(property.i("LastCanonicalRequest") && property.W())
 			{
-				return signer.C();
+				return signer.GetCanonicalRequest();
 			}
 			if(property.i("LastStringToSign") && property.W())
 			{
-				return signer.d();
+				return signer.GetStringToSign();
 			}
 
-			return base.F(property);
+			return base.GetAttributeValue(property);
 		}
 
 		public void AbortMultipartUpload(string vault, string multipartUploadId)
@@ -667,7 +667,7 @@ namespace App.Uploads
 		private string UrlEncode(string value)
 		{
 			bev.x();
-			SignatureBuilder.j(value, bev);
+			SignatureBuilder.UriEncodeInto(value, bev);
 			return bev.a();
 		}
 
@@ -699,7 +699,7 @@ namespace App.Uploads
 			{
 				int length = remaining.h() > chunkSize ? chunkSize : remaining.h();
 				chunk.y(remaining.a(), length);
-				SignatureBuilder.P(chunk, output);
+				SignatureBuilder.HashSha256(chunk, output);
 				chunkHashes.v(output.a(), output.h());
 				if(length == remaining.h())
 				{
@@ -736,7 +736,7 @@ namespace App.Uploads
 				while(level.h() >= 64)
 				{
 					pair.y(level.a(), 64);
-					SignatureBuilder.P(pair, output);
+					SignatureBuilder.HashSha256(pair, output);
 					current.v(output.a(), output.h());
 					if(64 == level.h())
 					{
@@ -753,7 +753,7 @@ namespace App.Uploads
 			// partHashes, so the part roots can later be combined into the whole-archive hash.
 			if(encode)
 			{
-				SignatureBuilder.N(current, output);
+				SignatureBuilder.Sha256HexString(current, output);
 			}
 			else
 			{
@@ -782,7 +782,7 @@ namespace App.Uploads
 				TextBuilder hexHash = new TextBuilder();
 				archiveSize += part.u();
 				hexHash.M(part.f());
-				SignatureBuilder.i(hexHash, hash);
+				SignatureBuilder.Sha256Latin1(hexHash, hash);
 				partHashes.v(hash.a(), hash.h());
 			}
 		}
@@ -943,8 +943,8 @@ namespace App.Uploads
 
 		private void ResetSigner()
 		{
-			signer.a();
-			signer.l(AccountId(), GetAccessKey(), "glacier");
+			signer.ResetState();
+			signer.SetCredentials(AccountId(), GetAccessKey(), "glacier");
 		}
 
 		public bool HasJobs()
@@ -1508,7 +1508,7 @@ namespace App.Uploads
 					archiveSize += body.h();
 					ComputeTreeHash(body, partHash, false);
 					partHashes.v(partHash.a(), partHash.h());
-					SignatureBuilder.N(partHash, hash);
+					SignatureBuilder.Sha256HexString(partHash, hash);
 					t("x-amz-sha256-tree-hash", hash.a());
 
 					partHash.M("bytes ");
@@ -1523,7 +1523,7 @@ namespace App.Uploads
 					break;
 			}
 			TV(Codec.cZ(body.a()));
-			SignatureBuilder.k(body, contentHash);
+			SignatureBuilder.HashSha256Hex(body, contentHash);
 			// Only the two upload operations send the body hash as its own header. The hash is
 			// still computed for every request because signing uses it.
 			if(operation == 8 || operation == 19)
@@ -1785,7 +1785,7 @@ namespace App.Uploads
 			TextBuilder authorization = new TextBuilder();
 			GetRegionFromUrl(url, urlRegion);
 			ResetSigner();
-			signer.e(false, method, urlRegion.a(), url, base.J, bep, contentHash.a(), authorization);
+			signer.Sign(false, method, urlRegion.a(), url, base.J, bep, contentHash.a(), authorization);
 			bO(authorization.a());
 		}
 
@@ -2041,15 +2041,15 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void p(string name, int index, byte[] data, int length, bool last)
+		protected internal override void SendData(string name, int index, byte[] data, int length, bool last)
 		{
 		}
 
-		protected internal override void RM(TextBuilder value)
+		protected internal override void WriteRequestLog(TextBuilder value)
 		{
 		}
 
-		protected internal override void RZ(TextBuilder value)
+		protected internal override void WriteResponseLog(TextBuilder value)
 		{
 		}
 		public void RaiseJobListed(int action, string archiveId, long archiveSize, string archiveTreeHash, bool completed, string completionDate, string creationDate, string description, string jobId, string retrievalByteRange, string treeHash, int statusCode, string statusMessage, string vaultArn, long inventorySize)

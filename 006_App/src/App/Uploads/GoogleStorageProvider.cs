@@ -36,7 +36,7 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 	{
 		return defaultList;
 	}
-    protected internal override string GetConfigValue(ConfigProperty property)
+    protected internal override string GetAttributeValue(ConfigProperty property)
 	{
 		if (property.i("AccessKey"))
 		{
@@ -61,7 +61,7 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 		}
 		else
 		{
-			return base.GetConfigValue(property);
+			return base.GetAttributeValue(property);
 		}
 		return "";
 	}
@@ -70,10 +70,10 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 	{
 		// Unrecognised or empty classes read as 1, matching the default branch of SetStorageClass,
 		// which clears the value.
-		if (RegionStore.W("MULTI_REGIONAL")) return 2;
-		if (RegionStore.W("REGIONAL")) return 3;
-		if (RegionStore.W("NEARLINE")) return 4;
-		if (RegionStore.W("COLDLINE")) return 5;
+		if (storageClassBuffer.W("MULTI_REGIONAL")) return 2;
+		if (storageClassBuffer.W("REGIONAL")) return 3;
+		if (storageClassBuffer.W("NEARLINE")) return 4;
+		if (storageClassBuffer.W("COLDLINE")) return 5;
 		return 1;
 	}
 	private
@@ -82,19 +82,19 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 		switch (storageClass)
 		{
 			case 2:
-				RegionStore.M("MULTI_REGIONAL");
+				storageClassBuffer.M("MULTI_REGIONAL");
 				break;
 			case 3:
-				RegionStore.M("REGIONAL");
+				storageClassBuffer.M("REGIONAL");
 				break;
 			case 4:
-				RegionStore.M("NEARLINE");
+				storageClassBuffer.M("NEARLINE");
 				break;
 			case 5:
-				RegionStore.M("COLDLINE");
+				storageClassBuffer.M("COLDLINE");
 				break;
 			default :
-				RegionStore.x();
+				storageClassBuffer.x();
 				break;
 		}
 	}

@@ -180,13 +180,13 @@ namespace App.Uploads
 			}
 		}
 
-		public override void Refresh()
+		public override void ResetTransfer()
 		{
-			base.Refresh();
+			base.ResetTransfer();
 			this.InitializeState();
 		}
 
-		protected internal override string EvaluateFunction(ConfigProperty property)
+		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
 			bool skip = !property.i("CreatePermission");
 			if (!skip)
@@ -218,7 +218,7 @@ namespace App.Uploads
 				}
 				else
 				{
-					return base.EvaluateFunction(property);
+					return base.GetAttributeValue(property);
 				}
 			}
 			return "";
@@ -881,7 +881,7 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void SendPayload(string url, int method, byte[] data, int length, bool flag)
+		protected internal override void SendData(string url, int method, byte[] data, int length, bool flag)
 		{
 			if (length < 0)
 			{
@@ -907,14 +907,14 @@ namespace App.Uploads
 			}
 		}
 
-		protected internal override void ResetWriteState()
+		protected internal override void FinishTransfer()
 		{
 			this.usingDataNodeUrl = false;
 			this.bn(0);
-			base.ResetWriteState();
+			base.FinishTransfer();
 		}
 
-		protected internal override void ThrowRemoteError(TextBuilder response)
+		protected internal override void WriteRequestLog(TextBuilder response)
 		{
 			TextBuilder message = new TextBuilder();
 			base.SetupJsonWriter();

@@ -50,14 +50,14 @@ namespace App.Uploads
 			return this.defaultObjects;
 		}
 
-		protected internal override string GetConfigValue(ConfigProperty property)
+		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
 			bool supported = !property.i("EnableTransferAcceleration") && !property.i("UseTransferAcceleration") && !property.i("ProductToken") && !property.i("UserToken") && !property.i("UseServerSideEncryption");
 			if (!supported)
 			{
 				throw new ProviderException(202, "Unknown config property name \"" + property.q() + "\".");
 			}
-			return base.GetConfigValue(property);
+			return base.GetAttributeValue(property);
 		}
 
 		public override void FireFragmentComplete(int fragmentNumber, int fragmentCount, bool[] interrupt)

@@ -42,14 +42,14 @@ namespace App.Uploads {
 		/// The "StorageClass" property is both read and written here: a read returns the index as a
 		/// decimal string, a write stores it and returns an empty string.
 		/// </summary>
-		protected internal override string GetConfigValue(ConfigProperty property) {
+		protected internal override string GetAttributeValue(ConfigProperty property) {
 			if (property.i("StorageClass")) {
 				if (property.W()) {
 					return GetStorageClassIndex().ToString();
 				}
 				SetStorageClassIndex(property.u());
 			} else {
-				return base.GetConfigValue(property);
+				return base.GetAttributeValue(property);
 			}
 			return "";
 		}
@@ -59,22 +59,22 @@ namespace App.Uploads {
 		/// set, reads back as 1.
 		/// </summary>
 		private int GetStorageClassIndex() {
-			if (RegionStore.W("REDUCED_REDUNDANCY")) {
+			if (storageClassBuffer.W("REDUCED_REDUNDANCY")) {
 				return 2;
 			}
-			if (RegionStore.W("STANDARD_IA")) {
+			if (storageClassBuffer.W("STANDARD_IA")) {
 				return 3;
 			}
-			if (RegionStore.W("ONEZONE_IA")) {
+			if (storageClassBuffer.W("ONEZONE_IA")) {
 				return 4;
 			}
-			if (RegionStore.W("INTELLIGENT_TIERING")) {
+			if (storageClassBuffer.W("INTELLIGENT_TIERING")) {
 				return 5;
 			}
-			if (RegionStore.W("GLACIER")) {
+			if (storageClassBuffer.W("GLACIER")) {
 				return 6;
 			}
-			if (RegionStore.W("DEEP_ARCHIVE")) {
+			if (storageClassBuffer.W("DEEP_ARCHIVE")) {
 				return 7;
 			}
 			return 1;
@@ -87,25 +87,25 @@ namespace App.Uploads {
 		private void SetStorageClassIndex(int storageClass) {
 			switch(storageClass) {
 			case 2:
-				RegionStore.M("REDUCED_REDUNDANCY");
+				storageClassBuffer.M("REDUCED_REDUNDANCY");
 				break;
 			case 3:
-				RegionStore.M("STANDARD_IA");
+				storageClassBuffer.M("STANDARD_IA");
 				break;
 			case 4:
-				RegionStore.M("ONEZONE_IA");
+				storageClassBuffer.M("ONEZONE_IA");
 				break;
 			case 5:
-				RegionStore.M("INTELLIGENT_TIERING");
+				storageClassBuffer.M("INTELLIGENT_TIERING");
 				break;
 			case 6:
-				RegionStore.M("GLACIER");
+				storageClassBuffer.M("GLACIER");
 				break;
 			case 7:
-				RegionStore.M("DEEP_ARCHIVE");
+				storageClassBuffer.M("DEEP_ARCHIVE");
 				break;
 			default:
-				RegionStore.x();
+				storageClassBuffer.x();
 				break;
 			}
 		}

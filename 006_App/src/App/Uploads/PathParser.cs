@@ -5,7 +5,7 @@ using System.Security.Cryptography;
 
 namespace App.Uploads
 {
-  internal abstract class PathParser : TransferEngine
+  internal abstract partial class PathParser : TransferEngine
   {
     protected internal bool AccumulatePages;
     private bool allowTransferEventOnly;

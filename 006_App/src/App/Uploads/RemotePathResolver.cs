@@ -14,7 +14,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		controller = transferController;
 		Resolving = false;
 	}
-	protected internal override void HandleEvent(LocalFileInfo file)
+	protected internal override void ApplyLocalFileInfo(LocalFileInfo file)
 	{
 		if (controller != null) controller.SetLocalFile(file);
 	}

@@ -291,13 +291,13 @@ namespace App.Uploads
             searchMarker.Set(value);
         }
         // Resets the control to its default state.
-        public override void Refresh()
+        public override void ResetTransfer()
         {
-            base.Refresh();
+            base.ResetTransfer();
             Reset();
         }
 
-        protected internal override string EvaluateFunction(ConfigProperty property)
+        protected internal override string GetAttributeValue(ConfigProperty property)
         {
             int index;
             TextBuilder result;
@@ -397,7 +397,7 @@ namespace App.Uploads
             }
             else
             {
-                return base.EvaluateFunction(property);
+                return base.GetAttributeValue(property);
             }
             return "";
         }
@@ -1593,7 +1593,7 @@ namespace App.Uploads
                 ClearContentLength();
             }
         }
-        protected internal override void UploadFragment(ByteBuffer fragment, long totalSize)
+        protected internal override void OnFragmentWritten(ByteBuffer fragment, long totalSize)
         {
             urlIsEncoded = isAbsoluteUrl = omitAuthorization = true;
             // Content-Range is inclusive on both ends, so a 320-byte fragment starting at 640 of
@@ -1723,13 +1723,13 @@ namespace App.Uploads
             }
         }
 
-        protected internal override void ResetRequestFlags()
+        protected internal override void FinishTransfer()
         {
             skipQueryParams = isAbsoluteUrl = omitAuthorization = urlIsEncoded = false;
-            base.ResetRequestFlags();
+            base.FinishTransfer();
         }
 
-        protected internal override void ProcessError(TextBuilder response)
+        protected internal override void WriteRequestLog(TextBuilder response)
         {
             TextBuilder message = new TextBuilder();
             SetupJsonWriter();

@@ -160,7 +160,7 @@ namespace App.Uploads {
     resumeUploadIdBuffer.x(); 
     profileBuffer.x(); 
     profileDirBuffer.x();
-    signer.V(); 
+    signer.ClearProfileValues(); 
     payloadHashBuffer.x(); 
     bucketBuffer.x(); 
     contentDispositionBuffer.x(); 
@@ -561,7 +561,7 @@ namespace App.Uploads {
     ud.C("<VersioningConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></VersioningConfiguration>", a?"Enabled":"Suspended");
     C(uc.a(), 5, ud.a());
    }
-   public override void ResetState() { base.ResetState(); this.ResetFields(); }
+   public override void ResetTransfer() { base.ResetTransfer(); this.ResetFields(); }
    public void ClearState() {
     base.E.S(); 
     metadataItems.Clear();
@@ -569,7 +569,7 @@ namespace App.Uploads {
     extraHeadersBuffer.x();
     this.e();
    }
-   protected internal override string GetConfigValue(ConfigProperty a) {
+   protected internal override string GetAttributeValue(ConfigProperty a) {
    int no;
     if (a.i("AWSProfile")) {
      if (!a.W()) {
@@ -683,10 +683,10 @@ namespace App.Uploads {
     }
    }
    else if (a.i("LastCanonicalRequest") && a.W()) {
-     return signer.C();
+     return signer.GetCanonicalRequest();
    }
    else if (a.i("LastStringToSign") && a.W()) {
-     return signer.d();
+     return signer.GetStringToSign();
    }
    else if (a.i("MaxObjects")) {
     if (!a.W()) {
@@ -893,7 +893,7 @@ namespace App.Uploads {
      }
     }
     else {
-     return base.GetConfigValue(a);
+     return base.GetAttributeValue(a);
     }
     return "";
    }
@@ -1197,8 +1197,8 @@ namespace App.Uploads {
      AddQueryParams(true);
      DetectSigningRegion(url.a(), da);
      ConfigureSigner();
-     signer.k(b);
-     signer.e(true, "GET", da.a(), url.a(), base.J, bep, "UNSIGNED-PAYLOAD", bev);
+     signer.SetExpires(b);
+     signer.Sign(true, "GET", da.a(), url.a(), base.J, bep, "UNSIGNED-PAYLOAD", bev);
      BuildRequestUrl(url.a(), bev);
     }
     finally {
@@ -1224,7 +1224,7 @@ namespace App.Uploads {
     finally {
      base.wI();
     }
-    a(contentBuffer, true);
+    this.a(contentBuffer, true);
     etagBuffer.M(Ug("ETag"));
     contentRangeBuffer.M(Ug("Content-Range"));
     if (contentRangeBuffer.h()>0) {
@@ -1340,7 +1340,7 @@ namespace App.Uploads {
      skipSigning = false;
      this.ww();
     }
-    a(contentBuffer, true);
+    this.a(contentBuffer, true);
     etagBuffer.M(Ug("ETag"));
     contentRangeBuffer.M(Ug("Content-Range"));
     if (contentRangeBuffer.h()>0) {
@@ -1752,11 +1752,11 @@ namespace App.Uploads {
     throw new ProviderException("Unsupported algorithm");
    }
    private void ConfigureSigner() {
-    signer.a();
-    signer.l (GetAccessKey(), GetSessionToken(), "s3");
-    signer.H(provider==1 || provider==2);
-    signer.q(provider!=2);
-    signer.C(signingTime);
+    signer.ResetState();
+    signer.SetCredentials(GetAccessKey(), GetSessionToken(), "s3");
+    signer.SetKeepPathSlashes(provider==1 || provider==2);
+    signer.SetStrictEncoding(provider!=2);
+    signer.SetFixedTime(signingTime);
    }
    private void InitSubresources () {
     subresourceNames.o();
@@ -1955,19 +1955,19 @@ namespace App.Uploads {
     }
    }
    private void LoadProfile(string a) {
-    signer.b(a, profileDirBuffer.a());
+    signer.LoadProfile(a, profileDirBuffer.a());
     // Profile credentials count as loaded only when the profile gives an access key; this decides
     // whether EC2 instance credentials are used instead.
-    profileCredentialsLoaded = M(signer.k())>0;
+    profileCredentialsLoaded = M(signer.GetProfileAccessKey())>0;
     if (profileCredentialsLoaded) {
-     SetAccessKey(signer.k());
-     SetSessionToken(signer.m());
-     if (M(signer.pa())>0) {
-      sessionTokenBuffer.M(signer.pa());
+     SetAccessKey(signer.GetProfileAccessKey());
+     SetSessionToken(signer.GetProfileSecretKey());
+     if (M(signer.GetSessionToken())>0) {
+      sessionTokenBuffer.M(signer.GetSessionToken());
      }
     }
-    if (M(signer.t())>0) {
-     SetRegion(signer.t());
+    if (M(signer.GetRegion())>0) {
+     SetRegion(signer.GetRegion());
     }
    }
    private void LoadInstanceCredentials () {
@@ -2048,7 +2048,7 @@ namespace App.Uploads {
      }
      else if (b && T("CommonPrefixes", H())==0) {
       for(int kdx=q(), pdx=1;pdx<=kdx;pdx++) {
-       b(url.a(), pdx);
+       this.b(url.a(), pdx);
        RenameFile(bucketBuffer.a(), N());
        if (storePrefixList) prefixList.C(N());
       }
@@ -2251,7 +2251,7 @@ namespace App.Uploads {
    /// number, then moves on the byte count and the part number so the next fragment becomes the
    /// next part.
    /// </summary>
-   protected internal override void cQ(ByteBuffer a, long b) {
+   protected internal override void OnFragmentWritten(ByteBuffer a, long b) {
     try {
      var url = new TextBuilder();
      BuildObjectUrl(bucketBuffer.a(), partObjectNameBuffer.a(), url);
@@ -2347,7 +2347,7 @@ namespace App.Uploads {
     if (payloadHashBuffer.h()==0) {
      var h = new TextBuilder();
      h.X(a, b);
-     SignatureBuilder.k(h, payloadHashBuffer);
+     SignatureBuilder.HashSha256Hex(h, payloadHashBuffer);
     }
     t("x-amz-content-sha256", payloadHashBuffer.a());
    }
@@ -2513,7 +2513,7 @@ namespace App.Uploads {
      X(a, doc);
      DetectSigningRegion(b, host);
      ConfigureSigner();
-     signer.e(false, doc.a(), host.a(), b, base.J, bep, payloadHashBuffer.a(), signature);
+     signer.Sign(false, doc.a(), host.a(), b, base.J, bep, payloadHashBuffer.a(), signature);
      bO(signature.a());
     }
    }
@@ -2529,7 +2529,7 @@ namespace App.Uploads {
     }
     base.bM(doc.a());
    }
-   protected internal override void p(string a, int b, byte[] c, int d, bool g) {
+   protected internal override void SendData(string a, int b, byte[] c, int d, bool g) {
     if (d<0) d=c.Length;
     try {
      var doc = new TextBuilder();
@@ -2558,8 +2558,8 @@ namespace App.Uploads {
      this.ww();
     }
    }
-   protected internal override void ww() {
-    base.ww();
+   protected internal override void FinishTransfer() {
+    base.FinishTransfer();
     payloadHashBuffer.x();
     includePayloadMd5 = false;
     bO("");
@@ -2567,7 +2567,7 @@ namespace App.Uploads {
     base.bM("");
     base.i("");
    }
-   protected internal override void ThrowResponseError (TextBuilder a) {
+   protected internal override void WriteRequestLog (TextBuilder a) {
     var msg = new TextBuilder();
     this.JJ();
     try {

@@ -1,0 +1,108 @@
+using System;
+using System.IO;
+using System.Security.Cryptography;
+
+namespace App.Uploads
+{
+    /// <summary>
+    /// Upload or download stream handle: a Stream over the wrapped stream <see cref="g"/>.
+    /// </summary>
+    internal class TransferStream : Stream
+    {
+        /// <summary>The wrapped stream.</summary>
+        public Stream g;
+
+        public TransferStream(Stream inner) { g = inner; }
+
+        /// <summary>True when the stream can seek.</summary>
+        public bool CanSeekStream() { return g.CanSeek; }
+        public bool I() { return CanSeekStream(); }
+
+        /// <summary>Seeks to an absolute position.</summary>
+        public void SeekTo(long position) { g.Seek(position, SeekOrigin.Begin); }
+        public void Z(long position) { SeekTo(position); }
+
+        /// <summary>Reads into part of a buffer; returns the bytes read.</summary>
+        public int w(byte[] buffer, int offset, int count) { return Read(buffer, offset, count); }
+
+        /// <summary>Reads until the buffer is full or the end is reached; returns the bytes read.</summary>
+        public int ReadFully(byte[] buffer)
+        {
+            int total = 0, read;
+            while (total < buffer.Length && (read = Read(buffer, total, buffer.Length - total)) > 0) total += read;
+            return total;
+        }
+        public int cJ(byte[] buffer) { return ReadFully(buffer); }
+
+        /// <summary>Finishes the stream (writes any final data).</summary>
+        public virtual void Finish() { g.Flush(); }
+        public void F() { Finish(); }
+
+        /// <summary>Closes the stream.</summary>
+        public void s() { Close(); }
+
+        public override bool CanRead { get { return g.CanRead; } }
+        public override bool CanSeek { get { return g.CanSeek; } }
+        public override bool CanWrite { get { return g.CanWrite; } }
+        public override long Length { get { return g.Length; } }
+        public override long Position { get { return g.Position; } set { g.Position = value; } }
+        public override void Flush() { g.Flush(); }
+        public override int Read(byte[] buffer, int offset, int count) { return g.Read(buffer, offset, count); }
+        public override long Seek(long offset, SeekOrigin origin) { return g.Seek(offset, origin); }
+        public override void SetLength(long value) { g.SetLength(value); }
+        public override void Write(byte[] buffer, int offset, int count) { g.Write(buffer, offset, count); }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) g.Dispose();
+            base.Dispose(disposing);
+        }
+    }
+
+    /// <summary>Input stream over a local file.</summary>
+    internal class ReadStream : TransferStream
+    {
+        public ReadStream(string path) : base(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)) { }
+    }
+
+    /// <summary>Input stream over a local file, used to hash file content.</summary>
+    internal class EncryptStream : TransferStream
+    {
+        public EncryptStream(string path) : base(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)) { }
+    }
+
+    /// <summary>
+    /// Download target that decrypts what is written to it into another stream; Finish writes the
+    /// final block (and fails on bad padding).
+    /// </summary>
+    internal class DecryptionStream : TransferStream
+    {
+        private readonly CryptoStream crypto;
+
+        public DecryptionStream(TransferStream target, ICryptoTransform decryptor) : base(target)
+        {
+            crypto = new CryptoStream(new NonClosingStream(target), decryptor, CryptoStreamMode.Write);
+        }
+
+        public override bool CanRead { get { return false; } }
+        public override bool CanSeek { get { return false; } }
+        public override bool CanWrite { get { return true; } }
+        public override void Write(byte[] buffer, int offset, int count) { crypto.Write(buffer, offset, count); }
+
+        public override void Finish()
+        {
+            if (!crypto.HasFlushedFinalBlock) crypto.FlushFinalBlock();
+            g.Flush();
+        }
+
+        protected override void Dispose(bool disposing) { }
+
+        /// <summary>Keeps the target open when the crypto stream closes.</summary>
+        private sealed class NonClosingStream : TransferStream
+        {
+            public NonClosingStream(Stream inner) : base(inner) { }
+
+            protected override void Dispose(bool disposing) { }
+        }
+    }
+}
