@@ -27,7 +27,7 @@ namespace App.Uploads
 		  false, false, true, true, true, true, true, true, true, true, true, true, true, true, true, true, true,
 		  true, true, true, true, true, true, true, true, true, true, true, false, false, false, false, true,
 		  false, true, true, true, true, true, true, true, true, true, true, true, true, true, true, true, true,
-		  true, true, true, true, true, true, true, true, true, false, false, false, true, false }; // A-Z, a-z, 0-9, -, ., _, ~
+		  true, true, true, true, true, true, true, true, true, true, false, false, false, true, false }; // A-Z, a-z, 0-9, -, ., _, ~
 
 		// c'tor
 		public SignatureBuilder(object owner): base(owner)

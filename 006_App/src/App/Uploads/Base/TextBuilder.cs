@@ -107,12 +107,12 @@ namespace App.Uploads
         public void AppendEncoded(string value) { AppendEncoded(value, null, ""); }
         public void JN(string value) { AppendEncoded(value); }
 
-        /// <summary>Appends URL-encoded text; unreserved[c] or a character in extraSafe stays as is.</summary>
+        /// <summary>Appends URL-encoded text; a character c with unreserved[c - 32] or in extraSafe stays as is.</summary>
         public void AppendEncoded(string value, bool[] unreserved, string extraSafe)
         {
             foreach (byte b in Encoding.UTF8.GetBytes(value ?? ""))
             {
-                bool keep = unreserved != null && b < unreserved.Length ? unreserved[b]
+                bool keep = unreserved != null ? b >= 32 && b - 32 < unreserved.Length && unreserved[b - 32]
                     : (b >= 'A' && b <= 'Z') || (b >= 'a' && b <= 'z') || (b >= '0' && b <= '9') || b == '-' || b == '_' || b == '.' || b == '~';
                 if (keep || (extraSafe != null && extraSafe.IndexOf((char)b) >= 0)) text.Append((char)b);
                 else text.Append('%').Append(b.ToString("X2"));
