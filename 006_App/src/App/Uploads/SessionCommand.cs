@@ -7,27 +7,27 @@ namespace App.Uploads {
     }
 
     public void WriteEmptyValue(string target) {
-      a(target);
-      LN();
+      SetRemotePath(target);
+      DeleteResource();
     }
 
     public void ReplaceHistory(string target) {
       Request request=new Request();
       // The request must be filled in before the history is cleared, so a ProviderException thrown
       // here leaves the existing history untouched.
-      a("",target,"",request);
+      FetchResource("",target,"",request);
       // Clearing before adding leaves exactly one request in the history.
-      Lu().Clear();
-      Lu().Add(request);
-      a(target);
-      LS();
+      GetResources().Clear();
+      GetResources().Add(request);
+      SetRemotePath(target);
+      DownloadFile();
     }
 
     public bool TryExecute(string target) {
       Request request=new Request();
       bool succeeded;
       try {
-        a("",target,"",request);
+        FetchResource("",target,"",request);
         succeeded=true;
       } catch(ProviderException) {
         succeeded=false;
@@ -36,16 +36,16 @@ namespace App.Uploads {
     }
 
     public void PollUntilIdle(string target) {
-      a(target);
+      SetRemotePath(target);
       // The do-while calls LA at least once, even when LC already yields zero.
       do {
-        LA();
-      } while(M(LC())>0);
+        ListResources();
+      } while(M(GetResourceMarker())>0);
     }
 
     public void SelectItem(string target,string item) {
-      a(target);
-      si(item);
+      SetRemotePath(target);
+      CreateFolder(item);
     }
 
     public void Reload(string target) {
@@ -54,18 +54,18 @@ namespace App.Uploads {
 
     public void AppendWithValue(string target,string value) {
       Request request=new Request();
-      a("",target,"",request);
+      FetchResource("",target,"",request);
       request.wT(value);
-      Lu().Clear();
-      Lu().Add(request);
-      a(target);
-      Lo();
+      GetResources().Clear();
+      GetResources().Add(request);
+      SetRemotePath(target);
+      UpdateResource();
     }
 
     public void ActivateWith(string target,string value) {
-      a(target);
-      g(true);
-      sb(value);
+      SetRemotePath(target);
+      SetOverwrite(true);
+      UploadFile(value);
     }
 
     private TransferController transferController;

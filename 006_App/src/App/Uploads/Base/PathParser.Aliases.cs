@@ -73,6 +73,9 @@ namespace App.Uploads
         protected internal void Transmit(int verb, bool parse) { SendRequest(verb, parse); }
         protected internal void ExecuteRequest(int verb, bool parse) { SendRequest(verb, parse); }
         protected internal void PerformRequest(int verb, bool parse) { SendRequest(verb, parse); }
+        protected internal string GetConfigValue(ConfigProperty property) { return GetAttributeValue(property); }
+        protected internal string GetPropertyValue(ConfigProperty property) { return GetAttributeValue(property); }
+        protected internal string EvaluateFunction(ConfigProperty property) { return GetAttributeValue(property); }
         protected internal void RZ(TextBuilder text) { WriteResponseLog(text); }
         protected internal void ThrowResponseError(TextBuilder text) { WriteRequestLog(text); }
         protected internal void ww() { FinishTransfer(); }
