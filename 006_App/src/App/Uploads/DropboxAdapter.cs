@@ -1,0 +1,106 @@
+namespace App.Uploads
+{
+    /// <summary>
+    /// Maps the transfer controller's seven actions onto DropboxRequest (provider 2). Paths are
+    /// Dropbox paths such as "/dir/file.txt"; the root is "" or "/".
+    /// </summary>
+    internal sealed class wa : DropboxRequest
+    {
+        /// <summary>
+        /// Creates the adapter for its owner (the event bridge); the controller is not needed here.
+        /// </summary>
+        public wa(object owner, object context, object controller) : base(owner, context)
+        {
+        }
+
+        /// <summary>
+        /// Gets or sets a configuration setting of the Dropbox client.
+        /// </summary>
+        public string F(ConfigProperty property)
+        {
+            return GetAttributeValue(property);
+        }
+
+        /// <summary>
+        /// Deletes a file.
+        /// </summary>
+        public void i(string path)
+        {
+            DeleteResource(path);
+        }
+
+        /// <summary>
+        /// Downloads a file to the local file or download stream.
+        /// </summary>
+        public void b(string path)
+        {
+            DownloadResource(path);
+        }
+
+        /// <summary>
+        /// Lists a folder, following the page cursor to the end; every listing starts afresh.
+        /// </summary>
+        public void r(string path)
+        {
+            SetChangeMarker("");
+            SetFolderCursor("");
+            do
+            {
+                ListFolderAll(path);
+            }
+            while (M(GetNodes()) > 0);
+        }
+
+        /// <summary>
+        /// Creates a folder.
+        /// </summary>
+        public void u(string path)
+        {
+            CreateFolder(path);
+        }
+
+        /// <summary>
+        /// Deletes a folder with its contents.
+        /// </summary>
+        public void d(string path)
+        {
+            DeleteResource(path);
+        }
+
+        /// <summary>
+        /// Renames an item within its folder.
+        /// </summary>
+        public void C(string path, string newName)
+        {
+            TextBuilder target = new TextBuilder();
+            target.M(path);
+            target.h(0, target.JU('/') + 1);
+            target.g(newName);
+            MoveResource(path, target.a());
+        }
+
+        /// <summary>
+        /// True when an item exists at the path.
+        /// </summary>
+        public bool q(string path)
+        {
+            try
+            {
+                FetchMetadata(path, new MetadataEntry());
+                return true;
+            }
+            catch (ProviderException)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Uploads the local file or upload stream to the path.
+        /// </summary>
+        public void y(string path)
+        {
+            UploadFile(path);
+        }
+    }
+}
