@@ -28,6 +28,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   private TextBuilder delimiter = new TextBuilder();
   private TextBuilder downloadAuthToken = new TextBuilder();
   private TextBuilder downloadUrl = new TextBuilder();
+  private TextBuilder authorizeUrl = new TextBuilder();
   private ByteBuffer fileData = new ByteBuffer();
   private TextBuilder startFileName = new TextBuilder();
   private TextBuilder ifRevision = new TextBuilder();
@@ -338,6 +339,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   protected internal override String GetAttributeValue(ConfigProperty oew) {
+    // The account authorization URL; empty for Backblaze's own (a local stand-in sets its URL).
+    if (oew.i("AuthorizeURL")) {
+      if (oew.W()) return authorizeUrl.a();
+      authorizeUrl.M(oew.y());
+      return "";
+    }
+
     bool nfv = !oew.i("APIURL") || !oew.W();
     if (!nfv) {
       return apiUrl.a();
@@ -515,7 +523,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // token.
     requestKind = -1;
 
-    C("https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
+    C(authorizeUrl.h() > 0 ? authorizeUrl.a() : "https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
 
     ParseAuthorization();
   }
@@ -1267,6 +1275,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 	}
 
   protected internal bool FileExists(String bucketName, String fileName) {
+    EnsureAuthorized();
+
     TextBuilder nx = new TextBuilder();
     
     nx.M(downloadUrl.a());

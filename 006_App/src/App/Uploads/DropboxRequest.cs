@@ -277,6 +277,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                 if (ln.W()) return GetCreateLinkVisibility().ToString();
                 SetCreateLinkVisibility(ln.u());
             }
+            else if (ln.i("Endpoint")) {
+                if (ln.W()) return endpoint.a();
+                endpoint.M(ln.y());
+            }
             else if (ln.i("IfRevision")) {
                 if (ln.W()) return GetRevisionId();
                 SetRevisionId(ln.y());
@@ -1784,6 +1788,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            APIHeaders.M(APIRequest);
            APIHeaders.I();
 
+           // With an Endpoint set (e.g. a local stand-in), it takes the place of the Dropbox host.
+           if (endpoint.h() > 0 && APIHeaders.Jq(".dropboxapi.com/")) {
+               APIHeaders.M(endpoint.a() + APIHeaders.a().Substring(APIHeaders.a().IndexOf('/', 8)));
+           }
+
            // With skipHeaders set, only the bare request text is copied, and neither custom
            // headers nor query values are added.
            if (skipHeaders) return;
@@ -1990,6 +1999,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
    private TextBuilder sharedLinkCursor = new TextBuilder();
    private TextBuilder clientModifiedTime = new TextBuilder();
    private TextBuilder uploadSessionId = new TextBuilder();
+   private TextBuilder endpoint = new TextBuilder();
    private bool noAuthorization;
    private bool noContentType;
    private bool skipHeaders;
