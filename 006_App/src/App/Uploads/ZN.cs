@@ -1,0 +1,86 @@
+namespace App.Uploads
+{
+    /// <summary>
+    /// Request options of the Wasabi client.
+    /// </summary>
+    internal class ZS : RequestOptions
+    {
+    }
+
+    /// <summary>
+    /// Listing entry of the Wasabi client.
+    /// </summary>
+    internal class ZD : ListEntry
+    {
+    }
+
+    /// <summary>
+    /// Part record of the Wasabi client.
+    /// </summary>
+    internal class Zk : ResponseContext
+    {
+    }
+
+    /// <summary>
+    /// Wasabi client (TransferController provider 7): the S3-compatible client with Wasabi's
+    /// provider code 3, plus Wasabi's own rename.
+    /// </summary>
+    internal sealed class ZN : StorageClientBase<ZS, ZD, Zk>
+    {
+        private EntryList objectListing = new EntryList();
+        private EntryList composeObjects = new EntryList();
+        private EntryList defaultObjects = new EntryList();
+
+        public ZN(object owner, object context) : base(owner, context, 3)
+        {
+        }
+
+        protected internal override ZS CreateObjectInfo()
+        {
+            return new ZS();
+        }
+
+        protected internal override ZD CreateObjectInfoFromListing()
+        {
+            return new ZD();
+        }
+
+        protected internal override Zk CreatePartInfo()
+        {
+            return new Zk();
+        }
+
+        protected internal override EntryList ObjectListing()
+        {
+            return objectListing;
+        }
+
+        protected internal override EntryList ComposeObjects()
+        {
+            return composeObjects;
+        }
+
+        protected internal override EntryList DefaultObjectList()
+        {
+            return defaultObjects;
+        }
+
+        public override void FirePartList(int partNumber, string objectName, string etag, long size, string lastModified, string uploadId, string data)
+        {
+        }
+
+        /// <summary>
+        /// Renames the object key of the current bucket to newName in the same folder: Wasabi's
+        /// MOVE request with the new key in its Destination header. (Hides the base AddMetadata,
+        /// which queues a metadata header; TransferController calls this one to rename.)
+        /// </summary>
+        public new void AddMetadata(string key, string newName)
+        {
+            RequireBucket();
+            TextBuilder url = new TextBuilder();
+            BuildObjectUrl(GetBucketName(), key, url);
+            AddFormField("Destination", key.Substring(0, key.LastIndexOf('/') + 1) + newName);
+            SendText(url.a(), 8, "");
+        }
+    }
+}
