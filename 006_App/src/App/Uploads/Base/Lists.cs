@@ -340,24 +340,14 @@ namespace App.Uploads
         public string Yk() { return GetText(); }
     }
 
-    /// <summary>A response header.</summary>
-    internal class NamedValue
+    /// <summary>A response header (read as a KeyValueItem by the storage clients).</summary>
+    internal class NamedValue : KeyValueItem
     {
-        private readonly string name;
-        private readonly string value;
-
-        public NamedValue(string name, string value) { this.name = name; this.value = value; }
+        public NamedValue(string name, string value) { SetKey(name); SetValue(value); }
 
         /// <summary>True when the name matches, ignoring case.</summary>
-        public bool IsNamed(string other) { return string.Equals(name, other, StringComparison.OrdinalIgnoreCase); }
+        public bool IsNamed(string other) { return string.Equals(GetKey(), other, StringComparison.OrdinalIgnoreCase); }
         public bool g(string other) { return IsNamed(other); }
-
-        /// <summary>Header name.</summary>
-        public string GetName() { return name; }
-
-        /// <summary>Header value.</summary>
-        public string GetValue() { return value; }
-        public string m() { return GetValue(); }
     }
 
     /// <summary>A byte range used as a request body.</summary>

@@ -651,7 +651,8 @@ namespace App.Uploads
             Stream source = null;
             bool ownSource = false;
             long length = 0;
-            if (bodyRange != null) { source = new MemoryStream(bodyRange.Data, bodyRange.Offset, bodyRange.Count, false); length = bodyRange.Count; }
+            if (method == "GET" || method == "HEAD") { }
+            else if (bodyRange != null && bodyRange.Count > 0) { source = new MemoryStream(bodyRange.Data, bodyRange.Offset, bodyRange.Count, false); length = bodyRange.Count; }
             else if (body != null && body.Length > 0) { source = new MemoryStream(body, false); length = body.Length; }
             else if (uploadStream != null) { source = uploadStream; length = uploadStream.CanSeek ? uploadStream.Length - uploadStream.Position : -1; }
             else if (uploadFile.Length > 0) { source = File.OpenRead(uploadFile); ownSource = true; length = source.Length; }
