@@ -195,15 +195,7 @@ namespace App.Uploads
                 }
                 SetContentType(requestContentType);
                 SetUrl(requestUrl.GetString());
-                // An empty body is no body: a GET or HEAD may not carry one.
-                if (length > 0)
-                {
-                    SetRequestBody(data, 0, length);
-                }
-                else
-                {
-                    SetBody((byte[])null);
-                }
+                SetRequestBody(data, 0, length);
                 SendRequest(verb, last);
             }
             finally
