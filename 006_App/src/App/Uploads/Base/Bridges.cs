@@ -6,7 +6,7 @@ namespace App.Uploads
     /// Owner of a provider client on behalf of a TransferController: passes the client's transfer,
     /// log and error events on to the controller, and its listing events as directory entries.
     /// </summary>
-    internal abstract class Pj : IApiParameters
+    internal abstract class Pj : IApiParameters, ISslEventSink
     {
         /// <summary>The controller the events go to.</summary>
         protected readonly TransferController controller;
@@ -20,6 +20,9 @@ namespace App.Uploads
         public void FireProgress(int direction, long bytesTransferred, long totalBytes, int percentDone) { controller.NotifyProgress(direction, bytesTransferred, totalBytes, percentDone); }
         public void FireStartTransfer(int direction) { controller.NotifyStartTransfer(direction); }
         public void FireTransfer(int direction, long bytesTransferred, int percentDone, byte[] text) { controller.NotifyTransfer(direction, bytesTransferred, percentDone, text); }
+
+        public void FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) { controller.NotifySslServerAuthentication(certEncoded, certSubject, certIssuer, status, accept); }
+        public void FireSSLStatus(string message) { controller.NotifySslStatus(message); }
 
         public void FireFragmentComplete(int fragment, int fragmentCount, bool[] cancel) { }
 

@@ -108,6 +108,16 @@ namespace App.Uploads
         public PR(object owner) : base(owner) { }
     }
 
+    /// <summary>Receives the SSL events of a client's connections (implemented by a client's owner).</summary>
+    internal interface ISslEventSink
+    {
+        /// <summary>The server's certificate; set accept[0] to go on or stop.</summary>
+        void FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept);
+
+        /// <summary>SSL status text.</summary>
+        void FireSSLStatus(string message);
+    }
+
     /// <summary>Proxy settings of a client.</summary>
     internal class ProxySettings
     {
@@ -227,8 +237,11 @@ namespace App.Uploads
         private string responseContentType = "";
         private long transferred;
 
+        private readonly ISslEventSink sslSink;
+
         public IGlacierOperations(object owner, object context) : base(context)
         {
+            sslSink = owner as ISslEventSink;
         }
 
         // ---- request settings ----
@@ -488,6 +501,21 @@ namespace App.Uploads
         /// <summary>A response header.</summary>
         public virtual void FireHeader(string field, string value) { }
 
+        /// <summary>
+        /// Raises SSLServerAuthentication for the server's certificate; the sink may accept a
+        /// certificate the platform rejects. Returns whether the connection goes on.
+        /// </summary>
+        private bool AuthenticateServer(System.Security.Cryptography.X509Certificates.X509Certificate cert, System.Net.Security.SslPolicyErrors errors)
+        {
+            bool[] accept = { errors == System.Net.Security.SslPolicyErrors.None };
+            if (cert != null && sslSink != null)
+            {
+                sslSink.FireSSLServerAuthentication(cert.GetRawCertData(), cert.Subject, cert.Issuer, accept[0] ? "OK" : errors.ToString(), accept);
+                sslSink.FireSSLStatus(accept[0] ? "Server certificate accepted." : "Server certificate rejected: " + errors);
+            }
+            return accept[0];
+        }
+
         /// <summary>True when secrets are masked in logged text (config MaskSensitiveData).</summary>
         public bool IsMaskingSecrets() { return maskSecrets; }
         public bool TO() { return IsMaskingSecrets(); }
@@ -558,7 +586,7 @@ namespace App.Uploads
                 request.ServerCertificateValidationCallback = (sender, cert, chain, errors) =>
                 {
                     serverCert.Certificate = cert;
-                    return errors == System.Net.Security.SslPolicyErrors.None;
+                    return AuthenticateServer(cert, errors);
                 };
                 ApplyHeaders(request);
                 WriteBody(request, method);
