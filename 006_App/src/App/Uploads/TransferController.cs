@@ -401,7 +401,7 @@ return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {w
 return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {wk events=new wk(this); objectStorageClient=new ZN((Pj)events,k); events.H(objectStorageClient);}
 return objectStorageClient.GetConfigValue(property); default:return base.GetConfigurationValue(property);}
     }
-    public void MakeDirectory(string name){
+    public void DeleteFile(string name){
       RunAction(6,name);
     }
     public void DownloadFile(){
@@ -429,13 +429,13 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:if (objectStorageClient!=null) {objectStorageClient.cG();} break;
       }
     }
-    public void DeleteFile(){
+    public void ListDirectory(){
       RunAction(7,"");
     }
-    public void ChangeRemoteFile(string name){
+    public void MakeDirectory(string name){
       RunAction(1,name);
     }
-    public void ListDirectory(string name){
+    public void RemoveDirectory(string name){
       RunAction(2,name);
     }
     public void RenameFile(string name){
