@@ -187,8 +187,16 @@ namespace App.Uploads
 						DeleteBlob(blobName, 0);
 					}
 				}
-				// Removes the "/"-terminated marker blob itself.
-				DeleteBlob(directory.a(), 0);
+				// Removes the "/"-terminated marker blob itself; a folder that existed only through the
+				// names of its blobs has none.
+				try
+				{
+					DeleteBlob(directory.a(), 0);
+				}
+				catch (ProviderException ex)
+				{
+					if (!ex.Message.Contains("[BlobNotFound]")) throw;
+				}
 			}
 		}
 		public void UploadFile(string path)

@@ -129,12 +129,16 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		SelectBucket(bucket);
 		if (folder.h() == 0)
 		{
-			// With no folder part, the listed objects are deleted first and then the bucket.
+			// With no folder part, the objects of every listed page are deleted first and then the bucket.
+			do
+			{
 			ListUploads();
 			for (int index = 0; index < this.ComposeObjects().N(); index++)
 			{
 				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).P());
 			}
+			}
+			while (M(GetIncludeContentMd5()) > 0);
 			DeleteBucket();
 		}
 		else 

@@ -126,12 +126,16 @@ namespace App.Uploads
 			this.SelectBucket(bucket);
 			if (objectName.h() == 0)
 			{
+				do
+				{
 				this.ListUploads();
 				for (int i = 0; i < this.ComposeObjects().N(); i++)
 				{
 					ListEntry entry = (ListEntry)this.ComposeObjects().k(i);
 					this.DeleteObject(entry.P());
 				}
+				}
+				while (this.M(this.GetIncludeContentMd5()) > 0);
 				this.DeleteBucket();
 			}
 			else

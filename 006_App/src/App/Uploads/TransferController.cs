@@ -1154,7 +1154,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     }
     /// <summary>
     /// Bucket-style providers: an empty key part calls CreateBucket, and otherwise the key is
-    /// stored with a trailing "/" through PutObject. Providers 1, 3 and 4 are split into parent and
+    /// stored with a trailing "/" through PutObject, with an empty body (the client's local file
+    /// and upload stream are cleared first). Providers 1, 3 and 4 are split into parent and
     /// name (last argument false).
     /// </summary>
     private void CreateRemoteDirectory(string directory){
@@ -1162,6 +1163,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       ResolveRemotePath(directory,remoteDirectory.a(),path);
       switch (serviceProvider) {
         case 0:
+          ((PathParser)s3Client).r().S(); ((PathParser)s3Client).m((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
           PathParser.b(path.a(),s3Bucket,s3Key,true);
@@ -1176,6 +1178,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
+          ((PathParser)azureBlobClient).r().S(); ((PathParser)azureBlobClient).m((TransferStream)null);
           azureBlobClient.ClearDirectory(path.a());
           break;
         case 11:
@@ -1191,6 +1194,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.u(cloudParent.a(),cloudName.a());
           break;
         case 8:
+          ((PathParser)digitalOceanClient).r().S(); ((PathParser)digitalOceanClient).m((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
           PathParser.b(path.a(),oceanBucket,oceanKey,true);
@@ -1214,15 +1218,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.Rename(driveParent.a(),driveName.a());
           break;
         case 9:
+          ((PathParser)googleStorageClient).r().S(); ((PathParser)googleStorageClient).m((TransferStream)null);
           googleStorageClient.RemoveFolder(path.a());
           break;
         case 10:
           hdfsClient.IsDefined(path.a());
           break;
         case 13:
+          ((PathParser)ibmClient).r().S(); ((PathParser)ibmClient).m((TransferStream)null);
           ibmClient.RemoveEmptyFolder(path.a());
           break;
         case 14:
+          ((PathParser)linodeClient).r().S(); ((PathParser)linodeClient).m((TransferStream)null);
           linodeClient.RemoveEmptyFolder(path.a());
           break;
         case 4:
@@ -1232,6 +1239,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SelectItem(sessionParent.a(),sessionName.a());
           break;
         case 7:
+          ((PathParser)objectStorageClient).r().S(); ((PathParser)objectStorageClient).m((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.b(path.a(),storeBucket,storeKey,true);
@@ -1246,9 +1254,6 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
       }
-      // The resolved path is stored in RemoteFile after the provider call succeeds. A failed call
-      // leaves RemoteFile unchanged.
-      remoteFile.M(path.a());
     }
     private void RemoveRemoteDirectory(string directory){
       TextBuilder path=new TextBuilder();
@@ -1259,13 +1264,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder s3Key=new TextBuilder();
           PathParser.b(path.a(),s3Bucket,s3Key,true);
           s3Client.SetBucketName(s3Bucket.a());
-          // An empty key part for provider 0 deletes every entry returned by one ListUploads call
-          // through GetComposeObjects, then calls DeleteBucket.
+          // An empty key part for provider 0 deletes the entries of every ListUploads page through
+          // GetComposeObjects, then calls DeleteBucket.
           if (s3Key.h()==0) {
+            do {
             s3Client.ListUploads();
             for (int i=0; i<s3Client.GetComposeObjects().N(); i++) {
               s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).P());
             }
+            } while (M(s3Client.GetIncludeContentMd5())>0);
             s3Client.DeleteBucket();
           } else {
             if (!s3Key.Jp("/")) {
@@ -1292,10 +1299,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           PathParser.b(path.a(),oceanBucket,oceanKey,true);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           if (oceanKey.h()==0) {
+            do {
             digitalOceanClient.ListUploads();
             for (int i=0; i<digitalOceanClient.GetComposeObjects().N(); i++) {
               digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).P());
             }
+            } while (M(digitalOceanClient.GetIncludeContentMd5())>0);
             digitalOceanClient.DeleteBucket();
           } else {
             if (!oceanKey.Jp("/")) {

@@ -1,0 +1,33 @@
+using nsoftware.IPWorksCloud;
+using Xunit;
+
+namespace AppTests
+{
+    /// <summary>
+    /// The checks the component makes before any request.
+    /// </summary>
+    public class CloudstorageTests
+    {
+        [Fact]
+        public void Refuses_provider_5()
+        {
+            Cloudstorage cloud = new Cloudstorage();
+            Assert.Equal(202, Assert.Throws<IPWorksCloudException>(() => cloud.ServiceProvider = (CloudstorageServiceProviders)5).Code);
+        }
+
+        [Fact]
+        public void Transfers_need_a_remote_file()
+        {
+            Cloudstorage cloud = new Cloudstorage { RemotePath = "/bucket", LocalFile = Files.Temp("x") };
+            Assert.Equal(604, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
+            Assert.Equal(604, Assert.Throws<IPWorksCloudException>(() => cloud.Download()).Code);
+        }
+
+        [Fact]
+        public void Rename_takes_a_name_without_a_path()
+        {
+            Cloudstorage cloud = new Cloudstorage { ServiceProvider = CloudstorageServiceProviders.Wasabi, RemotePath = "/bucket", RemoteFile = "a.txt" };
+            Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("sub/b.txt")).Code);
+        }
+    }
+}

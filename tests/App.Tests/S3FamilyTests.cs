@@ -1,0 +1,151 @@
+using System.IO;
+using System.Linq;
+using System.Text;
+using nsoftware.IPWorksCloud;
+using Xunit;
+
+namespace AppTests
+{
+    /// <summary>
+    /// The component's operations on the S3-compatible services, against s3rver.
+    /// </summary>
+    public class S3FamilyTests : IClassFixture<S3ServerFixture>
+    {
+        /// <summary>The S3-compatible services.</summary>
+        public static readonly TheoryData<CloudstorageServiceProviders> Providers = new TheoryData<CloudstorageServiceProviders>
+        {
+            CloudstorageServiceProviders.AmazonS3, CloudstorageServiceProviders.Wasabi, CloudstorageServiceProviders.DigitalOcean,
+            CloudstorageServiceProviders.GoogleStorage, CloudstorageServiceProviders.IBM, CloudstorageServiceProviders.Linode
+        };
+
+        private readonly S3ServerFixture server;
+
+        public S3FamilyTests(S3ServerFixture server)
+        {
+            this.server = server;
+        }
+
+        /// <summary>A new bucket named after the test and provider, holding a.txt ("hello").</summary>
+        private Cloudstorage Bucket(CloudstorageServiceProviders provider, string test)
+        {
+            Cloudstorage cloud = server.Connect(provider);
+            string bucket = test + "-" + (int)provider;
+            cloud.MakeDirectory("/" + bucket);
+            cloud.RemotePath = "/" + bucket;
+            cloud.LocalFile = Files.Temp("hello");
+            cloud.RemoteFile = "a.txt";
+            cloud.Upload();
+            return cloud;
+        }
+
+        private static string[] List(Cloudstorage cloud)
+        {
+            cloud.RemoteFile = "";
+            cloud.ListDirectory();
+            return cloud.DirList.Select(e => e.FileName.TrimEnd('/') + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Uploads_lists_and_downloads(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "transfer");
+            cloud.RemoteFile = "s.txt";
+            cloud.SetUploadStream(Files.Stream("from a stream"));
+            cloud.Upload();
+            int events = 0;
+            cloud.OnDirList += (sender, e) => events++;
+            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, List(cloud));
+            Assert.Equal(2, events);
+
+            cloud.RemoteFile = "a.txt";
+            cloud.LocalFile = Files.Temp(null);
+            cloud.Download();
+            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
+            cloud.LocalFile = Files.Temp("he");
+            cloud.StartByte = 2;
+            cloud.Download();
+            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
+
+            MemoryStream received = new MemoryStream();
+            cloud.SetDownloadStream(received);
+            cloud.RemoteFile = "s.txt";
+            cloud.StartByte = 0;
+            cloud.Download();
+            Assert.Equal("from a stream", Encoding.UTF8.GetString(received.ToArray()));
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Upload_onto_an_existing_file_needs_Overwrite(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "overwrite");
+            cloud.LocalFile = Files.Temp("changed");
+            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
+            cloud.Overwrite = true;
+            cloud.Upload();
+            Assert.Equal(new[] { "a.txt:7" }, List(cloud));
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Deletes_a_file(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "delete");
+            cloud.DeleteFile("a.txt");
+            Assert.Empty(List(cloud));
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Makes_and_removes_directories(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "dirs");
+            cloud.RemoteFile = "";
+            cloud.MakeDirectory("sub");
+            cloud.ListDirectory();
+            Assert.Equal(2, cloud.DirList.Count);
+            MemoryStream marker = new MemoryStream();
+            cloud.SetDownloadStream(marker);
+            cloud.RemoteFile = "sub/";
+            cloud.Download();
+            Assert.Equal(0, marker.Length);
+
+            cloud.RemoveDirectory("sub");
+            Assert.Equal(new[] { "a.txt:5" }, List(cloud));
+            cloud.DeleteFile("a.txt");
+            cloud.RemotePath = "/";
+            cloud.RemoveDirectory("dirs-" + (int)provider);
+            Assert.DoesNotContain("dirs-" + (int)provider + "/", List(cloud));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.AmazonS3)]
+        [InlineData(CloudstorageServiceProviders.DigitalOcean)]
+        [InlineData(CloudstorageServiceProviders.GoogleStorage)]
+        [InlineData(CloudstorageServiceProviders.IBM)]
+        [InlineData(CloudstorageServiceProviders.Linode)]
+        public void Removing_a_bucket_deletes_every_page_of_it(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "pages");
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            cloud.Config("MaxObjects=1");
+            cloud.RemotePath = "/";
+            cloud.RemoveDirectory("pages-" + (int)provider);
+            Assert.DoesNotContain("pages-" + (int)provider + "/", List(cloud));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.AmazonS3)]
+        [InlineData(CloudstorageServiceProviders.DigitalOcean)]
+        [InlineData(CloudstorageServiceProviders.GoogleStorage)]
+        [InlineData(CloudstorageServiceProviders.IBM)]
+        [InlineData(CloudstorageServiceProviders.Linode)]
+        public void Rename_is_refused_where_the_service_has_none(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "rename");
+            Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
+        }
+    }
+}
