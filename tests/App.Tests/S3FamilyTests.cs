@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -134,6 +135,26 @@ namespace AppTests
             cloud.RemotePath = "/";
             cloud.RemoveDirectory("pages-" + (int)provider);
             Assert.DoesNotContain("pages-" + (int)provider + "/", List(cloud));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.AmazonS3)]
+        [InlineData(CloudstorageServiceProviders.Wasabi)]
+        [InlineData(CloudstorageServiceProviders.DigitalOcean)]
+        public void A_listing_after_a_failed_one_starts_at_the_first_page(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Bucket(provider, "relist");
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            cloud.Config("MaxObjects=1");
+            EventHandler<CloudstorageDirListEventArgs> fail = (sender, e) =>
+            {
+                if (e.FileName == "b.txt") throw new InvalidOperationException();
+            };
+            cloud.OnDirList += fail;
+            Assert.Throws<InvalidOperationException>(() => List(cloud));
+            cloud.OnDirList -= fail;
+            Assert.Equal(new[] { "a.txt:5", "b.txt:5" }, List(cloud));
         }
 
         [Theory]

@@ -1056,6 +1056,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               s3Client.SetMaxObjects("");
               s3Client.SetStorePrefixList(false);
               s3Client.SetIfMatch("");
+              s3Client.SetIncludeContentMd5("");
             }
           }
           break;
@@ -1097,6 +1098,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               digitalOceanClient.SetMaxObjects("");
               digitalOceanClient.SetStorePrefixList(false);
               digitalOceanClient.SetIfMatch("");
+              digitalOceanClient.SetIncludeContentMd5("");
             }
           }
           break;
@@ -1147,6 +1149,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               objectStorageClient.SetMaxObjects("");
               objectStorageClient.SetStorePrefixList(false);
               objectStorageClient.SetIfMatch("");
+              objectStorageClient.SetIncludeContentMd5("");
             }
           }
           break;
