@@ -16,6 +16,7 @@ namespace Examples
                 case "transport": return TransportExample.Run();
                 case "reports": return ReportsExample.Run();
                 case "dto": return DtoExample.Run();
+                case "cloud": return CloudExample.Run();
                 default:
                     Console.Error.WriteLine("usage: Examples <part>");
                     return 1;
