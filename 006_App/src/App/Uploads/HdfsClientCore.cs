@@ -158,10 +158,10 @@ namespace App.Uploads
 				{
 					this.basePath.h(0, this.basePath.h() - 1);
 				}
-				check = this.basePath.Jq("");
+				check = this.basePath.Jq("/webhdfs/v1");
 				if (!check)
 				{
-					this.basePath.g("");
+					this.basePath.g("/webhdfs/v1");
 				}
 			}
 		}

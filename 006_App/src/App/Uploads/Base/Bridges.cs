@@ -142,7 +142,8 @@ namespace App.Uploads
         public yJ(TransferController controller) : base(controller) { }
         public void a(BucketStore value) { client = value; }
 
-        public void FireFileList(string bucketId, string fileName, string contentType, long uploadTimestamp, string fileId, long contentLength, long timeCreated, string md5, string sha1)
+        // B2Client passes (id, name, bucket id, length, type, upload time, ...) in that order (B2Client.ParseFiles).
+        public void FireFileList(string fileId, string fileName, string bucketId, long contentLength, string contentType, long uploadTimestamp, long timeCreated, string action, string sha1)
         {
             if (!client.IsTransferring) AddRelative(fileName, client.GetNamePrefix(), false, contentLength, client.FormatTimestamp(uploadTimestamp), fileId);
         }

@@ -1,0 +1,211 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text;
+using CloudHttpServers;
+using nsoftware.IPWorksCloud;
+using Xunit;
+
+namespace AppTests
+{
+    /// <summary>
+    /// The stand-ins of the JSON services (stubs/CloudHttpServers), shared by the tests of one class.
+    /// </summary>
+    public sealed class JsonServersFixture : IDisposable
+    {
+        /// <summary>The Google Drive stand-in.</summary>
+        public readonly GoogleDriveServer Drive = new GoogleDriveServer();
+        /// <summary>The OneDrive (Graph) stand-in.</summary>
+        public readonly OneDriveServer OneDrive = new OneDriveServer();
+        /// <summary>The Dropbox stand-in.</summary>
+        public readonly DropboxServer Dropbox = new DropboxServer();
+        /// <summary>The Backblaze B2, accepting one key stand-in.</summary>
+        public readonly BackblazeB2Server B2 = new BackblazeB2Server("key-id", "app-key");
+        /// <summary>The WebHDFS stand-in.</summary>
+        public readonly WebHdfsServer Hdfs = new WebHdfsServer();
+
+        /// <summary>A new component for the provider, pointed at its stand-in.</summary>
+        public Cloudstorage Connect(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = new Cloudstorage { ServiceProvider = provider, Authorization = "Bearer stand-in" };
+            switch (provider)
+            {
+                case CloudstorageServiceProviders.GoogleDrive:
+                    cloud.Config("HostName=" + Drive.Url);
+                    break;
+                case CloudstorageServiceProviders.OneDrive:
+                    cloud.Config("Endpoint=" + OneDrive.Url);
+                    break;
+                case CloudstorageServiceProviders.Dropbox:
+                    cloud.Config("Endpoint=" + Dropbox.Url);
+                    break;
+                case CloudstorageServiceProviders.BackblazeB2:
+                    cloud.Account.ApplicationKeyId = "key-id";
+                    cloud.Account.ApplicationKey = "app-key";
+                    cloud.Config("AuthorizeURL=" + B2.AuthorizeUrl);
+                    break;
+                case CloudstorageServiceProviders.HDFS:
+                    cloud.Account.HadoopURL = Hdfs.HadoopUrl;
+                    break;
+            }
+            return cloud;
+        }
+
+        /// <summary>Stops the servers.</summary>
+        public void Dispose()
+        {
+            Drive.Dispose();
+            OneDrive.Dispose();
+            Dropbox.Dispose();
+            B2.Dispose();
+            Hdfs.Dispose();
+        }
+    }
+
+    /// <summary>
+    /// The component's operations on Google Drive, OneDrive, Dropbox, Backblaze B2 and HDFS, each
+    /// against its stand-in. A top-level folder is a bucket on B2.
+    /// </summary>
+    public class JsonProviderTests : IClassFixture<JsonServersFixture>
+    {
+        /// <summary>The five JSON services.</summary>
+        public static readonly TheoryData<CloudstorageServiceProviders> Providers = new TheoryData<CloudstorageServiceProviders>
+        {
+            CloudstorageServiceProviders.GoogleDrive, CloudstorageServiceProviders.OneDrive, CloudstorageServiceProviders.Dropbox,
+            CloudstorageServiceProviders.BackblazeB2, CloudstorageServiceProviders.HDFS
+        };
+
+        private readonly JsonServersFixture servers;
+
+        public JsonProviderTests(JsonServersFixture servers)
+        {
+            this.servers = servers;
+        }
+
+        /// <summary>A new top-level folder named after the test and provider, holding a.txt ("hello").</summary>
+        private Cloudstorage Folder(CloudstorageServiceProviders provider, string test)
+        {
+            Cloudstorage cloud = servers.Connect(provider);
+            string folder = test + "-" + (int)provider;
+            cloud.MakeDirectory("/" + folder);
+            cloud.RemotePath = "/" + folder;
+            cloud.LocalFile = Files.Temp("hello");
+            cloud.RemoteFile = "a.txt";
+            cloud.Upload();
+            return cloud;
+        }
+
+        private static string[] List(Cloudstorage cloud)
+        {
+            cloud.RemoteFile = "";
+            cloud.ListDirectory();
+            return cloud.DirList.Select(e => e.FileName.TrimEnd('/') + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Uploads_lists_and_downloads(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Folder(provider, "transfer");
+            cloud.RemoteFile = "s.txt";
+            cloud.SetUploadStream(Files.Stream("from a stream"));
+            cloud.Upload();
+            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, List(cloud));
+
+            cloud.RemoteFile = "a.txt";
+            cloud.LocalFile = Files.Temp(null);
+            cloud.Download();
+            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
+            MemoryStream received = new MemoryStream();
+            cloud.SetDownloadStream(received);
+            cloud.RemoteFile = "s.txt";
+            cloud.Download();
+            Assert.Equal("from a stream", Encoding.UTF8.GetString(received.ToArray()));
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Deletes_files_and_makes_and_removes_directories(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Folder(provider, "dirs");
+            cloud.MakeDirectory("sub");
+            Assert.Equal(new[] { "a.txt:5", "sub/" }, List(cloud));
+            cloud.RemoveDirectory("sub");
+            cloud.DeleteFile("a.txt");
+            Assert.Empty(List(cloud));
+            cloud.RemotePath = "/";
+            cloud.RemoveDirectory("dirs-" + (int)provider);
+            Assert.DoesNotContain("dirs-" + (int)provider + "/", List(cloud));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.GoogleDrive)]
+        [InlineData(CloudstorageServiceProviders.OneDrive)]
+        [InlineData(CloudstorageServiceProviders.Dropbox)]
+        [InlineData(CloudstorageServiceProviders.HDFS)]
+        public void Renames_a_file_in_its_folder(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Folder(provider, "rename");
+            cloud.RenameFile("b.txt");
+            Assert.Equal(new[] { "b.txt:5" }, List(cloud));
+        }
+
+        [Fact]
+        public void Rename_is_refused_on_BackblazeB2()
+        {
+            Cloudstorage cloud = Folder(CloudstorageServiceProviders.BackblazeB2, "rename");
+            Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Upload_onto_an_existing_file_needs_Overwrite(CloudstorageServiceProviders provider)
+        {
+            Folder(provider, "overwrite");
+            // A fresh component, as a later run would have.
+            Cloudstorage cloud = servers.Connect(provider);
+            cloud.RemotePath = "/overwrite-" + (int)provider;
+            cloud.RemoteFile = "a.txt";
+            cloud.LocalFile = Files.Temp("changed");
+            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
+            cloud.Overwrite = true;
+            cloud.Upload();
+            Assert.Equal(new[] { "a.txt:7" }, List(cloud));
+        }
+
+        [Theory]
+        [MemberData(nameof(Providers))]
+        public void Downloading_a_missing_file_fails(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Folder(provider, "missing");
+            cloud.RemoteFile = "none.txt";
+            cloud.LocalFile = Files.Temp(null);
+            Assert.Throws<IPWorksCloudException>(() => cloud.Download());
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.GoogleDrive)]
+        [InlineData(CloudstorageServiceProviders.OneDrive)]
+        [InlineData(CloudstorageServiceProviders.Dropbox)]
+        [InlineData(CloudstorageServiceProviders.BackblazeB2)]
+        public void A_paged_listing_gives_every_page(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Folder(provider, "pages");
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            cloud.RemoteFile = "c.txt";
+            cloud.Upload();
+            cloud.Config("MaxResults=1");
+            Assert.Equal(new[] { "a.txt:5", "b.txt:5", "c.txt:5" }, List(cloud));
+        }
+
+        [Fact]
+        public void HadoopURL_may_leave_out_the_WebHDFS_path()
+        {
+            Cloudstorage cloud = servers.Connect(CloudstorageServiceProviders.HDFS);
+            cloud.Account.HadoopURL = servers.Hdfs.Url;
+            cloud.MakeDirectory("/short-url");
+            Assert.NotNull(servers.Hdfs.Find("/short-url"));
+        }
+    }
+}
