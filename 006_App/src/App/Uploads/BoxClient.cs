@@ -104,8 +104,9 @@ namespace App.Uploads
         /// </summary>
         public void H(string path)
         {
+            string id = Find(path, true);
             SetExtraField("recursive", "true");
-            Send(ApiUrl("/folders/" + Find(path, true)), 6, null);
+            Send(ApiUrl("/folders/" + id), 6, null);
         }
 
         /// <summary>

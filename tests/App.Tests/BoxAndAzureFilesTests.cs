@@ -1,0 +1,169 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text;
+using AzureFilesStandIn;
+using BoxStandIn;
+using nsoftware.IPWorksCloud;
+using Xunit;
+
+namespace AppTests
+{
+    /// <summary>
+    /// The seven jobs on Box and Azure Files through the component, against the stand-ins.
+    /// </summary>
+    public sealed class BoxAndAzureFilesTests : IDisposable
+    {
+        private const string AzureKey = "c3RhbmQtaW4ga2V5IGZvciB0aGUgdGVzdHM=";
+        private readonly BoxServer box = new BoxServer("box-token");
+        private readonly AzureFilesServer files = new AzureFilesServer("acct", AzureKey);
+        private readonly string folder = Path.Combine(Path.GetTempPath(), "boxfiles-" + Guid.NewGuid().ToString("N"));
+
+        public BoxAndAzureFilesTests()
+        {
+            Directory.CreateDirectory(folder);
+        }
+
+        public void Dispose()
+        {
+            box.Dispose();
+            files.Dispose();
+            Directory.Delete(folder, true);
+        }
+
+        /// <summary>
+        /// A component on the provider's stand-in, with "/top" made (a Box folder, an Azure share).
+        /// </summary>
+        private Cloudstorage Connect(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = new Cloudstorage();
+            cloud.ServiceProvider = provider;
+            if (provider == CloudstorageServiceProviders.Box)
+            {
+                cloud.Authorization = "Bearer box-token";
+                cloud.Config("Endpoint=" + box.Url);
+            }
+            else
+            {
+                cloud.Account.Account = "acct";
+                cloud.Account.AccessKey = AzureKey;
+                cloud.Config("URL=" + files.Url);
+            }
+            cloud.MakeDirectory("/top");
+            cloud.ChangeRemotePath("/top");
+            return cloud;
+        }
+
+        private void Upload(Cloudstorage cloud, string name, string text)
+        {
+            string path = Path.Combine(folder, Guid.NewGuid().ToString("N"));
+            File.WriteAllText(path, text);
+            cloud.LocalFile = path;
+            cloud.RemoteFile = name;
+            cloud.Upload();
+        }
+
+        private string Download(Cloudstorage cloud, string name)
+        {
+            MemoryStream target = new MemoryStream();
+            cloud.RemoteFile = name;
+            cloud.SetDownloadStream(target);
+            cloud.Download();
+            cloud.SetDownloadStream(null);
+            return Encoding.UTF8.GetString(target.ToArray());
+        }
+
+        private static string[] List(Cloudstorage cloud)
+        {
+            cloud.RemoteFile = "";
+            cloud.ListDirectory();
+            return cloud.DirList.Cast<CSDirEntry>().Select(e => e.FileName + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.Box)]
+        [InlineData(CloudstorageServiceProviders.AzureFile)]
+        public void UploadListAndDownload(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Connect(provider);
+            cloud.MakeDirectory("sub");
+            Upload(cloud, "a.txt", "first file");
+
+            Assert.Equal(new[] { "a.txt:10", "sub/" }, List(cloud));
+            Assert.Equal("first file", Download(cloud, "a.txt"));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.Box)]
+        [InlineData(CloudstorageServiceProviders.AzureFile)]
+        public void DownloadResumesAtStartByte(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Connect(provider);
+            Upload(cloud, "a.txt", "0123456789");
+            string target = Path.Combine(folder, "part.txt");
+            File.WriteAllText(target, "0123");
+            cloud.LocalFile = target;
+            cloud.StartByte = 4;
+            cloud.Download();
+
+            Assert.Equal("0123456789", File.ReadAllText(target));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.Box)]
+        [InlineData(CloudstorageServiceProviders.AzureFile)]
+        public void UploadOntoAFileReplacesItOnlyWithOverwrite(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Connect(provider);
+            Upload(cloud, "a.txt", "old");
+
+            IPWorksCloudException error = Assert.Throws<IPWorksCloudException>(() => Upload(cloud, "a.txt", "new"));
+            Assert.Equal(608, error.Code);
+            cloud.Overwrite = true;
+            Upload(cloud, "a.txt", "newer");
+            Assert.Equal("newer", Download(cloud, "a.txt"));
+        }
+
+        [Theory]
+        [InlineData(CloudstorageServiceProviders.Box)]
+        [InlineData(CloudstorageServiceProviders.AzureFile)]
+        public void DeleteFileAndRemoveDirectory(CloudstorageServiceProviders provider)
+        {
+            Cloudstorage cloud = Connect(provider);
+            cloud.MakeDirectory("sub");
+            Upload(cloud, "a.txt", "text");
+
+            cloud.DeleteFile("a.txt");
+            cloud.RemoveDirectory("sub");
+            Assert.Empty(List(cloud));
+        }
+
+        [Fact]
+        public void BoxRenamesAFileAndRemovesAFolderWithItsContents()
+        {
+            Cloudstorage cloud = Connect(CloudstorageServiceProviders.Box);
+            Upload(cloud, "a.txt", "text");
+            cloud.RemoteFile = "a.txt";
+            cloud.RenameFile("b.txt");
+            Assert.Equal(new[] { "b.txt:4" }, List(cloud));
+
+            cloud.ChangeRemotePath("/");
+            cloud.RemoveDirectory("top");
+            Assert.Empty(List(cloud));
+        }
+
+        [Fact]
+        public void AzureFilesKeepsANonEmptyDirectoryAndRefusesAWrongKey()
+        {
+            Cloudstorage cloud = Connect(CloudstorageServiceProviders.AzureFile);
+            cloud.MakeDirectory("sub");
+            Upload(cloud, "sub/a.txt", "text");
+            Assert.Equal(600, Assert.Throws<IPWorksCloudException>(() => cloud.RemoveDirectory("sub")).Code);
+            cloud.RemoteFile = "sub/a.txt";
+            Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
+
+            cloud.Account.AccessKey = "d3Jvbmcga2V5";
+            Assert.Equal(603, Assert.Throws<IPWorksCloudException>(() => List(cloud)).Code);
+        }
+    }
+}
