@@ -180,7 +180,8 @@ namespace AppTests
             Cloudstorage cloud = Folder(provider, "missing");
             cloud.RemoteFile = "none.txt";
             cloud.LocalFile = Files.Temp(null);
-            Assert.Throws<IPWorksCloudException>(() => cloud.Download());
+            // The message comes from the service's error body.
+            Assert.Matches("(?i)not.?found", Assert.Throws<IPWorksCloudException>(() => cloud.Download()).Message);
         }
 
         [Theory]

@@ -384,8 +384,11 @@ namespace App.Uploads
     /// <summary>JSON reader for error bodies.</summary>
     internal class JsonDoc
     {
-        private readonly PathDocument doc = new PathDocument();
+        private readonly PathDocument doc;
         private string input = "";
+
+        /// <summary>A reader over the given document (the clients read error bodies through both).</summary>
+        public JsonDoc(PathDocument document) { doc = document; }
 
         /// <summary>Sets the JSON text.</summary>
         public void SetInput(string text) { input = text ?? ""; }

@@ -13,8 +13,8 @@ namespace App.Uploads
         private readonly TextBuilder scratch = new TextBuilder();
         private int requestMode;
 
-        /// <summary>JSON reader for error bodies.</summary>
-        protected internal JsonDoc jsonWriter = new JsonDoc();
+        /// <summary>JSON reader for error bodies, over the same document as the navigator.</summary>
+        protected internal JsonDoc jsonWriter;
 
         /// <summary>JSON writer for request bodies.</summary>
         protected internal JsonOut resultWriter = new JsonOut();
@@ -22,7 +22,7 @@ namespace App.Uploads
         /// <summary>Uploads go through upload sessions in fragments (config UseResumableUpload).</summary>
         protected internal bool resumableUpload;
 
-        public JsonXPathAdapter(object owner, object context) : base(owner, context) { }
+        public JsonXPathAdapter(object owner, object context) : base(owner, context) { jsonWriter = new JsonDoc(document); }
 
         /// <summary>Same flag as <see cref="resumableUpload"/>.</summary>
         protected internal bool useResumableUpload { get { return resumableUpload; } set { resumableUpload = value; } }
