@@ -139,13 +139,17 @@ namespace AppTests
         }
 
         [Fact]
-        public void BoxRenamesAFileAndRemovesAFolderWithItsContents()
+        public void BoxRenamesUploadsANewVersionAndRemovesAFolderWithItsContents()
         {
             Cloudstorage cloud = Connect(CloudstorageServiceProviders.Box);
             Upload(cloud, "a.txt", "text");
             cloud.RemoteFile = "a.txt";
             cloud.RenameFile("b.txt");
             Assert.Equal(new[] { "b.txt:4" }, List(cloud));
+            cloud.Config("NewVersionOnOverwrite=true");
+            cloud.Overwrite = true;
+            Upload(cloud, "b.txt", "second");
+            Assert.Equal("second", Download(cloud, "b.txt"));
 
             cloud.ChangeRemotePath("/");
             cloud.RemoveDirectory("top");
