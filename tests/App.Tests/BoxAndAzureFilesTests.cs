@@ -157,7 +157,7 @@ namespace AppTests
         }
 
         [Fact]
-        public void AzureFilesKeepsANonEmptyDirectoryAndRefusesAWrongKey()
+        public void AzureFilesKeepsANonEmptyDirectoryListsSharesAndRefusesAWrongKey()
         {
             Cloudstorage cloud = Connect(CloudstorageServiceProviders.AzureFile);
             cloud.MakeDirectory("sub");
@@ -165,6 +165,8 @@ namespace AppTests
             Assert.Equal(600, Assert.Throws<IPWorksCloudException>(() => cloud.RemoveDirectory("sub")).Code);
             cloud.RemoteFile = "sub/a.txt";
             Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
+            cloud.ChangeRemotePath("/");
+            Assert.Equal(new[] { "top/" }, List(cloud));
 
             cloud.Account.AccessKey = "d3Jvbmcga2V5";
             Assert.Equal(603, Assert.Throws<IPWorksCloudException>(() => List(cloud)).Code);
