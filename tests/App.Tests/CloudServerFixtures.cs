@@ -17,7 +17,7 @@ namespace AppTests
         /// <summary>A component for the given S3-compatible provider, pointed at the server.</summary>
         public Cloudstorage Connect(CloudstorageServiceProviders provider)
         {
-            Cloudstorage cloud = new Cloudstorage { ServiceProvider = provider };
+            Cloudstorage cloud = new Cloudstorage { ServiceProvider = provider, Timeout = 30 };
             cloud.Account.AccessKey = CloudServer.S3Key;
             cloud.Account.SecretKey = CloudServer.S3Key;
             cloud.Config("URL=http://127.0.0.1:" + Server.Port);

@@ -76,6 +76,29 @@ namespace AppTests
             Assert.Equal("from a stream", Encoding.UTF8.GetString(received.ToArray()));
         }
 
+        [Fact]
+        public void Encrypts_on_upload_and_decrypts_on_download()
+        {
+            Cloudstorage cloud = server.Connect(CloudstorageServiceProviders.AmazonS3);
+            cloud.EncryptionAlgorithm = 1;
+            cloud.EncryptionPassword = "secret";
+            cloud.MakeDirectory("/encrypted");
+            cloud.RemotePath = "/encrypted";
+            cloud.RemoteFile = "e.txt";
+            cloud.SetUploadStream(Files.Stream("hello"));
+            cloud.Upload();
+            MemoryStream plain = new MemoryStream();
+            cloud.SetDownloadStream(plain);
+            cloud.Download();
+            Assert.Equal("hello", Encoding.UTF8.GetString(plain.ToArray()));
+            MemoryStream stored = new MemoryStream();
+            cloud.SetDownloadStream(stored);
+            cloud.EncryptionAlgorithm = 0;
+            cloud.EncryptionPassword = "";
+            cloud.Download();
+            Assert.NotEqual("hello", Encoding.UTF8.GetString(stored.ToArray()));
+        }
+
         [Theory]
         [MemberData(nameof(Providers))]
         public void Upload_onto_an_existing_file_needs_Overwrite(CloudstorageServiceProviders provider)

@@ -337,7 +337,8 @@ namespace App.Uploads
 
         /// <summary>True when a target stream is left open after the transfer.</summary>
         public bool KeepStreamOpen() { return true; }
-        public bool Tx() { return KeepStreamOpen(); }
+        /// <summary>True when the callers close a stream after the transfer; false, as streams are left open (a decrypting one is then finished instead).</summary>
+        public bool Tx() { return !KeepStreamOpen(); }
 
         /// <summary>True when request and response are captured for the log.</summary>
         public bool IsCapturing() { return capture; }
