@@ -18,70 +18,10 @@ namespace RenroTia.adTempus.Shared.FileOperations
         public ProxySettings ProxySettings { get; set; }
 
         /// <summary>
-        /// Reads a definition serialized with the data contract serializer: an FTP definition for
-        /// service type "ftp", an SFTP definition for "sftp" (either case), null for any other type.
-        /// </summary>
-        public static FileServiceProviderDefinition DeserializeDefinition(string serviceType, string serialized)
-        {
-            if (string.Equals(serviceType, "ftp", StringComparison.OrdinalIgnoreCase))
-            {
-                return SerializationUtility.DataContractDeserialize<FTPServiceDefinition>(serialized);
-            }
-            if (string.Equals(serviceType, "sftp", StringComparison.OrdinalIgnoreCase))
-            {
-                return SerializationUtility.DataContractDeserialize<SFTPServiceDefinition>(serialized);
-            }
-            return null;
-        }
-    }
-
-    /// <summary>
-    /// Settings of an SFTP service.
-    /// </summary>
-    [DataContract]
-    public class SFTPServiceDefinition : FileServiceProviderDefinition
-    {
-        /// <summary>
-        /// Identification string the client sends.
-        /// </summary>
-        [DataMember]
-        public string ClientIdentifier { get; set; }
-
-        /// <summary>
-        /// Local address to connect from.
-        /// </summary>
-        [DataMember]
-        public string ClientIPAddress { get; set; }
-
-        /// <summary>
         /// Seconds between connection retries.
         /// </summary>
         [DataMember]
         public int? ConnectionRetryDelay { get; set; }
-
-        /// <summary>
-        /// Character set of file names on the server.
-        /// </summary>
-        [DataMember]
-        public string FilenameCharset { get; set; }
-
-        /// <summary>
-        /// Cipher to use instead of negotiating one.
-        /// </summary>
-        [DataMember]
-        public string ForceCipher { get; set; }
-
-        /// <summary>
-        /// Use protocol version 3 only.
-        /// </summary>
-        [DataMember]
-        public bool ForceV3 { get; set; }
-
-        /// <summary>
-        /// Expected fingerprint of the server's host key.
-        /// </summary>
-        [DataMember]
-        public string HostKeyFingerprint { get; set; }
 
         /// <summary>
         /// Connection attempts after the first.
@@ -142,6 +82,66 @@ namespace RenroTia.adTempus.Shared.FileOperations
         /// </summary>
         [DataMember]
         public bool ValidateServerCertificate { get; set; }
+
+        /// <summary>
+        /// Reads a definition serialized with the data contract serializer: an FTP definition for
+        /// service type "ftp", an SFTP definition for "sftp" (either case), null for any other type.
+        /// </summary>
+        public static FileServiceProviderDefinition DeserializeDefinition(string serviceType, string serialized)
+        {
+            if (string.Equals(serviceType, "ftp", StringComparison.OrdinalIgnoreCase))
+            {
+                return SerializationUtility.DataContractDeserialize<FTPServiceDefinition>(serialized);
+            }
+            if (string.Equals(serviceType, "sftp", StringComparison.OrdinalIgnoreCase))
+            {
+                return SerializationUtility.DataContractDeserialize<SFTPServiceDefinition>(serialized);
+            }
+            return null;
+        }
+    }
+
+    /// <summary>
+    /// Settings of an SFTP service.
+    /// </summary>
+    [DataContract]
+    public class SFTPServiceDefinition : FileServiceProviderDefinition
+    {
+        /// <summary>
+        /// Identification string the client sends.
+        /// </summary>
+        [DataMember]
+        public string ClientIdentifier { get; set; }
+
+        /// <summary>
+        /// Local address to connect from.
+        /// </summary>
+        [DataMember]
+        public string ClientIPAddress { get; set; }
+
+        /// <summary>
+        /// Character set of file names on the server.
+        /// </summary>
+        [DataMember]
+        public string FilenameCharset { get; set; }
+
+        /// <summary>
+        /// Cipher to use instead of negotiating one.
+        /// </summary>
+        [DataMember]
+        public string ForceCipher { get; set; }
+
+        /// <summary>
+        /// Use protocol version 3 only.
+        /// </summary>
+        [DataMember]
+        public bool ForceV3 { get; set; }
+
+        /// <summary>
+        /// Expected fingerprint of the server's host key.
+        /// </summary>
+        [DataMember]
+        public string HostKeyFingerprint { get; set; }
     }
 
     /// <summary>
@@ -181,12 +181,6 @@ namespace RenroTia.adTempus.Shared.FileOperations
         public string ClientCertificateThumbprint { get; set; }
 
         /// <summary>
-        /// Seconds between connection retries.
-        /// </summary>
-        [DataMember]
-        public int? ConnectionRetryDelay { get; set; }
-
-        /// <summary>
         /// Go on when an initialization command fails.
         /// </summary>
         [DataMember]
@@ -197,30 +191,6 @@ namespace RenroTia.adTempus.Shared.FileOperations
         /// </summary>
         [DataMember]
         public string InitializationCommands { get; set; }
-
-        /// <summary>
-        /// Connection attempts after the first.
-        /// </summary>
-        [DataMember]
-        public int? MaxConnectionRetries { get; set; }
-
-        /// <summary>
-        /// Retries of a failed operation.
-        /// </summary>
-        [DataMember]
-        public int? MaxOperationRetries { get; set; }
-
-        /// <summary>
-        /// Network timeout in seconds.
-        /// </summary>
-        [DataMember]
-        public int? NetworkTimeout { get; set; }
-
-        /// <summary>
-        /// Seconds between operation retries.
-        /// </summary>
-        [DataMember]
-        public int? OperationRetryDelay { get; set; }
 
         /// <summary>
         /// Address to use for passive data connections.
@@ -235,40 +205,10 @@ namespace RenroTia.adTempus.Shared.FileOperations
         public bool PassiveUseHostAddr { get; set; }
 
         /// <summary>
-        /// Server port.
-        /// </summary>
-        [DataMember]
-        public int Port { get; set; }
-
-        /// <summary>
-        /// Keep the server's file time on downloaded files.
-        /// </summary>
-        [DataMember]
-        public bool PreserveTimestampOnDownload { get; set; }
-
-        /// <summary>
-        /// Keep the local file time on uploaded files.
-        /// </summary>
-        [DataMember]
-        public bool PreserveTimestampOnUpload { get; set; }
-
-        /// <summary>
-        /// Read timeout in seconds.
-        /// </summary>
-        [DataMember]
-        public int? ReadTimeout { get; set; }
-
-        /// <summary>
         /// Require a cipher of at least 128 bits.
         /// </summary>
         [DataMember]
         public bool Require128BitEncryption { get; set; }
-
-        /// <summary>
-        /// Host name or address of the server.
-        /// </summary>
-        [DataMember]
-        public string ServerAddress { get; set; }
 
         /// <summary>
         /// Time zone of the server's file times.
@@ -299,12 +239,6 @@ namespace RenroTia.adTempus.Shared.FileOperations
         /// </summary>
         [DataMember]
         public bool UseUnencryptedDataChannel { get; set; }
-
-        /// <summary>
-        /// Check the server's certificate.
-        /// </summary>
-        [DataMember]
-        public bool ValidateServerCertificate { get; set; }
 
         // The two enums are kept as numbers, so a value with no named member still serializes.
         [DataMember(Name = "EncryptionType")]
