@@ -58,7 +58,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public DateTime? ExecutionStart
         {
-            get { return ItemDTO.ExecutionStart.HasValue ? ItemDTO.ExecutionStart.Value.DateTime : (DateTime?) null; }
+            get { return ItemDTO.ExecutionStart?.DateTime; }
         }
 
         /// <summary>
@@ -66,7 +66,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public DateTime? ExecutionFinish
         {
-            get { return ItemDTO.ExecutionFinish.HasValue ? ItemDTO.ExecutionFinish.Value.DateTime : (DateTime?) null; }
+            get { return ItemDTO.ExecutionFinish?.DateTime; }
         }
 
         /// <summary>
@@ -106,11 +106,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public List<ExecutionHistoryStep> Steps
         {
-            get
-            {
-                return ItemDTO.Steps == null ? new List<ExecutionHistoryStep>()
-                    : ItemDTO.Steps.Select(dto => new ExecutionHistoryStep(DataContext, dto)).ToList();
-            }
+            get { return ItemDTO.Steps.Select(dto => new ExecutionHistoryStep(DataContext, dto)).ToList(); }
         }
     }
 
@@ -150,7 +146,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public DateTime? ExecutionStart
         {
-            get { return StepDTO.ExecutionStart.HasValue ? StepDTO.ExecutionStart.Value.DateTime : (DateTime?) null; }
+            get { return StepDTO.ExecutionStart?.DateTime; }
         }
 
         /// <summary>
@@ -158,7 +154,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public DateTime? ExecutionFinish
         {
-            get { return StepDTO.ExecutionFinish.HasValue ? StepDTO.ExecutionFinish.Value.DateTime : (DateTime?) null; }
+            get { return StepDTO.ExecutionFinish?.DateTime; }
         }
 
         /// <summary>

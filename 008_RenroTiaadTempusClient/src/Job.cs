@@ -96,8 +96,7 @@ namespace RenroTia.adTempus.Client
         private static TCollection Fill<TCollection, TItem, TDTO>(TCollection collection, IEnumerable<TDTO> dtos, System.Func<TDTO, TItem> wrap)
             where TCollection : List<TItem>
         {
-            if (dtos != null)
-                collection.AddRange(dtos.Select(wrap));
+            collection.AddRange(dtos.Select(wrap));
             return collection;
         }
     }

@@ -30,11 +30,7 @@ namespace RenroTia.adTempus.Client
         /// </summary>
         public List<SecurityEntity> Roles
         {
-            get
-            {
-                DTOCollection<SecurityRoleDTO> roles = ((SecurityEntityDTO) DTO).Roles;
-                return roles == null ? new List<SecurityEntity>() : roles.Select(dto => new SecurityEntity(DataContext, dto)).ToList();
-            }
+            get { return ((SecurityEntityDTO) DTO).Roles.Select(dto => new SecurityEntity(DataContext, dto)).ToList(); }
         }
 
         /// <summary>
