@@ -4,6 +4,7 @@
 // JobVariableDictionary; everything else a script reports is recorded as given for the caller to read.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Text;
 using System.Threading;
 using RenroTia.adTempus.ApplicationIntegration;
@@ -107,9 +108,13 @@ namespace ScriptHost
         public List<KeyValuePair<string, ResponseParameters>> OnDemandRequests { get; private set; }
 
         /// <summary>
-        /// Gets the status last reported by a condition script, or null.
+        /// Gets the status last reported by a condition script (the last additional result under
+        /// <see cref="ConditionStatusKey"/>), or null.
         /// </summary>
-        public string ConditionStatus { get; private set; }
+        public string ConditionStatus
+        {
+            get { return AdditionalResults.LastOrDefault(result => result.Key == ConditionStatusKey).Value; }
+        }
 
         /// <summary>
         /// Gets the outcome last set for the step, or null.
@@ -267,15 +272,11 @@ namespace ScriptHost
         }
 
         /// <summary>
-        /// Records an additional result; the condition-status key also sets <see cref="ConditionStatus"/>.
+        /// Records an additional result.
         /// </summary>
         public void SetAdditionalResult(string key, string value)
         {
             AdditionalResults.Add(new KeyValuePair<string, string>(key, value));
-            if (key == ConditionStatusKey)
-            {
-                ConditionStatus = value;
-            }
         }
 
         /// <summary>
