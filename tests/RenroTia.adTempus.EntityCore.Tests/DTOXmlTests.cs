@@ -1,6 +1,3 @@
-using System.IO;
-using System.Text;
-using System.Xml;
 using RenroTia.adTempus.EntityCore;
 using Xunit;
 
@@ -17,20 +14,7 @@ namespace EntityCoreTests
             job.Steps = new DTOCollection<JobStepDTO> { step };
             job.Triggers = new DTOCollection<TriggerDTO> { trigger };
 
-            var xml = new StringBuilder();
-            using (var writer = XmlWriter.Create(xml))
-            {
-                writer.WriteStartElement("Job");
-                job.WriteXml(writer);
-                writer.WriteEndElement();
-            }
-
-            JobDTO read;
-            using (var reader = XmlReader.Create(new StringReader(xml.ToString())))
-            {
-                reader.MoveToContent();
-                read = (JobDTO)DTOBase.ReadRelatedDTO(new DTOSerializationContext(), reader);
-            }
+            var read = (JobDTO)DTORoundTripTests.Read(DTORoundTripTests.Write(job));
 
             Assert.Equal(job.OID, read.OID);
             Assert.Equal("Nightly copy", read.Name);
