@@ -36,10 +36,7 @@ namespace RenroTia.adTempus.Importers.WindowsTaskScheduler
         {
             foreach (Task task in folder.Tasks)
             {
-                ImportEventArgs imported = new ImportEventArgs { Task = new ScheduledTask(task), Job = scheduler.CreateJob(task.Name) };
-                EventHandler<ImportEventArgs> handler = ScheduleImported;
-                if (handler != null)
-                    handler(this, imported);
+                ScheduleImported?.Invoke(this, new ImportEventArgs { Task = new ScheduledTask(task), Job = scheduler.CreateJob(task.Name) });
             }
             foreach (TaskFolder subFolder in folder.SubFolders)
                 Import(subFolder);
