@@ -1,6 +1,6 @@
-// Shared plumbing of the HTTP stand-ins for the JSON cloud services (Google Drive, OneDrive, Dropbox,
-// Backblaze B2, WebHDFS): an HttpListener on 127.0.0.1 at a free port, one request at a time, and an
-// in-memory tree of folders and files. Written from the requests the App clients send.
+// Shared plumbing of the HTTP stand-ins for the cloud services (Google Drive, OneDrive, Dropbox,
+// Backblaze B2, WebHDFS, Box, Azure Files): an HttpListener on 127.0.0.1 at a free port, one request
+// at a time, and an in-memory tree of folders and files. Written from the requests the App clients send.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -102,7 +102,7 @@ namespace CloudHttpServers
         /// <summary>
         /// Stops the server.
         /// </summary>
-        public void Dispose()
+        public virtual void Dispose()
         {
             try
             {
@@ -169,6 +169,14 @@ namespace CloudHttpServers
                 }
                 Body = body.ToArray();
             }
+        }
+
+        /// <summary>
+        /// The request as received.
+        /// </summary>
+        public HttpListenerRequest Request
+        {
+            get { return context.Request; }
         }
 
         /// <summary>

@@ -2,8 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Text;
-using AzureFilesStandIn;
-using BoxStandIn;
+using CloudHttpServers;
 using nsoftware.IPWorksCloud;
 using Xunit;
 

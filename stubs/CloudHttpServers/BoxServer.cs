@@ -7,20 +7,16 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
-using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Text;
-using System.Threading;
-using System.Web.Script.Serialization;
 
-namespace BoxStandIn
+namespace CloudHttpServers
 {
     /// <summary>
-    /// A Box content API on 127.0.0.1: create it, point the client at <see cref="Url"/>, dispose it.
+    /// A Box content API on 127.0.0.1: create it, point the client at <see cref="StandInServer.Url"/>
+    /// (API routes under /2.0, uploads under /api/2.0), dispose it.
     /// </summary>
-    public sealed class BoxServer : IDisposable
+    public sealed class BoxServer : StandInServer
     {
         private sealed class Item
         {
@@ -46,9 +42,6 @@ namespace BoxStandIn
         }
 
         private readonly Dictionary<string, Item> items = new Dictionary<string, Item>();
-        private readonly JavaScriptSerializer json = new JavaScriptSerializer();
-        private readonly HttpListener listener = new HttpListener();
-        private readonly Thread loop;
         private readonly string token;
         private int nextId = 1000;
 
@@ -59,99 +52,37 @@ namespace BoxStandIn
         {
             this.token = token;
             items["0"] = new Item { Id = "0", Name = "All Files", IsFolder = true };
-            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            Port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            listener.Prefixes.Add(Url + "/");
-            listener.Start();
-            loop = new Thread(Serve) { IsBackground = true };
-            loop.Start();
         }
 
-        /// <summary>
-        /// The port the server listens on.
-        /// </summary>
-        public int Port { get; private set; }
-
-        /// <summary>
-        /// The server's base URL (API routes under /2.0, uploads under /api/2.0).
-        /// </summary>
-        public string Url
+        /// <inheritdoc />
+        protected override void Handle(Exchange x)
         {
-            get { return "http://127.0.0.1:" + Port; }
-        }
-
-        /// <summary>
-        /// Stops the server.
-        /// </summary>
-        public void Dispose()
-        {
-            listener.Close();
-        }
-
-        private void Serve()
-        {
-            while (listener.IsListening)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return;
-                }
-                lock (items)
-                {
-                    Handle(context);
-                }
-            }
-        }
-
-        private void Handle(HttpListenerContext context)
-        {
-            HttpListenerResponse response = context.Response;
             try
             {
-                if (!string.IsNullOrEmpty(token) && context.Request.Headers["Authorization"] != "Bearer " + token)
+                if (!string.IsNullOrEmpty(token) && x.Header("Authorization") != "Bearer " + token)
                 {
                     throw new BoxError(401, "unauthorized", "Missing or wrong bearer token.");
                 }
-                Route(context.Request, response);
-            }
-            catch (BoxError e)
-            {
-                WriteJson(response, e.Status, new Dictionary<string, object>
-                {
-                    { "type", "error" }, { "status", e.Status }, { "code", e.Code }, { "message", e.Message }
-                });
+                Route(x);
             }
             catch (Exception e)
             {
-                WriteJson(response, 500, new Dictionary<string, object>
+                BoxError error = e as BoxError ?? new BoxError(500, "internal_server_error", e.Message);
+                x.Json(error.Status, new Dictionary<string, object>
                 {
-                    { "type", "error" }, { "status", 500 }, { "code", "internal_server_error" }, { "message", e.Message }
+                    { "type", "error" }, { "status", error.Status }, { "code", error.Code }, { "message", error.Message }
                 });
-            }
-            try
-            {
-                response.Close();
-            }
-            catch (Exception)
-            {
             }
         }
 
-        private void Route(HttpListenerRequest request, HttpListenerResponse response)
+        private void Route(Exchange x)
         {
-            string[] parts = request.Url.AbsolutePath.Trim('/').Split('/');
-            string method = request.HttpMethod;
+            string[] parts = x.Path.Trim('/').Split('/');
+            string method = x.Method;
             int n = parts.Length;
             if (n >= 4 && parts[0] == "api" && parts[1] == "2.0" && parts[2] == "files" && method == "POST")
             {
-                Upload(request, response, n == 4 && parts[3] == "content" ? null : parts[3]);
+                Upload(x, n == 4 && parts[3] == "content" ? null : parts[3]);
                 return;
             }
             if (n < 2 || parts[0] != "2.0")
@@ -165,10 +96,10 @@ namespace BoxStandIn
             }
             if (n == 2 && folders && method == "POST")
             {
-                Dictionary<string, object> body = ReadJson(request);
+                Dictionary<string, object> body = ReadJson(x);
                 Item parent = Find(ParentId(body), true);
                 Item folder = Add(parent, (string)body["name"], true);
-                WriteJson(response, 201, Describe(folder));
+                x.Json(201, Describe(folder));
                 return;
             }
             if (n < 3)
@@ -178,19 +109,19 @@ namespace BoxStandIn
             Item item = Find(parts[2], folders);
             if (n == 4 && folders && parts[3] == "items" && method == "GET")
             {
-                ListItems(request, response, item);
+                ListItems(x, item);
             }
             else if (n == 4 && !folders && parts[3] == "content" && method == "GET")
             {
-                Download(request, response, item);
+                Download(x, item);
             }
             else if (n == 3 && method == "GET")
             {
-                WriteJson(response, 200, Describe(item));
+                x.Json(200, Describe(item));
             }
             else if (n == 3 && method == "PUT")
             {
-                Dictionary<string, object> body = ReadJson(request);
+                Dictionary<string, object> body = ReadJson(x);
                 if (body.ContainsKey("name"))
                 {
                     string name = (string)body["name"];
@@ -199,7 +130,7 @@ namespace BoxStandIn
                     item.Name = name;
                     item.Modified = DateTime.UtcNow;
                 }
-                WriteJson(response, 200, Describe(item));
+                x.Json(200, Describe(item));
             }
             else if (n == 3 && method == "DELETE")
             {
@@ -208,12 +139,12 @@ namespace BoxStandIn
                     throw new BoxError(403, "access_denied_insufficient_permissions", "The root folder cannot be deleted.");
                 }
                 bool children = items.Values.Any(i => i.ParentId == item.Id);
-                if (children && request.QueryString["recursive"] != "true")
+                if (children && x.Param("recursive") != "true")
                 {
                     throw new BoxError(400, "folder_not_empty", "The folder is not empty.");
                 }
                 Remove(item);
-                response.StatusCode = 204;
+                x.Status(204);
             }
             else
             {
@@ -221,13 +152,13 @@ namespace BoxStandIn
             }
         }
 
-        private void ListItems(HttpListenerRequest request, HttpListenerResponse response, Item folder)
+        private void ListItems(Exchange x, Item folder)
         {
-            int offset = ParseInt(request.QueryString["offset"], 0);
-            int limit = Math.Min(ParseInt(request.QueryString["limit"], 100), 1000);
+            int offset = ParseInt(x.Param("offset"), 0);
+            int limit = Math.Min(ParseInt(x.Param("limit"), 100), 1000);
             List<Item> children = items.Values.Where(i => i.ParentId == folder.Id)
                 .OrderBy(i => i.IsFolder ? 0 : 1).ThenBy(i => i.Name, StringComparer.Ordinal).ToList();
-            WriteJson(response, 200, new Dictionary<string, object>
+            x.Json(200, new Dictionary<string, object>
             {
                 { "total_count", children.Count },
                 { "entries", children.Skip(offset).Take(limit).Select(Describe).ToArray() },
@@ -236,12 +167,13 @@ namespace BoxStandIn
             });
         }
 
-        private void Download(HttpListenerRequest request, HttpListenerResponse response, Item file)
+        private static void Download(Exchange x, Item file)
         {
             byte[] data = file.Content;
             long start = 0;
             long end = data.Length - 1;
-            string range = request.Headers["Range"];
+            int status = 200;
+            string range = x.Header("Range");
             if (!string.IsNullOrEmpty(range) && range.StartsWith("bytes="))
             {
                 string[] bounds = range.Substring(6).Split('-');
@@ -254,23 +186,21 @@ namespace BoxStandIn
                 {
                     throw new BoxError(416, "requested_range_not_satisfiable", "The range is past the end of the file.");
                 }
-                response.StatusCode = 206;
-                response.AddHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
+                status = 206;
+                x.SetHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
             }
-            response.ContentType = "application/octet-stream";
-            response.ContentLength64 = end - start + 1;
-            response.OutputStream.Write(data, (int)start, (int)(end - start + 1));
+            x.Bytes(status, data.Skip((int)start).Take((int)(end - start + 1)).ToArray(), "application/octet-stream");
         }
 
-        private void Upload(HttpListenerRequest request, HttpListenerResponse response, string fileId)
+        private void Upload(Exchange x, string fileId)
         {
             Dictionary<string, object> attributes = null;
             byte[] content = null;
-            foreach (KeyValuePair<string, byte[]> part in ReadMultipart(request))
+            foreach (KeyValuePair<string, byte[]> part in ReadMultipart(x))
             {
                 if (part.Key == "attributes")
                 {
-                    attributes = json.Deserialize<Dictionary<string, object>>(Encoding.UTF8.GetString(part.Value));
+                    attributes = Exchange.ParseJson(Encoding.UTF8.GetString(part.Value));
                 }
                 else if (part.Key == "file")
                 {
@@ -297,7 +227,7 @@ namespace BoxStandIn
             }
             file.Content = content;
             file.Modified = DateTime.UtcNow;
-            WriteJson(response, 201, new Dictionary<string, object>
+            x.Json(201, new Dictionary<string, object>
             {
                 { "total_count", 1 }, { "entries", new object[] { Describe(file) } }
             });
@@ -377,40 +307,26 @@ namespace BoxStandIn
             return result;
         }
 
-        private Dictionary<string, object> ReadJson(HttpListenerRequest request)
+        private static Dictionary<string, object> ReadJson(Exchange x)
         {
-            using (StreamReader reader = new StreamReader(request.InputStream, Encoding.UTF8))
+            Dictionary<string, object> body = x.Body.Length == 0 ? null : x.JsonBody();
+            if (body == null)
             {
-                Dictionary<string, object> body = json.Deserialize<Dictionary<string, object>>(reader.ReadToEnd());
-                if (body == null)
-                {
-                    throw new BoxError(400, "bad_request", "A JSON body is required.");
-                }
-                return body;
+                throw new BoxError(400, "bad_request", "A JSON body is required.");
             }
+            return body;
         }
 
-        private void WriteJson(HttpListenerResponse response, int status, object value)
+        private static List<KeyValuePair<string, byte[]>> ReadMultipart(Exchange x)
         {
-            byte[] data = Encoding.UTF8.GetBytes(json.Serialize(value));
-            response.StatusCode = status;
-            response.ContentType = "application/json";
-            response.ContentLength64 = data.Length;
-            response.OutputStream.Write(data, 0, data.Length);
-        }
-
-        private static List<KeyValuePair<string, byte[]>> ReadMultipart(HttpListenerRequest request)
-        {
-            string type = request.ContentType ?? "";
+            string type = x.Header("Content-Type") ?? "";
             int at = type.IndexOf("boundary=", StringComparison.OrdinalIgnoreCase);
             if (!type.StartsWith("multipart/form-data", StringComparison.OrdinalIgnoreCase) || at < 0)
             {
                 throw new BoxError(400, "bad_request", "multipart/form-data is required.");
             }
             byte[] boundary = Encoding.ASCII.GetBytes("--" + type.Substring(at + 9).Trim('"'));
-            MemoryStream buffer = new MemoryStream();
-            request.InputStream.CopyTo(buffer);
-            byte[] body = buffer.ToArray();
+            byte[] body = x.Body;
             List<KeyValuePair<string, byte[]>> parts = new List<KeyValuePair<string, byte[]>>();
             int start = IndexOf(body, boundary, 0);
             while (start >= 0)

@@ -11,17 +11,16 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Text;
-using System.Threading;
 
-namespace AzureFilesStandIn
+namespace CloudHttpServers
 {
     /// <summary>
-    /// An Azure Files service on 127.0.0.1: create it, point the client at <see cref="Url"/>, dispose it.
+    /// An Azure Files service on 127.0.0.1: create it, point the client at <see cref="StandInServer.Url"/>
+    /// (shares are its first path segment), dispose it.
     /// </summary>
-    public sealed class AzureFilesServer : IDisposable
+    public sealed class AzureFilesServer : StandInServer
     {
         private sealed class StorageError : Exception
         {
@@ -36,8 +35,6 @@ namespace AzureFilesStandIn
         }
 
         private const int PageSize = 1000;
-        private readonly HttpListener listener = new HttpListener();
-        private readonly Thread loop;
         private readonly string account;
         private readonly byte[] key;
         private readonly string root;
@@ -51,35 +48,14 @@ namespace AzureFilesStandIn
             this.key = Convert.FromBase64String(key);
             root = Path.Combine(Path.GetTempPath(), "azurefiles-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(root);
-            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            Port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            listener.Prefixes.Add(Url + "/");
-            listener.Start();
-            loop = new Thread(Serve) { IsBackground = true };
-            loop.Start();
-        }
-
-        /// <summary>
-        /// The port the server listens on.
-        /// </summary>
-        public int Port { get; private set; }
-
-        /// <summary>
-        /// The service's base URL; shares are its first path segment.
-        /// </summary>
-        public string Url
-        {
-            get { return "http://127.0.0.1:" + Port; }
         }
 
         /// <summary>
         /// Stops the server and removes its files.
         /// </summary>
-        public void Dispose()
+        public override void Dispose()
         {
-            listener.Close();
+            base.Dispose();
             try
             {
                 Directory.Delete(root, true);
@@ -89,58 +65,34 @@ namespace AzureFilesStandIn
             }
         }
 
-        private void Serve()
+        /// <inheritdoc />
+        protected override void Handle(Exchange x)
         {
-            while (listener.IsListening)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return;
-                }
-                lock (root)
-                {
-                    Handle(context);
-                }
-            }
-        }
-
-        private void Handle(HttpListenerContext context)
-        {
-            HttpListenerResponse response = context.Response;
-            response.AddHeader("x-ms-version", context.Request.Headers["x-ms-version"] ?? "");
+            x.SetHeader("x-ms-version", x.Header("x-ms-version") ?? "");
             try
             {
-                CheckSignature(context.Request);
-                Route(context.Request, response);
-            }
-            catch (StorageError e)
-            {
-                WriteError(context.Request, response, e.Status, e.Code, e.Message);
+                CheckSignature(x.Request);
+                Route(x);
             }
             catch (Exception e)
             {
-                WriteError(context.Request, response, 500, "InternalError", e.Message);
-            }
-            try
-            {
-                response.Close();
-            }
-            catch (Exception)
-            {
+                StorageError error = e as StorageError ?? new StorageError(500, "InternalError", e.Message);
+                x.SetHeader("x-ms-error-code", error.Code);
+                if (x.Method == "HEAD")
+                {
+                    x.Status(error.Status);
+                    return;
+                }
+                WriteBody(x, error.Status, "<?xml version=\"1.0\" encoding=\"utf-8\"?><Error><Code>" + error.Code + "</Code><Message>" + Escape(error.Message) + "</Message></Error>");
             }
         }
 
-        private void Route(HttpListenerRequest request, HttpListenerResponse response)
+        private void Route(Exchange x)
         {
-            string[] parts = RawPath(request).Trim('/').Split('/').Select(Uri.UnescapeDataString).ToArray();
-            string restype = request.QueryString["restype"];
-            string comp = request.QueryString["comp"];
-            string method = request.HttpMethod;
+            string[] parts = RawPath(x.Request).Trim('/').Split('/').Select(Uri.UnescapeDataString).ToArray();
+            string restype = x.Param("restype");
+            string comp = x.Param("comp");
+            string method = x.Method;
             if (parts.Length == 1 && parts[0] == "")
             {
                 if (method != "GET" || comp != "list")
@@ -148,7 +100,7 @@ namespace AzureFilesStandIn
                     throw new StorageError(400, "InvalidQueryParameterValue", "Only comp=list is served at the account.");
                 }
                 string[] shares = Directory.GetDirectories(root).Select(Path.GetFileName).ToArray();
-                WriteList(request, response, "<EnumerationResults ServiceEndpoint=\"" + Url + "/\">", "Shares", shares,
+                WriteList(x, "<EnumerationResults ServiceEndpoint=\"" + Url + "/\">", "Shares", shares,
                     name => "<Share><Name>" + Escape(name) + "</Name><Properties><Last-Modified>"
                         + Directory.GetLastWriteTimeUtc(Path.Combine(root, name)).ToString("R") + "</Last-Modified></Properties></Share>");
                 return;
@@ -163,14 +115,14 @@ namespace AzureFilesStandIn
                         throw new StorageError(409, "ShareAlreadyExists", "The specified share already exists.");
                     }
                     Directory.CreateDirectory(share);
-                    response.StatusCode = 201;
+                    x.Status(201);
                     return;
                 }
                 if (method == "DELETE")
                 {
                     RequireShare(share);
                     Directory.Delete(share, true);
-                    response.StatusCode = 202;
+                    x.Status(202);
                     return;
                 }
             }
@@ -189,9 +141,9 @@ namespace AzureFilesStandIn
                     {
                         throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
                     }
-                    string prefix = request.QueryString["prefix"] ?? "";
+                    string prefix = x.Param("prefix") ?? "";
                     string[] names = Directory.GetFileSystemEntries(path).Select(Path.GetFileName).Where(n => n.StartsWith(prefix, StringComparison.Ordinal)).ToArray();
-                    WriteList(request, response, "<EnumerationResults ServiceEndpoint=\"" + Url + "/\" ShareName=\"" + Escape(parts[0])
+                    WriteList(x, "<EnumerationResults ServiceEndpoint=\"" + Url + "/\" ShareName=\"" + Escape(parts[0])
                         + "\" DirectoryPath=\"" + Escape(string.Join("/", parts.Skip(1))) + "\">", "Entries", names,
                         name => Directory.Exists(Path.Combine(path, name))
                             ? "<Directory><Name>" + Escape(name) + "</Name><Properties /></Directory>"
@@ -209,7 +161,7 @@ namespace AzureFilesStandIn
                         throw new StorageError(409, "ResourceAlreadyExists", "The specified resource already exists.");
                     }
                     Directory.CreateDirectory(path);
-                    response.StatusCode = 201;
+                    x.Status(201);
                     return;
                 }
                 if (method == "DELETE" && parts.Length > 1)
@@ -223,7 +175,7 @@ namespace AzureFilesStandIn
                         throw new StorageError(409, "DirectoryNotEmpty", "The specified directory is not empty.");
                     }
                     Directory.Delete(path);
-                    response.StatusCode = 202;
+                    x.Status(202);
                     return;
                 }
                 throw new StorageError(400, "UnsupportedHttpVerb", "The resource doesn't support the specified HTTP verb.");
@@ -234,16 +186,16 @@ namespace AzureFilesStandIn
             }
             if (method == "PUT" && comp == "range")
             {
-                PutRange(request, response, path);
+                PutRange(x, path);
             }
             else if (method == "PUT")
             {
-                if (request.Headers["x-ms-type"] != "file")
+                if (x.Header("x-ms-type") != "file")
                 {
                     throw new StorageError(400, "MissingRequiredHeader", "x-ms-type: file is required.");
                 }
                 long length;
-                if (!long.TryParse(request.Headers["x-ms-content-length"], NumberStyles.Integer, CultureInfo.InvariantCulture, out length) || length < 0)
+                if (!long.TryParse(x.Header("x-ms-content-length"), NumberStyles.Integer, CultureInfo.InvariantCulture, out length) || length < 0)
                 {
                     throw new StorageError(400, "MissingRequiredHeader", "x-ms-content-length is required.");
                 }
@@ -259,7 +211,7 @@ namespace AzureFilesStandIn
                 {
                     file.SetLength(length);
                 }
-                response.StatusCode = 201;
+                x.Status(201);
             }
             else if (method == "GET" || method == "HEAD")
             {
@@ -267,7 +219,7 @@ namespace AzureFilesStandIn
                 {
                     throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
                 }
-                GetFile(request, response, path, method == "HEAD");
+                GetFile(x, path);
             }
             else if (method == "DELETE")
             {
@@ -276,7 +228,7 @@ namespace AzureFilesStandIn
                     throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
                 }
                 File.Delete(path);
-                response.StatusCode = 202;
+                x.Status(202);
             }
             else
             {
@@ -284,7 +236,7 @@ namespace AzureFilesStandIn
             }
         }
 
-        private static void PutRange(HttpListenerRequest request, HttpListenerResponse response, string path)
+        private static void PutRange(Exchange x, string path)
         {
             if (!File.Exists(path))
             {
@@ -292,7 +244,7 @@ namespace AzureFilesStandIn
             }
             long start;
             long end;
-            if (!ParseRange(request.Headers["x-ms-range"] ?? request.Headers["Range"], out start, out end))
+            if (!ParseRange(x.Header("x-ms-range") ?? x.Header("Range"), out start, out end))
             {
                 throw new StorageError(400, "MissingRequiredHeader", "x-ms-range is required.");
             }
@@ -303,30 +255,29 @@ namespace AzureFilesStandIn
                     throw new StorageError(416, "InvalidRange", "The range is past the end of the file.");
                 }
                 file.Position = start;
-                if (request.Headers["x-ms-write"] == "clear")
+                if (x.Header("x-ms-write") == "clear")
                 {
                     file.Write(new byte[end - start + 1], 0, (int)(end - start + 1));
                 }
                 else
                 {
-                    MemoryStream data = new MemoryStream();
-                    request.InputStream.CopyTo(data);
-                    if (data.Length != end - start + 1)
+                    if (x.Body.Length != end - start + 1)
                     {
                         throw new StorageError(400, "InvalidHeaderValue", "The body length does not match the range.");
                     }
-                    data.WriteTo(file);
+                    file.Write(x.Body, 0, x.Body.Length);
                 }
             }
-            response.StatusCode = 201;
+            x.Status(201);
         }
 
-        private static void GetFile(HttpListenerRequest request, HttpListenerResponse response, string path, bool headOnly)
+        private static void GetFile(Exchange x, string path)
         {
             byte[] data = File.ReadAllBytes(path);
             long start = 0;
             long end = data.Length - 1;
-            string range = request.Headers["x-ms-range"] ?? request.Headers["Range"];
+            int status = 200;
+            string range = x.Header("x-ms-range") ?? x.Header("Range");
             if (range != null && ParseRange(range, out start, out end))
             {
                 end = Math.Min(end, data.Length - 1);
@@ -334,17 +285,12 @@ namespace AzureFilesStandIn
                 {
                     throw new StorageError(416, "InvalidRange", "The range is past the end of the file.");
                 }
-                response.StatusCode = 206;
-                response.AddHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
+                status = 206;
+                x.SetHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
             }
-            response.AddHeader("x-ms-type", "File");
-            response.AddHeader("Last-Modified", File.GetLastWriteTimeUtc(path).ToString("R"));
-            response.ContentType = "application/octet-stream";
-            response.ContentLength64 = end - start + 1;
-            if (!headOnly)
-            {
-                response.OutputStream.Write(data, (int)start, (int)(end - start + 1));
-            }
+            x.SetHeader("x-ms-type", "File");
+            x.SetHeader("Last-Modified", File.GetLastWriteTimeUtc(path).ToString("R"));
+            x.Bytes(status, data.Skip((int)start).Take((int)(end - start + 1)).ToArray(), "application/octet-stream");
         }
 
         private static bool ParseRange(string range, out long start, out long end)
@@ -364,11 +310,11 @@ namespace AzureFilesStandIn
             return end >= start;
         }
 
-        private void WriteList(HttpListenerRequest request, HttpListenerResponse response, string open, string element, string[] names, Func<string, string> describe)
+        private void WriteList(Exchange x, string open, string element, string[] names, Func<string, string> describe)
         {
-            string marker = request.QueryString["marker"] ?? "";
+            string marker = x.Param("marker") ?? "";
             int max = PageSize;
-            int.TryParse(request.QueryString["maxresults"], NumberStyles.Integer, CultureInfo.InvariantCulture, out max);
+            int.TryParse(x.Param("maxresults"), NumberStyles.Integer, CultureInfo.InvariantCulture, out max);
             if (max <= 0 || max > PageSize)
             {
                 max = PageSize;
@@ -381,27 +327,12 @@ namespace AzureFilesStandIn
                 xml.Append(describe(name));
             }
             xml.Append("</").Append(element).Append("><NextMarker>").Append(sorted.Count > max ? Escape(sorted[max]) : "").Append("</NextMarker></EnumerationResults>");
-            WriteBody(response, 200, xml.ToString());
+            WriteBody(x, 200, xml.ToString());
         }
 
-        private void WriteError(HttpListenerRequest request, HttpListenerResponse response, int status, string code, string message)
+        private static void WriteBody(Exchange x, int status, string xml)
         {
-            response.AddHeader("x-ms-error-code", code);
-            if (request.HttpMethod == "HEAD")
-            {
-                response.StatusCode = status;
-                return;
-            }
-            WriteBody(response, status, "<?xml version=\"1.0\" encoding=\"utf-8\"?><Error><Code>" + code + "</Code><Message>" + Escape(message) + "</Message></Error>");
-        }
-
-        private static void WriteBody(HttpListenerResponse response, int status, string xml)
-        {
-            byte[] data = Encoding.UTF8.GetBytes(xml);
-            response.StatusCode = status;
-            response.ContentType = "application/xml";
-            response.ContentLength64 = data.Length;
-            response.OutputStream.Write(data, 0, data.Length);
+            x.Bytes(status, Encoding.UTF8.GetBytes(xml), "application/xml");
         }
 
         /// <summary>
