@@ -25,47 +25,9 @@ namespace App.Uploads
     /// Wasabi client (TransferController provider 7): the S3-compatible client with Wasabi's
     /// provider code 3, plus Wasabi's own rename.
     /// </summary>
-    internal sealed class ZN : StorageClientBase<ZS, ZD, Zk>
+    internal sealed class ZN : S3CompatibleClient<ZS, ZD, Zk>
     {
-        private EntryList objectListing = new EntryList();
-        private EntryList composeObjects = new EntryList();
-        private EntryList defaultObjects = new EntryList();
-
         public ZN(object owner, object context) : base(owner, context, 3)
-        {
-        }
-
-        protected internal override ZS CreateObjectInfo()
-        {
-            return new ZS();
-        }
-
-        protected internal override ZD CreateObjectInfoFromListing()
-        {
-            return new ZD();
-        }
-
-        protected internal override Zk CreatePartInfo()
-        {
-            return new Zk();
-        }
-
-        protected internal override EntryList ObjectListing()
-        {
-            return objectListing;
-        }
-
-        protected internal override EntryList ComposeObjects()
-        {
-            return composeObjects;
-        }
-
-        protected internal override EntryList DefaultObjectList()
-        {
-            return defaultObjects;
-        }
-
-        public override void FirePartList(int partNumber, string objectName, string etag, long size, string lastModified, string uploadId, string data)
         {
         }
 
