@@ -51,17 +51,7 @@ namespace App.Uploads
         /// </summary>
         protected internal override string GetAttributeValue(ConfigProperty property)
         {
-            if (!property.IsNamed("Endpoint"))
-            {
-                return base.GetAttributeValue(property);
-            }
-            if (property.IsQuery())
-            {
-                return endpoint.GetString();
-            }
-            endpoint.Assign(property.GetValue());
-            endpoint.TrimEnd('/');
-            return "";
+            return property.IsNamed("Endpoint") ? UrlSetting(property, endpoint) : base.GetAttributeValue(property);
         }
 
         /// <summary>
@@ -184,18 +174,8 @@ namespace App.Uploads
             }
             try
             {
-                TextBuilder requestUrl = new TextBuilder();
-                requestUrl.Assign(url);
-                for (int i = 0; i < ExtraFields.Size(); i++)
-                {
-                    HeaderEntry field = (HeaderEntry)ExtraFields[i];
-                    requestUrl.AppendChar(i == 0 ? '?' : '&');
-                    requestUrl.AppendEncoded(field.GetName());
-                    requestUrl.AppendChar('=');
-                    requestUrl.AppendEncoded(field.GetValue());
-                }
                 SetContentType(requestContentType);
-                SetUrl(requestUrl.GetString());
+                SetUrl(WithExtraFields(url));
                 SetRequestBody(data, 0, length);
                 SendRequest(verb, last);
             }

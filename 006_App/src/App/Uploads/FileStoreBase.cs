@@ -56,17 +56,7 @@ namespace App.Uploads
         /// </summary>
         protected internal override string GetAttributeValue(ConfigProperty property)
         {
-            if (!property.IsNamed("URL"))
-            {
-                return base.GetAttributeValue(property);
-            }
-            if (property.IsQuery())
-            {
-                return serviceUrl.GetString();
-            }
-            serviceUrl.Assign(property.GetValue());
-            serviceUrl.TrimEnd('/');
-            return "";
+            return property.IsNamed("URL") ? UrlSetting(property, serviceUrl) : base.GetAttributeValue(property);
         }
 
         /// <summary>
@@ -304,23 +294,14 @@ namespace App.Uploads
                 {
                     throw new ProviderException(603, "Account must be set.");
                 }
-                TextBuilder requestUrl = new TextBuilder();
-                requestUrl.Assign(url);
-                for (int i = 0; i < ExtraFields.Size(); i++)
-                {
-                    HeaderEntry field = (HeaderEntry)ExtraFields[i];
-                    requestUrl.AppendChar(i == 0 ? '?' : '&');
-                    requestUrl.AppendEncoded(field.GetName());
-                    requestUrl.AppendChar('=');
-                    requestUrl.AppendEncoded(field.GetValue());
-                }
+                string requestUrl = WithExtraFields(url);
                 AddFormField("x-ms-version", ApiVersion);
                 TextBuilder method = new TextBuilder();
                 TextBuilder authorization = new TextBuilder();
                 GetHttpMethodName(verb, method);
                 signer.SetCredentials(accountName.GetString(), accessKey.GetString());
                 signer.SetContentLength(length);
-                signer.Sign(method.GetString(), requestUrl.GetString(), ExtraFields, FormFields, authorization);
+                signer.Sign(method.GetString(), requestUrl, ExtraFields, FormFields, authorization);
                 TextBuilder headers = new TextBuilder();
                 foreach (HeaderEntry header in FormFields)
                 {
@@ -328,7 +309,7 @@ namespace App.Uploads
                 }
                 SetOtherHeaders(headers.GetString());
                 SetAuthorization(authorization.GetString());
-                SetUrl(requestUrl.GetString());
+                SetUrl(requestUrl);
                 SetRequestBody(data, 0, length);
                 SendRequest(verb, last);
             }
