@@ -75,7 +75,7 @@ Public Class ExecutionHistoryReportDataProviderInstance
     End Sub
 
     Public Overrides Function FetchData() As Object
-        Dim items As List(Of ExecutionHistoryItem) = Context.DataContext.Scheduler.FetchJobHistory(If(StartDateTime, New Date(1900, 1, 1)), If(EndDateTime, New Date(9999, 12, 31)))
+        Dim items As List(Of ExecutionHistoryItem) = Context.DataContext.Scheduler.FetchJobHistory(StartDateTime, EndDateTime)
         Return If(items.Count = 0, Nothing, items)
     End Function
 

@@ -130,9 +130,10 @@ namespace RenroTia.adTempus.Client
         }
 
         /// <summary>
-        /// The runs of jobs that started between the two times, with their steps.
+        /// The runs of jobs that started between the two times, with their steps; a null time
+        /// leaves that side of the range open.
         /// </summary>
-        public List<ExecutionHistoryItem> FetchJobHistory(DateTime startTime, DateTime endTime)
+        public List<ExecutionHistoryItem> FetchJobHistory(DateTime? startTime, DateTime? endTime)
         {
             InstanceQueryParameters parameters = new InstanceQueryParameters { StartTime = startTime, EndTime = endTime };
             return services.FetchJobHistory(SessionID, parameters).Select(dto => new ExecutionHistoryItem(DataContext, dto)).ToList();
