@@ -1,6 +1,3 @@
-using System.IO;
-using System.Linq;
-using System.Text;
 using nsoftware.IPWorksCloud;
 using Xunit;
 
@@ -21,60 +18,19 @@ namespace AppTests
         /// <summary>A new container named after the test, holding a.txt ("hello").</summary>
         private Cloudstorage Container(string test)
         {
-            Cloudstorage cloud = server.Connect();
-            cloud.MakeDirectory("/" + test);
-            cloud.RemotePath = "/" + test;
-            cloud.LocalFile = Files.Temp("hello");
-            cloud.RemoteFile = "a.txt";
-            cloud.Upload();
-            return cloud;
-        }
-
-        private static string[] List(Cloudstorage cloud)
-        {
-            cloud.RemoteFile = "";
-            cloud.ListDirectory();
-            return cloud.DirList.Select(e => e.FileName.TrimEnd('/') + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+            return CloudJobs.Seed(server.Connect(), test);
         }
 
         [Fact]
         public void Uploads_lists_and_downloads()
         {
-            Cloudstorage cloud = Container("transfer");
-            cloud.RemoteFile = "s.txt";
-            cloud.SetUploadStream(Files.Stream("from a stream"));
-            cloud.Upload();
-            int events = 0;
-            cloud.OnDirList += (sender, e) => events++;
-            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, List(cloud));
-            Assert.Equal(2, events);
-
-            cloud.RemoteFile = "a.txt";
-            cloud.LocalFile = Files.Temp(null);
-            cloud.Download();
-            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
-            cloud.LocalFile = Files.Temp("he");
-            cloud.StartByte = 2;
-            cloud.Download();
-            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
-
-            MemoryStream received = new MemoryStream();
-            cloud.SetDownloadStream(received);
-            cloud.RemoteFile = "s.txt";
-            cloud.StartByte = 0;
-            cloud.Download();
-            Assert.Equal("from a stream", Encoding.UTF8.GetString(received.ToArray()));
+            CloudJobs.Transfers(Container("transfer"));
         }
 
         [Fact]
         public void Upload_onto_an_existing_file_needs_Overwrite()
         {
-            Cloudstorage cloud = Container("overwrite");
-            cloud.LocalFile = Files.Temp("changed");
-            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
-            cloud.Overwrite = true;
-            cloud.Upload();
-            Assert.Equal(new[] { "a.txt:7" }, List(cloud));
+            CloudJobs.NeedsOverwrite(Container("overwrite"));
         }
 
         [Fact]
@@ -83,7 +39,7 @@ namespace AppTests
             Cloudstorage cloud = Container("delete");
             Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
             cloud.DeleteFile("a.txt");
-            Assert.Empty(List(cloud));
+            Assert.Empty(CloudJobs.List(cloud));
         }
 
         [Fact]
@@ -91,16 +47,16 @@ namespace AppTests
         {
             Cloudstorage cloud = Container("dirs");
             cloud.MakeDirectory("sub");
-            Assert.Equal(new[] { "a.txt:5", "sub/" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5", "sub/" }, CloudJobs.List(cloud));
             cloud.RemoteFile = "implicit/b.txt";
             cloud.Upload();
             cloud.RemoveDirectory("sub");
             cloud.RemoveDirectory("implicit");
-            Assert.Equal(new[] { "a.txt:5" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5" }, CloudJobs.List(cloud));
 
             cloud.RemotePath = "/";
             cloud.RemoveDirectory("dirs");
-            Assert.DoesNotContain("dirs/", List(cloud));
+            Assert.DoesNotContain("dirs/", CloudJobs.List(cloud));
         }
     }
 }

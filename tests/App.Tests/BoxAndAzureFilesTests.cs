@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Linq;
 using System.Text;
 using CloudHttpServers;
 using nsoftware.IPWorksCloud;
@@ -16,18 +15,11 @@ namespace AppTests
         private const string AzureKey = "c3RhbmQtaW4ga2V5IGZvciB0aGUgdGVzdHM=";
         private readonly BoxServer box = new BoxServer("box-token");
         private readonly AzureFilesServer files = new AzureFilesServer("acct", AzureKey);
-        private readonly string folder = Path.Combine(Path.GetTempPath(), "boxfiles-" + Guid.NewGuid().ToString("N"));
-
-        public BoxAndAzureFilesTests()
-        {
-            Directory.CreateDirectory(folder);
-        }
 
         public void Dispose()
         {
             box.Dispose();
             files.Dispose();
-            Directory.Delete(folder, true);
         }
 
         /// <summary>
@@ -53,16 +45,14 @@ namespace AppTests
             return cloud;
         }
 
-        private void Upload(Cloudstorage cloud, string name, string text)
+        private static void Upload(Cloudstorage cloud, string name, string text)
         {
-            string path = Path.Combine(folder, Guid.NewGuid().ToString("N"));
-            File.WriteAllText(path, text);
-            cloud.LocalFile = path;
+            cloud.LocalFile = Files.Temp(text);
             cloud.RemoteFile = name;
             cloud.Upload();
         }
 
-        private string Download(Cloudstorage cloud, string name)
+        private static string Download(Cloudstorage cloud, string name)
         {
             MemoryStream target = new MemoryStream();
             cloud.RemoteFile = name;
@@ -70,13 +60,6 @@ namespace AppTests
             cloud.Download();
             cloud.SetDownloadStream(null);
             return Encoding.UTF8.GetString(target.ToArray());
-        }
-
-        private static string[] List(Cloudstorage cloud)
-        {
-            cloud.RemoteFile = "";
-            cloud.ListDirectory();
-            return cloud.DirList.Cast<CSDirEntry>().Select(e => e.FileName + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
         }
 
         [Theory]
@@ -88,7 +71,7 @@ namespace AppTests
             cloud.MakeDirectory("sub");
             Upload(cloud, "a.txt", "first file");
 
-            Assert.Equal(new[] { "a.txt:10", "sub/" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:10", "sub/" }, CloudJobs.List(cloud, true));
             Assert.Equal("first file", Download(cloud, "a.txt"));
         }
 
@@ -99,8 +82,7 @@ namespace AppTests
         {
             Cloudstorage cloud = Connect(provider);
             Upload(cloud, "a.txt", "0123456789");
-            string target = Path.Combine(folder, "part.txt");
-            File.WriteAllText(target, "0123");
+            string target = Files.Temp("0123");
             cloud.LocalFile = target;
             cloud.StartByte = 4;
             cloud.Download();
@@ -134,7 +116,7 @@ namespace AppTests
 
             cloud.DeleteFile("a.txt");
             cloud.RemoveDirectory("sub");
-            Assert.Empty(List(cloud));
+            Assert.Empty(CloudJobs.List(cloud, true));
         }
 
         [Fact]
@@ -144,7 +126,7 @@ namespace AppTests
             Upload(cloud, "a.txt", "text");
             cloud.RemoteFile = "a.txt";
             cloud.RenameFile("b.txt");
-            Assert.Equal(new[] { "b.txt:4" }, List(cloud));
+            Assert.Equal(new[] { "b.txt:4" }, CloudJobs.List(cloud, true));
             cloud.Config("NewVersionOnOverwrite=true");
             cloud.Overwrite = true;
             Upload(cloud, "b.txt", "second");
@@ -152,7 +134,7 @@ namespace AppTests
 
             cloud.ChangeRemotePath("/");
             cloud.RemoveDirectory("top");
-            Assert.Empty(List(cloud));
+            Assert.Empty(CloudJobs.List(cloud, true));
         }
 
         [Fact]
@@ -165,10 +147,10 @@ namespace AppTests
             cloud.RemoteFile = "sub/a.txt";
             Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
             cloud.ChangeRemotePath("/");
-            Assert.Equal(new[] { "top/" }, List(cloud));
+            Assert.Equal(new[] { "top/" }, CloudJobs.List(cloud, true));
 
             cloud.Account.AccessKey = "d3Jvbmcga2V5";
-            Assert.Equal(603, Assert.Throws<IPWorksCloudException>(() => List(cloud)).Code);
+            Assert.Equal(603, Assert.Throws<IPWorksCloudException>(() => CloudJobs.List(cloud, true)).Code);
         }
     }
 }

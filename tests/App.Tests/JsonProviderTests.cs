@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Linq;
 using System.Text;
 using CloudHttpServers;
 using nsoftware.IPWorksCloud;
@@ -85,21 +84,7 @@ namespace AppTests
         /// <summary>A new top-level folder named after the test and provider, holding a.txt ("hello").</summary>
         private Cloudstorage Folder(CloudstorageServiceProviders provider, string test)
         {
-            Cloudstorage cloud = servers.Connect(provider);
-            string folder = test + "-" + (int)provider;
-            cloud.MakeDirectory("/" + folder);
-            cloud.RemotePath = "/" + folder;
-            cloud.LocalFile = Files.Temp("hello");
-            cloud.RemoteFile = "a.txt";
-            cloud.Upload();
-            return cloud;
-        }
-
-        private static string[] List(Cloudstorage cloud)
-        {
-            cloud.RemoteFile = "";
-            cloud.ListDirectory();
-            return cloud.DirList.Select(e => e.FileName.TrimEnd('/') + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+            return CloudJobs.Seed(servers.Connect(provider), test + "-" + (int)provider);
         }
 
         [Theory]
@@ -110,7 +95,7 @@ namespace AppTests
             cloud.RemoteFile = "s.txt";
             cloud.SetUploadStream(Files.Stream("from a stream"));
             cloud.Upload();
-            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, CloudJobs.List(cloud));
 
             cloud.RemoteFile = "a.txt";
             cloud.LocalFile = Files.Temp(null);
@@ -129,13 +114,13 @@ namespace AppTests
         {
             Cloudstorage cloud = Folder(provider, "dirs");
             cloud.MakeDirectory("sub");
-            Assert.Equal(new[] { "a.txt:5", "sub/" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5", "sub/" }, CloudJobs.List(cloud));
             cloud.RemoveDirectory("sub");
             cloud.DeleteFile("a.txt");
-            Assert.Empty(List(cloud));
+            Assert.Empty(CloudJobs.List(cloud));
             cloud.RemotePath = "/";
             cloud.RemoveDirectory("dirs-" + (int)provider);
-            Assert.DoesNotContain("dirs-" + (int)provider + "/", List(cloud));
+            Assert.DoesNotContain("dirs-" + (int)provider + "/", CloudJobs.List(cloud));
         }
 
         [Theory]
@@ -147,7 +132,7 @@ namespace AppTests
         {
             Cloudstorage cloud = Folder(provider, "rename");
             cloud.RenameFile("b.txt");
-            Assert.Equal(new[] { "b.txt:5" }, List(cloud));
+            Assert.Equal(new[] { "b.txt:5" }, CloudJobs.List(cloud));
         }
 
         [Fact]
@@ -166,11 +151,7 @@ namespace AppTests
             Cloudstorage cloud = servers.Connect(provider);
             cloud.RemotePath = "/overwrite-" + (int)provider;
             cloud.RemoteFile = "a.txt";
-            cloud.LocalFile = Files.Temp("changed");
-            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
-            cloud.Overwrite = true;
-            cloud.Upload();
-            Assert.Equal(new[] { "a.txt:7" }, List(cloud));
+            CloudJobs.NeedsOverwrite(cloud);
         }
 
         [Theory]
@@ -197,7 +178,7 @@ namespace AppTests
             cloud.RemoteFile = "c.txt";
             cloud.Upload();
             cloud.Config("MaxResults=1");
-            Assert.Equal(new[] { "a.txt:5", "b.txt:5", "c.txt:5" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5", "b.txt:5", "c.txt:5" }, CloudJobs.List(cloud));
         }
 
         [Fact]

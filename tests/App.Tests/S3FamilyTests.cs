@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Linq;
 using System.Text;
 using nsoftware.IPWorksCloud;
 using Xunit;
@@ -29,51 +28,24 @@ namespace AppTests
         /// <summary>A new bucket named after the test and provider, holding a.txt ("hello").</summary>
         private Cloudstorage Bucket(CloudstorageServiceProviders provider, string test)
         {
-            Cloudstorage cloud = server.Connect(provider);
-            string bucket = test + "-" + (int)provider;
-            cloud.MakeDirectory("/" + bucket);
-            cloud.RemotePath = "/" + bucket;
-            cloud.LocalFile = Files.Temp("hello");
-            cloud.RemoteFile = "a.txt";
-            cloud.Upload();
-            return cloud;
+            return CloudJobs.Seed(server.Connect(provider), test + "-" + (int)provider);
         }
 
-        private static string[] List(Cloudstorage cloud)
+        /// <summary>A new bucket holding a.txt and b.txt, listed one object a page.</summary>
+        private Cloudstorage TwoPages(CloudstorageServiceProviders provider, string test)
         {
-            cloud.RemoteFile = "";
-            cloud.ListDirectory();
-            return cloud.DirList.Select(e => e.FileName.TrimEnd('/') + (e.IsDir ? "/" : ":" + e.FileSize)).OrderBy(n => n).ToArray();
+            Cloudstorage cloud = Bucket(provider, test);
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            cloud.Config("MaxObjects=1");
+            return cloud;
         }
 
         [Theory]
         [MemberData(nameof(Providers))]
         public void Uploads_lists_and_downloads(CloudstorageServiceProviders provider)
         {
-            Cloudstorage cloud = Bucket(provider, "transfer");
-            cloud.RemoteFile = "s.txt";
-            cloud.SetUploadStream(Files.Stream("from a stream"));
-            cloud.Upload();
-            int events = 0;
-            cloud.OnDirList += (sender, e) => events++;
-            Assert.Equal(new[] { "a.txt:5", "s.txt:13" }, List(cloud));
-            Assert.Equal(2, events);
-
-            cloud.RemoteFile = "a.txt";
-            cloud.LocalFile = Files.Temp(null);
-            cloud.Download();
-            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
-            cloud.LocalFile = Files.Temp("he");
-            cloud.StartByte = 2;
-            cloud.Download();
-            Assert.Equal("hello", File.ReadAllText(cloud.LocalFile));
-
-            MemoryStream received = new MemoryStream();
-            cloud.SetDownloadStream(received);
-            cloud.RemoteFile = "s.txt";
-            cloud.StartByte = 0;
-            cloud.Download();
-            Assert.Equal("from a stream", Encoding.UTF8.GetString(received.ToArray()));
+            CloudJobs.Transfers(Bucket(provider, "transfer"));
         }
 
         [Fact]
@@ -103,12 +75,7 @@ namespace AppTests
         [MemberData(nameof(Providers))]
         public void Upload_onto_an_existing_file_needs_Overwrite(CloudstorageServiceProviders provider)
         {
-            Cloudstorage cloud = Bucket(provider, "overwrite");
-            cloud.LocalFile = Files.Temp("changed");
-            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
-            cloud.Overwrite = true;
-            cloud.Upload();
-            Assert.Equal(new[] { "a.txt:7" }, List(cloud));
+            CloudJobs.NeedsOverwrite(Bucket(provider, "overwrite"));
         }
 
         [Theory]
@@ -117,7 +84,7 @@ namespace AppTests
         {
             Cloudstorage cloud = Bucket(provider, "delete");
             cloud.DeleteFile("a.txt");
-            Assert.Empty(List(cloud));
+            Assert.Empty(CloudJobs.List(cloud));
         }
 
         [Theory]
@@ -136,11 +103,11 @@ namespace AppTests
             Assert.Equal(0, marker.Length);
 
             cloud.RemoveDirectory("sub");
-            Assert.Equal(new[] { "a.txt:5" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5" }, CloudJobs.List(cloud));
             cloud.DeleteFile("a.txt");
             cloud.RemotePath = "/";
             cloud.RemoveDirectory("dirs-" + (int)provider);
-            Assert.DoesNotContain("dirs-" + (int)provider + "/", List(cloud));
+            Assert.DoesNotContain("dirs-" + (int)provider + "/", CloudJobs.List(cloud));
         }
 
         [Theory]
@@ -151,13 +118,10 @@ namespace AppTests
         [InlineData(CloudstorageServiceProviders.Linode)]
         public void Removing_a_bucket_deletes_every_page_of_it(CloudstorageServiceProviders provider)
         {
-            Cloudstorage cloud = Bucket(provider, "pages");
-            cloud.RemoteFile = "b.txt";
-            cloud.Upload();
-            cloud.Config("MaxObjects=1");
+            Cloudstorage cloud = TwoPages(provider, "pages");
             cloud.RemotePath = "/";
             cloud.RemoveDirectory("pages-" + (int)provider);
-            Assert.DoesNotContain("pages-" + (int)provider + "/", List(cloud));
+            Assert.DoesNotContain("pages-" + (int)provider + "/", CloudJobs.List(cloud));
         }
 
         [Theory]
@@ -166,18 +130,15 @@ namespace AppTests
         [InlineData(CloudstorageServiceProviders.DigitalOcean)]
         public void A_listing_after_a_failed_one_starts_at_the_first_page(CloudstorageServiceProviders provider)
         {
-            Cloudstorage cloud = Bucket(provider, "relist");
-            cloud.RemoteFile = "b.txt";
-            cloud.Upload();
-            cloud.Config("MaxObjects=1");
+            Cloudstorage cloud = TwoPages(provider, "relist");
             EventHandler<CloudstorageDirListEventArgs> fail = (sender, e) =>
             {
                 if (e.FileName == "b.txt") throw new InvalidOperationException();
             };
             cloud.OnDirList += fail;
-            Assert.Throws<InvalidOperationException>(() => List(cloud));
+            Assert.Throws<InvalidOperationException>(() => CloudJobs.List(cloud));
             cloud.OnDirList -= fail;
-            Assert.Equal(new[] { "a.txt:5", "b.txt:5" }, List(cloud));
+            Assert.Equal(new[] { "a.txt:5", "b.txt:5" }, CloudJobs.List(cloud));
         }
 
         [Theory]
