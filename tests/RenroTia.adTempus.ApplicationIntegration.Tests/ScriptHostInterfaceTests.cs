@@ -31,7 +31,17 @@ namespace ApplicationIntegrationTests
             public override object Run() { SetConditionStatus("2 of 3 files found"); return false; }
         }
 
+        private class ComputerMonitor : ComputerMonitorScriptBase { public override object Run() { return Parameters; } }
+        private class DatabaseTask : DatabaseTaskScriptBase { public override object Run() { return Parameters; } }
+        private class EmailProcessing : EmailProcessingScriptBase { public override object Run() { return Parameters; } }
+        private class EventLogMonitor : EventLogMonitorScriptBase { public override object Run() { return Parameters; } }
+        private class FileCondition : FileConditionScriptBase { public override object Run() { return Parameters; } }
+        private class FileTrigger : FileTriggerScriptBase { public override object Run() { return Parameters; } }
+        private class ProcessTrigger : ProcessTriggerScriptBase { public override object Run() { return Parameters; } }
+        private class ResponseAction : ResponseActionScriptBase { public override object Run() { return Parameters; } }
+        private class ResponseEvent : ResponseEventScriptBase { public override object Run() { return Parameters; } }
         private class SuccessRule : SuccessRuleScriptBase { public override object Run() { return Parameters; } }
+        private class WMITrigger : WMITriggerScriptBase { public override object Run() { return Parameters; } }
 
         private class Settings : ICustomObjectSettings
         {
@@ -166,11 +176,26 @@ namespace ApplicationIntegrationTests
             Assert.Equal("2 of 3 files found", context.ConditionStatus);
         }
 
-        [Fact]
-        public void TypedScriptReceivesItsParameters()
+        public static IEnumerable<object[]> TypedScripts()
         {
-            var parameters = new SuccessRuleScriptParameters(5);
-            Assert.Same(parameters, context.RunScript(new SuccessRule(), parameters));
+            yield return new object[] { new ComputerMonitor(), new ComputerMonitorScriptParameters() };
+            yield return new object[] { new DatabaseTask(), new DatabaseTaskScriptParameters() };
+            yield return new object[] { new EmailProcessing(), new EmailProcessingParametersBase() };
+            yield return new object[] { new EventLogMonitor(), new EventLogMonitorParameters() };
+            yield return new object[] { new FileCondition(), new FoundFileParameters() };
+            yield return new object[] { new FileTrigger(), new FoundFileParameters() };
+            yield return new object[] { new ProcessTrigger(), new ProcessTriggerParameters() };
+            yield return new object[] { new ResponseAction(), new ResponseActionScriptParameters() };
+            yield return new object[] { new ResponseEvent(), new ResponseEventScriptParameters() };
+            yield return new object[] { new SuccessRule(), new SuccessRuleScriptParameters(5) };
+            yield return new object[] { new WMITrigger(), new WMITriggerParameters() };
+        }
+
+        [Theory]
+        [MemberData(nameof(TypedScripts))]
+        public void TypedScriptReceivesItsParameters(UserScriptBase script, IScriptParameters parameters)
+        {
+            Assert.Same(parameters, context.RunScript(script, parameters));
         }
 
         [Fact]
