@@ -22,18 +22,6 @@ namespace CloudHttpServers
     /// </summary>
     public sealed class AzureFilesServer : StandInServer
     {
-        private sealed class StorageError : Exception
-        {
-            public readonly int Status;
-            public readonly string Code;
-
-            public StorageError(int status, string code, string message) : base(message)
-            {
-                Status = status;
-                Code = code;
-            }
-        }
-
         private const int PageSize = 1000;
         private readonly string account;
         private readonly byte[] key;
@@ -76,7 +64,7 @@ namespace CloudHttpServers
             }
             catch (Exception e)
             {
-                StorageError error = e as StorageError ?? new StorageError(500, "InternalError", e.Message);
+                ServiceError error = e as ServiceError ?? new ServiceError(500, "InternalError", e.Message);
                 x.SetHeader("x-ms-error-code", error.Code);
                 if (x.Method == "HEAD")
                 {
@@ -97,7 +85,7 @@ namespace CloudHttpServers
             {
                 if (method != "GET" || comp != "list")
                 {
-                    throw new StorageError(400, "InvalidQueryParameterValue", "Only comp=list is served at the account.");
+                    throw new ServiceError(400, "InvalidQueryParameterValue", "Only comp=list is served at the account.");
                 }
                 string[] shares = Directory.GetDirectories(root).Select(Path.GetFileName).ToArray();
                 WriteList(x, "<EnumerationResults ServiceEndpoint=\"" + Url + "/\">", "Shares", shares,
@@ -112,7 +100,7 @@ namespace CloudHttpServers
                 {
                     if (Directory.Exists(share))
                     {
-                        throw new StorageError(409, "ShareAlreadyExists", "The specified share already exists.");
+                        throw new ServiceError(409, "ShareAlreadyExists", "The specified share already exists.");
                     }
                     Directory.CreateDirectory(share);
                     x.Status(201);
@@ -139,7 +127,7 @@ namespace CloudHttpServers
                 {
                     if (!Directory.Exists(path))
                     {
-                        throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
+                        throw new ServiceError(404, "ResourceNotFound", "The specified resource does not exist.");
                     }
                     string prefix = x.Param("prefix") ?? "";
                     string[] names = Directory.GetFileSystemEntries(path).Select(Path.GetFileName).Where(n => n.StartsWith(prefix, StringComparison.Ordinal)).ToArray();
@@ -154,11 +142,11 @@ namespace CloudHttpServers
                 {
                     if (!Directory.Exists(parent))
                     {
-                        throw new StorageError(404, "ParentNotFound", "The specified parent path does not exist.");
+                        throw new ServiceError(404, "ParentNotFound", "The specified parent path does not exist.");
                     }
                     if (Directory.Exists(path) || File.Exists(path))
                     {
-                        throw new StorageError(409, "ResourceAlreadyExists", "The specified resource already exists.");
+                        throw new ServiceError(409, "ResourceAlreadyExists", "The specified resource already exists.");
                     }
                     Directory.CreateDirectory(path);
                     x.Status(201);
@@ -168,21 +156,21 @@ namespace CloudHttpServers
                 {
                     if (!Directory.Exists(path))
                     {
-                        throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
+                        throw new ServiceError(404, "ResourceNotFound", "The specified resource does not exist.");
                     }
                     if (Directory.EnumerateFileSystemEntries(path).Any())
                     {
-                        throw new StorageError(409, "DirectoryNotEmpty", "The specified directory is not empty.");
+                        throw new ServiceError(409, "DirectoryNotEmpty", "The specified directory is not empty.");
                     }
                     Directory.Delete(path);
                     x.Status(202);
                     return;
                 }
-                throw new StorageError(400, "UnsupportedHttpVerb", "The resource doesn't support the specified HTTP verb.");
+                throw new ServiceError(400, "UnsupportedHttpVerb", "The resource doesn't support the specified HTTP verb.");
             }
             if (parts.Length < 2)
             {
-                throw new StorageError(400, "InvalidUri", "A file path is required.");
+                throw new ServiceError(400, "InvalidUri", "A file path is required.");
             }
             if (method == "PUT" && comp == "range")
             {
@@ -192,20 +180,20 @@ namespace CloudHttpServers
             {
                 if (x.Header("x-ms-type") != "file")
                 {
-                    throw new StorageError(400, "MissingRequiredHeader", "x-ms-type: file is required.");
+                    throw new ServiceError(400, "MissingRequiredHeader", "x-ms-type: file is required.");
                 }
                 long length;
                 if (!long.TryParse(x.Header("x-ms-content-length"), NumberStyles.Integer, CultureInfo.InvariantCulture, out length) || length < 0)
                 {
-                    throw new StorageError(400, "MissingRequiredHeader", "x-ms-content-length is required.");
+                    throw new ServiceError(400, "MissingRequiredHeader", "x-ms-content-length is required.");
                 }
                 if (!Directory.Exists(parent))
                 {
-                    throw new StorageError(404, "ParentNotFound", "The specified parent path does not exist.");
+                    throw new ServiceError(404, "ParentNotFound", "The specified parent path does not exist.");
                 }
                 if (Directory.Exists(path))
                 {
-                    throw new StorageError(409, "ResourceTypeMismatch", "A directory has this name.");
+                    throw new ServiceError(409, "ResourceTypeMismatch", "A directory has this name.");
                 }
                 using (FileStream file = new FileStream(path, FileMode.Create))
                 {
@@ -217,7 +205,7 @@ namespace CloudHttpServers
             {
                 if (!File.Exists(path))
                 {
-                    throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
+                    throw new ServiceError(404, "ResourceNotFound", "The specified resource does not exist.");
                 }
                 GetFile(x, path);
             }
@@ -225,14 +213,14 @@ namespace CloudHttpServers
             {
                 if (!File.Exists(path))
                 {
-                    throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
+                    throw new ServiceError(404, "ResourceNotFound", "The specified resource does not exist.");
                 }
                 File.Delete(path);
                 x.Status(202);
             }
             else
             {
-                throw new StorageError(400, "UnsupportedHttpVerb", "The resource doesn't support the specified HTTP verb.");
+                throw new ServiceError(400, "UnsupportedHttpVerb", "The resource doesn't support the specified HTTP verb.");
             }
         }
 
@@ -240,19 +228,19 @@ namespace CloudHttpServers
         {
             if (!File.Exists(path))
             {
-                throw new StorageError(404, "ResourceNotFound", "The specified resource does not exist.");
+                throw new ServiceError(404, "ResourceNotFound", "The specified resource does not exist.");
             }
             long start;
             long end;
             if (!ParseRange(x.Header("x-ms-range") ?? x.Header("Range"), out start, out end))
             {
-                throw new StorageError(400, "MissingRequiredHeader", "x-ms-range is required.");
+                throw new ServiceError(400, "MissingRequiredHeader", "x-ms-range is required.");
             }
             using (FileStream file = new FileStream(path, FileMode.Open))
             {
                 if (end >= file.Length)
                 {
-                    throw new StorageError(416, "InvalidRange", "The range is past the end of the file.");
+                    throw new ServiceError(416, "InvalidRange", "The range is past the end of the file.");
                 }
                 file.Position = start;
                 if (x.Header("x-ms-write") == "clear")
@@ -263,7 +251,7 @@ namespace CloudHttpServers
                 {
                     if (x.Body.Length != end - start + 1)
                     {
-                        throw new StorageError(400, "InvalidHeaderValue", "The body length does not match the range.");
+                        throw new ServiceError(400, "InvalidHeaderValue", "The body length does not match the range.");
                     }
                     file.Write(x.Body, 0, x.Body.Length);
                 }
@@ -283,7 +271,7 @@ namespace CloudHttpServers
                 end = Math.Min(end, data.Length - 1);
                 if (start >= data.Length)
                 {
-                    throw new StorageError(416, "InvalidRange", "The range is past the end of the file.");
+                    throw new ServiceError(416, "InvalidRange", "The range is past the end of the file.");
                 }
                 status = 206;
                 x.SetHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
@@ -344,7 +332,7 @@ namespace CloudHttpServers
             string prefix = "SharedKey " + account + ":";
             if (!authorization.StartsWith(prefix, StringComparison.Ordinal))
             {
-                throw new StorageError(403, "NoAuthenticationInformation", "SharedKey authorization is required.");
+                throw new ServiceError(403, "NoAuthenticationInformation", "SharedKey authorization is required.");
             }
             string length = request.Headers["Content-Length"];
             StringBuilder text = new StringBuilder(request.HttpMethod).Append('\n');
@@ -384,7 +372,7 @@ namespace CloudHttpServers
             }
             if (authorization.Substring(prefix.Length) != expected)
             {
-                throw new StorageError(403, "AuthenticationFailed", "Server failed to authenticate the request. The string to sign was: " + text.ToString().Replace("\n", "\\n"));
+                throw new ServiceError(403, "AuthenticationFailed", "Server failed to authenticate the request. The string to sign was: " + text.ToString().Replace("\n", "\\n"));
             }
         }
 
@@ -399,7 +387,7 @@ namespace CloudHttpServers
         {
             if (!Directory.Exists(share))
             {
-                throw new StorageError(404, "ShareNotFound", "The specified share does not exist.");
+                throw new ServiceError(404, "ShareNotFound", "The specified share does not exist.");
             }
         }
 
@@ -407,7 +395,7 @@ namespace CloudHttpServers
         {
             if (name.Length == 0 || name == "." || name == ".." || name.IndexOfAny(new[] { '\\', '"', ':', '|', '<', '>', '*', '?' }) >= 0)
             {
-                throw new StorageError(400, "InvalidResourceName", "The specifed resource name contains invalid characters.");
+                throw new ServiceError(400, "InvalidResourceName", "The specifed resource name contains invalid characters.");
             }
             return name;
         }

@@ -51,14 +51,6 @@ namespace CloudHttpServers
             return file == null || file.Action != "upload" ? null : file.Data;
         }
 
-        /// <summary>
-        /// The number of versions of a file.
-        /// </summary>
-        public int Versions(string bucketName, string fileName)
-        {
-            return files.Count(f => f.Bucket.Name == bucketName && f.Name == fileName);
-        }
-
         /// <inheritdoc />
         protected override void Handle(Exchange x)
         {

@@ -29,18 +29,6 @@ namespace CloudHttpServers
             public int Version = 1;
         }
 
-        private sealed class BoxError : Exception
-        {
-            public readonly int Status;
-            public readonly string Code;
-
-            public BoxError(int status, string code, string message) : base(message)
-            {
-                Status = status;
-                Code = code;
-            }
-        }
-
         private readonly Dictionary<string, Item> items = new Dictionary<string, Item>();
         private readonly string token;
         private int nextId = 1000;
@@ -61,13 +49,13 @@ namespace CloudHttpServers
             {
                 if (!string.IsNullOrEmpty(token) && x.Header("Authorization") != "Bearer " + token)
                 {
-                    throw new BoxError(401, "unauthorized", "Missing or wrong bearer token.");
+                    throw new ServiceError(401, "unauthorized", "Missing or wrong bearer token.");
                 }
                 Route(x);
             }
             catch (Exception e)
             {
-                BoxError error = e as BoxError ?? new BoxError(500, "internal_server_error", e.Message);
+                ServiceError error = e as ServiceError ?? new ServiceError(500, "internal_server_error", e.Message);
                 x.Json(error.Status, new Dictionary<string, object>
                 {
                     { "type", "error" }, { "status", error.Status }, { "code", error.Code }, { "message", error.Message }
@@ -87,12 +75,12 @@ namespace CloudHttpServers
             }
             if (n < 2 || parts[0] != "2.0")
             {
-                throw new BoxError(404, "not_found", "No such route.");
+                throw new ServiceError(404, "not_found", "No such route.");
             }
             bool folders = parts[1] == "folders";
             if (!folders && parts[1] != "files")
             {
-                throw new BoxError(404, "not_found", "No such route.");
+                throw new ServiceError(404, "not_found", "No such route.");
             }
             if (n == 2 && folders && method == "POST")
             {
@@ -104,7 +92,7 @@ namespace CloudHttpServers
             }
             if (n < 3)
             {
-                throw new BoxError(405, "method_not_allowed", "Method not allowed.");
+                throw new ServiceError(405, "method_not_allowed", "Method not allowed.");
             }
             Item item = Find(parts[2], folders);
             if (n == 4 && folders && parts[3] == "items" && method == "GET")
@@ -136,19 +124,19 @@ namespace CloudHttpServers
             {
                 if (item.Id == "0")
                 {
-                    throw new BoxError(403, "access_denied_insufficient_permissions", "The root folder cannot be deleted.");
+                    throw new ServiceError(403, "access_denied_insufficient_permissions", "The root folder cannot be deleted.");
                 }
                 bool children = items.Values.Any(i => i.ParentId == item.Id);
                 if (children && x.Param("recursive") != "true")
                 {
-                    throw new BoxError(400, "folder_not_empty", "The folder is not empty.");
+                    throw new ServiceError(400, "folder_not_empty", "The folder is not empty.");
                 }
                 Remove(item);
                 x.Status(204);
             }
             else
             {
-                throw new BoxError(405, "method_not_allowed", "Method not allowed.");
+                throw new ServiceError(405, "method_not_allowed", "Method not allowed.");
             }
         }
 
@@ -184,7 +172,7 @@ namespace CloudHttpServers
                 }
                 if (start > end)
                 {
-                    throw new BoxError(416, "requested_range_not_satisfiable", "The range is past the end of the file.");
+                    throw new ServiceError(416, "requested_range_not_satisfiable", "The range is past the end of the file.");
                 }
                 status = 206;
                 x.SetHeader("Content-Range", "bytes " + start + "-" + end + "/" + data.Length);
@@ -209,7 +197,7 @@ namespace CloudHttpServers
             }
             if (content == null)
             {
-                throw new BoxError(400, "bad_request", "The file part is missing.");
+                throw new ServiceError(400, "bad_request", "The file part is missing.");
             }
             Item file;
             if (fileId != null)
@@ -221,7 +209,7 @@ namespace CloudHttpServers
             {
                 if (attributes == null || !attributes.ContainsKey("name"))
                 {
-                    throw new BoxError(400, "bad_request", "The attributes part is missing.");
+                    throw new ServiceError(400, "bad_request", "The attributes part is missing.");
                 }
                 file = Add(Find(ParentId(attributes), true), (string)attributes["name"], false);
             }
@@ -238,7 +226,7 @@ namespace CloudHttpServers
             Item item;
             if (!items.TryGetValue(id, out item) || item.IsFolder != folder)
             {
-                throw new BoxError(404, "not_found", "Item " + id + " not found.");
+                throw new ServiceError(404, "not_found", "Item " + id + " not found.");
             }
             return item;
         }
@@ -265,7 +253,7 @@ namespace CloudHttpServers
         {
             if (string.IsNullOrEmpty(name) || name.Contains("/") || name.Contains("\\") || name == "." || name == "..")
             {
-                throw new BoxError(400, "item_name_invalid", "Item name invalid.");
+                throw new ServiceError(400, "item_name_invalid", "Item name invalid.");
             }
         }
 
@@ -275,7 +263,7 @@ namespace CloudHttpServers
                 && string.Equals(i.Name, name, StringComparison.OrdinalIgnoreCase));
             if (other != null)
             {
-                throw new BoxError(409, "item_name_in_use", "Item with the same name already exists.");
+                throw new ServiceError(409, "item_name_in_use", "Item with the same name already exists.");
             }
         }
 
@@ -284,7 +272,7 @@ namespace CloudHttpServers
             Dictionary<string, object> parent = body.ContainsKey("parent") ? body["parent"] as Dictionary<string, object> : null;
             if (parent == null || !parent.ContainsKey("id"))
             {
-                throw new BoxError(400, "bad_request", "parent.id is required.");
+                throw new ServiceError(400, "bad_request", "parent.id is required.");
             }
             return Convert.ToString(parent["id"], CultureInfo.InvariantCulture);
         }
@@ -312,7 +300,7 @@ namespace CloudHttpServers
             Dictionary<string, object> body = x.Body.Length == 0 ? null : x.JsonBody();
             if (body == null)
             {
-                throw new BoxError(400, "bad_request", "A JSON body is required.");
+                throw new ServiceError(400, "bad_request", "A JSON body is required.");
             }
             return body;
         }
@@ -323,7 +311,7 @@ namespace CloudHttpServers
             int at = type.IndexOf("boundary=", StringComparison.OrdinalIgnoreCase);
             if (!type.StartsWith("multipart/form-data", StringComparison.OrdinalIgnoreCase) || at < 0)
             {
-                throw new BoxError(400, "bad_request", "multipart/form-data is required.");
+                throw new ServiceError(400, "bad_request", "multipart/form-data is required.");
             }
             byte[] boundary = Encoding.ASCII.GetBytes("--" + type.Substring(at + 9).Trim('"'));
             byte[] body = x.Body;

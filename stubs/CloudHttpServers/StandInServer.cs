@@ -344,6 +344,31 @@ namespace CloudHttpServers
     }
 
     /// <summary>
+    /// An error a stand-in answers with its service's status and error code.
+    /// </summary>
+    public sealed class ServiceError : Exception
+    {
+        /// <summary>
+        /// The HTTP status.
+        /// </summary>
+        public readonly int Status;
+
+        /// <summary>
+        /// The service's error code.
+        /// </summary>
+        public readonly string Code;
+
+        /// <summary>
+        /// An error with its status, code and message.
+        /// </summary>
+        public ServiceError(int status, string code, string message) : base(message)
+        {
+            Status = status;
+            Code = code;
+        }
+    }
+
+    /// <summary>
     /// A folder or file of a stand-in's tree.
     /// </summary>
     public sealed class Item
