@@ -429,13 +429,10 @@ namespace App.Uploads
         public string p(byte[] data, int offset, int count) { return Decode(data, offset, count); }
     }
 
-    /// <summary>Byte counts of one transfer direction.</summary>
+    /// <summary>The byte count of one transfer direction.</summary>
     internal class TransferCounter
     {
         /// <summary>Content length announced by the response (0 = none).</summary>
         internal long O;
-
-        /// <summary>Bytes transferred.</summary>
-        internal long Transferred;
     }
 }

@@ -129,32 +129,17 @@ namespace App.Uploads
         /// <summary>Sets DriveId.</summary>
         public void SetDriveId(string value) { _DriveId = value ?? ""; }
 
-        /// <summary>FullFileExtension.</summary>
-        public string GetFullFileExtension() { return _FullFileExtension; }
-
         /// <summary>Sets FullFileExtension.</summary>
         public void SetFullFileExtension(string value) { _FullFileExtension = value ?? ""; }
-
-        /// <summary>Md5Checksum.</summary>
-        public string GetMd5Checksum() { return _Md5Checksum; }
 
         /// <summary>Sets Md5Checksum.</summary>
         public void SetMd5Checksum(string value) { _Md5Checksum = value ?? ""; }
 
-        /// <summary>OriginalFilename.</summary>
-        public string GetOriginalFilename() { return _OriginalFilename; }
-
         /// <summary>Sets OriginalFilename.</summary>
         public void SetOriginalFilename(string value) { _OriginalFilename = value ?? ""; }
 
-        /// <summary>ViewedByMe.</summary>
-        public bool IsViewedByMe() { return _ViewedByMe; }
-
         /// <summary>Sets ViewedByMe.</summary>
         public void SetViewedByMe(bool value) { _ViewedByMe = value; }
-
-        /// <summary>WebViewLink.</summary>
-        public string GetWebViewLink() { return _WebViewLink; }
 
         /// <summary>Sets WebViewLink.</summary>
         public void SetWebViewLink(string value) { _WebViewLink = value ?? ""; }
@@ -390,9 +375,6 @@ namespace App.Uploads
         /// <summary>Sets InfiniteLease.</summary>
         public void SetInfiniteLease(bool value) { _InfiniteLease = value; }
 
-        /// <summary>SequenceNumber.</summary>
-        public long GetSequenceNumber() { return _SequenceNumber; }
-
         /// <summary>Sets SequenceNumber.</summary>
         public void SetSequenceNumber(long value) { _SequenceNumber = value; }
 
@@ -511,9 +493,6 @@ namespace App.Uploads
         public void SetParentSharedFolder(string value) { _ParentSharedFolder = value ?? ""; }
         public void q(string value) { SetParentSharedFolder(value); }
 
-        /// <summary>ClientModified.</summary>
-        public string GetClientModified() { return _ClientModified; }
-
         /// <summary>Sets ClientModified.</summary>
         public void SetClientModified(string value) { _ClientModified = value ?? ""; }
         public void S(string value) { SetClientModified(value); }
@@ -526,22 +505,13 @@ namespace App.Uploads
         public void SetExportAs(string value) { _ExportAs = value ?? ""; }
         public void C(string value) { SetExportAs(value); }
 
-        /// <summary>ContentHash.</summary>
-        public string GetContentHash() { return _ContentHash; }
-
         /// <summary>Sets ContentHash.</summary>
         public void SetContentHash(string value) { _ContentHash = value ?? ""; }
         public void k(string value) { SetContentHash(value); }
 
-        /// <summary>ServerModified.</summary>
-        public string GetServerModified() { return _ServerModified; }
-
         /// <summary>Sets ServerModified.</summary>
         public void SetServerModified(string value) { _ServerModified = value ?? ""; }
         public void e(string value) { SetServerModified(value); }
-
-        /// <summary>Rev.</summary>
-        public string GetRev() { return _Rev; }
 
         /// <summary>Sets Rev.</summary>
         public void SetRev(string value) { _Rev = value ?? ""; }
@@ -558,9 +528,6 @@ namespace App.Uploads
         /// <summary>OwningUser.</summary>
         public string GetOwningUser() { return _OwningUser; }
         public string C() { return GetOwningUser(); }
-
-        /// <summary>Sets OwningUser.</summary>
-        public void SetOwningUser(string value) { _OwningUser = value ?? ""; }
 
         /// <summary>Copies all fields of another record.</summary>
         public void CopyFrom(MetadataEntry other) { MemberwiseCopy(other); }
@@ -823,9 +790,6 @@ namespace App.Uploads
         /// <summary>Hash.</summary>
         public string GetHash() { return _Hash; }
 
-        /// <summary>Sets Hash.</summary>
-        public void SetHash(string value) { _Hash = value ?? ""; }
-
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
 
@@ -893,9 +857,6 @@ namespace App.Uploads
         /// <summary>Sets ChildCount.</summary>
         public void SetChildCount(int value) { _ChildCount = value; }
 
-        /// <summary>Crc32Hash.</summary>
-        public string GetCrc32Hash() { return _Crc32Hash; }
-
         /// <summary>Sets Crc32Hash.</summary>
         public void SetCrc32Hash(string value) { _Crc32Hash = value ?? ""; }
 
@@ -911,26 +872,14 @@ namespace App.Uploads
         /// <summary>Sets DriveId.</summary>
         public void SetDriveId(string value) { _DriveId = value ?? ""; }
 
-        /// <summary>HashAlgorithm.</summary>
-        public int GetHashAlgorithm() { return _HashAlgorithm; }
-
         /// <summary>Sets HashAlgorithm.</summary>
         public void SetHashAlgorithm(int value) { _HashAlgorithm = value; }
-
-        /// <summary>QuickXorHash.</summary>
-        public string GetQuickXorHash() { return _QuickXorHash; }
 
         /// <summary>Sets QuickXorHash.</summary>
         public void SetQuickXorHash(string value) { _QuickXorHash = value ?? ""; }
 
-        /// <summary>Sha1Hash.</summary>
-        public string GetSha1Hash() { return _Sha1Hash; }
-
         /// <summary>Sets Sha1Hash.</summary>
         public void SetSha1Hash(string value) { _Sha1Hash = value ?? ""; }
-
-        /// <summary>WebUrl.</summary>
-        public string GetWebUrl() { return _WebUrl; }
 
         /// <summary>Sets WebUrl.</summary>
         public void SetWebUrl(string value) { _WebUrl = value ?? ""; }
@@ -968,9 +917,6 @@ namespace App.Uploads
         /// <summary>Sets BlockSize.</summary>
         public void SetBlockSize(long value) { _BlockSize = value; }
         public void j(long value) { SetBlockSize(value); }
-
-        /// <summary>ChildrenNum.</summary>
-        public long GetChildrenNum() { return _ChildrenNum; }
 
         /// <summary>Sets ChildrenNum.</summary>
         public void SetChildrenNum(long value) { _ChildrenNum = value; }
@@ -1032,9 +978,6 @@ namespace App.Uploads
         public void SetLength(long value) { _Length = value; }
         public void xn(long value) { SetLength(value); }
 
-        /// <summary>Symlink.</summary>
-        public string GetSymlink() { return _Symlink; }
-
         /// <summary>Sets Symlink.</summary>
         public void SetSymlink(string value) { _Symlink = value ?? ""; }
         public void xx(string value) { SetSymlink(value); }
@@ -1054,9 +997,6 @@ namespace App.Uploads
         /// <summary>Sets Path.</summary>
         public void SetPath(string value) { _Path = value ?? ""; }
         public void o(string value) { SetPath(value); }
-
-        /// <summary>ParentDirectory.</summary>
-        public string GetParentDirectory() { return _ParentDirectory; }
 
         /// <summary>Sets ParentDirectory.</summary>
         public void SetParentDirectory(string value) { _ParentDirectory = value ?? ""; }
@@ -1094,22 +1034,13 @@ namespace App.Uploads
         private long _SpaceQuota = 0;
         private long _SpaceConsumed = 0;
 
-        /// <summary>DirectoryCount.</summary>
-        public long GetDirectoryCount() { return _DirectoryCount; }
-
         /// <summary>Sets DirectoryCount.</summary>
         public void SetDirectoryCount(long value) { _DirectoryCount = value; }
         public void m(long value) { SetDirectoryCount(value); }
 
-        /// <summary>FileCount.</summary>
-        public long GetFileCount() { return _FileCount; }
-
         /// <summary>Sets FileCount.</summary>
         public void SetFileCount(long value) { _FileCount = value; }
         public void d(long value) { SetFileCount(value); }
-
-        /// <summary>Quota.</summary>
-        public long GetQuota() { return _Quota; }
 
         /// <summary>Sets Quota.</summary>
         public void SetQuota(long value) { _Quota = value; }
@@ -1122,15 +1053,9 @@ namespace App.Uploads
         public void SetLength(long value) { _Length = value; }
         public void P(long value) { SetLength(value); }
 
-        /// <summary>SpaceQuota.</summary>
-        public long GetSpaceQuota() { return _SpaceQuota; }
-
         /// <summary>Sets SpaceQuota.</summary>
         public void SetSpaceQuota(long value) { _SpaceQuota = value; }
         public void C(long value) { SetSpaceQuota(value); }
-
-        /// <summary>SpaceConsumed.</summary>
-        public long GetSpaceConsumed() { return _SpaceConsumed; }
 
         /// <summary>Sets SpaceConsumed.</summary>
         public void SetSpaceConsumed(long value) { _SpaceConsumed = value; }
@@ -1193,9 +1118,6 @@ namespace App.Uploads
         /// <summary>Sets Publisher.</summary>
         public void SetPublisher(string value) { _Publisher = value ?? ""; }
 
-        /// <summary>Edition.</summary>
-        public string GetEdition() { return _Edition; }
-
         /// <summary>Sets Edition.</summary>
         public void SetEdition(string value) { _Edition = value ?? ""; }
 
@@ -1248,9 +1170,6 @@ namespace App.Uploads
         /// <summary>Sets Footer.</summary>
         public void SetFooter(string value) { _Footer = value ?? ""; }
 
-        /// <summary>Body.</summary>
-        public string GetBody() { return _Body; }
-
         /// <summary>Sets Body.</summary>
         public void SetBody(string value) { _Body = value ?? ""; }
 
@@ -1260,26 +1179,14 @@ namespace App.Uploads
         /// <summary>Sets Notes.</summary>
         public void SetNotes(string value) { _Notes = value ?? ""; }
 
-        /// <summary>Summary.</summary>
-        public string GetSummary() { return _Summary; }
-
         /// <summary>Sets Summary.</summary>
         public void SetSummary(string value) { _Summary = value ?? ""; }
-
-        /// <summary>Remarks.</summary>
-        public string GetRemarks() { return _Remarks; }
 
         /// <summary>Sets Remarks.</summary>
         public void SetRemarks(string value) { _Remarks = value ?? ""; }
 
-        /// <summary>Anchor.</summary>
-        public long GetAnchor() { return _Anchor; }
-
         /// <summary>Sets Anchor.</summary>
         public void SetAnchor(long value) { _Anchor = value; }
-
-        /// <summary>Cursor.</summary>
-        public long GetCursor() { return _Cursor; }
 
         /// <summary>Sets Cursor.</summary>
         public void SetCursor(long value) { _Cursor = value; }
@@ -1350,32 +1257,17 @@ namespace App.Uploads
         /// <summary>Sets OwnerName.</summary>
         public void SetOwnerName(string value) { _OwnerName = value ?? ""; }
 
-        /// <summary>QuotaDeleted.</summary>
-        public long GetQuotaDeleted() { return _QuotaDeleted; }
-
         /// <summary>Sets QuotaDeleted.</summary>
         public void SetQuotaDeleted(long value) { _QuotaDeleted = value; }
-
-        /// <summary>QuotaRemaining.</summary>
-        public long GetQuotaRemaining() { return _QuotaRemaining; }
 
         /// <summary>Sets QuotaRemaining.</summary>
         public void SetQuotaRemaining(long value) { _QuotaRemaining = value; }
 
-        /// <summary>QuotaState.</summary>
-        public int GetQuotaState() { return _QuotaState; }
-
         /// <summary>Sets QuotaState.</summary>
         public void SetQuotaState(int value) { _QuotaState = value; }
 
-        /// <summary>QuotaTotal.</summary>
-        public long GetQuotaTotal() { return _QuotaTotal; }
-
         /// <summary>Sets QuotaTotal.</summary>
         public void SetQuotaTotal(long value) { _QuotaTotal = value; }
-
-        /// <summary>QuotaUsed.</summary>
-        public long GetQuotaUsed() { return _QuotaUsed; }
 
         /// <summary>Sets QuotaUsed.</summary>
         public void SetQuotaUsed(long value) { _QuotaUsed = value; }
@@ -1456,15 +1348,9 @@ namespace App.Uploads
         public void SetTypeCode(int value) { _TypeCode = value; }
         public void i(int value) { SetTypeCode(value); }
 
-        /// <summary>CanRevoke.</summary>
-        public bool IsCanRevoke() { return _CanRevoke; }
-
         /// <summary>Sets CanRevoke.</summary>
         public void SetCanRevoke(bool value) { _CanRevoke = value; }
         public void e(bool value) { SetCanRevoke(value); }
-
-        /// <summary>Expires.</summary>
-        public string GetExpires() { return _Expires; }
 
         /// <summary>Sets Expires.</summary>
         public void SetExpires(string value) { _Expires = value ?? ""; }
@@ -1473,9 +1359,6 @@ namespace App.Uploads
         /// <summary>ExpiresFlag.</summary>
         public int GetExpiresFlag() { return _ExpiresFlag; }
         public int V() { return GetExpiresFlag(); }
-
-        /// <summary>Sets ExpiresFlag.</summary>
-        public void SetExpiresFlag(int value) { _ExpiresFlag = value; }
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
@@ -1602,14 +1485,8 @@ namespace App.Uploads
         /// <summary>Sets PublicAccess.</summary>
         public void SetPublicAccess(int value) { _PublicAccess = value; }
 
-        /// <summary>HasImmutabilityPolicy.</summary>
-        public bool IsHasImmutabilityPolicy() { return _HasImmutabilityPolicy; }
-
         /// <summary>Sets HasImmutabilityPolicy.</summary>
         public void SetHasImmutabilityPolicy(bool value) { _HasImmutabilityPolicy = value; }
-
-        /// <summary>HasLegalHold.</summary>
-        public bool IsHasLegalHold() { return _HasLegalHold; }
 
         /// <summary>Sets HasLegalHold.</summary>
         public void SetHasLegalHold(bool value) { _HasLegalHold = value; }
@@ -1658,9 +1535,6 @@ namespace App.Uploads
 
         /// <summary>EncodedId.</summary>
         public TextBuilder GetEncodedId() { return _EncodedId; }
-
-        /// <summary>Sets EncodedId.</summary>
-        public void SetEncodedId(TextBuilder value) { _EncodedId = value; }
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
@@ -2027,9 +1901,6 @@ namespace App.Uploads
         public string GetRetrievalByteRange() { return _RetrievalByteRange; }
         public string o() { return GetRetrievalByteRange(); }
 
-        /// <summary>Sets RetrievalByteRange.</summary>
-        public void SetRetrievalByteRange(string value) { _RetrievalByteRange = value ?? ""; }
-
         /// <summary>TreeHash.</summary>
         public string GetTreeHash() { return _TreeHash; }
         public string C() { return GetTreeHash(); }
@@ -2164,9 +2035,6 @@ namespace App.Uploads
         public void SetLength(long value) { _Length = value; }
         public void a(long value) { SetLength(value); }
 
-        /// <summary>Start.</summary>
-        public long GetStart() { return _Start; }
-
         /// <summary>Sets Start.</summary>
         public void SetStart(long value) { _Start = value; }
         public void P(long value) { SetStart(value); }
@@ -2231,9 +2099,6 @@ namespace App.Uploads
         private long _UsageInDrive = 0;
         private long _UsageInDriveTrash = 0;
 
-        /// <summary>CanCreateDrives.</summary>
-        public bool IsCanCreateDrives() { return _CanCreateDrives; }
-
         /// <summary>Sets CanCreateDrives.</summary>
         public void SetCanCreateDrives(bool value) { _CanCreateDrives = value; }
 
@@ -2249,32 +2114,17 @@ namespace App.Uploads
         /// <summary>Sets EmailAddress.</summary>
         public void SetEmailAddress(string value) { _EmailAddress = value ?? ""; }
 
-        /// <summary>Limit.</summary>
-        public long GetLimit() { return _Limit; }
-
         /// <summary>Sets Limit.</summary>
         public void SetLimit(long value) { _Limit = value; }
-
-        /// <summary>PermissionId.</summary>
-        public string GetPermissionId() { return _PermissionId; }
 
         /// <summary>Sets PermissionId.</summary>
         public void SetPermissionId(string value) { _PermissionId = value ?? ""; }
 
-        /// <summary>Usage.</summary>
-        public long GetUsage() { return _Usage; }
-
         /// <summary>Sets Usage.</summary>
         public void SetUsage(long value) { _Usage = value; }
 
-        /// <summary>UsageInDrive.</summary>
-        public long GetUsageInDrive() { return _UsageInDrive; }
-
         /// <summary>Sets UsageInDrive.</summary>
         public void SetUsageInDrive(long value) { _UsageInDrive = value; }
-
-        /// <summary>UsageInDriveTrash.</summary>
-        public long GetUsageInDriveTrash() { return _UsageInDriveTrash; }
 
         /// <summary>Sets UsageInDriveTrash.</summary>
         public void SetUsageInDriveTrash(long value) { _UsageInDriveTrash = value; }

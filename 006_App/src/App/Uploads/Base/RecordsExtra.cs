@@ -30,9 +30,6 @@ namespace App.Uploads
 
         private readonly List<TypeQuota> typeQuotas = new List<TypeQuota>();
 
-        /// <summary>Per-storage-type quotas.</summary>
-        public List<TypeQuota> GetTypeQuotas() { return typeQuotas; }
-
         /// <summary>Adds a storage type quota.</summary>
         public void AddTypeQuota(long quota, string storageType, long consumed) { typeQuotas.Add(new TypeQuota { Quota = quota, StorageType = storageType, Consumed = consumed }); }
         public void i(long quota, string storageType, long consumed) { AddTypeQuota(quota, storageType, consumed); }
