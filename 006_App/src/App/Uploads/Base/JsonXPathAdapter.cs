@@ -106,9 +106,6 @@ namespace App.Uploads
         /// <summary>JSON text of the current node.</summary>
         public string GetSubTree() { return document.Raw; }
 
-        /// <summary>Path of the parent node.</summary>
-        public string GetParent() { return document.ParentPath; }
-
         /// <summary>Child nodes of the current node (NodeItem).</summary>
         public EntryList GetNodes()
         {

@@ -369,9 +369,6 @@ namespace App.Uploads
         /// <summary>Sets Leased.</summary>
         public void SetLeased(bool value) { _Leased = value; }
 
-        /// <summary>InfiniteLease.</summary>
-        public bool IsInfiniteLease() { return _InfiniteLease; }
-
         /// <summary>Sets InfiniteLease.</summary>
         public void SetInfiniteLease(bool value) { _InfiniteLease = value; }
 
@@ -1490,9 +1487,6 @@ namespace App.Uploads
 
         /// <summary>Sets HasLegalHold.</summary>
         public void SetHasLegalHold(bool value) { _HasLegalHold = value; }
-
-        /// <summary>InfiniteLease.</summary>
-        public bool IsInfiniteLease() { return _InfiniteLease; }
 
         /// <summary>Sets InfiniteLease.</summary>
         public void SetInfiniteLease(bool value) { _InfiniteLease = value; }
