@@ -50,11 +50,6 @@ namespace CloudHttpServers
         }
 
         /// <summary>
-        /// The number of requests answered so far.
-        /// </summary>
-        public int RequestCount { get; private set; }
-
-        /// <summary>
         /// Answers one request.
         /// </summary>
         protected abstract void Handle(Exchange exchange);
@@ -76,7 +71,6 @@ namespace CloudHttpServers
                 try
                 {
                     exchange = new Exchange(context);
-                    RequestCount++;
                     Handle(exchange);
                 }
                 catch (Exception e)
