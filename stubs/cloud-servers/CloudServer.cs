@@ -4,6 +4,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
 using System.Text.RegularExpressions;
 using System.Threading;
 
@@ -137,6 +138,8 @@ namespace CloudServers
         {
             ProcessStartInfo info = new ProcessStartInfo("node", nodeFlags + " \"" + Path.Combine(ModulesFolder(), script) + "\" " + arguments) { WorkingDirectory = folder, UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
             Process process = Process.Start(info);
+            // Node closes a kept-alive connection after 5 s idle: drop it on this side first, so no request goes out on one node has closed.
+            ServicePointManager.MaxServicePointIdleTime = 4000;
             int port = 0;
             ManualResetEvent ready = new ManualResetEvent(false);
             DataReceivedEventHandler onLine = (sender, e) =>
