@@ -4,7 +4,6 @@
 using System;
 using System.Diagnostics;
 using System.IO;
-using System.Net;
 using System.Text.RegularExpressions;
 using System.Threading;
 
@@ -136,10 +135,10 @@ namespace CloudServers
 
         private static CloudServer Start(string nodeFlags, string script, string arguments, string folder, string listening)
         {
-            ProcessStartInfo info = new ProcessStartInfo("node", nodeFlags + " \"" + Path.Combine(ModulesFolder(), script) + "\" " + arguments) { WorkingDirectory = folder, UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
+            string modules = ModulesFolder();
+            string preload = " --require \"" + Path.Combine(Path.GetDirectoryName(modules), "content-length-204.js") + "\" ";
+            ProcessStartInfo info = new ProcessStartInfo("node", nodeFlags + preload + "\"" + Path.Combine(modules, script) + "\" " + arguments) { WorkingDirectory = folder, UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
             Process process = Process.Start(info);
-            // Node closes a kept-alive connection after 5 s idle: drop it on this side first, so no request goes out on one node has closed.
-            ServicePointManager.MaxServicePointIdleTime = 4000;
             int port = 0;
             ManualResetEvent ready = new ManualResetEvent(false);
             DataReceivedEventHandler onLine = (sender, e) =>
