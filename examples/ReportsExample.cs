@@ -73,9 +73,12 @@ namespace Examples
             SecurityRoleDTO operators = new SecurityRoleDTO { Name = "Operators" };
             SecurityLoginDTO alice = new SecurityLoginDTO { Name = "alice" };
             alice.Roles.Add(operators);
-            server.Store(operators, alice, new SecurityLoginDTO { Name = "bob" },
-                new AccessControlEntryDTO { SecurityEntity = alice, SecuredObject = backup, GrantedRightsString = "View, Execute", DeniedRightsString = "Delete" },
-                new AccessControlEntryDTO { SecurityEntity = operators, SecuredObject = group, GrantedRightsString = "View" });
+            AccessControlEntryDTO aliceOnBackup = new AccessControlEntryDTO { SecurityEntity = alice, SecuredObject = backup };
+            aliceOnBackup.SetGrantedRights(new[] { (int)SecurityPermission.Permission1, (int)SecurityPermission.Permission16 });
+            aliceOnBackup.SetDeniedRights(new[] { (int)SecurityPermission.Permission8 });
+            AccessControlEntryDTO operatorsOnGroup = new AccessControlEntryDTO { SecurityEntity = operators, SecuredObject = group };
+            operatorsOnGroup.SetGrantedRights(new[] { (int)SecurityPermission.Permission1 });
+            server.Store(operators, alice, new SecurityLoginDTO { Name = "bob" }, aliceOnBackup, operatorsOnGroup);
         }
 
         /// <summary>

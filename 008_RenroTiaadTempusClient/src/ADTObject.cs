@@ -84,13 +84,13 @@ namespace RenroTia.adTempus.Client
         }
 
         /// <summary>
-        /// Describes the object: its description, else its name, else its class name.
+        /// Describes the object: its name, else its description, else its class name.
         /// </summary>
         public string GetDescription()
         {
-            if (!string.IsNullOrEmpty(Description))
-                return Description;
-            return string.IsNullOrEmpty(Name) ? ClassName : Name;
+            if (!string.IsNullOrEmpty(Name))
+                return Name;
+            return string.IsNullOrEmpty(Description) ? ClassName : Description;
         }
     }
 }

@@ -9,8 +9,8 @@ Imports SchedulerServer
 Imports Xunit
 
 ''' <summary>
-''' The stand-in server with two jobs in a group, three runs on Day and one later, a login in a
-''' role with a permission, and a scheduler connected to it.
+''' The stand-in server with two described jobs in a group and one in another, four runs on Day and
+''' one later, a login in a role with a permission, and a scheduler connected to it.
 ''' </summary>
 Public Class ServerFixture
     Implements IDisposable
@@ -22,16 +22,21 @@ Public Class ServerFixture
     Public Sub New()
         Server.Start()
         Dim group As New JobGroupDTO With {.Name = "Nightly"}
-        Dim backup As New JobDTO With {.Name = "Backup", .Group = group}
+        Dim backup As New JobDTO With {.Name = "Backup", .Group = group, .Description = "Copies the databases"}
         backup.Steps.Add(New JobStepDTO With {.StepNumber = 1, .Description = "Copy"})
-        Dim report As New JobDTO With {.Name = "Report", .Group = group}
+        Dim report As New JobDTO With {.Name = "Report", .Group = group, .Description = "Mails the report"}
+        Dim ops As New JobGroupDTO With {.Name = "Ops"}
+        Dim cleanup As New JobDTO With {.Name = "Cleanup", .Group = ops}
         report.Conditions.Add(New JobConditionDTO With {.TargetJobOID = backup.OID, .Description = "Backup succeeded"})
         Server.Store(group, backup, report, Run(backup, 1, 1, Day.AddHours(1), 75, 20, 5), Run(backup, 2, 2, Day.AddHours(2), 40, 12, 3),
-                     Run(report, 1, 1, Day.AddHours(3), 30, 4, 1), Run(report, 2, 1, Day.AddDays(5), 10, 1, 1))
+                     Run(report, 1, 1, Day.AddHours(3), 30, 4, 1), Run(report, 2, 1, Day.AddDays(5), 10, 1, 1), ops, cleanup, Run(cleanup, 1, 1, Day.AddHours(4), 20, 2, 2))
         Dim operators As New SecurityRoleDTO With {.Name = "Operators"}
         Dim alice As New SecurityLoginDTO With {.Name = "alice"}
         alice.Roles.Add(operators)
-        Server.Store(operators, alice, New AccessControlEntryDTO With {.SecurityEntity = alice, .SecuredObject = backup, .GrantedRightsString = "View", .DeniedRightsString = "Delete"})
+        Dim entry As New AccessControlEntryDTO With {.SecurityEntity = alice, .SecuredObject = backup}
+        entry.SetGrantedRights({SecurityPermission.Permission1})
+        entry.SetDeniedRights({SecurityPermission.Permission8})
+        Server.Store(operators, alice, entry)
         Scheduler = New Scheduler With {.HostName = "127.0.0.1", .Port = Server.Port}
         Scheduler.Connect()
     End Sub
@@ -84,7 +89,7 @@ Public Class ReportTests
         Assert.Contains("2026-03-01 00:00:00 to 2026-03-02 00:00:00", shown)
         Assert.Equal(2, shown.Count(Function(l) l.StartsWith("Backup ")))
         Assert.Equal(1, shown.Count(Function(l) l.StartsWith("Report ")))
-        Assert.Contains("Total instances: 3", shown)
+        Assert.Contains("Total instances: 4", shown)
     End Sub
 
     <Fact>
@@ -92,14 +97,15 @@ Public Class ReportTests
         Dim report As New JobHistoryReport
         report.SetGrouping(JobHistoryReport.ReportGroupingCombination.GroupJobStatus)
         Dim shown = Lines(Prepare(New JobHistoryReportDataProvider, report)).Where(Function(l) Regex.IsMatch(l, "^((Group|Job|Status): .*|\d+)$"))
-        Assert.Equal({"Group: Nightly", "Job: Backup", "Status: 1", "1", "Status: 2", "1", "2", "Job: Report", "Status: 1", "1", "1", "3"}, shown)
+        Assert.Equal({"Group: Nightly", "Job: Backup", "Status: 1", "1", "Status: 2", "1", "2", "Job: Report", "Status: 1", "1", "1", "3", "Group: Ops", "Job: Cleanup", "Status: 1", "1", "1", "1"}, shown)
     End Sub
 
     <Fact>
-    Public Sub JobAccountingSumsElapsedAndCpuTimePerJobAndShowsTheSteps()
+    Public Sub JobAccountingSumsElapsedAndCpuTimePerJobUnderEachGroupAndShowsTheSteps()
         Dim shown = Lines(Prepare(New JobAccountingReportDataProvider))
+        Assert.Equal({"Group Nightly", "Job Backup", "Job Report", "Group Ops", "Job Cleanup"}, shown.Where(Function(l) Regex.IsMatch(l, "^(Group|Job) \S+$")))
         Assert.Matches("^Total instances: 2\s+115\s+40$", shown.Single(Function(l) l.StartsWith("Total instances: 2")))
-        Assert.Matches("^Total instances: 1\s+30\s+5$", shown.Single(Function(l) l.StartsWith("Total instances: 1")))
+        Assert.Contains(shown, Function(l) Regex.IsMatch(l, "^Total instances: 1\s+30\s+5$"))
         Assert.Equal(2, shown.Count(Function(l) l.Contains("2026-03-01 01:00:00")))
     End Sub
 
@@ -118,8 +124,8 @@ Public Class ReportTests
         Assert.Contains("alice", shown)
         Assert.Contains("Operators", shown)
         Assert.Contains("Job Backup", shown)
-        Assert.Contains("Grant: View", shown)
-        Assert.Contains("Deny:  Delete", shown)
+        Assert.Contains("Grant: 1", shown)
+        Assert.Contains("Deny:  8", shown)
     End Sub
 
     <Fact>
