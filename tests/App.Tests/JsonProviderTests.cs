@@ -142,6 +142,21 @@ namespace AppTests
             Assert.Equal(601, Assert.Throws<IPWorksCloudException>(() => cloud.RenameFile("b.txt")).Code);
         }
 
+        [Fact]
+        public void A_folder_made_on_BackblazeB2_after_an_upload_is_empty()
+        {
+            Cloudstorage cloud = Folder(CloudstorageServiceProviders.BackblazeB2, "marker");
+            cloud.MakeDirectory("after-file");
+            cloud.RemoteFile = "a.txt";
+            cloud.SetUploadStream(Files.Stream("a refused stream"));
+            Assert.Equal(608, Assert.Throws<IPWorksCloudException>(() => cloud.Upload()).Code);
+            cloud.MakeDirectory("after-stream");
+            Assert.Equal(new[] { "a.txt:5", "after-file/", "after-stream/" }, CloudJobs.List(cloud));
+            // The component downloads by a name without its trailing slash, so the markers are read from the stand-in.
+            Assert.Empty(servers.B2.Read("marker-12", "after-file/"));
+            Assert.Empty(servers.B2.Read("marker-12", "after-stream/"));
+        }
+
         [Theory]
         [MemberData(nameof(Providers))]
         public void Upload_onto_an_existing_file_needs_Overwrite(CloudstorageServiceProviders provider)

@@ -1188,6 +1188,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureFileClient.DeleteItem(path.a());
           break;
         case 12:
+          ((PathParser)b2Client).r().S(); ((PathParser)b2Client).m((TransferStream)null);
           b2Client.SetRawResponseHeaders(path.a());
           break;
         case 1:
