@@ -199,6 +199,17 @@ namespace ApplicationIntegrationTests
         }
 
         [Fact]
+        public void ResponseActionParametersKeepTheirResultAfterSerialization()
+        {
+            var sent = new ResponseActionScriptParameters { ExitCode = 3, TaskResult = "Failed", DefaultMessageSubject = "Job failed" };
+            var received = (IResponseActionScriptParameters)context.RunScript(new ResponseAction(),
+                SerializationUtility.DataContractDeserialize<ResponseActionScriptParameters>(SerializationUtility.DataContractSerialize(sent)));
+            Assert.Equal(3, received.ExitCode);
+            Assert.Equal("Failed", received.TaskResult);
+            Assert.Equal("Job failed", received.DefaultMessageSubject);
+        }
+
+        [Fact]
         public void CustomTaskRunsWithTheTaskContext()
         {
             context.JobVariables["Day"] = "Monday";

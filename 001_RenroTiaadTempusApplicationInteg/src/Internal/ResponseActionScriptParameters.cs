@@ -31,11 +31,14 @@ namespace RenroTia.adTempus.ApplicationIntegration.Internal
             set { m_Messages = value; }
         }
         /// <summary>
-        /// ExitCode, TaskResult and DefaultMessageSubject carry no DataMember attribute, so data
-        /// contract serialization drops them.
+        /// ExitCode, TaskResult and DefaultMessageSubject carry the DataMember attribute, so data
+        /// contract serialization includes them.
         /// </summary>
+        [DataMember]
         public int? ExitCode { get; set; }
+        [DataMember]
         public string TaskResult { get; set; }
+        [DataMember]
         public string DefaultMessageSubject { get; set; }
     }
 }
