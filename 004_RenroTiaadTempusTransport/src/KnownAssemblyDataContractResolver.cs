@@ -40,12 +40,13 @@ namespace RenroTia.adTempus.Transport
 		}
 
 		/// <summary>
-		/// Each call replaces KnownTypes, so after several calls only the last assembly's known
-		/// types remain; the dictionary and namespace map keep growing.
+		/// Each call adds to KnownTypes, so known types from every loaded assembly are kept;
+		/// the dictionary and namespace map keep growing as well.
 		/// </summary>
 		public bool LoadTypes(string assemblyName)
 		{
-			KnownTypes = new List<Type>();
+			if (KnownTypes == null)
+				KnownTypes = new List<Type>();
 
 			if(log.IsInfoEnabled)
 				log.Info("Loading assembly " + assemblyName);
