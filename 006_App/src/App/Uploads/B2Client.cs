@@ -1820,7 +1820,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       bool nfv = !IsDefinedPair(nx.a(), "/uploadTimestamp");
       if (!nfv) {
-        mgb.SetOffset(GetLongValue());
+        mgb.SetLength(GetLongValue());
       }
 
       nfv = !IsDefinedPair(nx.a(), "/contentMd5") || IsNullLiteral();
@@ -2217,7 +2217,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       throw new ProviderException(iq, cvar.a());
     }
 
-    isAuthError = !cvar.Jq("service_unavailable") || !cvar.Jq("busy");
+    isAuthError = !cvar.Jq("service_unavailable") && !cvar.Jq("busy");
     if (!isAuthError) {
       throw new ProviderException(702, cvar.a());
     }

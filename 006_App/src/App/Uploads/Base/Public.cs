@@ -152,12 +152,13 @@ namespace App.Uploads
         public string GetDescription() { return description; }
         public void SetDescription(string value) { description = value ?? ""; }
 
-        /// <summary>Offset field.</summary>
+        /// <summary>Content length.</summary>
         public long GetOffset() { return offset; }
         public void SetOffset(long value) { offset = value; }
 
-        /// <summary>Length field.</summary>
+        /// <summary>Upload timestamp.</summary>
         public long GetLength() { return length; }
+        public void SetLength(long value) { length = value; }
     }
 
     /// <summary>Small text builder for request XML.</summary>
