@@ -34,6 +34,18 @@ namespace AppTests
         }
 
         [Fact]
+        public void Uploads_in_blocks_when_block_ids_are_not_encoded()
+        {
+            Cloudstorage cloud = Container("blocks");
+            cloud.Config("SimpleUploadLimit=4");
+            cloud.Config("EncodeBlockIds=false");
+            cloud.LocalFile = Files.Temp("hello world");
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            Assert.Equal(new[] { "a.txt:5", "b.txt:11" }, CloudJobs.List(cloud));
+        }
+
+        [Fact]
         public void Deletes_a_file_and_refuses_a_rename()
         {
             Cloudstorage cloud = Container("delete");

@@ -1388,6 +1388,7 @@ private void UploadInBlocks(string blob,long length){
 TextBuilder tempFile=new TextBuilder();
 bool usedTempFile=false;
 bool savedSendMetadata=sendMetadataOnPutBlockList;
+bool savedEncode=encodeBlockIds;
 try{
 inBlockUpload=true;
 ResetProgress();
@@ -1406,11 +1407,13 @@ UploadFragments(length,requestBody,tempFile.Value());}
 // The commit sends the metadata according to SendMetadata. The caller's SendMetadataOnPutBlockList
 // is restored in the finally block.
 sendMetadataOnPutBlockList=sendMetadata;
+encodeBlockIds=true;
 CommitBlockList(blob,"");
 // uploadedBytes returns to 0 only after a successful commit, so a failure leaves the count for a
 // resumed call.
 uploadedBytes=0;}finally{
 sendMetadataOnPutBlockList=savedSendMetadata;
+encodeBlockIds=savedEncode;
 inBlockUpload=false;
 uploadBlobName.Clear();
 if(usedTempFile)DeleteTempFile(tempFile.Value());
