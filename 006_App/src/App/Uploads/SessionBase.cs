@@ -906,10 +906,10 @@ namespace App.Uploads
                 EnableDownload(true);
                 // A Range header is added only for a resumed or partial download; the saved
                 // headers are restored in finally even if the request fails.
+                savedHeaders.Set(((IGlacierOperations)this).GetOtherHeaders());
                 if (startByte > 0L || byteRange.Length() > 0)
                 {
                     rangeHeaders.Set(((IGlacierOperations)this).GetOtherHeaders());
-                    savedHeaders.Set(((IGlacierOperations)this).GetOtherHeaders());
                     if (rangeHeaders.Length() > 0 && !rangeHeaders.EndsWith("\r\n"))
                     {
                         rangeHeaders.Append("\r\n");
@@ -954,7 +954,7 @@ namespace App.Uploads
             {
                 Request resource = (Request)resources.Get(i);
                 if (byId && CompareIgnoreCase(id, resource.GetId()) == 0) return resource;
-                if (CompareIgnoreCase(path, resource.GetPath()) == 0) return resource;
+                if (SafeLength(path) > 0 && CompareIgnoreCase(path, resource.GetPath()) == 0) return resource;
             }
             return null;
         }
