@@ -2620,7 +2620,7 @@ namespace App.Uploads {
    public virtual void FireObjectListEntry (string Bucket, string Key, string a, long b,
     string c, string d, string e, string f, string g,
     bool h, bool ij) {
-     this.FireObjectList(Key, a, b, c, d, e, f, g, h, ij);
+     this.FireObjectList(Bucket, Key, b, c, d, e, f, g, h, ij);
     }
    public virtual void FireObjectList (string Bucket, string Key, long a, string b,
     string c, string d, string e, string f,

@@ -50,7 +50,7 @@ namespace App.Uploads
 
         public void FireBucketList(string name, string creationDate, string ownerName, string ownerId) { controller.AddDirListItem(name, true, 0, creationDate, ""); }
         public void FireMetadataList(string name, string value) { }
-        public void FireObjectList(string key, string etag, long size, string lastModified, string storageClass, string owner, string objectKey, string versionId, bool isLatest, bool deleteMarker) { AddRelative(key, ListPrefix(), false, size, lastModified, ""); }
+        public void FireObjectList(string bucket, string key, long size, string lastModified, string storageClass, string owner, string objectKey, string versionId, bool isLatest, bool deleteMarker) { AddRelative(key, ListPrefix(), false, size, lastModified, ""); }
         public void FirePrefixList(string prefix) { AddRelative(prefix, ListPrefix(), true, 0, "", ""); }
         public void FirePartList(int partNumber, string a, string b, long size, string c, string d, string e) { }
     }
