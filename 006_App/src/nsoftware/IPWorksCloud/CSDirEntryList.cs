@@ -188,7 +188,7 @@ namespace nsoftware.IPWorksCloud{
             EntryList al = new EntryList();
             for(int i=0; i<this.Count; i++)
             {
-                al.Add(this[i].Clone());
+                al.Add(UnwrapHelper(this[i].Clone()));
             }
             return new CSDirEntryList(al, this.readOnly);
         }
