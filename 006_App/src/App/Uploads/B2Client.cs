@@ -1847,7 +1847,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       nfv = !resultsToList;
       if (!nfv) {
-        FirePartList(mgb.GetLevel(), mgb.GetName(), mgb.GetLength(), mgb.GetOffset(), mgb.GetDescription());
+        FirePartList(mgb.GetLevel(), mgb.GetDescription(), mgb.GetLength(), mgb.GetOffset(), mgb.GetName());
       }
 
       count++;
