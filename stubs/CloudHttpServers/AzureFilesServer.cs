@@ -1,5 +1,5 @@
 // Stands in for the Azure Files REST service ({account}.file.core.windows.net, path-style here): the
-// share, directory and file routes that 006_App's Azure Files client sends (list shares, create and
+// share, directory and file routes that App's Azure Files client sends (list shares, create and
 // delete a share, create, delete and list a directory, create a file, put a range, get a file with
 // Range, get its properties, delete it), over HttpListener on a free 127.0.0.1 port. Each request's
 // SharedKey signature is checked against the account and key given; shares, directories and files

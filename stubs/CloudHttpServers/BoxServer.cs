@@ -1,5 +1,5 @@
 // Stands in for the Box content API (api.box.com/2.0 and upload.box.com/api/2.0): the folder and
-// file routes that 006_App's Box client sends (list a folder's items, folder and file info, create,
+// file routes that App's Box client sends (list a folder's items, folder and file info, create,
 // rename, delete folders and files, download a file with Range, upload a new file or a new version
 // as multipart/form-data), over HttpListener on a free 127.0.0.1 port. Items and their contents are
 // kept in memory; folder "0" is the root. Requests must carry "Authorization: Bearer <token>" when a
