@@ -316,7 +316,7 @@ namespace App.Uploads {
     C(vB.a(), 1, "");
     // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
     // only works with the bucket in the host.
-    if (C("/AccelerateConfiguration/Status") && T("Enabled", N())==0) { useTransferAcceleration = useVirtualHosting = true; }
+    if (TryMoveTo("/AccelerateConfiguration/Status") && T("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
     return useTransferAcceleration;
    }
     public void SetAccelerateEnabled(bool a) {
@@ -545,7 +545,7 @@ namespace App.Uploads {
      BuildUrl(bucketBuffer.a(), "", false, vB);
      Ey("versioning", "");
      C(vB.a(), 1, "");
-     return C("/VersioningConfiguration/Status") && T("Enabled", N())== 0;
+     return TryMoveTo("/VersioningConfiguration/Status") && T("Enabled", GetText())== 0;
     }
     catch (System.Exception) { return false; }
    }
@@ -963,8 +963,8 @@ namespace App.Uploads {
      // A completion request can fail and still return 200, so the XML body is checked for an Error
      // element before the ETag is read.
      CheckErrorResponse();
-     base.Q.C("/CompleteMultipartUploadResult/ETag");
-     etagBuffer.M(base.Q.j());
+     base.Navigator.C("/CompleteMultipartUploadResult/ETag");
+     etagBuffer.M(base.Navigator.j());
     }
     finally {
      beq = false;
@@ -1144,10 +1144,10 @@ namespace App.Uploads {
      BuildObjectUrl(bucketBuffer.a(), "", url);
      Ey("location", "");
      C(url.a(), 1, "");
-     base.j(provider!=5 ?
+     base.SetPath(provider!=5 ?
       "/LocationConstraint" : "/CreateBucketConfiguration/LocationConstraint"
      );
-     bev.M(N());
+     bev.M(GetText());
      bev.F();
      // For Linode an empty location means the bucket does not exist; otherwise the configured
      // region is returned instead of the one parsed.
@@ -1161,13 +1161,13 @@ namespace App.Uploads {
     else {
      Ey("extended", "");
      C(GetServiceUrl(), 1, "");
-     base.j("/ListAllMyBucketsResult/Buckets");
-     var owner=q();
+     base.SetPath("/ListAllMyBucketsResult/Buckets");
+     var owner=GetChildCount();
      for(int i=1;i<=owner;i++) {
-      N("/ListAllMyBucketsResult/Buckets", i, "/Name");
-      if (bucketBuffer.W(N())) {
-       N("/ListAllMyBucketsResult/Buckets", i, "/LocationConstraint");
-       bev.M(N());
+      SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/Name");
+      if (bucketBuffer.W(GetText())) {
+       SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/LocationConstraint");
+       bev.M(GetText());
        // IBM location constraints have the storage class added after a dash; cutting at the last
        // dash gives the region.
        bev.h(0, bev.JU('-'));
@@ -1349,7 +1349,7 @@ namespace App.Uploads {
       contentRangeBuffer.H(idx+6);
      }
     }
-    if (base.y()) {
+    if (base.IsXmlContent()) {
      var h = new TextBuilder();
      UQ(h);
      this.RZ(h);
@@ -1371,8 +1371,8 @@ namespace App.Uploads {
      t ("x-amz-storage-class", storageClassBuffer.a());
     }
     C(url.a(), 2, "");
-    base.j("/InitiateMultipartUploadResult/UploadId");
-    uploadIdBuffer.M(N());
+    base.SetPath("/InitiateMultipartUploadResult/UploadId");
+    uploadIdBuffer.M(GetText());
     return uploadIdBuffer.a();
    }
     public void GetBucketAcl () {
@@ -1879,12 +1879,12 @@ namespace App.Uploads {
     case 0:
      if (storePrefixList) prefixList.o();
      ParseListResult("/ListBucketResult", true);
-     if (C("/ListBucketResult/IsTruncated") && JB()) {
+     if (TryMoveTo("/ListBucketResult/IsTruncated") && IsTrueValue()) {
       // The legacy API may leave out NextMarker, and in that case the last key returned becomes
       // the marker for the next page.
       if (useLegacyListObjectsApi) {
-       if (C("/ListBucketResult/NextMarker")) {
-        markerBuffer.M(N());
+       if (TryMoveTo("/ListBucketResult/NextMarker")) {
+        markerBuffer.M(GetText());
        }
        else {
         if (this.ComposeObjects().N()>0) {
@@ -1896,8 +1896,8 @@ namespace App.Uploads {
        }
       }
       else {
-       base.j("/ListBucketResult/NextContinuationToken");
-       markerBuffer.M(N());
+       base.SetPath("/ListBucketResult/NextContinuationToken");
+       markerBuffer.M(GetText());
       }
      }
      else
@@ -1905,27 +1905,27 @@ namespace App.Uploads {
      break;
     case 1:
      ParseListResult("/ListMultipartUploadsResult", false);
-     if (C("/ListMultipartUploadsResult/IsTruncated") && JB()) {
-      base.j("/ListMultipartUploadsResult/NextKeyMarker");
-      markerBuffer.M(N());
+     if (TryMoveTo("/ListMultipartUploadsResult/IsTruncated") && IsTrueValue()) {
+      base.SetPath("/ListMultipartUploadsResult/NextKeyMarker");
+      markerBuffer.M(GetText());
       // Key marker and upload id marker are kept in one string, split by the "<#[|]#>" separator;
       // the next call splits them back apart.
       markerBuffer.g("<#[|]#>");
-      base.j("/ListMultipartUploadsResult/NextUploadIdMarker");
-      markerBuffer.g(N());
+      base.SetPath("/ListMultipartUploadsResult/NextUploadIdMarker");
+      markerBuffer.g(GetText());
      }
      else
       markerBuffer.x();
      break;
     case 2:
      ParseListResult(provider!=2 ? "/ListVersionsResult" : "/ListBucketResult", true);
-     if (C(provider!=2 ? "/ListVersionsResult/IsTruncated" : "/ListBucketResult/IsTruncated")
-      && JB()) {
-      base.j(provider!=2 ? "/ListVersionsResult/NextKeyMarker" : "/ListBucketResult/NextMarker");
-      versionMarkerBuffer.M(N());
+     if (TryMoveTo(provider!=2 ? "/ListVersionsResult/IsTruncated" : "/ListBucketResult/IsTruncated")
+      && IsTrueValue()) {
+      base.SetPath(provider!=2 ? "/ListVersionsResult/NextKeyMarker" : "/ListBucketResult/NextMarker");
+      versionMarkerBuffer.M(GetText());
       versionMarkerBuffer.g("<#[|]#>");
-      base.j(provider!=2 ? "/ListVersionsResult/NextVersionIdMarker" : "/ListBucketResult/NextGenerationMarker");
-      versionMarkerBuffer.g(N());
+      base.SetPath(provider!=2 ? "/ListVersionsResult/NextVersionIdMarker" : "/ListBucketResult/NextGenerationMarker");
+      versionMarkerBuffer.g(GetText());
      }
      else
       versionMarkerBuffer.x();
@@ -1948,8 +1948,8 @@ namespace App.Uploads {
     this.ParseParts(e, d);
     // The marker is cleared whenever the result is not truncated or carries no next marker, which
     // ends the do-while loops that page through parts.
-    if (!C("/ListPartsResult/IsTruncated") || !JB() ||
-     !r("/ListPartsResult/NextPartNumberMarker", f)
+    if (!TryMoveTo("/ListPartsResult/IsTruncated") || !IsTrueValue() ||
+     !TryReadValue("/ListPartsResult/NextPartNumberMarker", f)
     ) {
      f.x();
     }
@@ -1999,11 +1999,11 @@ namespace App.Uploads {
     }
    }
    private void ParseBucketList () {
-    var owner=C("/ListAllMyBucketsResult/Owner/ID") ? N() : "";
-    var dispName=C("/ListAllMyBucketsResult/Owner/DisplayName") ? N() : "";
+    var owner=TryMoveTo("/ListAllMyBucketsResult/Owner/ID") ? GetText() : "";
+    var dispName=TryMoveTo("/ListAllMyBucketsResult/Owner/DisplayName") ? GetText() : "";
     var ctx=new TextBuilder();
-    base.j("/ListAllMyBucketsResult/Buckets");
-    for(int i=1, l=q();i<=l;i++) {
+    base.SetPath("/ListAllMyBucketsResult/Buckets");
+    for(int i=1, l=GetChildCount();i<=l;i++) {
      TBucket item=CreateObjectInfo();
      ctx.C("/ListAllMyBucketsResult/Buckets/[%d]", i);
      FillBucket(ctx.a(), owner, dispName, item);
@@ -2013,11 +2013,11 @@ namespace App.Uploads {
     }
    }
    private void FillBucket(string a, string b, string c, TBucket d){
-    if (u(a, "/CreationDate")) {
-     d.S(N());
+    if (TryMoveToJoined(a, "/CreationDate")) {
+     d.S(GetText());
     }
-    if (u(a, "/Name")) {
-     d.H(N());
+    if (TryMoveToJoined(a, "/Name")) {
+     d.H(GetText());
     }
     d.C(c);
     d.u(b);
@@ -2035,29 +2035,29 @@ namespace App.Uploads {
    }
    private void ParseListResult(string a, bool b) {
     var url=new TextBuilder();
-    base.j(a);
-    for(int idx=1, l=q();idx<=l;idx++) {
+    base.SetPath(a);
+    for(int idx=1, l=GetChildCount();idx<=l;idx++) {
      url.C("%s/[%d]", a, idx);
-     base.j(url.a());
-     if (q(url.a(), "/Key")) {
+     base.SetPath(url.a());
+     if (MoveToJoinedPath(url.a(), "/Key")) {
       TEntry tx=CreateObjectInfoFromListing();
       FillListEntry(url.a(), tx);
       this.ComposeObjects().Add(tx);
       FireObjectListEntry(bucketBuffer.a(), tx.P(), tx.l(), tx.N(), tx.i(), tx.V(), tx.W(), tx.b(), tx.Yk(), tx.X(), tx.a());
       base.wo();
      }
-     else if (b && T("CommonPrefixes", H())==0) {
-      for(int kdx=q(), pdx=1;pdx<=kdx;pdx++) {
-       this.b(url.a(), pdx);
-       RenameFile(bucketBuffer.a(), N());
-       if (storePrefixList) prefixList.C(N());
+     else if (b && T("CommonPrefixes", GetName())==0) {
+      for(int kdx=GetChildCount(), pdx=1;pdx<=kdx;pdx++) {
+       this.SetIndexed(url.a(), pdx);
+       RenameFile(bucketBuffer.a(), GetText());
+       if (storePrefixList) prefixList.C(GetText());
       }
      }
     }
    }
    private void FillListEntry(string a, TEntry b) {
-    base.j(a);
-    var doVersion = T("Version", H())==0;
+    base.SetPath(a);
+    var doVersion = T("Version", GetName())==0;
     var version = "";
     if (!doVersion) {
      version=Ug("x-amz-version-id");
@@ -2066,9 +2066,9 @@ namespace App.Uploads {
     bool notDeleted;
     // An entry is marked deleted when it carries no version data and is not a DeleteMarker, or
     // when it has a non-empty DeletedTime.
-    if (doVersion || T("DeleteMarker", H())!=0) {
-     if (doVersion && u(a, "/DeletedTime")) {
-      notDeleted = M(N())<=0;
+    if (doVersion || T("DeleteMarker", GetName())!=0) {
+     if (doVersion && TryMoveToJoined(a, "/DeletedTime")) {
+      notDeleted = M(GetText())<=0;
      }
      else {
       notDeleted = true;
@@ -2081,36 +2081,36 @@ namespace App.Uploads {
      doVersion = true;
      b.f(true);
     }
-    if (u(a, "/ETag")) {
-     b.y(N());
+    if (TryMoveToJoined(a, "/ETag")) {
+     b.y(GetText());
     }
-    if (u(a, "/LastModified")) {
-     b.N(N());
+    if (TryMoveToJoined(a, "/LastModified")) {
+     b.N(GetText());
     }
-    if (u(a, "/Key")) {
-     b.b(N());
+    if (TryMoveToJoined(a, "/Key")) {
+     b.b(GetText());
     }
-    if (u(a, "/Owner/DisplayName")) {
-     b.W(N());
+    if (TryMoveToJoined(a, "/Owner/DisplayName")) {
+     b.W(GetText());
     }
-    if (u(a, "/Owner/ID")) {
-     b.i(N());
+    if (TryMoveToJoined(a, "/Owner/ID")) {
+     b.i(GetText());
     }
-    if (u(a, "/Size")) {
-     b.o(JM());
+    if (TryMoveToJoined(a, "/Size")) {
+     b.o(GetLongSize());
     }
-    if (u(a, "/StorageClass")) {
-     b.j(N());
+    if (TryMoveToJoined(a, "/StorageClass")) {
+     b.j(GetText());
     }
-    if (u(a, "/UploadId")) {
-     b.k(N());
+    if (TryMoveToJoined(a, "/UploadId")) {
+     b.k(GetText());
     }
     if (doVersion) {
-     if (u(a, "/IsLatest")) {
-      b.C(JB());
+     if (TryMoveToJoined(a, "/IsLatest")) {
+      b.C(IsTrueValue());
      }
-     if (u(a, provider==2 ? "/Generation" : "/VersionId")) {
-      b.t(N());
+     if (TryMoveToJoined(a, provider==2 ? "/Generation" : "/VersionId")) {
+      b.t(GetText());
      }
      // When the XML has no version id, the x-amz-version-id response header is used instead.
      if (M(b.Yk())==0) {
@@ -2132,15 +2132,15 @@ namespace App.Uploads {
     }
    }
    private void ParseParts(EntryList a, bool b) {
-    var owner=C("/ListPartsResult/Key") ? N() : "";
-    var id=C("/ListPartsResult/Owner/ID") ? N() : "";
-    var dispName=C("/ListPartsResult/Owner/DisplayName") ? N() : "";
+    var owner=TryMoveTo("/ListPartsResult/Key") ? GetText() : "";
+    var id=TryMoveTo("/ListPartsResult/Owner/ID") ? GetText() : "";
+    var dispName=TryMoveTo("/ListPartsResult/Owner/DisplayName") ? GetText() : "";
     var ctx=new TextBuilder();
-    base.j("/ListPartsResult");
-    for(int idx=1, l=q();idx<=l;idx++) {
+    base.SetPath("/ListPartsResult");
+    for(int idx=1, l=GetChildCount();idx<=l;idx++) {
      ctx.C("/ListPartsResult/[%d]", idx);
-     base.j(ctx.a());
-     if (T("Part", H())!=0) {
+     base.SetPath(ctx.a());
+     if (T("Part", GetName())!=0) {
       continue;
      }
      TPart p=CreatePartInfo();
@@ -2150,20 +2150,20 @@ namespace App.Uploads {
     }
    }
    private void FillPart(string a, string b, string c, string d, TPart e) {
-    if (u(a, "/ETag")) {
-     e.g(N());
+    if (TryMoveToJoined(a, "/ETag")) {
+     e.g(GetText());
     }
-    if (u(a, "/LastModified")) {
-     e.S(N());
+    if (TryMoveToJoined(a, "/LastModified")) {
+     e.S(GetText());
     }
     e.V(b);
     e.t(d);
     e.N(c);
-    if (u(a, "/PartNumber")) {
-     e.k(JC());
+    if (TryMoveToJoined(a, "/PartNumber")) {
+     e.k(CountNodes());
     }
-    if (u(a, "/Size")) {
-     e.P(JM());
+    if (TryMoveToJoined(a, "/Size")) {
+     e.P(GetLongSize());
     }
    }
    private void UploadMultipart(string a, long b) {
@@ -2569,23 +2569,23 @@ namespace App.Uploads {
    }
    protected internal override void WriteRequestLog (TextBuilder a) {
     var msg = new TextBuilder();
-    this.JJ();
+    this.ConfigureOptions();
     try {
-     base.Q.V(a.a());
-     base.Q.d();
-     base.j("/Error/Code");
-     msg.M(this.N());
-     if (base.C("/Error/Message")) {
+     base.Navigator.V(a.a());
+     base.Navigator.d();
+     base.SetPath("/Error/Code");
+     msg.M(this.GetText());
+     if (base.TryMoveTo("/Error/Message")) {
       msg.g(": ");
-      msg.g(this.N());
+      msg.g(this.GetText());
      }
-     if (base.C("/Error/Details")) {
+     if (base.TryMoveTo("/Error/Details")) {
       msg.g(" (Details: ");
-      msg.g(this.N());
+      msg.g(this.GetText());
       msg.N(')');
      }
-     if (base.C("/Error/Endpoint")) {
-      msg.M(" (Endpoint: %s)", this.N());
+     if (base.TryMoveTo("/Error/Endpoint")) {
+      msg.M(" (Endpoint: %s)", this.GetText());
      }
     }
     catch(System.Exception) {
@@ -2596,7 +2596,7 @@ namespace App.Uploads {
    private void CheckErrorResponse () {
    // AWS can return a 200 status code, even if the request failed. It will send the
    // error in XML though.
-    if (base.m("/Error/Code")) {
+    if (base.MoveToPath("/Error/Code")) {
      bev.x();
      this.UQ(bev);
      bev.C();
