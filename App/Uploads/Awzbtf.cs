@@ -180,7 +180,7 @@ namespace App.Uploads
 				// directory is skipped here and deleted last, after its contents.
 				for (index = 0; index < this.GetBlobItems().N(); index++)
 				{
-					blobName = ((ListingItem)this.GetBlobItems().k(index)).eB();
+					blobName = ((ListingItem)this.GetBlobItems().k(index)).GetName();
 					flag = directory.W(blobName);
 					if (!flag)
 					{

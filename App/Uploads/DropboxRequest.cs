@@ -241,13 +241,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
             // stores the new value and falls through to the empty return. The three account
             // entries are read-only.
             if (ln.i("AccountHomeNamespace") && ln.W()) {
-                return accountInfo.u();
+                return accountInfo.GetHomeNamespace();
             }
             else if (ln.i("AccountHomePath") && ln.W()) {
-                return accountInfo.P();
+                return accountInfo.GetHomePath();
             }
             else if (ln.i("AccountRootNamespace") && ln.W()) {
-                return accountInfo.f();
+                return accountInfo.GetRootNamespace();
             }
             else if (ln.i("AllowCopySharedFolders")) {
                 if (ln.W()) return this.allowCopySharedFolders ? "True" : "False";
@@ -435,12 +435,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // A folder can only be downloaded as a zip archive. Downloading one throws unless
            // AllowFolderDownloads is on, and thumbnail settings never apply to it.
-           bool isFolder = metaData.JJ() == 1;
+           bool isFolder = metaData.GetResourceType() == 1;
 
            if (isFolder && !allowFolderDownloads) throw new ProviderException(607, "The AllowDownloadFolders configuration setting must be enabled before attempting to download a folder resource.");
            // A file whose metadata carries an export format goes through the export endpoint and
            // not the plain download endpoint.
-           bool isExport = !isFolder && (M(metaData.N()) > 0);
+           bool isExport = !isFolder && (M(metaData.GetExportAs()) > 0);
 
            SetupWriter();
            this.resultWriter.EV();
@@ -470,7 +470,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                if (isExport && (this.E.H() > 0) && (ben == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
                    tmp.M(".");
-                   tmp.g(metaData.N());
+                   tmp.g(metaData.GetExportAs());
                    tmp.s();
 
                    inp.M(this.E.C());
@@ -478,7 +478,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
                    if (!inp.Jp(tmp.a())) {
                        this.E.H(".");
-                       this.E.H(metaData.N());
+                       this.E.H(metaData.GetExportAs());
 
                        Rx(this.E);
                    }
@@ -505,7 +505,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                beq = true;
                wt();
 
-               accountInfo.N();
+               accountInfo.Clear();
 
                // Each call resets noContentType through Cleanup, so it is set again before the
                // second request.
@@ -557,7 +557,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // GetMetadata replaces the whole result list with this one entry.
            resources.Clear();
            resources.Add(metaData);
-           FireResourceList(metaData.k(), metaData.S(), metaData.r(), metaData.JJ(), metaData.C(), metaData.JE(), metaData.H(), metaData.f(), metaData.X(), metaData.W());
+           FireResourceList(metaData.GetPath(), metaData.GetName(), metaData.GetId(), metaData.GetResourceType(), metaData.GetOwningUser(), metaData.GetSize(), metaData.GetSharingPermissions(), metaData.GetSharedFolder(), metaData.GetParentSharedFolder(), metaData.IsDeleted());
        }
 
        public void ListFolderAll(string s) {
@@ -938,7 +938,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            for (int i = 0; i < resources.N(); ++i) {
                MetadataEntry entry = (MetadataEntry)resources.k(i);
 
-               if (T(resource, entry.k()) == 0 || g(resource, entry.r()) == 0 || T(resource, entry.f()) == 0) {
+               if (T(resource, entry.GetPath()) == 0 || g(resource, entry.GetId()) == 0 || T(resource, entry.GetSharedFolder()) == 0) {
                    return entry;
                }
            }
@@ -959,7 +959,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (tmp != null) {
                // A cached entry is copied into the caller's entry, so the caller never holds a
                // reference into the result list.
-               entry.y(tmp);
+               entry.CopyFrom(tmp);
            }
            else {
                FetchMetadata(resource, entry);
@@ -1344,53 +1344,53 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void ParseAccount(AccountInfo acctData) {
            //Top Level Data
            if (IsDefined("/json/country")) {
-               acctData.j(GetText());
+               acctData.SetCountry(GetText());
            }
            
            //Name Section
            if (IsDefined("/json/name/display_name")) {
-               acctData.C(GetText());
+               acctData.SetDisplayName(GetText());
            }
            if (IsDefined("/json/email")) {
-               acctData.u(GetText());
+               acctData.SetEmail(GetText());
            }
            if (IsDefined("/json/name/given_name")) {
-               acctData.N(GetText());
+               acctData.SetFirstName(GetText());
            }
            
            //Root Info Section
            if (IsDefined("/json/root_info/home_path")) {
-               acctData.W(GetText());
+               acctData.SetHomePath(GetText());
            }
            if (IsDefined("/json/root_info/home_namespace_id")) {
-               acctData.S(GetText());
+               acctData.SetHomeNamespace(GetText());
            }
            
            if (IsDefined("/json/account_id")) {
-               acctData.d(GetText());
+               acctData.SetId(GetText());
            }
            
            if (IsDefined("/json/name/surname")) {
-               acctData.r(GetText());
+               acctData.SetLastName(GetText());
            }
            
            if (IsDefined("/json/root_info/root_namespace_id")) {
-               acctData.i(GetText());
+               acctData.SetRootNamespace(GetText());
            }
            
            //Team Section
            if (IsDefined("/json/team/id")) {
-               acctData.f(GetText());
+               acctData.SetTeamId(GetText());
            }
            if (IsDefined("/json/team_member_id")) {
-               acctData.o(GetText());
+               acctData.SetTeamMemberId(GetText());
            }
            if (IsDefined("/json/team/name")) {
-               acctData.q(GetText());
+               acctData.SetTeamName(GetText());
            }
 
            if (IsDefined("/json/account_type/.tag")) {
-               acctData.LT(ParseAccountType(GetText()));
+               acctData.SetType(ParseAccountType(GetText()));
            }
        }
 
@@ -1402,31 +1402,31 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private void ParseSpaceUsage(AccountInfo acctData) {
            if (IsDefined("/json/used")) {
-               acctData.LL(this.GetLongValue());
+               acctData.SetUsedSpace(this.GetLongValue());
            }
            
            SetPath("/json/allocation/.tag");
            //if individual... otherwise it's "team" allocation
            if (T("individual", GetText()) == 0) {
                if (IsDefined("/json/allocation/allocated")) {
-                   acctData.z(GetLongValue());
+                   acctData.SetTotalSpace(GetLongValue());
                }
            }
            else {
                if (IsDefined("/json/allocation/allocated")) {
-                   acctData.e(GetLongValue());
+                   acctData.SetTeamTotalSpace(GetLongValue());
                }
                if (IsDefined("/json/allocation/used")) {
-                   acctData.k(GetLongValue());
+                   acctData.SetTeamUsedSpace(GetLongValue());
                }
                if (IsDefined("/json/allocation/user_within_team_space_allocated")) {
-                   acctData.z(GetLongValue());
+                   acctData.SetTotalSpace(GetLongValue());
                }
                
                // If no per-user allocation is set, the team's allocated value is used in its
                // place.
                if (acctData.LL() == 0) {
-                   acctData.z(acctData.C());
+                   acctData.SetTotalSpace(acctData.GetTeamTotalSpace());
                }
            }
        }
@@ -1456,11 +1456,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                ParseMetadata(url.a(), metaDataEntry);
 
                if (isDeleted) {
-                   metaDataEntry.u(true);
+                   metaDataEntry.SetDeleted(true);
                }
 
                resources.Add(metaDataEntry);
-               FireResourceList(metaDataEntry.k(), metaDataEntry.S(), metaDataEntry.r(), metaDataEntry.JJ(), metaDataEntry.C(), metaDataEntry.JE(), metaDataEntry.H(), metaDataEntry.f(), metaDataEntry.X(), metaDataEntry.W());
+               FireResourceList(metaDataEntry.GetPath(), metaDataEntry.GetName(), metaDataEntry.GetId(), metaDataEntry.GetResourceType(), metaDataEntry.GetOwningUser(), metaDataEntry.GetSize(), metaDataEntry.GetSharingPermissions(), metaDataEntry.GetSharedFolder(), metaDataEntry.GetParentSharedFolder(), metaDataEntry.IsDeleted());
 
                offset++;
            }
@@ -1481,63 +1481,63 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (IsDefinedPair(path, "/.tag")) {
                tmp.M(GetText());
 
-               metaData.u(tmp.W("deleted"));
+               metaData.SetDeleted(tmp.W("deleted"));
                isFile = !tmp.W("folder");
            }
 
-           metaData.i(isFile ? 0 : 1);
+           metaData.SetResourceType(isFile ? 0 : 1);
 
            if (IsDefinedPair(path, "/name")) {
-               metaData.j(GetText());
+               metaData.SetName(GetText());
            }
            if (IsDefinedPair(path, "/path_lower")) {
-               metaData.d(GetText());
+               metaData.SetPath(GetText());
            }
 
            // A deleted entry keeps only its tag, name and lowercase path. Its id, sharing, size
            // and revision are not read.
-           if (metaData.W()) return;
+           if (metaData.IsDeleted()) return;
 
            if (IsDefinedPair(path, "/id")) {
-               metaData.g(GetText());
+               metaData.SetId(GetText());
            }
 
            //Initialize Sharing Permissions before parsing metadata
-           metaData.H(0);
+           metaData.SetSharingPermissions(0);
 
            if (IsDefinedPair(path, "/sharing_info")) {
                // Only the first matching flag is used: traverse_only gives 2 and no_access gives 3
                // (folders only), and read_only gives 1.
                if (!isFile && IsDefinedPair(path, "/sharing_info/traverse_only") && IsTrueLiteral()) {
-                   metaData.H(2);
+                   metaData.SetSharingPermissions(2);
                }
                else if (!isFile && IsDefinedPair(path, "/sharing_info/no_access") && IsTrueLiteral()) {
-                   metaData.H(3);
+                   metaData.SetSharingPermissions(3);
                }
                else if (IsDefinedPair(path, "/sharing_info/read_only") && IsTrueLiteral()) {
-                   metaData.H(1);
+                   metaData.SetSharingPermissions(1);
                }
 
                if (!isFile && IsDefinedPair(path, "/sharing_info/shared_folder_id")) {
-                   metaData.t(GetText());
+                   metaData.SetSharedFolder(GetText());
                }
                if (IsDefinedPair(path, "/sharing_info/parent_shared_folder_id")) {
-                   metaData.q(GetText());
+                   metaData.SetParentSharedFolder(GetText());
                }
            }
 
            if (isFile) {
                if (IsDefinedPair(path, "/client_modified")) {
-                   metaData.S(GetText());
+                   metaData.SetClientModified(GetText());
                }
                if (IsDefinedPair(path, "/export_info/export_as")) {
-                   metaData.C(GetText());
+                   metaData.SetExportAs(GetText());
                }
                if (IsDefinedPair(path, "/content_hash")) {
-                   metaData.k(GetText());
+                   metaData.SetContentHash(GetText());
                }
                if (IsDefinedPair(path, "/server_modified")) {
-                   metaData.e(GetText());
+                   metaData.SetServerModified(GetText());
                }
                if (IsDefinedPair(path, "/rev")) {
                    // The "rev:" prefix is added so the stored value can be passed back to
@@ -1547,11 +1547,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    tmp.g(GetText());
                    
                    if (tmp.h() > 4) {
-                       metaData.o(tmp.a());
+                       metaData.SetRev(tmp.a());
                    }
                }
                if (IsDefinedPair(path, "/size")) {
-                   metaData.N(GetLongValue());
+                   metaData.SetSize(GetLongValue());
                }
            }
        }
@@ -1574,7 +1574,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                ParseSharedLink(url.a(), linkEntry);
 
                sharedLinks.Add(linkEntry);
-               FireSharedLinkList(linkEntry.u(), linkEntry.y(), linkEntry.q(), linkEntry.a(), linkEntry.m(), linkEntry.V(), linkEntry.W());
+               FireSharedLinkList(linkEntry.GetType(), linkEntry.GetId(), linkEntry.GetName(), linkEntry.GetPath(), linkEntry.GetVisibility(), linkEntry.GetExpiresFlag(), linkEntry.GetUrl());
 
                offset++;
            }
@@ -1593,29 +1593,29 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // value "file" maps to 0 and any other tag to 1.
            if (!IsDefinedPair(path, "/.tag")) throw new ProviderException(600, "Cannot parse shared link.");
 
-           entry.i(T("file", GetText()) == 0 ? 0 : 1);
+           entry.SetTypeCode(T("file", GetText()) == 0 ? 0 : 1);
 
            if (IsDefinedPair(path, "/link_permissions/can_revoke")) {
-               entry.e(IsTrueLiteral());
+               entry.SetCanRevoke(IsTrueLiteral());
            }
            if (IsDefinedPair(path, "/expires")) {
-               entry.S(GetText());
+               entry.SetExpires(GetText());
            }
            if (IsDefinedPair(path, "/id")) {
-               entry.H(GetText());
+               entry.SetId(GetText());
            }
            if (IsDefinedPair(path, "/name")) {
-               entry.P(GetText());
+               entry.SetName(GetText());
            }
            if (IsDefinedPair(path, "/path_lower")) {
-               entry.N(GetText());
+               entry.SetPath(GetText());
            }
            if (IsDefinedPair(path, "/url")) {
-               entry.l(GetText());
+               entry.SetUrl(GetText());
            }
 
            if (IsDefinedPair(path, "/link_permissions/resolved_visibility/.tag")) {
-               entry.W(ParseVisibility(GetText()));
+               entry.SetVisibility(ParseVisibility(GetText()));
            }
        }
 
@@ -1639,7 +1639,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            tmpUrl.h(0, tmpUrl.JK('/'));
 
            FetchMetadata(tmpUrl.a(), tmpMData);
-           ResourcePath.j(tmpUrl.a(), tmpMData.r());
+           ResourcePath.j(tmpUrl.a(), tmpMData.GetId());
        }
 
        
@@ -2046,7 +2046,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
       
       Tz("application/json");
 
-      accountInfo.N();
+      accountInfo.Clear();
       folderCursor.x();
       createLinkExpiration.x();
       createLinkPassword.x();

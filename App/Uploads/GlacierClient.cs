@@ -273,7 +273,7 @@ namespace App.Uploads
 			uploads.Clear();
 			parts.Clear();
 			vaults.Clear();
-			notificationConfig.V();
+			notificationConfig.Clear();
 			requestId.x();
 			payload.t();
 			responseText.x();
@@ -780,8 +780,8 @@ namespace App.Uploads
 				PartInfo part = (PartInfo)parts.k(i);
 				TextBuilder hash = new TextBuilder();
 				TextBuilder hexHash = new TextBuilder();
-				archiveSize += part.u();
-				hexHash.M(part.f());
+				archiveSize += part.GetLength();
+				hexHash.M(part.GetTreeHash());
 				SignatureBuilder.Sha256Latin1(hexHash, hash);
 				partHashes.v(hash.a(), hash.h());
 			}
@@ -794,7 +794,7 @@ namespace App.Uploads
 		private void ValidateSnsTopic()
 		{
             TextBuilder topic = new TextBuilder();
-            topic.M(notificationConfig.l());
+            topic.M(notificationConfig.GetSnsTopic());
             topic.F();
             if (!topic.JJ("arn:aws:sns"))
             {
@@ -1021,41 +1021,41 @@ namespace App.Uploads
 			ReadField(path, "StatusMessage", statusMessage);
 			ReadField(path, "VaultARN", vaultArn);
 
-			job.k(ParseJobAction(action.a()));
-			job.V(archive.a());
-			job.wV(archiveSizeText.Y());
-			job.l(archiveTreeHash.a());
-			job.wF(completed.z("true"));
-			job.S(completionDate.a());
-			job.N(creationDate.a());
-			job.wT(inventorySize.Y());
-			job.r(description.a());
-			job.H(id.a());
-			job.d(sha256TreeHash.a());
-			job.b(topic.a());
-			job.e(ParseStatusCode(statusCode.a()));
-			job.P(statusMessage.a());
-			job.m(vaultArn.a());
+			job.SetAction(ParseJobAction(action.a()));
+			job.SetArchiveId(archive.a());
+			job.SetArchiveSize(archiveSizeText.Y());
+			job.SetArchiveTreeHash(archiveTreeHash.a());
+			job.SetCompleted(completed.z("true"));
+			job.SetCompletionDate(completionDate.a());
+			job.SetCreationDate(creationDate.a());
+			job.SetInventorySize(inventorySize.Y());
+			job.SetDescription(description.a());
+			job.SetJobId(id.a());
+			job.SetTreeHash(sha256TreeHash.a());
+			job.SetSnsTopic(topic.a());
+			job.SetStatusCode(ParseStatusCode(statusCode.a()));
+			job.SetStatusMessage(statusMessage.a());
+			job.SetVaultArn(vaultArn.a());
 			jobs.Add(job);
 
 			if(raiseEvent)
 			{
 				RaiseJobListed(
-				  job.sQ(),
-				  job.j(),
-				  job.sG(),
-				  job.a(),
-				  job.ss(),
-				  job.b(),
-				  job.m(),
-				  job.H(),
-				  job.X(),
-				  job.o(),
-				  job.C(),
-				  job.f(),
-				  job.W(),
-				  job.u(),
-				  job.sY()
+				  job.GetAction(),
+				  job.GetArchiveId(),
+				  job.GetArchiveSize(),
+				  job.GetArchiveTreeHash(),
+				  job.IsCompleted(),
+				  job.GetCompletionDate(),
+				  job.GetCreationDate(),
+				  job.GetDescription(),
+				  job.GetJobId(),
+				  job.GetRetrievalByteRange(),
+				  job.GetTreeHash(),
+				  job.GetStatusCode(),
+				  job.GetStatusMessage(),
+				  job.GetVaultArn(),
+				  job.GetInventorySize()
 				);
 			}
 		}
@@ -1109,15 +1109,15 @@ namespace App.Uploads
 				ReadField(path.a(), "MultipartUploadId", id);
 				ReadField(path.a(), "PartSizeInBytes", partSize);
 				ReadField(path.a(), "VaultARN", vaultArn);
-				upload.r(description.a());
-				upload.l(creationDate.a());
-				upload.g(id.a());
-				upload.q(vaultArn.a());
+				upload.SetDescription(description.a());
+				upload.SetCreationDate(creationDate.a());
+				upload.SetUploadId(id.a());
+				upload.SetVaultArn(vaultArn.a());
 				// Bytes become whole megabytes, rounded down. For example, 8388608 gives 8.
-				upload.u((int)(partSize.Y() / 1024 / 1024));
+				upload.SetPartSizeMb((int)(partSize.Y() / 1024 / 1024));
 				uploads.Add(upload);
 
-				RaiseMultipartUploadListed(upload.e(), upload.g(), upload.q(), upload.H(), upload.d());
+				RaiseMultipartUploadListed(upload.GetDescription(), upload.GetUploadId(), upload.GetVaultArn(), upload.GetCreationDate(), upload.GetPartSizeMb());
 			}
 		}
 
@@ -1128,8 +1128,8 @@ namespace App.Uploads
 
 			ReadValue("/json/SNSTopic", topic);
 			ReadArray("/json/Events", events);
-			notificationConfig.j(topic.a());
-			notificationConfig.S(ParseEvents(events.a()));
+			notificationConfig.SetSnsTopic(topic.a());
+			notificationConfig.SetEvents(ParseEvents(events.a()));
 		}
 
 		private void ParsePartList()
@@ -1163,23 +1163,23 @@ namespace App.Uploads
 				path.g("]/");
 				ReadField(path.a(), "RangeInBytes", range);
 				ReadField(path.a(), "SHA256TreeHash", hash);
-				part.q(description.a());
-				part.o(creationDate.a());
-				part.r(id.a());
-				part.a(GetRangeLength(range.a()));
-				part.P(GetRangeStart(range.a()));
-				part.f(vaultArn.a());
-				part.l(hash.a());
+				part.SetDescription(description.a());
+				part.SetCreationDate(creationDate.a());
+				part.SetUploadId(id.a());
+				part.SetLength(GetRangeLength(range.a()));
+				part.SetStart(GetRangeStart(range.a()));
+				part.SetVaultArn(vaultArn.a());
+				part.SetTreeHash(hash.a());
 				parts.Add(part);
 
 				RaisePartListed(
-				  part.o(),
-				  part.r(),
-				  part.l(),
-				  part.a(),
-				  part.u(),
-				  part.f(),
-				  part.P()
+				  part.GetCreationDate(),
+				  part.GetUploadId(),
+				  part.GetTreeHash(),
+				  part.GetLength(),
+				  part.GetLength(),
+				  part.GetTreeHash(),
+				  part.GetDescription()
 				);
 			}
 		}
@@ -1218,23 +1218,23 @@ namespace App.Uploads
 			ReadField(path, "VaultARN", vaultArn);
 			ReadField(path, "VaultName", name);
 
-			vault.e(creationDate.a());
-			vault.o(lastInventoryDate.a());
-			vault.b(archiveCount.d());
-			vault.W(size.Y());
-			vault.i(vaultArn.a());
-			vault.y(name.a());
+			vault.SetCreationDate(creationDate.a());
+			vault.SetLastInventoryDate(lastInventoryDate.a());
+			vault.SetArchiveCount(archiveCount.d());
+			vault.SetSize(size.Y());
+			vault.SetVaultArn(vaultArn.a());
+			vault.SetVaultName(name.a());
 			vaults.Add(vault);
 
 			if(raiseEvent)
 			{
 				RaiseVaultListed(
-				  vault.i(),
-				  vault.H(),
-				  vault.k(),
-				  vault.a(),
-				  vault.g(),
-				  vault.W()
+				  vault.GetVaultArn(),
+				  vault.GetVaultName(),
+				  vault.GetCreationDate(),
+				  vault.GetLastInventoryDate(),
+				  vault.GetArchiveCount(),
+				  vault.GetSize()
 				);
 			}
 		}
@@ -1451,9 +1451,9 @@ namespace App.Uploads
 				case 5:
 					body.g("{\r\n");
 					body.g("\"SNSTopic\":\"");
-					body.g(notificationConfig.l());
+					body.g(notificationConfig.GetSnsTopic());
 					body.g("\",\r\n\"Events\":");
-					body.g(FormatEvents(notificationConfig.S()));
+					body.g(FormatEvents(notificationConfig.GetEvents()));
 					body.g("\r\n}");
 					break;
 				case 8:
@@ -1711,7 +1711,7 @@ namespace App.Uploads
 					break;
 				case 6: // Get notification configuration
 				case 7: // Delete notification configuration
-					notificationConfig.V();
+					notificationConfig.Clear();
 					break;
 				case 8: // Upload archive
 					location.x();

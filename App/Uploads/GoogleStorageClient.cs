@@ -135,7 +135,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 			ListUploads();
 			for (int index = 0; index < this.ComposeObjects().N(); index++)
 			{
-				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).P());
+				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).GetKey());
 			}
 			}
 			while (M(GetIncludeContentMd5()) > 0);

@@ -51,7 +51,7 @@ namespace App.Uploads
 			this.recursiveDelete = true;
 			base.bq(3);
 			this.createPermission.x();
-			this.contentSummary.o();
+			this.contentSummary.Clear();
 			this.authToken.x();
 			this.authPassword.x();
 			this.basePath.x();
@@ -249,7 +249,7 @@ namespace App.Uploads
 			this.F(filePath, "FilePath must be specified when calling this method.", true);
 			FileStatusInfo status = new FileStatusInfo();
 			this.ResolveFileStatus(filePath, status);
-			if (status.i() == 1)
+			if (status.GetType() == 1)
 			{
 				throw new ProviderException(607, "The specified resource is a folder and cannot be downloaded");
 			}
@@ -293,7 +293,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("GETCONTENTSUMMARY", path, url);
 			base.C(url.a(), 1, "");
-			this.contentSummary.o();
+			this.contentSummary.Clear();
 			this.ParseContentSummary(this.contentSummary);
 		}
 
@@ -303,7 +303,7 @@ namespace App.Uploads
 			FileStatusInfo status = new FileStatusInfo();
 			this.FetchFileStatus(path, status);
 			this.fileStatuses.Add(status);
-			this.FireResourceList(status.o(), status.H(), status.i(), status.m(), status.l(), status.a(), status.e(), status.d(), status.u(), status.t());
+			this.FireResourceList(status.GetName(), status.GetPath(), status.GetType(), status.GetLength(), status.GetModificationTime(), status.GetAccessTime(), status.GetOwner(), status.GetGroup(), status.GetPermission(), status.GetReplication());
 		}
 
 		public void WriteRaw(string targetFilePath, string sourceFilePaths)
@@ -512,7 +512,7 @@ namespace App.Uploads
 			for (int i = 0; i < this.fileStatuses.N(); i++)
 			{
 				FileStatusInfo status = (FileStatusInfo)this.fileStatuses.k(i);
-				if (this.T(path, status.H()) == 0)
+				if (this.T(path, status.GetPath()) == 0)
 				{
 					return status;
 				}
@@ -525,7 +525,7 @@ namespace App.Uploads
 			FileStatusInfo cached = this.FindCachedStatus(path);
 			if (cached != null)
 			{
-				status.xI(cached);
+				status.CopyFrom(cached);
 			}
 			else
 			{
@@ -550,12 +550,12 @@ namespace App.Uploads
 			this.BuildOperationPath("GETFILESTATUS", normalized.a(), url);
 			base.C(url.a(), 1, "");
 			this.ParseFileStatus("/json/FileStatus", status);
-			status.o(normalized.a());
+			status.SetPath(normalized.a());
 			int separatorIndex = 0;
 			if (normalized.h() > 1 && (separatorIndex = normalized.JU('/')) > -1)
 			{
 				normalized.H(separatorIndex + 1);
-				status.g(normalized.a());
+				status.SetName(normalized.a());
 			}
 		}
 
@@ -563,27 +563,27 @@ namespace App.Uploads
 		{
 			if (this.IsDefined("/json/ContentSummary/directoryCount"))
 			{
-				summary.m(this.GetLongValue());
+				summary.SetDirectoryCount(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/fileCount"))
 			{
-				summary.d(this.GetLongValue());
+				summary.SetFileCount(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/quota"))
 			{
-				summary.e(this.GetLongValue());
+				summary.SetQuota(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/length"))
 			{
-				summary.P(this.GetLongValue());
+				summary.SetLength(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/spaceQuota"))
 			{
-				summary.C(this.GetLongValue());
+				summary.SetSpaceQuota(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/spaceConsumed"))
 			{
-				summary.W(this.GetLongValue());
+				summary.SetSpaceConsumed(this.GetLongValue());
 			}
 			if (this.IsDefined("/json/ContentSummary/typeQuota"))
 			{
@@ -625,9 +625,9 @@ namespace App.Uploads
 					i
 				});
 				this.ParseFileStatus(itemPath.a(), status);
-				status.W(directory.a());
+				status.SetParentDirectory(directory.a());
 				this.fileStatuses.Add(status);
-				this.FireResourceList(status.o(), status.H(), status.i(), status.m(), status.l(), status.a(), status.e(), status.d(), status.u(), status.t());
+				this.FireResourceList(status.GetName(), status.GetPath(), status.GetType(), status.GetLength(), status.GetModificationTime(), status.GetAccessTime(), status.GetOwner(), status.GetGroup(), status.GetPermission(), status.GetReplication());
 			}
 		}
 
@@ -635,63 +635,63 @@ namespace App.Uploads
 		{
 			if (this.IsDefinedPair(jsonPath, "/accessTime"))
 			{
-				status.k(this.GetLongValue());
+				status.SetAccessTime(this.GetLongValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/blockSize"))
 			{
-				status.j(this.GetLongValue());
+				status.SetBlockSize(this.GetLongValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/childrenNum"))
 			{
-				status.e(this.GetLongValue());
+				status.SetChildrenNum(this.GetLongValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/group"))
 			{
-				status.u(base.GetText());
+				status.SetGroup(base.GetText());
 			}
 			if (this.IsDefinedPair(jsonPath, "/modificationTime"))
 			{
-				status.r(this.GetLongValue());
+				status.SetModificationTime(this.GetLongValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/pathSuffix"))
 			{
 				TextBuilder suffix = new TextBuilder();
 				suffix.M(base.GetText());
-				status.g(suffix.a());
+				status.SetName(suffix.a());
 			}
 			if (this.IsDefinedPair(jsonPath, "/owner"))
 			{
-				status.d(base.GetText());
+				status.SetOwner(base.GetText());
 			}
 			if (this.IsDefinedPair(jsonPath, "/permission"))
 			{
-				status.f(base.GetText());
+				status.SetPermission(base.GetText());
 			}
 			if (this.IsDefinedPair(jsonPath, "/replication"))
 			{
-				status.P(base.GetIntValue());
+				status.SetReplication(base.GetIntValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/length"))
 			{
-				status.xn(this.GetLongValue());
+				status.SetLength(this.GetLongValue());
 			}
 			if (this.IsDefinedPair(jsonPath, "/symlink"))
 			{
-				status.xx(base.GetText());
+				status.SetSymlink(base.GetText());
 			}
 			if (this.IsDefinedPair(jsonPath, "/type"))
 			{
 				if (this.g("DIRECTORY", base.GetText()) == 0)
 				{
-					status.xA(1);
+					status.SetType(1);
 				}
 				else if (this.g("SYMLINK", base.GetText()) == 0)
 				{
-					status.xA(2);
+					status.SetType(2);
 				}
 				else
 				{
-					status.xA(0);
+					status.SetType(0);
 				}
 			}
 		}

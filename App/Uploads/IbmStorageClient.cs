@@ -132,7 +132,7 @@ namespace App.Uploads
 				for (int i = 0; i < this.ComposeObjects().N(); i++)
 				{
 					ListEntry entry = (ListEntry)this.ComposeObjects().k(i);
-					this.DeleteObject(entry.P());
+					this.DeleteObject(entry.GetKey());
 				}
 				}
 				while (this.M(this.GetIncludeContentMd5()) > 0);

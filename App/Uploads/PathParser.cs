@@ -1382,7 +1382,7 @@ namespace App.Uploads
       {
         NamedValue item = (NamedValue) headers.k(i);
         if (item.g(name))
-          return item.m();
+          return item.GetValue();
       }
       return "";
     }

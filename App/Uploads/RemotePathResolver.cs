@@ -28,7 +28,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		pathCache.o();
 		RemoteItem root = new RemoteItem();
 		this.LoadResourceMetadata("root", "id", root);
-		idCache.C(root.o());
+		idCache.C(root.GetId());
 		pathCache.C("/");
 	}
 
@@ -134,13 +134,13 @@ internal sealed class RemotePathResolver : DriveResourceClient
 						RemoteItem item = (RemoteItem)GetResourceItems().k(index);
 						childPath.M(parentPath.a());
 						childPath.N('/');
-						childPath.g(item.V());
+						childPath.g(item.GetName());
 						// Each listed child is cached, not just the match, so later lookups of
 						// siblings need no request.
-						CachePath(childPath.a(), item.o());
+						CachePath(childPath.a(), item.GetId());
 						if (childPath.W(path))
 						{
-							id.M(item.o());
+							id.M(item.GetId());
 							found = true;
 							break;
 						}
@@ -243,8 +243,8 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			this.LoadResourceMetadata(folderId, "*", folder);
 			folderPath.M(path);
 			folderPath.N('/');
-			folderPath.g(folder.V());
-			CachePath(folderPath.a(), folder.o());
+			folderPath.g(folder.GetName());
+			CachePath(folderPath.a(), folder.GetId());
 		}
 	}
 
@@ -271,17 +271,17 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			TextBuilder parentPath = new TextBuilder();
 			TextBuilder fileName = new TextBuilder();
 			this.LoadResourceMetadata(id.a(), "*", item);
-			item.C(newName);
+			item.SetName(newName);
 			GetResourceItems().Clear();
 			GetResourceItems().Add(item);
-			UploadExistingResource(item.o());
+			UploadExistingResource(item.GetId());
 			// The old path is dropped before the renamed one is cached; otherwise the stale entry
 			// would still resolve to the same id.
 			this.RemoveCachedPath(path, false);
 			PathParser.b(path, parentPath, fileName, false);
 			parentPath.N('/');
-			parentPath.g(item.V());
-			CachePath(parentPath.a(), item.o());
+			parentPath.g(item.GetName());
+			CachePath(parentPath.a(), item.GetId());
 		}
 	}
 
@@ -296,7 +296,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			RemoteItem created = new RemoteItem();
 			TextBuilder createdPath = new TextBuilder();
 			GetResourceItems().Clear();
-			source.OO(id.a());
+			source.SetParents(id.a());
 			GetResourceItems().Add(source);
 			string createdId;
 			createdId = CreateResource(target, "");
@@ -304,8 +304,8 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			this.LoadResourceMetadata(createdId, "*", created);
 			createdPath.M(path);
 			createdPath.N('/');
-			createdPath.g(created.V());
-			CachePath(createdPath.a(), created.o());
+			createdPath.g(created.GetName());
+			CachePath(createdPath.a(), created.GetId());
 		}
 	}
 

@@ -55,7 +55,7 @@ namespace App.Uploads {
     public void AppendWithValue(string target,string value) {
       Request request=new Request();
       FetchResource("",target,"",request);
-      request.wT(value);
+      request.SetName(value);
       GetResources().Clear();
       GetResources().Add(request);
       SetRemotePath(target);

@@ -910,8 +910,8 @@ namespace App.Uploads {
     public void AddMetadata (string a, string b) {
       Eh(a, "Name must be specified when calling this method.");
       GG item=new GG();
-      item.j(a);
-      item.S(b);
+      item.SetName(a);
+      item.SetValue(b);
       metadataItems.Add(item);
    }
 
@@ -956,7 +956,7 @@ namespace App.Uploads {
      doc.M("<CompleteMultipartUpload>");
      for(int i=0;i<ctx.N();i++) {
       var item=(TPart) ctx.k(i);
-      doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.t(), item.a());
+      doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.GetPartNumber(), item.GetETag());
      }
      doc.g("</CompleteMultipartUpload>");
      C(url.a(), 2, doc.a());
@@ -996,10 +996,10 @@ namespace App.Uploads {
     for(int i=0;i<ComposeObjects().N();i++) {
      TEntry item=(TEntry) ComposeObjects().k(i);
      if (provider==2) {
-      doc.M("<Component><Name>%s</Name></Component>", item.P());
+      doc.M("<Component><Name>%s</Name></Component>", item.GetKey());
      }
      else {
-      doc.M("<Component><Key>%s</Key></Component>", item.P());
+      doc.M("<Component><Key>%s</Key></Component>", item.GetKey());
      }
     }
     doc.g("</ComposeRequest>");
@@ -1244,10 +1244,10 @@ namespace App.Uploads {
     this.ComposeObjects().Add(tx);
     metadataItems.Clear();
     this.ReadMetadataHeaders();
-    FireObjectListEntry(bucketBuffer.a(), tx.P(), tx.l(), tx.N(), tx.i(), tx.V(), tx.W(), tx.b(), tx.Yk(), tx.X(), tx.a());
+    FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
     for (int i=0;i<metadataItems.N();i++) {
      var meta=(GG)metadataItems.k(i);
-     this.FireMetadataList(meta.g(), meta.V());
+     this.FireMetadataList(meta.GetName(), meta.GetValue());
     }
    }
     public void GetTorrent (string a) {
@@ -1528,8 +1528,8 @@ namespace App.Uploads {
     for(int i=0;i<metadataItems.N();i++) {
      var item=(GG) metadataItems.k(i);
      tx.M("x-amz-meta-");
-     tx.g(item.g());
-     t(tx.a(), item.V());
+     tx.g(item.GetName());
+     t(tx.a(), item.GetValue());
     }
    }
    protected internal void BuildObjectUrl(string a, string b, TextBuilder c){
@@ -1889,7 +1889,7 @@ namespace App.Uploads {
        else {
         if (this.ComposeObjects().N()>0) {
          item=(TEntry) this.ComposeObjects().k(this.ComposeObjects().N()-1);
-         markerBuffer.M(item.P());
+         markerBuffer.M(item.GetKey());
         }
         else
          markerBuffer.x();
@@ -2008,28 +2008,28 @@ namespace App.Uploads {
      ctx.C("/ListAllMyBucketsResult/Buckets/[%d]", i);
      FillBucket(ctx.a(), owner, dispName, item);
      this.ObjectListing().Add(item);
-     this.FireBucketList(item.i(), item.b(), item.q(), item.r());
+     this.FireBucketList(item.GetName(), item.GetCreationDate(), item.GetOwnerName(), item.GetOwnerId());
      base.wo();
     }
    }
    private void FillBucket(string a, string b, string c, TBucket d){
     if (TryMoveToJoined(a, "/CreationDate")) {
-     d.S(GetText());
+     d.SetCreationDate(GetText());
     }
     if (TryMoveToJoined(a, "/Name")) {
-     d.H(GetText());
+     d.SetName(GetText());
     }
-    d.C(c);
-    d.u(b);
+    d.SetOwnerName(c);
+    d.SetOwnerId(b);
    }
    private void ReadMetadataHeaders() {
     var ctx = yy();
     for(int i=0;i<ctx.N();i++) {
      var pair=(KeyValueItem) ctx.k(i);
-     var key = pair.j();
+     var key = pair.GetKey();
      // Only x-amz-meta- and x-goog-meta- response headers are collected as user metadata.
      if (b("x-amz-meta-", key, 11)==0 || b("x-goog-meta-", key, 12)==0) {
-      AddMetadata(key, pair.m());
+      AddMetadata(key, pair.GetValue());
      }
     }
    }
@@ -2043,7 +2043,7 @@ namespace App.Uploads {
       TEntry tx=CreateObjectInfoFromListing();
       FillListEntry(url.a(), tx);
       this.ComposeObjects().Add(tx);
-      FireObjectListEntry(bucketBuffer.a(), tx.P(), tx.l(), tx.N(), tx.i(), tx.V(), tx.W(), tx.b(), tx.Yk(), tx.X(), tx.a());
+      FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
       base.wo();
      }
      else if (b && T("CommonPrefixes", GetName())==0) {
@@ -2079,56 +2079,56 @@ namespace App.Uploads {
     }
     if (!notDeleted) {
      doVersion = true;
-     b.f(true);
+     b.SetDeleteMarker(true);
     }
     if (TryMoveToJoined(a, "/ETag")) {
-     b.y(GetText());
+     b.SetETag(GetText());
     }
     if (TryMoveToJoined(a, "/LastModified")) {
-     b.N(GetText());
+     b.SetLastModified(GetText());
     }
     if (TryMoveToJoined(a, "/Key")) {
-     b.b(GetText());
+     b.SetKey(GetText());
     }
     if (TryMoveToJoined(a, "/Owner/DisplayName")) {
-     b.W(GetText());
+     b.SetOwnerName(GetText());
     }
     if (TryMoveToJoined(a, "/Owner/ID")) {
-     b.i(GetText());
+     b.SetOwnerId(GetText());
     }
     if (TryMoveToJoined(a, "/Size")) {
-     b.o(GetLongSize());
+     b.SetSize(GetLongSize());
     }
     if (TryMoveToJoined(a, "/StorageClass")) {
-     b.j(GetText());
+     b.SetStorageClass(GetText());
     }
     if (TryMoveToJoined(a, "/UploadId")) {
-     b.k(GetText());
+     b.SetUploadId(GetText());
     }
     if (doVersion) {
      if (TryMoveToJoined(a, "/IsLatest")) {
-      b.C(IsTrueValue());
+      b.SetIsLatest(IsTrueValue());
      }
      if (TryMoveToJoined(a, provider==2 ? "/Generation" : "/VersionId")) {
-      b.t(GetText());
+      b.SetVersionId(GetText());
      }
      // When the XML has no version id, the x-amz-version-id response header is used instead.
-     if (M(b.Yk())==0) {
-      b.t(version);
+     if (M(b.GetVersionId())==0) {
+      b.SetVersionId(version);
      }
     }
    }
    private void FillEntryFromHeaders(string a, string b, TEntry c){
-    c.f(g("true", Ug("x-amz-delete-marker"))==0);
-    c.y(Ug("ETag"));
-    c.N(Ug("Last-Modified"));
-    c.b(a);
-    c.o(base.e(Ug("Content-Length")));
-    c.j(Ug(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
-    c.t(M(b)!=0 ? b : Ug("x-amz-version-id"));
+    c.SetDeleteMarker(g("true", Ug("x-amz-delete-marker"))==0);
+    c.SetETag(Ug("ETag"));
+    c.SetLastModified(Ug("Last-Modified"));
+    c.SetKey(a);
+    c.SetSize(base.e(Ug("Content-Length")));
+    c.SetStorageClass(Ug(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
+    c.SetVersionId(M(b)!=0 ? b : Ug("x-amz-version-id"));
     // An object with no storage-class header is reported as STANDARD.
-    if (M(c.S())==0) {
-     c.j("STANDARD");
+    if (M(c.GetStorageClass())==0) {
+     c.SetStorageClass("STANDARD");
     }
    }
    private void ParseParts(EntryList a, bool b) {
@@ -2146,24 +2146,24 @@ namespace App.Uploads {
      TPart p=CreatePartInfo();
      FillPart(ctx.a(), owner, id, dispName, p);
      a.Add(p);
-     if (b) FirePartList(p.t(), p.V(), p.C(), p.m(), p.a(), p.k(), p.d());
+     if (b) FirePartList(p.GetPartNumber(), p.GetKey(), p.GetLastModified(), p.GetSize(), p.GetETag(), p.GetETag(), p.GetOwnerName());
     }
    }
    private void FillPart(string a, string b, string c, string d, TPart e) {
     if (TryMoveToJoined(a, "/ETag")) {
-     e.g(GetText());
+     e.SetETag(GetText());
     }
     if (TryMoveToJoined(a, "/LastModified")) {
-     e.S(GetText());
+     e.SetLastModified(GetText());
     }
-    e.V(b);
-    e.t(d);
-    e.N(c);
+    e.SetKey(b);
+    e.SetOwnerName(d);
+    e.SetOwnerId(c);
     if (TryMoveToJoined(a, "/PartNumber")) {
-     e.k(CountNodes());
+     e.SetPartNumber(CountNodes());
     }
     if (TryMoveToJoined(a, "/Size")) {
-     e.P(GetLongSize());
+     e.SetSize(GetLongSize());
     }
    }
    private void UploadMultipart(string a, long b) {

@@ -1274,7 +1274,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             do {
             s3Client.ListUploads();
             for (int i=0; i<s3Client.GetComposeObjects().N(); i++) {
-              s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).P());
+              s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).GetKey());
             }
             } while (M(s3Client.GetIncludeContentMd5())>0);
             s3Client.DeleteBucket();
@@ -1306,7 +1306,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             do {
             digitalOceanClient.ListUploads();
             for (int i=0; i<digitalOceanClient.GetComposeObjects().N(); i++) {
-              digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).P());
+              digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).GetKey());
             }
             } while (M(digitalOceanClient.GetIncludeContentMd5())>0);
             digitalOceanClient.DeleteBucket();

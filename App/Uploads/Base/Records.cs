@@ -55,7 +55,6 @@ namespace App.Uploads
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
-        public string o() { return GetId(); }
 
         /// <summary>Sets Id.</summary>
         public void SetId(string value) { _Id = value ?? ""; }
@@ -80,11 +79,9 @@ namespace App.Uploads
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string V() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void C(string value) { SetName(value); }
 
         /// <summary>OwnerEmail.</summary>
         public string GetOwnerEmail() { return _OwnerEmail; }
@@ -103,7 +100,6 @@ namespace App.Uploads
 
         /// <summary>Sets Parents.</summary>
         public void SetParents(string value) { _Parents = value ?? ""; }
-        public void OO(string value) { SetParents(value); }
 
         /// <summary>Size.</summary>
         public long GetSize() { return _Size; }
@@ -334,7 +330,6 @@ namespace App.Uploads
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string eB() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
@@ -428,107 +423,81 @@ namespace App.Uploads
 
         /// <summary>ResourceType.</summary>
         public int GetResourceType() { return _ResourceType; }
-        public int JJ() { return GetResourceType(); }
 
         /// <summary>Sets ResourceType.</summary>
         public void SetResourceType(int value) { _ResourceType = value; }
-        public void i(int value) { SetResourceType(value); }
 
         /// <summary>Deleted.</summary>
         public bool IsDeleted() { return _Deleted; }
-        public bool W() { return IsDeleted(); }
 
         /// <summary>Sets Deleted.</summary>
         public void SetDeleted(bool value) { _Deleted = value; }
-        public void u(bool value) { SetDeleted(value); }
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string S() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void j(string value) { SetName(value); }
 
         /// <summary>Path.</summary>
         public string GetPath() { return _Path; }
-        public string k() { return GetPath(); }
 
         /// <summary>Sets Path.</summary>
         public void SetPath(string value) { _Path = value ?? ""; }
-        public void d(string value) { SetPath(value); }
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
-        public string r() { return GetId(); }
 
         /// <summary>Sets Id.</summary>
         public void SetId(string value) { _Id = value ?? ""; }
-        public void g(string value) { SetId(value); }
 
         /// <summary>SharingPermissions.</summary>
         public int GetSharingPermissions() { return _SharingPermissions; }
-        public int H() { return GetSharingPermissions(); }
 
         /// <summary>Sets SharingPermissions.</summary>
         public void SetSharingPermissions(int value) { _SharingPermissions = value; }
-        public void H(int value) { SetSharingPermissions(value); }
 
         /// <summary>SharedFolder.</summary>
         public string GetSharedFolder() { return _SharedFolder; }
-        public string f() { return GetSharedFolder(); }
 
         /// <summary>Sets SharedFolder.</summary>
         public void SetSharedFolder(string value) { _SharedFolder = value ?? ""; }
-        public void t(string value) { SetSharedFolder(value); }
 
         /// <summary>ParentSharedFolder.</summary>
         public string GetParentSharedFolder() { return _ParentSharedFolder; }
-        public string X() { return GetParentSharedFolder(); }
 
         /// <summary>Sets ParentSharedFolder.</summary>
         public void SetParentSharedFolder(string value) { _ParentSharedFolder = value ?? ""; }
-        public void q(string value) { SetParentSharedFolder(value); }
 
         /// <summary>Sets ClientModified.</summary>
         public void SetClientModified(string value) { _ClientModified = value ?? ""; }
-        public void S(string value) { SetClientModified(value); }
 
         /// <summary>ExportAs.</summary>
         public string GetExportAs() { return _ExportAs; }
-        public string N() { return GetExportAs(); }
 
         /// <summary>Sets ExportAs.</summary>
         public void SetExportAs(string value) { _ExportAs = value ?? ""; }
-        public void C(string value) { SetExportAs(value); }
 
         /// <summary>Sets ContentHash.</summary>
         public void SetContentHash(string value) { _ContentHash = value ?? ""; }
-        public void k(string value) { SetContentHash(value); }
 
         /// <summary>Sets ServerModified.</summary>
         public void SetServerModified(string value) { _ServerModified = value ?? ""; }
-        public void e(string value) { SetServerModified(value); }
 
         /// <summary>Sets Rev.</summary>
         public void SetRev(string value) { _Rev = value ?? ""; }
-        public void o(string value) { SetRev(value); }
 
         /// <summary>Size.</summary>
         public long GetSize() { return _Size; }
-        public long JE() { return GetSize(); }
 
         /// <summary>Sets Size.</summary>
         public void SetSize(long value) { _Size = value; }
-        public void N(long value) { SetSize(value); }
 
         /// <summary>OwningUser.</summary>
         public string GetOwningUser() { return _OwningUser; }
-        public string C() { return GetOwningUser(); }
 
         /// <summary>Copies all fields of another record.</summary>
         public void CopyFrom(MetadataEntry other) { MemberwiseCopy(other); }
-        public void y(MetadataEntry other) { CopyFrom(other); }
         private void MemberwiseCopy(MetadataEntry other)
         {
             _ResourceType = other._ResourceType;
@@ -576,7 +545,6 @@ namespace App.Uploads
 
         /// <summary>Sets Country.</summary>
         public void SetCountry(string value) { _Country = value ?? ""; }
-        public void j(string value) { SetCountry(value); }
 
         /// <summary>DisplayName.</summary>
         public string GetDisplayName() { return _DisplayName; }
@@ -584,7 +552,6 @@ namespace App.Uploads
 
         /// <summary>Sets DisplayName.</summary>
         public void SetDisplayName(string value) { _DisplayName = value ?? ""; }
-        public void C(string value) { SetDisplayName(value); }
 
         /// <summary>Email.</summary>
         public string GetEmail() { return _Email; }
@@ -592,7 +559,6 @@ namespace App.Uploads
 
         /// <summary>Sets Email.</summary>
         public void SetEmail(string value) { _Email = value ?? ""; }
-        public void u(string value) { SetEmail(value); }
 
         /// <summary>FirstName.</summary>
         public string GetFirstName() { return _FirstName; }
@@ -600,23 +566,18 @@ namespace App.Uploads
 
         /// <summary>Sets FirstName.</summary>
         public void SetFirstName(string value) { _FirstName = value ?? ""; }
-        public void N(string value) { SetFirstName(value); }
 
         /// <summary>HomePath.</summary>
         public string GetHomePath() { return _HomePath; }
-        public string P() { return GetHomePath(); }
 
         /// <summary>Sets HomePath.</summary>
         public void SetHomePath(string value) { _HomePath = value ?? ""; }
-        public void W(string value) { SetHomePath(value); }
 
         /// <summary>HomeNamespace.</summary>
         public string GetHomeNamespace() { return _HomeNamespace; }
-        public string u() { return GetHomeNamespace(); }
 
         /// <summary>Sets HomeNamespace.</summary>
         public void SetHomeNamespace(string value) { _HomeNamespace = value ?? ""; }
-        public void S(string value) { SetHomeNamespace(value); }
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
@@ -624,7 +585,6 @@ namespace App.Uploads
 
         /// <summary>Sets Id.</summary>
         public void SetId(string value) { _Id = value ?? ""; }
-        public void d(string value) { SetId(value); }
 
         /// <summary>LastName.</summary>
         public string GetLastName() { return _LastName; }
@@ -632,15 +592,12 @@ namespace App.Uploads
 
         /// <summary>Sets LastName.</summary>
         public void SetLastName(string value) { _LastName = value ?? ""; }
-        public void r(string value) { SetLastName(value); }
 
         /// <summary>RootNamespace.</summary>
         public string GetRootNamespace() { return _RootNamespace; }
-        public string f() { return GetRootNamespace(); }
 
         /// <summary>Sets RootNamespace.</summary>
         public void SetRootNamespace(string value) { _RootNamespace = value ?? ""; }
-        public void i(string value) { SetRootNamespace(value); }
 
         /// <summary>TeamId.</summary>
         public string GetTeamId() { return _TeamId; }
@@ -648,7 +605,6 @@ namespace App.Uploads
 
         /// <summary>Sets TeamId.</summary>
         public void SetTeamId(string value) { _TeamId = value ?? ""; }
-        public void f(string value) { SetTeamId(value); }
 
         /// <summary>TeamMemberId.</summary>
         public string GetTeamMemberId() { return _TeamMemberId; }
@@ -656,7 +612,6 @@ namespace App.Uploads
 
         /// <summary>Sets TeamMemberId.</summary>
         public void SetTeamMemberId(string value) { _TeamMemberId = value ?? ""; }
-        public void o(string value) { SetTeamMemberId(value); }
 
         /// <summary>TeamName.</summary>
         public string GetTeamName() { return _TeamName; }
@@ -664,7 +619,6 @@ namespace App.Uploads
 
         /// <summary>Sets TeamName.</summary>
         public void SetTeamName(string value) { _TeamName = value ?? ""; }
-        public void q(string value) { SetTeamName(value); }
 
         /// <summary>Type.</summary>
         public int GetType() { return _Type; }
@@ -672,7 +626,6 @@ namespace App.Uploads
 
         /// <summary>Sets Type.</summary>
         public void SetType(int value) { _Type = value; }
-        public void LT(int value) { SetType(value); }
 
         /// <summary>UsedSpace.</summary>
         public long GetUsedSpace() { return _UsedSpace; }
@@ -680,7 +633,6 @@ namespace App.Uploads
 
         /// <summary>Sets UsedSpace.</summary>
         public void SetUsedSpace(long value) { _UsedSpace = value; }
-        public void LL(long value) { SetUsedSpace(value); }
 
         /// <summary>TotalSpace.</summary>
         public long GetTotalSpace() { return _TotalSpace; }
@@ -688,16 +640,13 @@ namespace App.Uploads
 
         /// <summary>Sets TotalSpace.</summary>
         public void SetTotalSpace(long value) { _TotalSpace = value; }
-        public void z(long value) { SetTotalSpace(value); }
 
         /// <summary>TeamTotalSpace.</summary>
         public long GetTeamTotalSpace() { return _TeamTotalSpace; }
         public long getTeamTotalSpace() { return GetTeamTotalSpace(); }
-        public long C() { return GetTeamTotalSpace(); }
 
         /// <summary>Sets TeamTotalSpace.</summary>
         public void SetTeamTotalSpace(long value) { _TeamTotalSpace = value; }
-        public void e(long value) { SetTeamTotalSpace(value); }
 
         /// <summary>TeamUsedSpace.</summary>
         public long GetTeamUsedSpace() { return _TeamUsedSpace; }
@@ -705,7 +654,6 @@ namespace App.Uploads
 
         /// <summary>Sets TeamUsedSpace.</summary>
         public void SetTeamUsedSpace(long value) { _TeamUsedSpace = value; }
-        public void k(long value) { SetTeamUsedSpace(value); }
 
         /// <summary>Clears all fields.</summary>
         public void Clear()
@@ -728,7 +676,6 @@ namespace App.Uploads
             _TeamTotalSpace = 0;
             _TeamUsedSpace = 0;
         }
-        public void N() { Clear(); }
         /// <summary>A copy of this record.</summary>
         public object Clone() { return MemberwiseClone(); }
     }
@@ -810,7 +757,6 @@ namespace App.Uploads
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void wT(string value) { SetName(value); }
 
         /// <summary>ParentId.</summary>
         public string GetParentId() { return _ParentId; }
@@ -902,106 +848,81 @@ namespace App.Uploads
 
         /// <summary>AccessTime.</summary>
         public long GetAccessTime() { return _AccessTime; }
-        public long a() { return GetAccessTime(); }
 
         /// <summary>Sets AccessTime.</summary>
         public void SetAccessTime(long value) { _AccessTime = value; }
-        public void k(long value) { SetAccessTime(value); }
 
         /// <summary>BlockSize.</summary>
         public long GetBlockSize() { return _BlockSize; }
 
         /// <summary>Sets BlockSize.</summary>
         public void SetBlockSize(long value) { _BlockSize = value; }
-        public void j(long value) { SetBlockSize(value); }
 
         /// <summary>Sets ChildrenNum.</summary>
         public void SetChildrenNum(long value) { _ChildrenNum = value; }
-        public void e(long value) { SetChildrenNum(value); }
 
         /// <summary>Group.</summary>
         public string GetGroup() { return _Group; }
-        public string d() { return GetGroup(); }
 
         /// <summary>Sets Group.</summary>
         public void SetGroup(string value) { _Group = value ?? ""; }
-        public void u(string value) { SetGroup(value); }
 
         /// <summary>ModificationTime.</summary>
         public long GetModificationTime() { return _ModificationTime; }
-        public long l() { return GetModificationTime(); }
 
         /// <summary>Sets ModificationTime.</summary>
         public void SetModificationTime(long value) { _ModificationTime = value; }
-        public void r(long value) { SetModificationTime(value); }
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string o() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void g(string value) { SetName(value); }
 
         /// <summary>Owner.</summary>
         public string GetOwner() { return _Owner; }
-        public string e() { return GetOwner(); }
 
         /// <summary>Sets Owner.</summary>
         public void SetOwner(string value) { _Owner = value ?? ""; }
-        public void d(string value) { SetOwner(value); }
 
         /// <summary>Permission.</summary>
         public string GetPermission() { return _Permission; }
-        public string u() { return GetPermission(); }
 
         /// <summary>Sets Permission.</summary>
         public void SetPermission(string value) { _Permission = value ?? ""; }
-        public void f(string value) { SetPermission(value); }
 
         /// <summary>Replication.</summary>
         public int GetReplication() { return _Replication; }
-        public int t() { return GetReplication(); }
 
         /// <summary>Sets Replication.</summary>
         public void SetReplication(int value) { _Replication = value; }
-        public void P(int value) { SetReplication(value); }
 
         /// <summary>Length.</summary>
         public long GetLength() { return _Length; }
-        public long m() { return GetLength(); }
 
         /// <summary>Sets Length.</summary>
         public void SetLength(long value) { _Length = value; }
-        public void xn(long value) { SetLength(value); }
 
         /// <summary>Sets Symlink.</summary>
         public void SetSymlink(string value) { _Symlink = value ?? ""; }
-        public void xx(string value) { SetSymlink(value); }
 
         /// <summary>Type.</summary>
         public int GetType() { return _Type; }
-        public int i() { return GetType(); }
 
         /// <summary>Sets Type.</summary>
         public void SetType(int value) { _Type = value; }
-        public void xA(int value) { SetType(value); }
 
         /// <summary>Path.</summary>
         public string GetPath() { return _Path; }
-        public string H() { return GetPath(); }
 
         /// <summary>Sets Path.</summary>
         public void SetPath(string value) { _Path = value ?? ""; }
-        public void o(string value) { SetPath(value); }
 
         /// <summary>Sets ParentDirectory.</summary>
         public void SetParentDirectory(string value) { _ParentDirectory = value ?? ""; }
-        public void W(string value) { SetParentDirectory(value); }
 
         /// <summary>Copies all fields of another record.</summary>
         public void CopyFrom(FileStatusInfo other) { MemberwiseCopy(other); }
-        public void xI(FileStatusInfo other) { CopyFrom(other); }
         private void MemberwiseCopy(FileStatusInfo other)
         {
             _AccessTime = other._AccessTime;
@@ -1033,30 +954,24 @@ namespace App.Uploads
 
         /// <summary>Sets DirectoryCount.</summary>
         public void SetDirectoryCount(long value) { _DirectoryCount = value; }
-        public void m(long value) { SetDirectoryCount(value); }
 
         /// <summary>Sets FileCount.</summary>
         public void SetFileCount(long value) { _FileCount = value; }
-        public void d(long value) { SetFileCount(value); }
 
         /// <summary>Sets Quota.</summary>
         public void SetQuota(long value) { _Quota = value; }
-        public void e(long value) { SetQuota(value); }
 
         /// <summary>Length.</summary>
         public long GetLength() { return _Length; }
 
         /// <summary>Sets Length.</summary>
         public void SetLength(long value) { _Length = value; }
-        public void P(long value) { SetLength(value); }
 
         /// <summary>Sets SpaceQuota.</summary>
         public void SetSpaceQuota(long value) { _SpaceQuota = value; }
-        public void C(long value) { SetSpaceQuota(value); }
 
         /// <summary>Sets SpaceConsumed.</summary>
         public void SetSpaceConsumed(long value) { _SpaceConsumed = value; }
-        public void W(long value) { SetSpaceConsumed(value); }
 
         /// <summary>Clears all fields.</summary>
         public void Clear()
@@ -1068,7 +983,6 @@ namespace App.Uploads
             _SpaceQuota = 0;
             _SpaceConsumed = 0;
         }
-        public void o() { Clear(); }
     }
 
     /// <summary>Record TableInfo.</summary>
@@ -1333,7 +1247,6 @@ namespace App.Uploads
 
         /// <summary>Type.</summary>
         public string GetType() { return _Type; }
-        public string u() { return GetType(); }
 
         /// <summary>Sets Type.</summary>
         public void SetType(string value) { _Type = value ?? ""; }
@@ -1343,59 +1256,45 @@ namespace App.Uploads
 
         /// <summary>Sets TypeCode.</summary>
         public void SetTypeCode(int value) { _TypeCode = value; }
-        public void i(int value) { SetTypeCode(value); }
 
         /// <summary>Sets CanRevoke.</summary>
         public void SetCanRevoke(bool value) { _CanRevoke = value; }
-        public void e(bool value) { SetCanRevoke(value); }
 
         /// <summary>Sets Expires.</summary>
         public void SetExpires(string value) { _Expires = value ?? ""; }
-        public void S(string value) { SetExpires(value); }
 
         /// <summary>ExpiresFlag.</summary>
         public int GetExpiresFlag() { return _ExpiresFlag; }
-        public int V() { return GetExpiresFlag(); }
 
         /// <summary>Id.</summary>
         public string GetId() { return _Id; }
-        public string y() { return GetId(); }
 
         /// <summary>Sets Id.</summary>
         public void SetId(string value) { _Id = value ?? ""; }
-        public void H(string value) { SetId(value); }
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string q() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void P(string value) { SetName(value); }
 
         /// <summary>Path.</summary>
         public string GetPath() { return _Path; }
-        public string a() { return GetPath(); }
 
         /// <summary>Sets Path.</summary>
         public void SetPath(string value) { _Path = value ?? ""; }
-        public void N(string value) { SetPath(value); }
 
         /// <summary>Url.</summary>
         public string GetUrl() { return _Url; }
-        public string W() { return GetUrl(); }
 
         /// <summary>Sets Url.</summary>
         public void SetUrl(string value) { _Url = value ?? ""; }
-        public void l(string value) { SetUrl(value); }
 
         /// <summary>Visibility.</summary>
         public int GetVisibility() { return _Visibility; }
-        public int m() { return GetVisibility(); }
 
         /// <summary>Sets Visibility.</summary>
         public void SetVisibility(int value) { _Visibility = value; }
-        public void W(int value) { SetVisibility(value); }
     }
 
     /// <summary>Record ChangeEntry.</summary>
@@ -1616,14 +1515,12 @@ namespace App.Uploads
 
         /// <summary>Key.</summary>
         public string GetKey() { return _Key; }
-        public string j() { return GetKey(); }
 
         /// <summary>Sets Key.</summary>
         public void SetKey(string value) { _Key = value ?? ""; }
 
         /// <summary>Value.</summary>
         public string GetValue() { return _Value; }
-        public string m() { return GetValue(); }
 
         /// <summary>Sets Value.</summary>
         public void SetValue(string value) { _Value = value ?? ""; }
@@ -1637,19 +1534,15 @@ namespace App.Uploads
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string g() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void j(string value) { SetName(value); }
 
         /// <summary>Value.</summary>
         public string GetValue() { return _Value; }
-        public string V() { return GetValue(); }
 
         /// <summary>Sets Value.</summary>
         public void SetValue(string value) { _Value = value ?? ""; }
-        public void S(string value) { SetValue(value); }
     }
 
     /// <summary>Record ItemInfo.</summary>
@@ -1744,51 +1637,39 @@ namespace App.Uploads
 
         /// <summary>CreationDate.</summary>
         public string GetCreationDate() { return _CreationDate; }
-        public string k() { return GetCreationDate(); }
 
         /// <summary>Sets CreationDate.</summary>
         public void SetCreationDate(string value) { _CreationDate = value ?? ""; }
-        public void e(string value) { SetCreationDate(value); }
 
         /// <summary>LastInventoryDate.</summary>
         public string GetLastInventoryDate() { return _LastInventoryDate; }
-        public string a() { return GetLastInventoryDate(); }
 
         /// <summary>Sets LastInventoryDate.</summary>
         public void SetLastInventoryDate(string value) { _LastInventoryDate = value ?? ""; }
-        public void o(string value) { SetLastInventoryDate(value); }
 
         /// <summary>ArchiveCount.</summary>
         public int GetArchiveCount() { return _ArchiveCount; }
-        public int g() { return GetArchiveCount(); }
 
         /// <summary>Sets ArchiveCount.</summary>
         public void SetArchiveCount(int value) { _ArchiveCount = value; }
-        public void b(int value) { SetArchiveCount(value); }
 
         /// <summary>Size.</summary>
         public long GetSize() { return _Size; }
-        public long W() { return GetSize(); }
 
         /// <summary>Sets Size.</summary>
         public void SetSize(long value) { _Size = value; }
-        public void W(long value) { SetSize(value); }
 
         /// <summary>VaultArn.</summary>
         public string GetVaultArn() { return _VaultArn; }
-        public string i() { return GetVaultArn(); }
 
         /// <summary>Sets VaultArn.</summary>
         public void SetVaultArn(string value) { _VaultArn = value ?? ""; }
-        public void i(string value) { SetVaultArn(value); }
 
         /// <summary>VaultName.</summary>
         public string GetVaultName() { return _VaultName; }
-        public string H() { return GetVaultName(); }
 
         /// <summary>Sets VaultName.</summary>
         public void SetVaultName(string value) { _VaultName = value ?? ""; }
-        public void y(string value) { SetVaultName(value); }
     }
 
     /// <summary>Record JobInfo.</summary>
@@ -1813,126 +1694,96 @@ namespace App.Uploads
 
         /// <summary>Action.</summary>
         public int GetAction() { return _Action; }
-        public int sQ() { return GetAction(); }
 
         /// <summary>Sets Action.</summary>
         public void SetAction(int value) { _Action = value; }
-        public void k(int value) { SetAction(value); }
 
         /// <summary>ArchiveId.</summary>
         public string GetArchiveId() { return _ArchiveId; }
-        public string j() { return GetArchiveId(); }
 
         /// <summary>Sets ArchiveId.</summary>
         public void SetArchiveId(string value) { _ArchiveId = value ?? ""; }
-        public void V(string value) { SetArchiveId(value); }
 
         /// <summary>ArchiveSize.</summary>
         public long GetArchiveSize() { return _ArchiveSize; }
-        public long sG() { return GetArchiveSize(); }
 
         /// <summary>Sets ArchiveSize.</summary>
         public void SetArchiveSize(long value) { _ArchiveSize = value; }
-        public void wV(long value) { SetArchiveSize(value); }
 
         /// <summary>ArchiveTreeHash.</summary>
         public string GetArchiveTreeHash() { return _ArchiveTreeHash; }
-        public string a() { return GetArchiveTreeHash(); }
 
         /// <summary>Sets ArchiveTreeHash.</summary>
         public void SetArchiveTreeHash(string value) { _ArchiveTreeHash = value ?? ""; }
-        public void l(string value) { SetArchiveTreeHash(value); }
 
         /// <summary>Completed.</summary>
         public bool IsCompleted() { return _Completed; }
-        public bool ss() { return IsCompleted(); }
 
         /// <summary>Sets Completed.</summary>
         public void SetCompleted(bool value) { _Completed = value; }
-        public void wF(bool value) { SetCompleted(value); }
 
         /// <summary>CompletionDate.</summary>
         public string GetCompletionDate() { return _CompletionDate; }
-        public string b() { return GetCompletionDate(); }
 
         /// <summary>Sets CompletionDate.</summary>
         public void SetCompletionDate(string value) { _CompletionDate = value ?? ""; }
-        public void S(string value) { SetCompletionDate(value); }
 
         /// <summary>CreationDate.</summary>
         public string GetCreationDate() { return _CreationDate; }
-        public string m() { return GetCreationDate(); }
 
         /// <summary>Sets CreationDate.</summary>
         public void SetCreationDate(string value) { _CreationDate = value ?? ""; }
-        public void N(string value) { SetCreationDate(value); }
 
         /// <summary>InventorySize.</summary>
         public long GetInventorySize() { return _InventorySize; }
-        public long sY() { return GetInventorySize(); }
 
         /// <summary>Sets InventorySize.</summary>
         public void SetInventorySize(long value) { _InventorySize = value; }
-        public void wT(long value) { SetInventorySize(value); }
 
         /// <summary>Description.</summary>
         public string GetDescription() { return _Description; }
-        public string H() { return GetDescription(); }
 
         /// <summary>Sets Description.</summary>
         public void SetDescription(string value) { _Description = value ?? ""; }
-        public void r(string value) { SetDescription(value); }
 
         /// <summary>JobId.</summary>
         public string GetJobId() { return _JobId; }
-        public string X() { return GetJobId(); }
 
         /// <summary>Sets JobId.</summary>
         public void SetJobId(string value) { _JobId = value ?? ""; }
-        public void H(string value) { SetJobId(value); }
 
         /// <summary>RetrievalByteRange.</summary>
         public string GetRetrievalByteRange() { return _RetrievalByteRange; }
-        public string o() { return GetRetrievalByteRange(); }
 
         /// <summary>TreeHash.</summary>
         public string GetTreeHash() { return _TreeHash; }
-        public string C() { return GetTreeHash(); }
 
         /// <summary>Sets TreeHash.</summary>
         public void SetTreeHash(string value) { _TreeHash = value ?? ""; }
-        public void d(string value) { SetTreeHash(value); }
 
         /// <summary>SnsTopic.</summary>
         public string GetSnsTopic() { return _SnsTopic; }
 
         /// <summary>Sets SnsTopic.</summary>
         public void SetSnsTopic(string value) { _SnsTopic = value ?? ""; }
-        public void b(string value) { SetSnsTopic(value); }
 
         /// <summary>StatusCode.</summary>
         public int GetStatusCode() { return _StatusCode; }
-        public int f() { return GetStatusCode(); }
 
         /// <summary>Sets StatusCode.</summary>
         public void SetStatusCode(int value) { _StatusCode = value; }
-        public void e(int value) { SetStatusCode(value); }
 
         /// <summary>StatusMessage.</summary>
         public string GetStatusMessage() { return _StatusMessage; }
-        public string W() { return GetStatusMessage(); }
 
         /// <summary>Sets StatusMessage.</summary>
         public void SetStatusMessage(string value) { _StatusMessage = value ?? ""; }
-        public void P(string value) { SetStatusMessage(value); }
 
         /// <summary>VaultArn.</summary>
         public string GetVaultArn() { return _VaultArn; }
-        public string u() { return GetVaultArn(); }
 
         /// <summary>Sets VaultArn.</summary>
         public void SetVaultArn(string value) { _VaultArn = value ?? ""; }
-        public void m(string value) { SetVaultArn(value); }
     }
 
     /// <summary>Record UploadInfo.</summary>
@@ -1946,43 +1797,33 @@ namespace App.Uploads
 
         /// <summary>Description.</summary>
         public string GetDescription() { return _Description; }
-        public string e() { return GetDescription(); }
 
         /// <summary>Sets Description.</summary>
         public void SetDescription(string value) { _Description = value ?? ""; }
-        public void r(string value) { SetDescription(value); }
 
         /// <summary>CreationDate.</summary>
         public string GetCreationDate() { return _CreationDate; }
-        public string H() { return GetCreationDate(); }
 
         /// <summary>Sets CreationDate.</summary>
         public void SetCreationDate(string value) { _CreationDate = value ?? ""; }
-        public void l(string value) { SetCreationDate(value); }
 
         /// <summary>UploadId.</summary>
         public string GetUploadId() { return _UploadId; }
-        public string g() { return GetUploadId(); }
 
         /// <summary>Sets UploadId.</summary>
         public void SetUploadId(string value) { _UploadId = value ?? ""; }
-        public void g(string value) { SetUploadId(value); }
 
         /// <summary>VaultArn.</summary>
         public string GetVaultArn() { return _VaultArn; }
-        public string q() { return GetVaultArn(); }
 
         /// <summary>Sets VaultArn.</summary>
         public void SetVaultArn(string value) { _VaultArn = value ?? ""; }
-        public void q(string value) { SetVaultArn(value); }
 
         /// <summary>PartSizeMb.</summary>
         public int GetPartSizeMb() { return _PartSizeMb; }
-        public int d() { return GetPartSizeMb(); }
 
         /// <summary>Sets PartSizeMb.</summary>
         public void SetPartSizeMb(int value) { _PartSizeMb = value; }
-        public void u(int value) { SetPartSizeMb(value); }
     }
 
     /// <summary>Record PartInfo.</summary>
@@ -1998,56 +1839,42 @@ namespace App.Uploads
 
         /// <summary>Description.</summary>
         public string GetDescription() { return _Description; }
-        public string P() { return GetDescription(); }
 
         /// <summary>Sets Description.</summary>
         public void SetDescription(string value) { _Description = value ?? ""; }
-        public void q(string value) { SetDescription(value); }
 
         /// <summary>CreationDate.</summary>
         public string GetCreationDate() { return _CreationDate; }
-        public string o() { return GetCreationDate(); }
 
         /// <summary>Sets CreationDate.</summary>
         public void SetCreationDate(string value) { _CreationDate = value ?? ""; }
-        public void o(string value) { SetCreationDate(value); }
 
         /// <summary>UploadId.</summary>
         public string GetUploadId() { return _UploadId; }
-        public string r() { return GetUploadId(); }
 
         /// <summary>Sets UploadId.</summary>
         public void SetUploadId(string value) { _UploadId = value ?? ""; }
-        public void r(string value) { SetUploadId(value); }
 
         /// <summary>Length.</summary>
         public long GetLength() { return _Length; }
-        public long a() { return GetLength(); }
-        public long u() { return GetLength(); }
 
         /// <summary>Sets Length.</summary>
         public void SetLength(long value) { _Length = value; }
-        public void a(long value) { SetLength(value); }
 
         /// <summary>Sets Start.</summary>
         public void SetStart(long value) { _Start = value; }
-        public void P(long value) { SetStart(value); }
 
         /// <summary>VaultArn.</summary>
         public string GetVaultArn() { return _VaultArn; }
 
         /// <summary>Sets VaultArn.</summary>
         public void SetVaultArn(string value) { _VaultArn = value ?? ""; }
-        public void f(string value) { SetVaultArn(value); }
 
         /// <summary>TreeHash.</summary>
         public string GetTreeHash() { return _TreeHash; }
-        public string l() { return GetTreeHash(); }
-        public string f() { return GetTreeHash(); }
 
         /// <summary>Sets TreeHash.</summary>
         public void SetTreeHash(string value) { _TreeHash = value ?? ""; }
-        public void l(string value) { SetTreeHash(value); }
     }
 
     /// <summary>Record NotificationConfig.</summary>
@@ -2058,19 +1885,15 @@ namespace App.Uploads
 
         /// <summary>SnsTopic.</summary>
         public string GetSnsTopic() { return _SnsTopic; }
-        public string l() { return GetSnsTopic(); }
 
         /// <summary>Sets SnsTopic.</summary>
         public void SetSnsTopic(string value) { _SnsTopic = value ?? ""; }
-        public void j(string value) { SetSnsTopic(value); }
 
         /// <summary>Events.</summary>
         public int GetEvents() { return _Events; }
-        public int S() { return GetEvents(); }
 
         /// <summary>Sets Events.</summary>
         public void SetEvents(int value) { _Events = value; }
-        public void S(int value) { SetEvents(value); }
 
         /// <summary>Clears all fields.</summary>
         public void Clear()
@@ -2078,7 +1901,6 @@ namespace App.Uploads
             _SnsTopic = "";
             _Events = 0;
         }
-        public void V() { Clear(); }
     }
 
     /// <summary>Record AboutInfo.</summary>
@@ -2155,91 +1977,69 @@ namespace App.Uploads
 
         /// <summary>Key.</summary>
         public string GetKey() { return _Key; }
-        public string P() { return GetKey(); }
-        public string b() { return GetKey(); }
 
         /// <summary>Sets Key.</summary>
         public void SetKey(string value) { _Key = value ?? ""; }
-        public void b(string value) { SetKey(value); }
 
         /// <summary>ETag.</summary>
         public string GetETag() { return _ETag; }
-        public string l() { return GetETag(); }
 
         /// <summary>Sets ETag.</summary>
         public void SetETag(string value) { _ETag = value ?? ""; }
-        public void y(string value) { SetETag(value); }
 
         /// <summary>LastModified.</summary>
         public string GetLastModified() { return _LastModified; }
-        public string i() { return GetLastModified(); }
 
         /// <summary>Sets LastModified.</summary>
         public void SetLastModified(string value) { _LastModified = value ?? ""; }
-        public void N(string value) { SetLastModified(value); }
 
         /// <summary>Size.</summary>
         public long GetSize() { return _Size; }
-        public long N() { return GetSize(); }
 
         /// <summary>Sets Size.</summary>
         public void SetSize(long value) { _Size = value; }
-        public void o(long value) { SetSize(value); }
 
         /// <summary>StorageClass.</summary>
         public string GetStorageClass() { return _StorageClass; }
-        public string S() { return GetStorageClass(); }
-        public string V() { return GetStorageClass(); }
 
         /// <summary>Sets StorageClass.</summary>
         public void SetStorageClass(string value) { _StorageClass = value ?? ""; }
-        public void j(string value) { SetStorageClass(value); }
 
         /// <summary>OwnerName.</summary>
         public string GetOwnerName() { return _OwnerName; }
-        public string W() { return GetOwnerName(); }
 
         /// <summary>Sets OwnerName.</summary>
         public void SetOwnerName(string value) { _OwnerName = value ?? ""; }
-        public void W(string value) { SetOwnerName(value); }
 
         /// <summary>OwnerId.</summary>
         public string GetOwnerId() { return _OwnerId; }
 
         /// <summary>Sets OwnerId.</summary>
         public void SetOwnerId(string value) { _OwnerId = value ?? ""; }
-        public void i(string value) { SetOwnerId(value); }
 
         /// <summary>UploadId.</summary>
         public string GetUploadId() { return _UploadId; }
 
         /// <summary>Sets UploadId.</summary>
         public void SetUploadId(string value) { _UploadId = value ?? ""; }
-        public void k(string value) { SetUploadId(value); }
 
         /// <summary>IsLatest.</summary>
         public bool IsIsLatest() { return _IsLatest; }
-        public bool X() { return IsIsLatest(); }
 
         /// <summary>Sets IsLatest.</summary>
         public void SetIsLatest(bool value) { _IsLatest = value; }
-        public void C(bool value) { SetIsLatest(value); }
 
         /// <summary>VersionId.</summary>
         public string GetVersionId() { return _VersionId; }
-        public string Yk() { return GetVersionId(); }
 
         /// <summary>Sets VersionId.</summary>
         public void SetVersionId(string value) { _VersionId = value ?? ""; }
-        public void t(string value) { SetVersionId(value); }
 
         /// <summary>DeleteMarker.</summary>
         public bool IsDeleteMarker() { return _DeleteMarker; }
-        public bool a() { return IsDeleteMarker(); }
 
         /// <summary>Sets DeleteMarker.</summary>
         public void SetDeleteMarker(bool value) { _DeleteMarker = value; }
-        public void f(bool value) { SetDeleteMarker(value); }
     }
 
     /// <summary>Record RequestOptions.</summary>
@@ -2252,35 +2052,27 @@ namespace App.Uploads
 
         /// <summary>Name.</summary>
         public string GetName() { return _Name; }
-        public string i() { return GetName(); }
 
         /// <summary>Sets Name.</summary>
         public void SetName(string value) { _Name = value ?? ""; }
-        public void H(string value) { SetName(value); }
 
         /// <summary>CreationDate.</summary>
         public string GetCreationDate() { return _CreationDate; }
-        public string b() { return GetCreationDate(); }
 
         /// <summary>Sets CreationDate.</summary>
         public void SetCreationDate(string value) { _CreationDate = value ?? ""; }
-        public void S(string value) { SetCreationDate(value); }
 
         /// <summary>OwnerName.</summary>
         public string GetOwnerName() { return _OwnerName; }
-        public string q() { return GetOwnerName(); }
 
         /// <summary>Sets OwnerName.</summary>
         public void SetOwnerName(string value) { _OwnerName = value ?? ""; }
-        public void C(string value) { SetOwnerName(value); }
 
         /// <summary>OwnerId.</summary>
         public string GetOwnerId() { return _OwnerId; }
-        public string r() { return GetOwnerId(); }
 
         /// <summary>Sets OwnerId.</summary>
         public void SetOwnerId(string value) { _OwnerId = value ?? ""; }
-        public void u(string value) { SetOwnerId(value); }
     }
 
     /// <summary>Record ResponseContext.</summary>
@@ -2296,59 +2088,45 @@ namespace App.Uploads
 
         /// <summary>PartNumber.</summary>
         public int GetPartNumber() { return _PartNumber; }
-        public int t() { return GetPartNumber(); }
 
         /// <summary>Sets PartNumber.</summary>
         public void SetPartNumber(int value) { _PartNumber = value; }
-        public void k(int value) { SetPartNumber(value); }
 
         /// <summary>ETag.</summary>
         public string GetETag() { return _ETag; }
-        public string a() { return GetETag(); }
-        public string k() { return GetETag(); }
 
         /// <summary>Sets ETag.</summary>
         public void SetETag(string value) { _ETag = value ?? ""; }
-        public void g(string value) { SetETag(value); }
 
         /// <summary>LastModified.</summary>
         public string GetLastModified() { return _LastModified; }
-        public string C() { return GetLastModified(); }
 
         /// <summary>Sets LastModified.</summary>
         public void SetLastModified(string value) { _LastModified = value ?? ""; }
-        public void S(string value) { SetLastModified(value); }
 
         /// <summary>Size.</summary>
         public long GetSize() { return _Size; }
-        public long m() { return GetSize(); }
 
         /// <summary>Sets Size.</summary>
         public void SetSize(long value) { _Size = value; }
-        public void P(long value) { SetSize(value); }
 
         /// <summary>Key.</summary>
         public string GetKey() { return _Key; }
-        public string V() { return GetKey(); }
 
         /// <summary>Sets Key.</summary>
         public void SetKey(string value) { _Key = value ?? ""; }
-        public void V(string value) { SetKey(value); }
 
         /// <summary>OwnerName.</summary>
         public string GetOwnerName() { return _OwnerName; }
-        public string d() { return GetOwnerName(); }
 
         /// <summary>Sets OwnerName.</summary>
         public void SetOwnerName(string value) { _OwnerName = value ?? ""; }
-        public void t(string value) { SetOwnerName(value); }
 
         /// <summary>OwnerId.</summary>
         public string GetOwnerId() { return _OwnerId; }
 
         /// <summary>Sets OwnerId.</summary>
         public void SetOwnerId(string value) { _OwnerId = value ?? ""; }
-        public void N(string value) { SetOwnerId(value); }
     }
 
     /// <summary>Record RequestContext.</summary>
