@@ -47,7 +47,7 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, container, name, true);
+			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
 			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
 			DeleteBlob(name.a(), 0);
@@ -56,7 +56,7 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, container, name, true);
+			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
 			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
 			DownloadBlob(name.a());
@@ -65,7 +65,7 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder prefix = new TextBuilder();
-			PathParser.b(path, container, prefix, true);
+			PathParser.SplitPath(path, container, prefix, true);
 			// With no container part, all containers are listed page by page until the container
 			// marker comes back empty.
 			bool flag = !(container.h() == 0);
@@ -122,7 +122,7 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, container, name, true);
+			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
 			// An empty name creates the container itself; otherwise a zero-length blob ending in
 			// "/" is written as a directory marker.
@@ -142,7 +142,7 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder directory = new TextBuilder();
-			PathParser.b(path, container, directory, true);
+			PathParser.SplitPath(path, container, directory, true);
 			SelectContainer(container);
 			string blobName;
 			int index;
@@ -203,13 +203,13 @@ namespace App.Uploads
 		{
 			TextBuilder container = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, container, name, true);
+			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
 			bool flag = !(name.h() == 0);
 			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureBlob account.");
 			// The existence check is skipped when bee is set; otherwise an existing blob stops the
 			// upload with error 608.
-			flag = bee || !BlobExists(name.a());
+			flag = Overwrite || !BlobExists(name.a());
 			if (!flag) throw new ProviderException(608, "Item with the same name already exists.");
 			this.PutBlob(name.a(), 0, -1L);
 		}
@@ -251,7 +251,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, share, name, true);
+			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
 			this.ww(name.a());
@@ -260,7 +260,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, share, name, true);
+			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
 			this.wo(name.a());
@@ -269,7 +269,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder directory = new TextBuilder();
-			PathParser.b(path, share, directory, true);
+			PathParser.SplitPath(path, share, directory, true);
 			// With no share part, shares are listed page by page until RP returns empty.
 			bool flag = !(share.h() == 0);
 			if (!flag)
@@ -297,7 +297,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, share, name, true);
+			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share itself through hw.
 			if (name.h() == 0) hw();
@@ -307,7 +307,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, share, name, true);
+			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share through hR.
 			if (name.h() == 0) hR();
@@ -317,7 +317,7 @@ namespace App.Uploads
 		{
 			TextBuilder share = new TextBuilder();
 			TextBuilder name = new TextBuilder();
-			PathParser.b(path, share, name, true);
+			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			bool flag = !(name.h() == 0);
 			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureFile account.");
@@ -326,7 +326,7 @@ namespace App.Uploads
 			flag = !this.FileExists(name.a());
 			if (!flag)
 			{
-				flag = !bee;
+				flag = !Overwrite;
 				if (!flag)
 				{
 					this.ww(name.a());
@@ -442,7 +442,7 @@ namespace App.Uploads
 			{
 				bucketName = new TextBuilder();
 				rest = new TextBuilder();
-				PathParser.b(trimmed.a(), bucketName, rest, true);
+				PathParser.SplitPath(trimmed.a(), bucketName, rest, true);
 				ListBuckets();
 				found = false;
 				for (index = 0; index < GetBuckets().N(); index++)
@@ -476,7 +476,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder name = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, name, true);
+			PathParser.SplitPath(path, bucket, name, true);
 			// The bucket builder is overwritten in place: it goes in holding the name and comes
 			// out holding the id.
 			this.ResolveBucketId(bucket.a(), bucket);
@@ -487,7 +487,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder name = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, name, true);
+			PathParser.SplitPath(path, bucket, name, true);
 			DownloadFileByName(bucket.a(), name.a());
 		}
 		public void PurgeContainer(string path, bool recursive)
@@ -495,7 +495,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder prefix = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, prefix, true);
+			PathParser.SplitPath(path, bucket, prefix, true);
 			bool flag = !(bucket.h() == 0);
 			if (!flag)
 			{
@@ -551,7 +551,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder folder = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, folder, true);
+			PathParser.SplitPath(path, bucket, folder, true);
 			string bucketId;
 			bool flag = !(folder.h() == 0);
 			if (!flag)
@@ -576,7 +576,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder folder = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, folder, true);
+			PathParser.SplitPath(path, bucket, folder, true);
 			this.ResolveBucketId(bucket.a(), bucket);
 			TableInfo file;
 			int index;
@@ -625,7 +625,7 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder name = new TextBuilder();
 			path = TrimSlashes(path);
-			PathParser.b(path, bucket, name, true);
+			PathParser.SplitPath(path, bucket, name, true);
 			// The existence check uses the bucket name, before it is resolved to an id on the next
 			// line.
 			if (!(overwrite ? true : !FileExists(bucket.a(), name.a()))) throw new ProviderException(608, "Item with the same name already exists.");

@@ -56,7 +56,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   private void ResetState() {
     credentialsChanged = false;
     requestKind = 0;
-    bed = -1;
+    FragmentSize = -1;
     lastListType = -1;
     listWithMetadata = false;
     maxAppKeyResults = -1;
@@ -64,7 +64,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     maxResults = -1;
     nextPartNumber = 0;
 
-    beu = true;
+    ProgressAbsolute = true;
     sendMetadataOnCopy = false;
     simpleUploadLimit = -1L;
     retryingPart = false;
@@ -180,14 +180,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public int GetFragmentSize() {
-    return bed;
+    return FragmentSize;
   }
 
   public void SetFragmentSize(int value) {
     // 5242880 bytes is 5 MiB, so fragments are at least that size.
     if (!(value >= 5242880 && value <= int.MaxValue)) throw new ProviderException(202, "Valid values for FragmentSize are 5242880 to 2147483647, inclusive.");
 
-    bed = value;
+    FragmentSize = value;
   }
 
   private int GetMaxAppKeyResults() {
@@ -257,11 +257,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetRange() {
-    return beh.a();
+    return Range.a();
   }
 
   public void SetRange(String value) {
-    beh.M(value);
+    Range.M(value);
   }
 
   /// <summary>
@@ -273,24 +273,24 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv = nextPartNumber > 0 && largeFileId.h() != 0;
     if (!nfv) return "";
 
-    bev.JR(largeFileId);
-    bev.g("<#[|]#>");
-    bev.O(nextPartNumber);
+    ScratchBuffer.JR(largeFileId);
+    ScratchBuffer.g("<#[|]#>");
+    ScratchBuffer.O(nextPartNumber);
 
     nfv = uploadPartUrl.h() > 0 && uploadPartAuthToken.h() > 0;
     if (nfv) {
-      bev.g("<#[|]#>");
-      bev.g(uploadPartUrl.a());
-      bev.g("<#[|]#>");
-      bev.g(uploadPartAuthToken.a());
+      ScratchBuffer.g("<#[|]#>");
+      ScratchBuffer.g(uploadPartUrl.a());
+      ScratchBuffer.g("<#[|]#>");
+      ScratchBuffer.g(uploadPartAuthToken.a());
     }
 
-    return bev.a();
+    return ScratchBuffer.a();
   }
 
   public void ApplyResumableUploadState(String value) {
     StringList eeg = new StringList();
-    s(value, "<#[|]#>", eeg);
+    SplitList(value, "<#[|]#>", eeg);
 
     // Only the 2-field and 4-field forms from GetResumableUploadState are accepted. A 3-field
     // value is rejected.
@@ -484,18 +484,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void CancelLargeFile(String multipartFileId) {
     EnsureAuthorized();
 
-    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_cancel_large_file", nx);
 
-    Ey("fileId", multipartFileId);
+    SetExtraField("fileId", multipartFileId);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
   }
 
   public void AddFileMetadata(String name, String value) {
-    Eh(name, "Name must be specified when calling this method.");
+    RequireNonEmpty(name, "Name must be specified when calling this method.");
 
     ValuePair eg = new ValuePair();
     eg.SetLabel(name);
@@ -505,13 +505,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public void AddCustomHeader(String name, String value) {
-    C(customHeaders, name, value, false);
+    AddEntry(customHeaders, name, value, false);
   }
 
   public void Authorize2() {
-    Eh(applicationKeyId.a(), "The ApplicationKeyId property must be set before calling this method.");
+    RequireNonEmpty(applicationKeyId.a(), "The ApplicationKeyId property must be set before calling this method.");
 
-    Eh(applicationKey.a(), "The ApplicationKey property must be set before calling this method.");
+    RequireNonEmpty(applicationKey.a(), "The ApplicationKey property must be set before calling this method.");
 
     bq(0);
 
@@ -523,7 +523,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // token.
     requestKind = -1;
 
-    C(authorizeUrl.h() > 0 ? authorizeUrl.a() : "https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
+    SendText(authorizeUrl.h() > 0 ? authorizeUrl.a() : "https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
 
     ParseAuthorization();
   }
@@ -531,18 +531,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void FinishLargeFile(String multipartFileId) {
     EnsureAuthorized();
 
-    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
     try {
       beq = true;
 
-      wt();
+      ResetForNewTransfer();
 
       EntryList vxb = new EntryList();
 
       // bev serves as the part cursor here and must start empty so listing begins at the first
       // part.
-      bev.x();
+      ScratchBuffer.x();
 
       TextBuilder nx;
       
@@ -553,9 +553,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       do {
         // All parts are gathered, 1000 per page, without raising list events. The SHA-1 array
         // below is built in the order the server lists them.
-        ListPartsPage(multipartFileId, 1000, false, vxb, bev);
+        ListPartsPage(multipartFileId, 1000, false, vxb, ScratchBuffer);
 
-        nfv = bev.h() > 0;
+        nfv = ScratchBuffer.h() > 0;
       } while (nfv);
 
       nx = new TextBuilder();
@@ -579,7 +579,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       resultWriter.EJ();
 
-      C(nx.a(), 2, resultWriter.V());
+      SendText(nx.a(), 2, resultWriter.V());
     }
     finally {
       beq = false;
@@ -590,9 +590,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public String CopyFile(String srcFileId, String destBucketId, String destFileName) {
     EnsureAuthorized();
 
-    F(srcFileId, "SrcFileId must be specified when calling this method.", true);
+    RequireNonEmpty(srcFileId, "SrcFileId must be specified when calling this method.", true);
 
-    F(destFileName, "DestFileName must be specified when calling this method.", true);
+    RequireNonEmpty(destFileName, "DestFileName must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_copy_file", nx);
@@ -602,7 +602,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     WriteAttribute("sourceFileId", srcFileId);
     WriteValue("destinationBucketId", destBucketId, 2);
     WriteAttribute("fileName", destFileName);
-    WriteValue("range", beh.a(), 2);
+    WriteValue("range", Range.a(), 2);
 
     // Metadata is replaced only when SendMetadataOnCopy is on and there is a content type, time or
     // metadata to send. Otherwise the source's metadata is copied.
@@ -620,7 +620,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
 
     SetPath("/json/fileId");
 
@@ -630,9 +630,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void CopyPart(String srcFileId, String multipartFileId, int partNumber) {
     EnsureAuthorized();
 
-    F(srcFileId, "SrcFileId must be specified when calling this method.", true);
+    RequireNonEmpty(srcFileId, "SrcFileId must be specified when calling this method.", true);
 
-    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_copy_part", nx);
@@ -644,19 +644,19 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     WriteInt("partNumber", partNumber);
 
-    WriteValue("range", beh.a(), 2);
+    WriteValue("range", Range.a(), 2);
 
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
   }
 
   public String CreateKey(String keyName, String capabilities, String allowedBucketId, String allowedPrefix, long validDuration) {
     EnsureAuthorized();
 
-    Eh(keyName, "KeyName must be specified when calling this method.");
+    RequireNonEmpty(keyName, "KeyName must be specified when calling this method.");
 
-    Eh(capabilities, "Capabilities cannot be empty.");
+    RequireNonEmpty(capabilities, "Capabilities cannot be empty.");
 
     // A prefix is accepted only together with a bucket id; a bucket id alone is allowed.
     bool nfv = M(allowedBucketId) != 0 || M(allowedPrefix) <= 0;
@@ -666,7 +666,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     StringList eeg = new StringList();
 
     BuildApiUrl("b2_create_key", nx);
-    s(capabilities, ",", eeg);
+    SplitList(capabilities, ",", eeg);
 
     base.SetupWriter();
     resultWriter.EV();
@@ -685,24 +685,24 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
 
     SetPath("/json/applicationKeyId");
     // Returns id and secret on two lines, id first.
-    bev.M(base.GetText());
+    ScratchBuffer.M(base.GetText());
 
-    bev.N('\n');
+    ScratchBuffer.N('\n');
 
     SetPath("/json/applicationKey");
-    bev.g(base.GetText());
+    ScratchBuffer.g(base.GetText());
 
-    return bev.a();
+    return ScratchBuffer.a();
   }
 
   public String CreateBucket(String bucketName, String bucketType) {
     EnsureAuthorized();
 
-    F(bucketName, "BucketName must be specified when calling this method.", true);
+    RequireNonEmpty(bucketName, "BucketName must be specified when calling this method.", true);
 
     // An empty bucket type becomes a private bucket.
     if (M(bucketType) == 0) bucketType = "allPrivate";
@@ -720,7 +720,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
 
     SetPath("/json/bucketId");
 
@@ -730,41 +730,41 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void DeleteKey(String keyId) {
     EnsureAuthorized();
 
-    F(keyId, "KeyId must be specified when calling this method.", true);
+    RequireNonEmpty(keyId, "KeyId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_delete_key", nx);
 
-    Ey("applicationKeyId", keyId);
+    SetExtraField("applicationKeyId", keyId);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
   }
 
   public void DeleteBucket(String bucketId) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_delete_bucket", nx);
 
-    Ey("accountId", accountInfo.GetHeader());
-    Ey("bucketId", bucketId);
+    SetExtraField("accountId", accountInfo.GetHeader());
+    SetExtraField("bucketId", bucketId);
     
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
   }
 
   public void DeleteFileVersions(String bucketId, String fileName) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    F(fileName, "FileName must be specified when calling this method.", true);
+    RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     try {
       beq = true;
 
-      wt();
+      ResetForNewTransfer();
 
       StringList eeg = new StringList();
 
@@ -776,10 +776,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       
       // Ids are deleted in the reverse of the order they were listed.
       for (int iq = eeg.A() - 1; iq >= 0; iq--) {
-        Ey("fileName", fileName);
-        Ey("fileId", eeg.O(iq));
+        SetExtraField("fileName", fileName);
+        SetExtraField("fileId", eeg.O(iq));
 
-        C(nx.a(), 1, "");
+        SendText(nx.a(), 1, "");
       }
     }
     finally {
@@ -791,12 +791,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void DeleteFileVersion(String fileId) {
     EnsureAuthorized();
 
-    F(fileId, "FileId must be specified when calling this method.", true);
+    RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
     try {
       beq = true;
 
-      wt();
+      ResetForNewTransfer();
 
       TableInfo saiv = new TableInfo();
 
@@ -806,10 +806,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       BuildApiUrl("b2_delete_file_version", nx);
 
-      Ey("fileName", saiv.GetIsbn());
-      Ey("fileId", fileId);
+      SetExtraField("fileName", saiv.GetIsbn());
+      SetExtraField("fileId", fileId);
 
-      C(nx.a(), 1, "");
+      SendText(nx.a(), 1, "");
     }
     finally {
       beq = false;
@@ -846,9 +846,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       if (!nfv) throw new ProviderException(202, "The DownloadURL config cannot be empty; call Authorize() or set it manually.");
     }
 
-    F(bucketName, "BucketName must be specified when calling this method.", true);
+    RequireNonEmpty(bucketName, "BucketName must be specified when calling this method.", true);
 
-    F(fileName, "FileName must be specified when calling this method.", true);
+    RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     nx.M(downloadUrl.a());
@@ -867,12 +867,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void DownloadFileById(String fileId) {
     EnsureAuthorized();
 
-    F(fileId, "FileId must be specified when calling this method.", true);
+    RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_download_file_by_id", nx);
 
-    Ey("fileId", fileId);
+    SetExtraField("fileId", fileId);
 
     Download(nx.a(), authToken.a());
   }
@@ -880,15 +880,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListBucketById(String bucketId) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_list_buckets", nx);
 
-    Ey("accountId", accountInfo.GetHeader());
-    Ey("bucketId", bucketId);
+    SetExtraField("accountId", accountInfo.GetHeader());
+    SetExtraField("bucketId", bucketId);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     SetPath("/json/buckets");
 
@@ -904,9 +904,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public String GetDownloadAuthorization(String allowedBucketId, String allowedPrefix, int validDuration) {
     EnsureAuthorized();
 
-    Eh(allowedBucketId, "AllowedBucketId must be specified when calling this method.");
+    RequireNonEmpty(allowedBucketId, "AllowedBucketId must be specified when calling this method.");
 
-    Eh(allowedPrefix, "AllowedPrefix must be specified when calling this method.");
+    RequireNonEmpty(allowedPrefix, "AllowedPrefix must be specified when calling this method.");
 
     // 604800 seconds is seven days.
     if (!(validDuration >= 1 && validDuration <= 604800)) throw new ProviderException(202, "ValidityDuration must be a value in the range 1 to 604800, inclusive");
@@ -914,11 +914,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_get_download_authorization", nx);
 
-    Ey("bucketId", allowedBucketId);
-    Ey("fileNamePrefix", allowedPrefix);
-    EE("validDurationInSeconds", validDuration);
+    SetExtraField("bucketId", allowedBucketId);
+    SetExtraField("fileNamePrefix", allowedPrefix);
+    SetExtraField("validDurationInSeconds", validDuration);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     SetPath("/json/authorizationToken");
 
@@ -928,7 +928,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void GetFileInfo(String fileId) {
     EnsureAuthorized();
 
-    F(fileId, "FileId must be specified when calling this method.", true);
+    RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
     TableInfo saiv = new TableInfo();
 
@@ -945,17 +945,17 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public String HideFile(String bucketId, String fileName) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    F(fileName, "FileName must be specified when calling this method.", true);
+    RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_hide_file", nx);
 
-    Ey("bucketId", bucketId);
-    Ey("fileName", fileName);
+    SetExtraField("bucketId", bucketId);
+    SetExtraField("fileName", fileName);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     SetPath("/json/fileId");
 
@@ -968,16 +968,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_list_keys", nx);
 
-    Ey("accountId", accountInfo.GetHeader());
+    SetExtraField("accountId", accountInfo.GetHeader());
 
-    W(maxAppKeyResults != -1, "maxKeyCount", maxAppKeyResults);
+    SetExtraFieldIf(maxAppKeyResults != -1, "maxKeyCount", maxAppKeyResults);
 
-    EX("startApplicationKeyId", appKeyCursor.a());
+    SetExtraFieldIfSet("startApplicationKeyId", appKeyCursor.a());
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     // Key results are appended only when continuing from a cursor and the base flag U is set.
-    bool nfv = base.U && appKeyCursor.h() != 0;
+    bool nfv = base.AccumulatePages && appKeyCursor.h() != 0;
     if (!nfv) {
       appKeys.Clear();
     }
@@ -996,10 +996,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_list_buckets", nx);
 
-    Ey("accountId", accountInfo.GetHeader());
-    EX("bucketId", accountInfo.GetFooter());
+    SetExtraField("accountId", accountInfo.GetHeader());
+    SetExtraFieldIfSet("bucketId", accountInfo.GetFooter());
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     buckets.Clear();
 
@@ -1009,7 +1009,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListFileNames(String bucketId) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
     ListFiles(0, bucketId);
   }
@@ -1017,7 +1017,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListFileVersions(String bucketId) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
     ListFiles(2, bucketId);
   }
@@ -1025,7 +1025,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListUnfinishedLargeFiles(String bucketId) {
     EnsureAuthorized();
 
-    F(bucketId,"BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId,"BucketId must be specified when calling this method.", true);
 
     ListFiles(1, bucketId);
   }
@@ -1033,34 +1033,34 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListParts(String multipartFileId) {
     EnsureAuthorized();
 
-    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
     ListPartsPage(multipartFileId, maxPartResults, true, parts, partCursor);
   }
 
   public void SendRequest(String httpMethod, String operation, String data) {
-    int method = y(httpMethod, 1);
+    int method = ParseHttpMethod(httpMethod, 1);
     bool nfv = method == 1 || method == 3 || method == 2;
 
     if (!nfv) throw new ProviderException(202, "HttpMethod must be GET, HEAD, or POST.");
 
-    Eh(operation, "Operation must be specified when calling this method.");
+    RequireNonEmpty(operation, "Operation must be specified when calling this method.");
 
     TextBuilder nx = new TextBuilder();
 
     BuildApiUrl(operation, nx);
 
-    j(false, -1L, false);
+    StartDownload(false, -1L, false);
 
-    M(nx.a(), method, data, false);
+    SendText(nx.a(), method, data, false);
 
-    a(fileData, false);
+    CompleteDownload(fileData, false);
 
     nfv = !IsJson();
     if (!nfv) {
       TextBuilder zy = new TextBuilder();
 
-      UQ(zy);
+      GetResponseText(zy);
       WriteContent(zy);
     }
   }
@@ -1068,9 +1068,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public String StartLargeFile(String bucketId, String fileName) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    F(fileName, "FileName must be specified when calling this method.", true);
+    RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_start_large_file", nx);
@@ -1086,7 +1086,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
 
     SetPath("/json/fileId");
 
@@ -1100,7 +1100,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     EnsureAuthorized();
 
-    F(bucketId,"BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId,"BucketId must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_update_bucket", nx);
@@ -1126,22 +1126,22 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    C(nx.a(), 2, resultWriter.V());
+    SendText(nx.a(), 2, resultWriter.V());
   }
 
   public String UploadFile(String bucketId, String fileName) {
     EnsureAuthorized();
 
-    F(bucketId, "BucketId must be specified when calling this method.", true);
+    RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    F(fileName, "FileName must be specified when calling this method.", true);
+    RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
     
     // With a limit of -1 every upload goes through a single request, whatever its size.
     bool nfv = simpleUploadLimit == -1;
     if (!nfv) {
-      wb();
+      CheckLocalFileReadable();
 
-      long fileSize = UH(fileData);
+      long fileSize = GetRemainingUploadLength(fileData);
 
       nfv = !(fileSize > simpleUploadLimit);
       if (!nfv) {
@@ -1152,7 +1152,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     try {
       beq = true;
 
-      wt();
+      ResetForNewTransfer();
 
       TextBuilder nx = new TextBuilder();
       TextBuilder eeg = new TextBuilder();
@@ -1162,21 +1162,21 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       mgb.JN(fileName);
 
-      t("X-Bz-File-Name", mgb.a());
+      AddFormField("X-Bz-File-Name", mgb.a());
       Tz(contentType.h() > 0 ? contentType.a() : "b2/x-auto");
-      Ev("X-Bz-Info-src_last_modified_millis", clientModifiedTime.a());
+      AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.a());
 
       ValuePair eg;
       for (int iq = 0; iq < fileMetadata.N(); iq++) {
         eg = (ValuePair) fileMetadata.k(iq);
 
-        bev.M("X-Bz-Info-");
-        bev.g(eg.GetLabel());
+        ScratchBuffer.M("X-Bz-Info-");
+        ScratchBuffer.g(eg.GetLabel());
 
         mgb.x();
         mgb.JN(eg.GetText());
 
-        t(bev.a(), mgb.a());
+        AddFormField(ScratchBuffer.a(), mgb.a());
       }
 
       // Kind 2 makes a token error report 702 without clearing any stored token.
@@ -1197,18 +1197,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void UploadPart(String multipartFileId, int partNumber) {
     EnsureAuthorized();
 
-    F(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
+    RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
     
     try {
       beq = true;
       
-      wt();
+      ResetForNewTransfer();
 
       TextBuilder nx = new TextBuilder();
       TextBuilder eeg = new TextBuilder();
       GetUploadUrl(multipartFileId, true, nx, eeg);
 
-      f("X-Bz-Part-Number", partNumber);
+      AddFormField("X-Bz-Part-Number", partNumber);
 
       // Same as in UploadFile: a token error here reports 702.
       requestKind = 2;
@@ -1258,20 +1258,20 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 	}
 
 	private void Download(String url, String downloadAuthToken) {
-		UP(bev);
-		Ev("Range", bev.a());
+		BuildRangeHeader(ScratchBuffer);
+		AddFormFieldIfSet("Range", ScratchBuffer.a());
 
 		try {
-			UN(true);
-			UB(true);
+			CheckResumeDownload(true);
+			StartDownload(true);
 			bO(downloadAuthToken);
 
-			M(url, 1, "", false);
+			SendText(url, 1, "", false);
 		} finally {
-      wI();
+      ResetForNewTransfer();
 		}
 
-		a(fileData, true);
+		CompleteDownload(fileData, true);
 	}
 
   protected internal bool FileExists(String bucketName, String fileName) {
@@ -1286,7 +1286,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     nx.JN(fileName);
     
     try {
-      C(nx.a(), 3, "");
+      SendText(nx.a(), 3, "");
       return true;
     }
     catch (ProviderException) {}
@@ -1296,7 +1296,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void ComputeSha1(String filePath, ByteBuffer sourceStream, TextBuilder result) {
     hashContext.j();
-    hashContext.k(L);
+    hashContext.k(UsePlatformHash);
     hashContext.i(0);
     hashContext.i("CloseInputStreamAfterProcessing=False");
 
@@ -1314,15 +1314,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         hashContext.S(filePath);
       }
       else {
-        nfv = beo == null;
+        nfv = UploadStream == null;
         if (!nfv) {
-          sourceStreamLength = wF();
-          hashContext.o(beo);
+          sourceStreamLength = GetUploadPosition();
+          hashContext.o(UploadStream);
         }
         else {
-          nfv = E.H() <= 0;
+          nfv = Headers.H() <= 0;
           if (!nfv) {
-            hashContext.S(d());
+            hashContext.S(GetHeaderText());
           }
           else {
             hashContext.N(fileData.m());
@@ -1334,7 +1334,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     hashContext.C();
 
     // Passes the stream length, -1 unless the base input stream was hashed.
-    base.C(sourceStreamLength);
+    base.SeekUploadStream(sourceStreamLength);
 
     result.d(hashContext.y());
     result.F();
@@ -1344,9 +1344,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_get_file_info", nx);
 
-    Ey("fileId", fileId);
+    SetExtraField("fileId", fileId);
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     ParseFileInfo("/json", fdc);
   }
@@ -1366,28 +1366,28 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       namePrefix.M(accountInfo.GetNotes());
     }
 
-    Ey("bucketId", bucketId);
+    SetExtraField("bucketId", bucketId);
     // Unfinished-large-file listing takes the prefix under a different parameter name.
-    EX(listType == 1 ? "namePrefix" : "prefix", namePrefix.a());
+    SetExtraFieldIfSet(listType == 1 ? "namePrefix" : "prefix", namePrefix.a());
 
     switch (listType) {
       case 2:
         
         BuildApiUrl("b2_list_file_versions", nx);
 
-        EX("delimiter", delimiter.a());
+        SetExtraFieldIfSet("delimiter", delimiter.a());
 
-        W(maxResults != -1, "maxFileCount", maxResults);
+        SetExtraFieldIf(maxResults != -1, "maxFileCount", maxResults);
 
         nfv = !more;
         if (!nfv) {
           eeg = new StringList();
-          s(fileVersionCursor.a(), "<#[|]#>", eeg);
+          SplitList(fileVersionCursor.a(), "<#[|]#>", eeg);
 
           // startFileId is sent only when the cursor held both parts.
-          Ey("startFileName", eeg.O(0));
+          SetExtraField("startFileName", eeg.O(0));
 
-          i(eeg.A() == 2, "startFileId", eeg.O(1));
+          SetExtraFieldIf(eeg.A() == 2, "startFileId", eeg.O(1));
         }
 
         break;
@@ -1398,7 +1398,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         nfv = !more;
         if (!nfv) {
           // For unfinished large files the cursor is a file id, kept in startFileName.
-          Ey("startFileId", startFileName.a());
+          SetExtraField("startFileId", startFileName.a());
         }
 
         break;
@@ -1406,23 +1406,23 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
         BuildApiUrl("b2_list_file_names", nx);
 
-        EX("delimiter", delimiter.a());
+        SetExtraFieldIfSet("delimiter", delimiter.a());
 
-        W(maxResults != -1, "maxFileCount", maxResults);
+        SetExtraFieldIf(maxResults != -1, "maxFileCount", maxResults);
 
         nfv = !more;
         if (!nfv) {
-          Ey("startFileName", startFileName.a());
+          SetExtraField("startFileName", startFileName.a());
         }
 
         break;
     }
 
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     // Results are appended only when continuing the same listing; otherwise earlier entries are
     // dropped.
-    nfv = base.U && lastListType == listType && more;
+    nfv = base.AccumulatePages && lastListType == listType && more;
 		if (!nfv) {
 			files.Clear();
 		}
@@ -1475,14 +1475,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv;
     
     do {
-      Ey("bucketId", bucketId);
+      SetExtraField("bucketId", bucketId);
       // 10000 per page. The loop ends when the server returns no next name and no next id.
-      EE("maxFileCount", 10000);
-      Ey("prefix", prefix);
-      EX("startFileName", eeg.a()); // could be the empty string
-      EX("startFileId", mgb.a()); // could be the empty string
+      SetExtraField("maxFileCount", 10000);
+      SetExtraField("prefix", prefix);
+      SetExtraFieldIfSet("startFileName", eeg.a()); // could be the empty string
+      SetExtraFieldIfSet("startFileId", mgb.a()); // could be the empty string
 
-      C(nx.a(), 1, "");
+      SendText(nx.a(), 1, "");
 
       SetPath("/json/files");
 
@@ -1516,17 +1516,17 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_list_parts", nx);
     
-    Ey("fileId", multipartFileId);
+    SetExtraField("fileId", multipartFileId);
 
-    W(startPartNumber.h() > 0, "startPartNumber", startPartNumber.d());
+    SetExtraFieldIf(startPartNumber.h() > 0, "startPartNumber", startPartNumber.d());
 
-    W(maxPartCount != -1, "maxPartCount", maxPartCount);
+    SetExtraFieldIf(maxPartCount != -1, "maxPartCount", maxPartCount);
     
-    C(nx.a(), 1, "");
+    SendText(nx.a(), 1, "");
 
     // The caller's list is cleared unless this page continues a cursor. Public listing also needs
     // the base flag U to keep earlier pages.
-    bool nfv = (!resultsToList || base.U) && startPartNumber.h() != 0;
+    bool nfv = (!resultsToList || base.AccumulatePages) && startPartNumber.h() != 0;
 		if (!nfv) {
 			partsList.Clear();
 		}
@@ -1575,9 +1575,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       StringList eeg = new StringList();
 
       CopyItemsTo(eeg);
-      H(eeg, ",", bev);
+      JoinList(eeg, ",", ScratchBuffer);
 
-      accountInfo.SetRemarks(bev.a());
+      accountInfo.SetRemarks(ScratchBuffer.a());
     }
 
     nfv = !base.IsDefined("/json/absoluteMinimumPartSize");
@@ -1593,11 +1593,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // Fragment size and simple-upload limit come from the server only on the first sign-in, or
       // after the key or key id changed. A value set by the caller otherwise survives
       // re-authorization.
-      nfv = bed != -1 && !credentialsChanged;
+      nfv = FragmentSize != -1 && !credentialsChanged;
       if (!nfv) {
         // Example: a recommended size of 100000000 gives FragmentSize 100000000 and
         // SimpleUploadLimit 200000000. Sizes above int.MaxValue are clamped for FragmentSize only.
-        bed = eeg > int.MaxValue ? int.MaxValue : (int)eeg;
+        FragmentSize = eeg > int.MaxValue ? int.MaxValue : (int)eeg;
         simpleUploadLimit = 2 * eeg;
         credentialsChanged = false;
       }
@@ -1629,8 +1629,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       nfv = !IsDefinedPair(nx.a(), "/capabilities");
       if (!nfv) {
         CopyItemsTo(jeo);
-        H(jeo, ",", bev);
-        vx.SetCategory(bev.a());
+        JoinList(jeo, ",", ScratchBuffer);
+        vx.SetCategory(ScratchBuffer.a());
       }
 
       nfv = !IsDefinedPair(nx.a(), "/expirationTimestamp");
@@ -1857,9 +1857,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   private void GetUploadUrl(String key, bool url, TextBuilder uploadUrl, TextBuilder authToken) {
     BuildApiUrl(url ? "b2_get_upload_part_url" : "b2_get_upload_url", uploadUrl);
 
-    Ey(url ? "fileId" : "bucketId", key);
+    SetExtraField(url ? "fileId" : "bucketId", key);
 
-    C(uploadUrl.a(), 1, "");
+    SendText(uploadUrl.a(), 1, "");
 
     SetPath("/json/uploadUrl");
 
@@ -1877,7 +1877,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     try {
       beq = true;
       
-      wt();
+      ResetForNewTransfer();
       
       // An id already present, set by ApplyResumableUploadState or left by a failed upload,
       // resumes that file instead of starting a new one.
@@ -1889,15 +1889,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       
       // bej holds bytes already sent. When it reaches fileSize no parts are sent, and only the
       // finish call runs.
-      saib = bej < fileSize;
+      saib = StartByte < fileSize;
       if (saib) {
-        bool nfv = fileSize > 0 || beo != null;
-        nfv = nfv && wy();
+        bool nfv = fileSize > 0 || UploadStream != null;
+        nfv = nfv && HasEncryptionInput();
         if (nfv) {
-          UU(vy);
-          t(vy.a(), true, fileData, beo);
+          LoadTempFileText(vy);
+          ProcessEncryption(vy.a(), true, fileData, UploadStream);
           localCache = true;
-          fileSize = US(vy.a());
+          fileSize = GetRemoteFileSize(vy.a());
         }
 
         // Part URL and token restored from resumable state are reused; otherwise they are
@@ -1907,27 +1907,27 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           GetUploadUrl(largeFileId.a(), true, uploadPartUrl, uploadPartAuthToken);
         }
         
-        m(fileSize, fileData, vy.a());
+        UploadFragments(fileSize, fileData, vy.a());
       }
       
       FinishLargeFile(largeFileId.a());
 
-      bev.M(largeFileId.a());
+      ScratchBuffer.M(largeFileId.a());
 
       // Resets only after FinishLargeFile succeeds. On failure the state stays, so a later call
       // can resume.
-      bej = 0;
+      StartByte = 0;
       nextPartNumber = 0;
       uploadPartUrl.x();
       uploadPartAuthToken.x();
       largeFileId.x();
 
-      return bev.a();
+      return ScratchBuffer.a();
     }
     finally {
       beq = false;
 
-      if (localCache) Ue(vy.a());
+      if (localCache) DeleteLocalFile(vy.a());
 
       ClearRequestState();
     }
@@ -1935,42 +1935,42 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void UploadData(String url, String withAuthToken, bool isSimpleUpload) {
     
-    wb();
+    CheckLocalFileReadable();
 
     TextBuilder vy = new TextBuilder();
     
     bool localCache = false;
-    long fileSize = UH(fileData);
+    long fileSize = GetRemainingUploadLength(fileData);
 
     // Only single-request uploads go through the local copy. Parts come with their own buffer.
-    if (isSimpleUpload && (fileSize > 0 || beo != null) && wy()) {
-      UU(vy);
-      t(vy.a(), true, fileData, beo);
+    if (isSimpleUpload && (fileSize > 0 || UploadStream != null) && HasEncryptionInput()) {
+      LoadTempFileText(vy);
+      ProcessEncryption(vy.a(), true, fileData, UploadStream);
       localCache = true;
-      fileSize = US(vy.a());
+      fileSize = GetRemoteFileSize(vy.a());
     }
 
     try {
-      UJ(fileSize);
+      BeginProgress(fileSize);
 
-      ComputeSha1(vy.a(), null, bev);
-      t("X-Bz-Content-Sha1", bev.a());
+      ComputeSha1(vy.a(), null, ScratchBuffer);
+      AddFormField("X-Bz-Content-Sha1", ScratchBuffer.a());
 
       bO(withAuthToken);
 
       // Sends from memory when there is no local file to stream from.
-      bool nfjr = Ui(vy.a());
+      bool nfjr = TryReadLocalFile(vy.a());
       if (nfjr) {
         SendUploadPart(url, 2, fileData.m(), fileData.l(), true);
       }
       else {
-        C(url, 2, "");
+        SendText(url, 2, "");
       }
     }
     finally {
-      wr();
+      EndProgressScope();
 
-      if (localCache) Ue(vy.a());
+      if (localCache) DeleteLocalFile(vy.a());
     }
   }
 
@@ -2009,13 +2009,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bO(uploadPartAuthToken.a());
 
     // Part numbers start at 1, set when the large file starts, and go up by one per part sent.
-    f("X-Bz-Part-Number", nextPartNumber);
-    t("X-Bz-Content-Sha1", sha);
+    AddFormField("X-Bz-Part-Number", nextPartNumber);
+    AddFormField("X-Bz-Content-Sha1", sha);
     SendUploadPart(uploadPartUrl.a(), 2, sourceStream.m(), sourceStream.l(), true);
 
     // Byte count and part number advance only after SendUploadPart returns. A part that throws is
     // neither counted nor skipped.
-    bej += sourceStream.l();
+    StartByte += sourceStream.l();
 
     nextPartNumber++;
   }
@@ -2028,13 +2028,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     HeaderEntry dgj;
     for (jep = 0; jep < customHeaders.N(); jep++) {
       dgj = (HeaderEntry) customHeaders.k(jep);
-      Ey(dgj.j(), dgj.m());
+      SetExtraField(dgj.j(), dgj.m());
     }
 
     int eq = cvar.JK('?');
     if (eq > -1) {
       StringList eeg = new StringList();
-      s(cvar.JE(eq + 1), "&", eeg);
+      SplitList(cvar.JE(eq + 1), "&", eeg);
       cvar.h(0, eq);
       TextBuilder nx = new TextBuilder();
       TextBuilder vy = new TextBuilder();
@@ -2056,12 +2056,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           }
           else continue;
         }
-        Ey(nx.a(), vy.a());
+        SetExtraField(nx.a(), vy.a());
       }
     }
 
-    for (jep = 0; jep < J.N(); jep++) {
-      dgj = (HeaderEntry) J.k(jep);
+    for (jep = 0; jep < ExtraFields.N(); jep++) {
+      dgj = (HeaderEntry) ExtraFields.k(jep);
 
       // The first parameter starts with '?', the rest with '&'.
       cvar.N(jep > 0 ? '&' : '?');
@@ -2091,7 +2091,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         cvar.JA(wz + 1);
         cvar.C();
         dgj.j(cvar.a());
-        bep.Add(dgj);
+        FormFields.Add(dgj);
       }
       else {
         if (dgj != null) {
@@ -2108,8 +2108,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     HeaderEntry dgj = null;
 
-    for (int i = 0; i < bep.N(); i++) {
-      dgj = (HeaderEntry) bep.k(i);
+    for (int i = 0; i < FormFields.N(); i++) {
+      dgj = (HeaderEntry) FormFields.k(i);
       cvar.g(dgj.j());
       cvar.g(": ");
       cvar.g(dgj.m());
@@ -2139,13 +2139,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       WriteHeaders();
       TJ(vy.a());
       k(postData, 0, count);
-      N(method, closeAfter);
+      SendRequest(method, closeAfter);
     }
     finally {
       nfv = beq;
-      if (!nfv) wt();
+      if (!nfv) ResetForNewTransfer();
 
-      wh();
+      LogExchange();
       ClearRequestState();
     }
   }
@@ -2155,7 +2155,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     // During a part retry only header lists are cleared, not the base state the retry still needs.
     if (retryingPart) {
-      bep.Clear();
+      FormFields.Clear();
       customHeaders.Clear();
     }
     else base.FinishTransfer();

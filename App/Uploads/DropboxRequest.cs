@@ -359,7 +359,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
    }
 
        public void AddHeader(string s, string s2) {
-           C(headers, s, s2, false);
+           AddEntry(headers, s, s2, false);
        }
 
        public string CreateFolder(string s) {
@@ -376,7 +376,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteBool("autorename", renameIfExists);
            this.resultWriter.EJ();
 
-           C("https://api.dropboxapi.com/2/files/create_folder_v2", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/files/create_folder_v2", 2, this.resultWriter.V());
            SetPath("/json/metadata/id");
 
            return GetText();
@@ -406,7 +406,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            this.resultWriter.EJ();
            this.resultWriter.EJ();
 
-           C("https://api.dropboxapi.com/2/sharing/create_shared_link_with_settings", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/sharing/create_shared_link_with_settings", 2, this.resultWriter.V());
            SetPath("/json/url");
 
            return GetText();
@@ -423,7 +423,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteValue("parent_rev", revisionId.a(), 2);
            this.resultWriter.EJ();
 
-           C(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.V());
+           SendText(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.V());
        }
 
        public void DownloadResource(string s) {
@@ -458,7 +458,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
 
            this.resultWriter.EJ();
-           Ey("arg", this.resultWriter.V());
+           SetExtraField("arg", this.resultWriter.V());
 
            if (isFolder) {
                ExecuteDownload("https://content.dropboxapi.com/2/files/download_zip", false);
@@ -467,20 +467,20 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // The export extension is built as "." plus the export format, compared in the case
                // form given by s(), and appended to the local name only when the Jp test on the
                // current name fails.
-               if (isExport && (this.E.H() > 0) && (ben == null)) {
+               if (isExport && (this.Headers.H() > 0) && (DownloadStream == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
                    tmp.M(".");
                    tmp.g(metaData.GetExportAs());
                    tmp.s();
 
-                   inp.M(this.E.C());
+                   inp.M(this.Headers.C());
                    inp.s();
 
                    if (!inp.Jp(tmp.a())) {
-                       this.E.H(".");
-                       this.E.H(metaData.GetExportAs());
+                       this.Headers.H(".");
+                       this.Headers.H(metaData.GetExportAs());
 
-                       Rx(this.E);
+                       SetHeaders(this.Headers);
                    }
                }
 
@@ -503,18 +503,18 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // beq is set only for the two account calls and is cleared even when one of them
                // fails.
                beq = true;
-               wt();
+               ResetForNewTransfer();
 
                accountInfo.Clear();
 
                // Each call resets noContentType through Cleanup, so it is set again before the
                // second request.
                noContentType = true;
-               C("https://api.dropboxapi.com/2/users/get_current_account", 2, "");
+               SendText("https://api.dropboxapi.com/2/users/get_current_account", 2, "");
                ParseAccount(accountInfo);
 
                noContentType = true;
-               C("https://api.dropboxapi.com/2/users/get_space_usage", 2, "");
+               SendText("https://api.dropboxapi.com/2/users/get_space_usage", 2, "");
                ParseSpaceUsage(accountInfo);
            }
            finally {
@@ -541,7 +541,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
            this.resultWriter.EJ();
 
-           C(rs.a(), 2, this.resultWriter.V());
+           SendText(rs.a(), 2, this.resultWriter.V());
 
            SetChangeMarker(IsDefined("/json/cursor") ? GetText() : "");
        }
@@ -600,11 +600,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                noContentType = true;
            }
 
-           C("https://api.dropboxapi.com/2/sharing/list_shared_links", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/sharing/list_shared_links", 2, this.resultWriter.V());
 
            // Earlier links are kept only when the previous call left a cursor and base.U holds.
            // The cursor check comes before the cursor is replaced below.
-           if (!base.U || (this.sharedLinkCursor.h() == 0)) {
+           if (!base.AccumulatePages || (this.sharedLinkCursor.h() == 0)) {
                sharedLinks.Clear();
            }
            ParseSharedLinks();
@@ -637,21 +637,21 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
      WriteAttribute("path", tt.a());
      this.resultWriter.EJ();
 
-     C("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.V());
+     SendText("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.V());
      SetPath("/json/id");
 
      return GetText();
    }
 
        public void RevokeSharedLink(string s) {
-           Eh(s, "Invalid value provided for SharedLink.");
+           RequireNonEmpty(s, "Invalid value provided for SharedLink.");
 
            SetupWriter();
            this.resultWriter.EV();
            WriteAttribute("url", s);
            this.resultWriter.EJ();
 
-           M("https://api.dropboxapi.com/2/sharing/revoke_shared_link", 2, this.resultWriter.V(), false);
+           SendText("https://api.dropboxapi.com/2/sharing/revoke_shared_link", 2, this.resultWriter.V(), false);
        }
 
    public void SearchFolder(String folderPath, String query) {
@@ -661,7 +661,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
    }
 
        public void SendRequest(string m, string p, string r) {
-           int iMethod = y(m, 2);
+           int iMethod = ParseHttpMethod(m, 2);
            // Only GET and POST are accepted, and the path is joined to the API root with exactly
            // one '/' between them.
            if (iMethod != 1 && iMethod != 2) throw new ProviderException(202, "HttpMethod must be GET or POST.");
@@ -682,14 +682,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                noContentType = true;
            }
 
-           j(false, -1, false);
-           M(url.a(), iMethod, r, false);
-           a(content, false);
+           StartDownload(false, -1, false);
+           SendText(url.a(), iMethod, r, false);
+           CompleteDownload(content, false);
 
            if (IsJson()) {
                TextBuilder tmp = new TextBuilder();
 
-               UQ(tmp);
+               GetResponseText(tmp);
                WriteContent(tmp);
            }
        }
@@ -702,7 +702,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (revisionId.h() > 0) {
                md.M("update");
            }
-           else if (!renameIfExists && bee) {
+           else if (!renameIfExists && Overwrite) {
                md.M("overwrite");
            }
            else {
@@ -742,7 +742,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                cG(iTimeout + 90);
                // The long-poll request is sent without the authorization value.
                noAuthorization = true;
-               C("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.V());
+               SendText("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.V());
 
                bRet = IsDefined("/json/changes") && IsTrueLiteral();
            }
@@ -870,7 +870,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteBool(toCopy ? "allow_shared_folder" : "allow_ownership_transfer", toCopy ? allowCopySharedFolders : allowOwnershipTransfers);
            this.resultWriter.EJ();
 
-           C(toCopy ? "https://api.dropboxapi.com/2/files/copy_v2" : "https://api.dropboxapi.com/2/files/move_v2", 2, this.resultWriter.V());
+           SendText(toCopy ? "https://api.dropboxapi.com/2/files/copy_v2" : "https://api.dropboxapi.com/2/files/move_v2", 2, this.resultWriter.V());
        }
 
 //***************************************************************************
@@ -883,12 +883,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            TextBuilder tmpDwnld=new TextBuilder(), tmpUpld=new TextBuilder();
 
            try {
-               UN(isDwnld);
+               CheckResumeDownload(isDwnld);
 
                // When resuming from offset bej, a Range header is added to the extra header text.
                // Example: with bej = 1024 the line "Range: bytes=1024-" asks for the rest of the
                // file.
-               if (bej > 0) {
+               if (StartByte > 0) {
                    tmpDwnld.M(LM());
                    // A copy taken before the Range line is added is put back in the finally block,
                    // so the Range header does not carry over to later requests.
@@ -901,7 +901,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    }
 
                    tmpDwnld.g("Range: bytes=");
-                   tmpDwnld.Y(bej);
+                   tmpDwnld.Y(StartByte);
                    tmpDwnld.g("-\r\n");
 
                    bM(tmpDwnld.a());
@@ -911,16 +911,16 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // noAuthorization, noContentType or skipHeaders again before each call that needs
                // them.
                noContentType = true;
-               UB(isDwnld);
+               StartDownload(isDwnld);
 
-               M(m, 2, "", false);
+               SendText(m, 2, "", false);
            }
            finally {
                bM(tmpUpld.a());
-               wI();
+               ResetForNewTransfer();
            }
 
-           a(content, isDwnld);
+           CompleteDownload(content, isDwnld);
        }
 
 
@@ -1063,7 +1063,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteAttribute("path", path);
            WriteBool("include_deleted", includeDeleted);
            this.resultWriter.EJ();
-           C("https://api.dropboxapi.com/2/files/get_metadata", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/files/get_metadata", 2, this.resultWriter.V());
 
            ParseMetadata("/json", entry);
        }
@@ -1283,9 +1283,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                        FormatFileStatus(searchMode, tmp);
                        WriteAttribute("file_status", tmp.a());
                        WriteBool("filename_only", searchFilenameOnly);
-                       s(fileCategories.a(), ",", tmpList);
+                       SplitList(fileCategories.a(), ",", tmpList);
                        WriteNamedArray("file_categories", tmpList, 2);
-                       s(fileExtensions.a(), ",", tmpList);
+                       SplitList(fileExtensions.a(), ",", tmpList);
                        WriteNamedArray("file_extensions", tmpList, 2);
                        // A value of -1 leaves out max_results, so the service applies its own
                        // default.
@@ -1298,12 +1298,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
            this.resultWriter.EJ();
 
-           C(url.a(), 2, this.resultWriter.V());
+           SendText(url.a(), 2, this.resultWriter.V());
 
            // Earlier results are kept only when the same list type is continued through a cursor
            // and base.U holds. lastRequestType starts at -1, so the first list call after a reset
            // always clears the results.
-           if (!(base.U && (lastRequestType == requestType) && isCursoredRequest)) {
+           if (!(base.AccumulatePages && (lastRequestType == requestType) && isCursoredRequest)) {
                resources.Clear();
            }
            ParseResourceList();
@@ -1654,23 +1654,23 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void HandleUpload(string resource, string mode) {
            // To resume a chunked upload, the caller must supply the session id that the earlier
            // chunks were sent under.
-           if (bel && bej > 0 && uploadSessionId.h() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
+           if (bel && StartByte > 0 && uploadSessionId.h() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
 
-           wb();
+           CheckLocalFileReadable();
 
            TextBuilder tmpFile = new TextBuilder();
            bool inited = false;
-           long commitLength = UH(content);
+           long commitLength = GetRemainingUploadLength(content);
 
            // When there is data to send and wy() holds, the content is first written to a
            // temporary file, and commitLength becomes that file's length. The finally block below
            // removes the file only if it was created.
-           if ((commitLength > 0 || beo != null) && wy()) {
-               UU(tmpFile);
-               t(tmpFile.a(), true, content, beo);
+           if ((commitLength > 0 || UploadStream != null) && HasEncryptionInput()) {
+               LoadTempFileText(tmpFile);
+               ProcessEncryption(tmpFile.a(), true, content, UploadStream);
 
                inited = true;
-               commitLength = US(tmpFile.a());
+               commitLength = GetRemoteFileSize(tmpFile.a());
            }
 
            TextBuilder tmpContentType=new TextBuilder(), fStream=new TextBuilder();
@@ -1684,7 +1684,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            origTimeout = yN();
            try {
-               wt();
+               ResetForNewTransfer();
                Tz("application/octet-stream");
                beq = true;
 
@@ -1695,12 +1695,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // commit offset.
                if (commitLength > 0 && bel) {
                    bn(0);
-                   m(commitLength, content, tmpFile.a());
+                   UploadFragments(commitLength, content, tmpFile.a());
 
                    BuildUploadArgs(resource, mode, commitLength, jsonObj);
-                   Ey("arg", jsonObj.a());
+                   SetExtraField("arg", jsonObj.a());
 
-                   C("https://content.dropboxapi.com/2/files/upload_session/finish", 2, "");
+                   SendText("https://content.dropboxapi.com/2/files/upload_session/finish", 2, "");
                    // Once the finish call succeeds, the session is closed, so the stored id is
                    // cleared to stop it from being reused.
                    uploadSessionId.x();
@@ -1708,12 +1708,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                else {
                    BuildUploadArgs(resource, mode, commitLength, jsonObj);
 
-                   Ey("arg", jsonObj.a());
+                   SetExtraField("arg", jsonObj.a());
                    SendUploadData(commitLength, tmpFile.a());
                }
            }
            finally {
-               if (inited) Ue(tmpFile.a());
+               if (inited) DeleteLocalFile(tmpFile.a());
 
                Tz(tmpContentType.a());
                bM(fStream.a());
@@ -1732,17 +1732,17 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private void SendUploadData(long oldEndOffset, string fileName) {
            try {
-               UJ(oldEndOffset);
+               BeginProgress(oldEndOffset);
 
-               if (Ui(fileName)) {
+               if (TryReadLocalFile(fileName)) {
                    SendRequestBody("https://content.dropboxapi.com/2/files/upload", 2, content.m(), content.l(), true);
                }
                else {
-                   C("https://content.dropboxapi.com/2/files/upload", 2, "");
+                   SendText("https://content.dropboxapi.com/2/files/upload", 2, "");
                }
            }
            finally {
-               wr();
+               EndProgressScope();
            }
        }
 
@@ -1759,9 +1759,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // appended under the stored session id at offset bej.
            if (uploadSessionId.h() != 0) {
                TextBuilder tmpArg = new TextBuilder();
-               tmpArg.C("{\"cursor\":{\"session_id\":\"%s\",\"offset\":%lld}}", new object[] { uploadSessionId.a(), bej });
+               tmpArg.C("{\"cursor\":{\"session_id\":\"%s\",\"offset\":%lld}}", new object[] { uploadSessionId.a(), StartByte });
                
-               Ey("arg", tmpArg.a());
+               SetExtraField("arg", tmpArg.a());
            }
 
            SendRequestBody(uploadSessionId.h() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.m(), b.l(), uploadSessionId.h() == 0);
@@ -1776,7 +1776,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // The offset grows by each chunk's length. Example: with 4 MB chunks, the appends go
            // out at 4194304, 8388608 and so on.
-           bej += b.l();
+           StartByte += b.l();
        }
 
 //***************************************************************************
@@ -1799,7 +1799,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            for (int i = 0; i < headers.N(); ++i) {
                HeaderEntry temp = (HeaderEntry)headers.k(i);
-               Ey(temp.j(), temp.m());
+               SetExtraField(temp.j(), temp.m());
            }
 
            int qIndex = APIHeaders.JK('?');
@@ -1810,7 +1810,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                TextBuilder nvPair = new TextBuilder();
                TextBuilder nvValue = new TextBuilder();
 
-               s(APIHeaders.JE(qIndex + 1), "&", strList);
+               SplitList(APIHeaders.JE(qIndex + 1), "&", strList);
                APIHeaders.h(0, qIndex);
 
                for (int i = 0; i < strList.A(); ++i) {
@@ -1830,13 +1830,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    }
                    else continue;
 
-                   Ey(nvPair.a(), nvValue.a());
+                   SetExtraField(nvPair.a(), nvValue.a());
                }
            }
 
            //append appropriate GET params if need be
-           for (int i = 0; i < base.J.N(); ++i) {
-               HeaderEntry tmpQP = (HeaderEntry)base.J.k(i);
+           for (int i = 0; i < base.ExtraFields.N(); ++i) {
+               HeaderEntry tmpQP = (HeaderEntry)base.ExtraFields.k(i);
 
                APIHeaders.N(i > 0 ? '&' : '?');
                APIHeaders.JN(tmpQP.j());
@@ -1878,7 +1878,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                TJ(temp.a());
 
                k(s, 0, bLength);
-               N(rType, WebRequest);
+               SendRequest(rType, WebRequest);
            }
            finally {
                if (temp2.h() > 0) {
@@ -1891,9 +1891,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
                // While beq is set, wt() is not called here. Multi-step operations set beq around
                // their calls and call wt() themselves.
-               if (!beq) wt();
+               if (!beq) ResetForNewTransfer();
 
-               wh();
+               LogExchange();
                Cleanup();
            }
        }

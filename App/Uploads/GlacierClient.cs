@@ -517,7 +517,7 @@ namespace App.Uploads
 			vaultName.M(vault);
 			jobId.M(job);
 			ValidateVaultName(vault);
-			UB(true);
+			StartDownload(true);
 			payload.t();
 			try
 			{
@@ -525,20 +525,20 @@ namespace App.Uploads
 			}
 			finally
 			{
-				wI();
+				ResetForNewTransfer();
 			}
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(Ug("Content-Type"));
+			contentType.M(FindHeaderValue("Content-Type"));
 			bool isBinary = contentType.Jq("application/octet-stream");
 			if(isBinary)
 			{
-				treeHash.M(Ug("x-amz-sha256-tree-hash"));
+				treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
 			}
-			if(false == (bdy.h() > 0 || ben != null))
+			if(false == (DownloadTempFile.h() > 0 || DownloadStream != null))
 			{
-				if(base.E.H() > 0)
+				if(base.Headers.H() > 0)
 				{
-					wX();
+					EnsureLocalFileExists();
 					if(isBinary)
 					{
 						responseText.x();
@@ -551,13 +551,13 @@ namespace App.Uploads
 			}
 			// When bdy is set, the result goes to that target rather than staying in memory. It is
 			// then cleared so the next call does not reuse it.
-			if(bdy.h() > 0)
+			if(DownloadTempFile.h() > 0)
 			{
 				payload.t();
 				responseText.x();
-				t(bdy.a(), false, payload, null);
-				Ue(bdy.a());
-				bdy.x();
+				ProcessEncryption(DownloadTempFile.a(), false, payload, null);
+				DeleteLocalFile(DownloadTempFile.a());
+				DownloadTempFile.x();
 			}
 		}
 
@@ -652,7 +652,7 @@ namespace App.Uploads
 		/// </summary>
 		public void UploadMultipartPart(string vault, string multipartUploadId, int part)
 		{
-			if(wy())
+			if(HasEncryptionInput())
 			{
 				throw new ProviderException(601, "Encryption is not supported for multipart " + "uploads.");
 			}
@@ -666,9 +666,9 @@ namespace App.Uploads
 
 		private string UrlEncode(string value)
 		{
-			bev.x();
-			SignatureBuilder.UriEncodeInto(value, bev);
-			return bev.a();
+			ScratchBuffer.x();
+			SignatureBuilder.UriEncodeInto(value, ScratchBuffer);
+			return ScratchBuffer.a();
 		}
 
 		private void ComputeTreeHashFromParts(TextBuilder output)
@@ -1079,7 +1079,7 @@ namespace App.Uploads
 				items.C(output.a());
 			}
 			TextBuilder joined = new TextBuilder();
-			H(items, ",", joined);
+			JoinList(items, ",", joined);
 			output.M("[");
 			output.g(joined.a());
 			output.g("]");
@@ -1245,7 +1245,7 @@ namespace App.Uploads
 		/// </summary>
 		private int ReadEncryptedData(TextBuilder output, string fileName)
 		{
-			TransferStream stream = beo;
+			TransferStream stream = UploadStream;
 			bool ownsStream = false;
 			try
 			{
@@ -1254,9 +1254,9 @@ namespace App.Uploads
 					stream = new EncryptStream(fileName);
 					ownsStream = true;
 				}
-				else if(null == stream && base.E.H() > 0)
+				else if(null == stream && base.Headers.H() > 0)
 				{
-					stream = new EncryptStream(d());
+					stream = new EncryptStream(GetHeaderText());
 					ownsStream = true;
 				}
 
@@ -1290,14 +1290,14 @@ namespace App.Uploads
 		private void BuildHeaders()
 		{
 			TextBuilder value = new TextBuilder();
-			bep.Clear();
+			FormFields.Clear();
 
 			// bep was just emptied, so this version header is always the first entry.
-			t("x-amz-glacier-version", "2012-06-01");
+			AddFormField("x-amz-glacier-version", "2012-06-01");
 
 			if(operation == 8)
 			{
-				t("x-amz-archive-description", archiveDescription.a());
+				AddFormField("x-amz-archive-description", archiveDescription.a());
 			}
 			else if(operation == 12)
 			{
@@ -1305,7 +1305,7 @@ namespace App.Uploads
 				{
 					value.M("bytes=");
 					value.g(outputByteRange.a());
-					t("Range", value.a());
+					AddFormField("Range", value.a());
 				}
 			}
 			else if(operation == 14)
@@ -1313,20 +1313,20 @@ namespace App.Uploads
 				// The part size in MB becomes bytes for the header. For example, 1 gives
 				// "1048576", and 4 gives "4194304".
 				value.O(partSizeMb * 1024 * 1024);
-				t("x-amz-archive-description", archiveDescription.a());
-				t("x-amz-part-size", value.a());
+				AddFormField("x-amz-archive-description", archiveDescription.a());
+				AddFormField("x-amz-part-size", value.a());
 			}
 			else if(operation == 19)
 			{
-				t("Content-Type", "application/octet-stream");
+				AddFormField("Content-Type", "application/octet-stream");
 			}
 			else if(operation == 15)
 			{
 				TextBuilder hash = new TextBuilder();
 				value.Y(archiveSize);
 				ComputeTreeHashFromParts(hash);
-				t("x-amz-sha256-tree-hash", hash.a());
-				t("x-amz-archive-size", value.a());
+				AddFormField("x-amz-sha256-tree-hash", hash.a());
+				AddFormField("x-amz-archive-size", value.a());
 			}
 
 			LineReader lines = new LineReader();
@@ -1346,7 +1346,7 @@ namespace App.Uploads
 					value.JA(colon + 1);
 					value.C();
 					header.j(value.a());
-					bep.Add(header);
+					FormFields.Add(header);
 				}
 				else if(header != null)
 				{
@@ -1429,9 +1429,9 @@ namespace App.Uploads
 			TextBuilder headers = new TextBuilder();
 			HeaderEntry header = null;
 
-			for(int i = 0; i < bep.N(); i++)
+			for(int i = 0; i < FormFields.N(); i++)
 			{
-				header = (HeaderEntry)bep.k(i);
+				header = (HeaderEntry)FormFields.k(i);
 				headers.g(header.j());
 				headers.g(": ");
 				headers.g(header.m());
@@ -1459,7 +1459,7 @@ namespace App.Uploads
 				case 8:
 					ReadRequestData(body);
 					ComputeTreeHash(body, hash, true);
-					t("x-amz-sha256-tree-hash", hash.a());
+					AddFormField("x-amz-sha256-tree-hash", hash.a());
 					break;
 				case 10:
 					if(jobType == 0)
@@ -1509,14 +1509,14 @@ namespace App.Uploads
 					ComputeTreeHash(body, partHash, false);
 					partHashes.v(partHash.a(), partHash.h());
 					SignatureBuilder.Sha256HexString(partHash, hash);
-					t("x-amz-sha256-tree-hash", hash.a());
+					AddFormField("x-amz-sha256-tree-hash", hash.a());
 
 					partHash.M("bytes ");
 					partHash.Y(rangeStart);
 					partHash.g("-");
 					partHash.Y(rangeEnd);
 					partHash.g("/*");
-					t("Content-Range", partHash.a());
+					AddFormField("Content-Range", partHash.a());
 					break;
 				case 9:
 				default:
@@ -1528,13 +1528,13 @@ namespace App.Uploads
 			// still computed for every request because signing uses it.
 			if(operation == 8 || operation == 19)
 			{
-				t("x-amz-content-sha256", contentHash.a());
+				AddFormField("x-amz-content-sha256", contentHash.a());
 			}
 		}
 
 		private void BuildUrl(TextBuilder url)
 		{
-			base.J.Clear();
+			base.ExtraFields.Clear();
 			url.M(GetBaseUrl());
 
 			// A query string in the base URL is split into parameters here, before the operation's
@@ -1544,7 +1544,7 @@ namespace App.Uploads
 			if(queryStart > -1)
 			{
 				StringList pairs = new StringList();
-				s(url.JE(queryStart + 1), "&", pairs);
+				SplitList(url.JE(queryStart + 1), "&", pairs);
 				url.h(0, queryStart);
 
 				TextBuilder name = new TextBuilder();
@@ -1563,7 +1563,7 @@ namespace App.Uploads
 						value.x();
 					}
 					name.h(0, equals);
-					Ey(name.a(), value.a());
+					SetExtraField(name.a(), value.a());
 				}
 			}
 
@@ -1576,12 +1576,12 @@ namespace App.Uploads
 					break;
 				case 4:
 					url.g("/-/vaults");
-					EX("marker", vaultMarker.a());
+					SetExtraFieldIfSet("marker", vaultMarker.a());
 					// Only limits from 1 to 999 are sent. Any other value, including the default
 					// of 1000, leaves the limit to the service.
 					if(maxVaultResults > 0 && maxVaultResults < 1000)
 					{
-						EE("limit", maxVaultResults);
+						SetExtraField("limit", maxVaultResults);
 					}
 					break;
 				case 5:
@@ -1600,12 +1600,12 @@ namespace App.Uploads
 					break;
 				case 13:
 					url.g("/-/vaults/[VAULTNAME]/jobs");
-					EX("completed", GetCompletionFilterValue());
-					EX("marker", jobMarker.a());
-					EX("statuscode", GetStatusFilterValue());
+					SetExtraFieldIfSet("completed", GetCompletionFilterValue());
+					SetExtraFieldIfSet("marker", jobMarker.a());
+					SetExtraFieldIfSet("statuscode", GetStatusFilterValue());
 					if(maxJobResults > 0 && maxJobResults < 1000)
 					{
-						EE("limit", maxJobResults);
+						SetExtraField("limit", maxJobResults);
 					}
 					break;
 				case 11:
@@ -1619,10 +1619,10 @@ namespace App.Uploads
 					break;
 				case 18:
 					url.g("/-/vaults/[VAULTNAME]/multipart-uploads");
-					EX("marker", uploadMarker.a());
+					SetExtraFieldIfSet("marker", uploadMarker.a());
 					if(maxUploadResults > 0 && maxUploadResults < 1000)
 					{
-						EE("limit", maxUploadResults);
+						SetExtraField("limit", maxUploadResults);
 					}
 					break;
 				case 15:
@@ -1632,10 +1632,10 @@ namespace App.Uploads
 					break;
 				case 17:
 					url.g("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
-					EX("marker", partMarker.a());
+					SetExtraFieldIfSet("marker", partMarker.a());
 					if(maxPartResults > 0 && maxPartResults < 1000)
 					{
-						EE("limit", maxPartResults);
+						SetExtraField("limit", maxPartResults);
 					}
 					break;
 			}
@@ -1647,9 +1647,9 @@ namespace App.Uploads
 			url.j("[JOBID]", UrlEncode(jobId.a()));
 			url.j("[MULUPLOADID]", UrlEncode(uploadId.a()));
 
-			for(int i = 0; i < base.J.N(); i++)
+			for(int i = 0; i < base.ExtraFields.N(); i++)
 			{
-				HeaderEntry parameter = (HeaderEntry)base.J.k(i);
+				HeaderEntry parameter = (HeaderEntry)base.ExtraFields.k(i);
 				url.N(i > 0 ? '&' : '?');
 				url.JN(parameter.j());
 				url.N('=');
@@ -1660,30 +1660,30 @@ namespace App.Uploads
 		private void ReadRequestData(TextBuilder data)
 		{
 			TextBuilder tempFile = new TextBuilder();
-			if(wy())
+			if(HasEncryptionInput())
 			{
-				UU(tempFile);
-				t(tempFile.a(), true, payload, beo);
+				LoadTempFileText(tempFile);
+				ProcessEncryption(tempFile.a(), true, payload, UploadStream);
 				ReadEncryptedData(data, tempFile.a());
-				Ue(tempFile.a());
+				DeleteLocalFile(tempFile.a());
 			}
-			else if(beo != null)
+			else if(UploadStream != null)
 			{
 				ReadEncryptedData(data, "");
 			}
-			else if(base.E.H() > 0)
+			else if(base.Headers.H() > 0)
 			{
 				// The file is checked first, so a missing file gives error 611 with its name
 				// instead of the generic code 2801.
-				if(false == new FileReader(d()).C())
+				if(false == new FileReader(GetHeaderText()).C())
 				{
-					throw new ProviderException(611, "Cannot open file \"" + d() + "\" for reading.");
+					throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
 				}
 				ReadEncryptedData(data, "");
 			}
 			else data.d(payload.m());
 
-			UJ(data.h());
+			BeginProgress(data.h());
 		}
 
 		/// <summary>
@@ -1701,7 +1701,7 @@ namespace App.Uploads
 					// Pages are added to the list only when base.U is set and a marker from the
 					// previous page is present. Otherwise each list call starts with an empty
 					// list.
-					if(!base.U || vaultMarker.h() == 0)
+					if(!base.AccumulatePages || vaultMarker.h() == 0)
 					{
 						vaults.Clear();
 					}
@@ -1725,7 +1725,7 @@ namespace App.Uploads
 					jobs.Clear();
 					break;
 				case 13: // List jobs
-					if(!base.U || jobMarker.h() == 0)
+					if(!base.AccumulatePages || jobMarker.h() == 0)
 					{
 						jobs.Clear();
 					}
@@ -1736,13 +1736,13 @@ namespace App.Uploads
 					parts.Clear();
 					break;
 				case 17: // List parts
-					if(!base.U || partMarker.h() == 0)
+					if(!base.AccumulatePages || partMarker.h() == 0)
 					{
 						parts.Clear();
 					}
 					break;
 				case 18: // List multipart uploads
-					if(!base.U || uploadMarker.h() == 0)
+					if(!base.AccumulatePages || uploadMarker.h() == 0)
 					{
 						uploads.Clear();
 					}
@@ -1785,7 +1785,7 @@ namespace App.Uploads
 			TextBuilder authorization = new TextBuilder();
 			GetRegionFromUrl(url, urlRegion);
 			ResetSigner();
-			signer.Sign(false, method, urlRegion.a(), url, base.J, bep, contentHash.a(), authorization);
+			signer.Sign(false, method, urlRegion.a(), url, base.ExtraFields, FormFields, contentHash.a(), authorization);
 			bO(authorization.a());
 		}
 
@@ -1814,15 +1814,15 @@ namespace App.Uploads
 			}
 			finally
 			{
-				wr();
+				EndProgressScope();
 			}
 
-			requestId.M(Ug("x-amzn-RequestId"));
+			requestId.M(FindHeaderValue("x-amzn-RequestId"));
 
 			switch(operation)
 			{
 				case 1:
-					location.M(Ug("Location"));
+					location.M(FindHeaderValue("Location"));
 					break;
 				case 2:
 					break;
@@ -1840,28 +1840,28 @@ namespace App.Uploads
 				case 7:
 					break;
 				case 8:
-					location.M(Ug("Location"));
-					archiveId.M(Ug("x-amz-archive-id"));
+					location.M(FindHeaderValue("Location"));
+					archiveId.M(FindHeaderValue("x-amz-archive-id"));
 					break;
 				case 9:
 					break;
 				case 10:
-					location.M(Ug("Location"));
-					jobId.M(Ug("x-amz-job-id"));
+					location.M(FindHeaderValue("Location"));
+					jobId.M(FindHeaderValue("x-amz-job-id"));
 					break;
 				case 11:
 					ParseJob("/json/", true, false);
 					break;
 				case 12:
-					contentType.M(Ug("Content-Type"));
+					contentType.M(FindHeaderValue("Content-Type"));
 					// When wy() holds, neither the payload nor the tree hash is stored here.
 					if(contentType.Jq("application/octet-stream"))
 					{
-						if(false == wy())
+						if(false == HasEncryptionInput())
 						{
-							UW(payload);
+							WriteTransferData(payload);
 							responseText.x();
-							treeHash.M(Ug("x-amz-sha256-tree-hash"));
+							treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
 						}
 					}
 					else
@@ -1874,12 +1874,12 @@ namespace App.Uploads
 					ParseJobList();
 					break;
 				case 14:
-					location.M(Ug("Location"));
-					uploadId.M(Ug("x-amz-multipart-upload-id"));
+					location.M(FindHeaderValue("Location"));
+					uploadId.M(FindHeaderValue("x-amz-multipart-upload-id"));
 					break;
 				case 15:
-					location.M(Ug("Location"));
-					archiveId.M(Ug("x-amz-archive-id"));
+					location.M(FindHeaderValue("Location"));
+					archiveId.M(FindHeaderValue("x-amz-archive-id"));
 					break;
 				case 16:
 					break;
@@ -1891,7 +1891,7 @@ namespace App.Uploads
 					break;
 				case 19:
 					// Uploading multipart part
-					treeHash.M(Ug("x-amz-sha256-tree-hash"));
+					treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
 					break;
 			}
 		}
@@ -1976,14 +1976,14 @@ namespace App.Uploads
 		private bool IsJsonResponse()
 		{
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(Ug("Content-Type"));
+			contentType.M(FindHeaderValue("Content-Type"));
 			return contentType.Jq("/json");
 		}
 
 		private bool IsXmlResponse()
 		{
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(Ug("Content-Type"));
+			contentType.M(FindHeaderValue("Content-Type"));
 			return contentType.Jq("/xml");
 		}
 

@@ -36,7 +36,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder objectName = new TextBuilder();
-		PathParser.b(remotePath, bucket, objectName, true);
+		PathParser.SplitPath(remotePath, bucket, objectName, true);
 		SelectBucket(bucket);
 		DeleteObject(objectName.a());
 	}
@@ -46,7 +46,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder objectName = new TextBuilder();
-		PathParser.b(remotePath, bucket, objectName, true);
+		PathParser.SplitPath(remotePath, bucket, objectName, true);
 		SelectBucket(bucket);
 		GetObject(objectName.a());
 	}
@@ -56,7 +56,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder prefix = new TextBuilder();
-		PathParser.b(remotePath, bucket, prefix, true);
+		PathParser.SplitPath(remotePath, bucket, prefix, true);
 		// Without a bucket, the call configures the service provider instead of listing.
 		if (bucket.h() == 0)
 		{
@@ -102,7 +102,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder folder = new TextBuilder();
-		PathParser.b(remotePath, bucket, folder, true);
+		PathParser.SplitPath(remotePath, bucket, folder, true);
 		SelectBucket(bucket);
 		// An empty folder part creates the bucket itself; otherwise a placeholder object ending in
 		// "/" is written.
@@ -125,7 +125,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder folder = new TextBuilder();
-		PathParser.b(remotePath, bucket, folder, true);
+		PathParser.SplitPath(remotePath, bucket, folder, true);
 		SelectBucket(bucket);
 		if (folder.h() == 0)
 		{
@@ -162,7 +162,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	{
 		TextBuilder bucket = new TextBuilder();
 		TextBuilder objectName = new TextBuilder();
-		PathParser.b(remotePath, bucket, objectName, true);
+		PathParser.SplitPath(remotePath, bucket, objectName, true);
 		SelectBucket(bucket);
 		// Without overwrite, an existing object raises 608; the existence check treats any
 		// provider error as "absent".

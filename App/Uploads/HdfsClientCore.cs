@@ -203,8 +203,8 @@ namespace App.Uploads
 				skip = !property.i("HomeDir") || !property.W();
 				if (!skip)
 				{
-					this.ReadHomeDirectory(this.bev);
-					return this.bev.a();
+					this.ReadHomeDirectory(this.ScratchBuffer);
+					return this.ScratchBuffer.a();
 				}
 				skip = !property.i("RecursiveDelete");
 				if (!skip)
@@ -226,27 +226,27 @@ namespace App.Uploads
 
 		public void AddParam(string name, string value)
 		{
-			base.C(this.customParams, name, value, false);
+			base.AddEntry(this.customParams, name, value, false);
 		}
 
 		public void AppendFile(string filePath)
 		{
-			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			this.RequireNonEmpty(filePath, "FilePath must be specified when calling this method.", true);
 			this.UploadContent(filePath, true, false);
 		}
 
 		public void DeleteDirectory(string path)
 		{
-			this.F(path, "Path must be specified when calling this method.", true);
+			this.RequireNonEmpty(path, "Path must be specified when calling this method.", true);
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("DELETE", path, url);
-			this.Ey("recursive", this.recursiveDelete ? "true" : "false");
-			base.C(url.a(), 6, "");
+			this.SetExtraField("recursive", this.recursiveDelete ? "true" : "false");
+			base.SendText(url.a(), 6, "");
 		}
 
 		public void DownloadFile(string filePath)
 		{
-			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			this.RequireNonEmpty(filePath, "FilePath must be specified when calling this method.", true);
 			FileStatusInfo status = new FileStatusInfo();
 			this.ResolveFileStatus(filePath, status);
 			if (status.GetType() == 1)
@@ -258,8 +258,8 @@ namespace App.Uploads
 
 		public void ExecuteOperation(string httpMethod, string path, string operation)
 		{
-			this.Eh(operation, "Op must be specified when calling this method.");
-			int method = this.y(httpMethod, 1);
+			this.RequireNonEmpty(operation, "Op must be specified when calling this method.");
+			int method = this.ParseHttpMethod(httpMethod, 1);
 			bool isValid;
 			switch (method)
 			{
@@ -279,11 +279,11 @@ namespace App.Uploads
 			}
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath(operation, path, url);
-			base.C(url.a(), method, "");
+			base.SendText(url.a(), method, "");
 			if (base.IsJson())
 			{
 				TextBuilder response = new TextBuilder();
-				base.UQ(response);
+				base.GetResponseText(response);
 				this.WriteContent(response);
 			}
 		}
@@ -292,7 +292,7 @@ namespace App.Uploads
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("GETCONTENTSUMMARY", path, url);
-			base.C(url.a(), 1, "");
+			base.SendText(url.a(), 1, "");
 			this.contentSummary.Clear();
 			this.ParseContentSummary(this.contentSummary);
 		}
@@ -308,8 +308,8 @@ namespace App.Uploads
 
 		public void WriteRaw(string targetFilePath, string sourceFilePaths)
 		{
-			this.F(targetFilePath, "TargetFilePath must be specified when calling this method", true);
-			this.F(sourceFilePaths, "SourceFilePaths must be specified when calling this method", true);
+			this.RequireNonEmpty(targetFilePath, "TargetFilePath must be specified when calling this method", true);
+			this.RequireNonEmpty(sourceFilePaths, "SourceFilePaths must be specified when calling this method", true);
 			TextBuilder target = new TextBuilder();
 			StringList sources = new StringList();
 			if (this.b("/", targetFilePath, 1) != 0)
@@ -317,7 +317,7 @@ namespace App.Uploads
 				target.N('/');
 			}
 			target.g(targetFilePath);
-			this.N(sourceFilePaths, ",", sources, true, false, true);
+			this.SplitList(sourceFilePaths, ",", sources, true, false, true);
 			if (sources.A() == 0)
 			{
 				throw new ProviderException(202, "Invalid SourceFilePaths value; must contain at least one non-empty path.");
@@ -326,53 +326,53 @@ namespace App.Uploads
 			{
 				if (this.b("/", sources.O(i), 1) != 0)
 				{
-					this.bev.M("/");
-					this.bev.g(sources.O(i));
-					sources.E(i, this.bev.a());
+					this.ScratchBuffer.M("/");
+					this.ScratchBuffer.g(sources.O(i));
+					sources.E(i, this.ScratchBuffer.a());
 				}
 			}
-			this.H(sources, ",", this.bev);
+			this.JoinList(sources, ",", this.ScratchBuffer);
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("CONCAT", target.a(), url);
-			this.Ey("sources", this.bev.a());
-			base.C(url.a(), 2, "");
+			this.SetExtraField("sources", this.ScratchBuffer.a());
+			base.SendText(url.a(), 2, "");
 		}
 
 		public void ListDirectory(string path)
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("LISTSTATUS", path, url);
-			base.C(url.a(), 1, "");
+			base.SendText(url.a(), 1, "");
 			this.fileStatuses.Clear();
 			this.ParseDirectoryListing(path);
 		}
 
 		public string CreateDirectory(string newDirPath)
 		{
-			this.F(newDirPath, "NewDirPath must be specified when calling this method.", true);
-			this.NormalizePath(newDirPath, this.bev);
+			this.RequireNonEmpty(newDirPath, "NewDirPath must be specified when calling this method.", true);
+			this.NormalizePath(newDirPath, this.ScratchBuffer);
 			TextBuilder url = new TextBuilder();
-			this.BuildOperationPath("MKDIRS", this.bev.a(), url);
-			this.EX("permission", this.createPermission.a());
-			base.C(url.a(), 5, "");
+			this.BuildOperationPath("MKDIRS", this.ScratchBuffer.a(), url);
+			this.SetExtraFieldIfSet("permission", this.createPermission.a());
+			base.SendText(url.a(), 5, "");
 			this.EnsureSuccess();
-			return this.bev.a();
+			return this.ScratchBuffer.a();
 		}
 
 		public void RenameFile(string fromPath, string toPath)
 		{
-			this.F(fromPath, "FromPath must be specified when calling this method.", true);
-			this.F(toPath, "ToPath must be specified when calling this method.", true);
+			this.RequireNonEmpty(fromPath, "FromPath must be specified when calling this method.", true);
+			this.RequireNonEmpty(toPath, "ToPath must be specified when calling this method.", true);
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("RENAME", fromPath, url);
-			this.Ey("destination", toPath);
-			base.C(url.a(), 5, "");
+			this.SetExtraField("destination", toPath);
+			base.SendText(url.a(), 5, "");
 			this.EnsureSuccess();
 		}
 
 		public void SetReplication(string filePath, int replication)
 		{
-			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			this.RequireNonEmpty(filePath, "FilePath must be specified when calling this method.", true);
 			if (replication < 0 || replication > 32767)
 			{
 				throw new ProviderException(202, "Replication must be a value in the range 0-32767 (inclusive).");
@@ -381,38 +381,38 @@ namespace App.Uploads
 			this.BuildOperationPath("SETREPLICATION", filePath, url);
 			if (replication > 0)
 			{
-				this.EE("replication", replication);
+				this.SetExtraField("replication", replication);
 			}
-			base.C(url.a(), 5, "");
+			base.SendText(url.a(), 5, "");
 			this.EnsureSuccess();
 		}
 
 		public void SetOwnerGroup(string path, string owner, string group)
 		{
-			this.F(path, "Path must be specified when calling this method.", true);
+			this.RequireNonEmpty(path, "Path must be specified when calling this method.", true);
 			if (this.M(owner) == 0 && this.M(group) == 0)
 			{
 				return;
 			}
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("SETOWNER", path, url);
-			this.EX("owner", owner);
-			this.EX("group", group);
-			base.C(url.a(), 5, "");
+			this.SetExtraFieldIfSet("owner", owner);
+			this.SetExtraFieldIfSet("group", group);
+			base.SendText(url.a(), 5, "");
 		}
 
 		public void SetPermission(string path, string permission)
 		{
-			this.F(path, "Path must be specified when calling this method.", true);
+			this.RequireNonEmpty(path, "Path must be specified when calling this method.", true);
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("SETPERMISSION", path, url);
-			this.EX("permission", permission);
-			base.C(url.a(), 5, "");
+			this.SetExtraFieldIfSet("permission", permission);
+			base.SendText(url.a(), 5, "");
 		}
 
 		public void SetTimes(string path, long modificationTime, long accessTime)
 		{
-			this.F(path, "Path must be specified when calling this method.", true);
+			this.RequireNonEmpty(path, "Path must be specified when calling this method.", true);
 			if (modificationTime < 0 && accessTime < 0)
 			{
 				return;
@@ -421,36 +421,36 @@ namespace App.Uploads
 			this.BuildOperationPath("SETTIMES", path, url);
 			if (modificationTime >= 0)
 			{
-				this.EM("modificationtime", modificationTime);
+				this.SetExtraField("modificationtime", modificationTime);
 			}
 			if (accessTime >= 0)
 			{
-				this.EM("accesstime", accessTime);
+				this.SetExtraField("accesstime", accessTime);
 			}
-			base.C(url.a(), 5, "");
+			base.SendText(url.a(), 5, "");
 		}
 
 		public bool Truncate(string filePath, long newSize)
 		{
-			this.F(filePath, "FilePath must be specified when calling this method.", true);
+			this.RequireNonEmpty(filePath, "FilePath must be specified when calling this method.", true);
 			if (newSize < 0)
 			{
 				throw new ProviderException(202, "NewSize must be greater than or equal to 0.");
 			}
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("TRUNCATE", filePath, url);
-			this.EM("newlength", newSize);
-			base.C(url.a(), 2, "");
+			this.SetExtraField("newlength", newSize);
+			base.SendText(url.a(), 2, "");
 			base.SetPath("/json/boolean");
 			return base.IsTrueLiteral();
 		}
 
 		public string CreateFile(string newFilePath)
 		{
-			this.F(newFilePath, "NewFilePath must be specified when calling this method.", true);
-			this.NormalizePath(newFilePath, this.bev);
-			this.UploadContent(this.bev.a(), false, true);
-			return this.bev.a();
+			this.RequireNonEmpty(newFilePath, "NewFilePath must be specified when calling this method.", true);
+			this.NormalizePath(newFilePath, this.ScratchBuffer);
+			this.UploadContent(this.ScratchBuffer.a(), false, true);
+			return this.ScratchBuffer.a();
 		}
 
 		private void BuildOperationPath(string operation, string path, TextBuilder url)
@@ -464,7 +464,7 @@ namespace App.Uploads
 			}
 			url.JN(encodedPath.a());
 			url.j("%2F", "/");
-			this.Ey("op", operation);
+			this.SetExtraField("op", operation);
 		}
 
 		private void NormalizePath(string path, TextBuilder result)
@@ -487,24 +487,24 @@ namespace App.Uploads
 			{
 				TextBuilder url = new TextBuilder();
 				this.BuildOperationPath("OPEN", path, url);
-				this.UN(true);
-				if (this.bej > 0)
+				this.CheckResumeDownload(true);
+				if (this.StartByte > 0)
 				{
-					this.EM("offset", this.bej);
+					this.SetExtraField("offset", this.StartByte);
 				}
 				if (this.readLength > -1)
 				{
-					this.EM("length", this.readLength);
+					this.SetExtraField("length", this.readLength);
 				}
-				this.UB(true);
+				this.StartDownload(true);
 				this.bn(1);
-				this.M(url.a(), 1, "", false);
+				this.SendText(url.a(), 1, "", false);
 			}
 			finally
 			{
-				this.wI();
+				this.ResetForNewTransfer();
 			}
-			this.a(this.dataBuffer, true);
+			this.CompleteDownload(this.dataBuffer, true);
 		}
 
 		private FileStatusInfo FindCachedStatus(string path)
@@ -537,7 +537,7 @@ namespace App.Uploads
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("GETHOMEDIRECTORY", "", url);
-			base.C(url.a(), 1, "");
+			base.SendText(url.a(), 1, "");
 			base.SetPath("/json/Path");
 			result.M(base.GetText());
 		}
@@ -548,7 +548,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.NormalizePath(path, normalized);
 			this.BuildOperationPath("GETFILESTATUS", normalized.a(), url);
-			base.C(url.a(), 1, "");
+			base.SendText(url.a(), 1, "");
 			this.ParseFileStatus("/json/FileStatus", status);
 			status.SetPath(normalized.a());
 			int separatorIndex = 0;
@@ -710,11 +710,11 @@ namespace App.Uploads
 			this.BuildOperationPath(operation, path, location);
 			if (this.T(operation, "CREATE") == 0)
 			{
-				this.Ey("overwrite", this.bee ? "true" : "false");
-				this.EX("permission", this.createPermission.a());
+				this.SetExtraField("overwrite", this.Overwrite ? "true" : "false");
+				this.SetExtraFieldIfSet("permission", this.createPermission.a());
 			}
-			this.Ey("noredirect", "true");
-			base.C(location.a(), method, "");
+			this.SetExtraField("noredirect", "true");
+			base.SendText(location.a(), method, "");
 			if (!base.TryGetValue("/json/Location", location) || location.h() == 0)
 			{
 				throw new ProviderException(600, "Server didn't redirect to a data node.");
@@ -723,43 +723,43 @@ namespace App.Uploads
 
 		private void UploadContent(string path, bool append, bool isCreate)
 		{
-			this.wb();
+			this.CheckLocalFileReadable();
 			TextBuilder tempFile = new TextBuilder();
 			bool usesTempFile = false;
-			long length = this.UH(this.dataBuffer);
-			if (isCreate && (length > 0 || this.beo != null) && this.wy())
+			long length = this.GetRemainingUploadLength(this.dataBuffer);
+			if (isCreate && (length > 0 || this.UploadStream != null) && this.HasEncryptionInput())
 			{
-				this.UU(tempFile);
-				this.t(tempFile.a(), true, this.dataBuffer, this.beo);
+				this.LoadTempFileText(tempFile);
+				this.ProcessEncryption(tempFile.a(), true, this.dataBuffer, this.UploadStream);
 				usesTempFile = true;
-				length = this.US(tempFile.a());
+				length = this.GetRemoteFileSize(tempFile.a());
 			}
 			try
 			{
 				this.beq = true;
 				TextBuilder location = new TextBuilder();
-				this.wt();
+				this.ResetForNewTransfer();
 				this.GetWriteLocation(path, append ? "APPEND" : "CREATE", location);
-				bool sendBuffer = this.Ui(tempFile.a());
+				bool sendBuffer = this.TryReadLocalFile(tempFile.a());
 				int method = append ? 2 : 5;
 				this.usingDataNodeUrl = true;
-				this.UJ(length);
+				this.BeginProgress(length);
 				if (sendBuffer)
 				{
 					this.SendPayload(location.a(), method, this.dataBuffer.m(), this.dataBuffer.l(), true);
 				}
 				else
 				{
-					base.C(location.a(), method, "");
+					base.SendText(location.a(), method, "");
 				}
 			}
 			finally
 			{
 				this.beq = false;
-				this.wr();
+				this.EndProgressScope();
 				if (usesTempFile)
 				{
-					this.Ue(tempFile.a());
+					this.DeleteLocalFile(tempFile.a());
 				}
 				this.ResetWriteState();
 			}
@@ -822,11 +822,11 @@ namespace App.Uploads
 			for (int i = 0; i < this.customParams.N(); i++)
 			{
 				HeaderEntry param = (HeaderEntry)this.customParams.k(i);
-				if (skipExisting && this.EC(this.J, param.j()))
+				if (skipExisting && this.ContainsEntry(this.ExtraFields, param.j()))
 				{
 					continue;
 				}
-				this.Ey(param.j(), param.m());
+				this.SetExtraField(param.j(), param.m());
 			}
 		}
 
@@ -840,14 +840,14 @@ namespace App.Uploads
 			}
 			if (this.authMechanism == 1 && this.authUser.h() > 0)
 			{
-				this.Ey("user.name", this.authUser.a());
+				this.SetExtraField("user.name", this.authUser.a());
 			}
 			this.AddCustomParams(false);
 			int queryIndex = result.JK('?');
 			if (queryIndex > -1)
 			{
 				StringList pairs = new StringList();
-				this.s(result.JE(queryIndex + 1), "&", pairs);
+				this.SplitList(result.JE(queryIndex + 1), "&", pairs);
 				result.h(0, queryIndex);
 				TextBuilder name = new TextBuilder();
 				TextBuilder value = new TextBuilder();
@@ -868,12 +868,12 @@ namespace App.Uploads
 					{
 						value.x();
 					}
-					this.Ey(name.a(), value.a());
+					this.SetExtraField(name.a(), value.a());
 				}
 			}
-			for (int i = 0; i < this.J.N(); i++)
+			for (int i = 0; i < this.ExtraFields.N(); i++)
 			{
-				HeaderEntry param = (HeaderEntry)this.J.k(i);
+				HeaderEntry param = (HeaderEntry)this.ExtraFields.k(i);
 				result.N(i > 0 ? '&' : '?');
 				result.JN(param.j());
 				result.N('=');
@@ -894,15 +894,15 @@ namespace App.Uploads
 				((StorageParser)this).i(Codec.QL(requestUrl.a()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
 				base.TJ(requestUrl.a());
 				this.k(data, 0, length);
-				this.N(method, flag);
+				this.SendRequest(method, flag);
 			}
 			finally
 			{
 				if (!this.beq)
 				{
-					this.wt();
+					this.ResetForNewTransfer();
 				}
-				this.wh();
+				this.LogExchange();
 				this.ResetWriteState();
 			}
 		}

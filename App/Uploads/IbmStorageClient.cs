@@ -39,7 +39,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder objectName = new TextBuilder();
-			PathParser.b(remotePath, bucket, objectName, true);
+			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
 			this.DeleteObject(objectName.a());
 		}
@@ -48,7 +48,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder objectName = new TextBuilder();
-			PathParser.b(remotePath, bucket, objectName, true);
+			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
 			this.GetObject(objectName.a());
 		}
@@ -57,7 +57,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder prefix = new TextBuilder();
-			PathParser.b(remotePath, bucket, prefix, true);
+			PathParser.SplitPath(remotePath, bucket, prefix, true);
 			if (bucket.h() == 0)
 			{
 				this.ConfigureServiceProvider();
@@ -102,7 +102,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder objectName = new TextBuilder();
-			PathParser.b(remotePath, bucket, objectName, true);
+			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
 			if (objectName.h() == 0)
 			{
@@ -122,7 +122,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder objectName = new TextBuilder();
-			PathParser.b(remotePath, bucket, objectName, true);
+			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
 			if (objectName.h() == 0)
 			{
@@ -157,7 +157,7 @@ namespace App.Uploads
 		{
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder objectName = new TextBuilder();
-			PathParser.b(remotePath, bucket, objectName, true);
+			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
 			if (!overwrite && this.ObjectExists(objectName.a()))
 			{

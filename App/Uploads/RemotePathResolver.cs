@@ -107,7 +107,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			TextBuilder parentPath = new TextBuilder();
 			TextBuilder fileName = new TextBuilder();
 			TextBuilder childPath = new TextBuilder();
-			PathParser.b(path, parentPath, fileName, false);
+			PathParser.SplitPath(path, parentPath, fileName, false);
 			// Resolves the parent recursively, down to the root, before listing its children;
 			// every level reached is cached on the way.
 			ResolvePath(parentPath.a(), id, false);
@@ -278,7 +278,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			// The old path is dropped before the renamed one is cached; otherwise the stale entry
 			// would still resolve to the same id.
 			this.RemoveCachedPath(path, false);
-			PathParser.b(path, parentPath, fileName, false);
+			PathParser.SplitPath(path, parentPath, fileName, false);
 			parentPath.N('/');
 			parentPath.g(item.GetName());
 			CachePath(parentPath.a(), item.GetId());

@@ -133,7 +133,7 @@ namespace App.Uploads {
     resumePartNumber = 0; 
     prefixList.o();
     profileCredentialsLoaded = false; 
-    beu = true;
+    ProgressAbsolute = true;
     sendObjectAcls = true; 
     signCustomRequest = true; 
     signingTime = 0;
@@ -181,7 +181,7 @@ namespace App.Uploads {
     partObjectNameBuffer.x(); 
     productTokenBuffer.x(); 
     projectIdBuffer.x(); 
-    beh.x(); 
+    Range.x(); 
     responseCacheControlBuffer.x(); 
     responseContentDispositionBuffer.x(); 
     responseContentEncodingBuffer.x();
@@ -312,8 +312,8 @@ namespace App.Uploads {
     useTransferAcceleration = false; 
     RequireBucket();
     BuildUrl(bucketBuffer.a(), "", false, vB);
-    Ey("accelerate", "");
-    C(vB.a(), 1, "");
+    SetExtraField("accelerate", "");
+    SendText(vB.a(), 1, "");
     // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
     // only works with the bucket in the host.
     if (TryMoveTo("/AccelerateConfiguration/Status") && T("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
@@ -325,9 +325,9 @@ namespace App.Uploads {
     var vB=new TextBuilder();
     var vC=new TextBuilder();
     BuildUrl(bucketBuffer.a(), "", false, vB);
-    Ey("accelerate", "");
+    SetExtraField("accelerate", "");
     vC.C("<AccelerateConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></AccelerateConfiguration>", a?"Enabled":"Suspended");
-    C(vB.a(), 5, vC.a());
+    SendText(vB.a(), 5, vC.a());
     useTransferAcceleration = a; 
     if(useTransferAcceleration) useVirtualHosting = true;
    }
@@ -412,10 +412,10 @@ namespace App.Uploads {
     return queryParams;
    }
    public string GetSessionName() {
-    return beh.a();
+    return Range.a();
    }
     public void SetSessionName (string a) {
-     beh.M(a);
+     Range.M(a);
    }
    public string GetRegion() {
     return regionBuffer.a();
@@ -441,14 +441,14 @@ namespace App.Uploads {
     // Returns empty unless an upload is in progress, which keeps a finished or unstarted upload
     // from being resumed.
     if (resumePartNumber<=0 || resumeUploadIdBuffer.h()==0) return "";
-    bev.JR(resumeUploadIdBuffer);
-    bev.g("<#[|]#>");
-    bev.O(resumePartNumber);
-    return bev.a();
+    ScratchBuffer.JR(resumeUploadIdBuffer);
+    ScratchBuffer.g("<#[|]#>");
+    ScratchBuffer.O(resumePartNumber);
+    return ScratchBuffer.a();
    }
     public void SetResumableUploadState (string a)  {
      var l=new StringList();
-     s(a, "<#[|]#>", l);
+     SplitList(a, "<#[|]#>", l);
      // The state must have exactly two parts, an upload id and a part number above zero, as
      // GetResumableUploadState writes them, e.g. "abc<#[|]#>4".
      if (l.A()!=2)
@@ -543,8 +543,8 @@ namespace App.Uploads {
     try {
      var vB=new TextBuilder();
      BuildUrl(bucketBuffer.a(), "", false, vB);
-     Ey("versioning", "");
-     C(vB.a(), 1, "");
+     SetExtraField("versioning", "");
+     SendText(vB.a(), 1, "");
      return TryMoveTo("/VersioningConfiguration/Status") && T("Enabled", GetText())== 0;
     }
     catch (System.Exception) { return false; }
@@ -557,13 +557,13 @@ namespace App.Uploads {
     var uc=new TextBuilder();
     var ud=new TextBuilder();
     BuildUrl(bucketBuffer.a(),"",false,uc);
-    Ey("versioning", "");
+    SetExtraField("versioning", "");
     ud.C("<VersioningConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></VersioningConfiguration>", a?"Enabled":"Suspended");
-    C(uc.a(), 5, ud.a());
+    SendText(uc.a(), 5, ud.a());
    }
    public override void ResetTransfer() { base.ResetTransfer(); this.ResetFields(); }
    public void ClearState() {
-    base.E.S(); 
+    base.Headers.S(); 
     metadataItems.Clear();
     queryParams.Clear(); 
     extraHeadersBuffer.x();
@@ -900,15 +900,15 @@ namespace App.Uploads {
     public void InitiateUpload (string a, string b) {
      CheckProviderSupported(2);
      RequireBucket();
-     Eh(b, "UploadId must be specified when calling this method.");
+     RequireNonEmpty(b, "UploadId must be specified when calling this method.");
      var url = new TextBuilder();
      BuildObjectUrl(bucketBuffer.a(), a, url);
-     Ey("uploadId", b);
-     C(url.a(), 6, "");
+     SetExtraField("uploadId", b);
+     SendText(url.a(), 6, "");
    }
 
     public void AddMetadata (string a, string b) {
-      Eh(a, "Name must be specified when calling this method.");
+      RequireNonEmpty(a, "Name must be specified when calling this method.");
       GG item=new GG();
       item.SetName(a);
       item.SetValue(b);
@@ -916,7 +916,7 @@ namespace App.Uploads {
    }
 
     public void SendRequest (string a, string b) {
-      C(queryParams, a, b, false);
+      AddEntry(queryParams, a, b, false);
    }
 
     public bool CheckBucketExists () {
@@ -924,7 +924,7 @@ namespace App.Uploads {
     var url = new TextBuilder();
     BuildUrl(bucketBuffer.a(), "", false, url);
     try {
-     C(url.a(), 3, "");
+     SendText(url.a(), 3, "");
     }
     catch (ProviderException e) {
      // A HEAD error with a status code is read as a status instead of being thrown again, so a 404
@@ -937,29 +937,29 @@ namespace App.Uploads {
     public void CompleteUpload (string a, string b) {
     CheckProviderSupported(2);
     RequireBucket();
-    Eh(a, "ObjectName must be specified when calling this method.");
-    Eh(b, "UploadId must be specified when calling this method.");
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method.");
+    RequireNonEmpty(b, "UploadId must be specified when calling this method.");
     try {
      beq = true;
-     base.wt();
+     base.ResetForNewTransfer();
      var ctx = new EntryList();
-     bev.x();
+     ScratchBuffer.x();
      // All pages of parts are collected first, because the completion document has to name every
      // uploaded part with its ETag.
      do {
-      ListPartsPage(a,b,-1,false,ctx,bev);
-     } while (bev.h()>0);
+      ListPartsPage(a,b,-1,false,ctx,ScratchBuffer);
+     } while (ScratchBuffer.h()>0);
      var url = new TextBuilder();
      var doc = new TextBuilder();
      BuildObjectUrl(bucketBuffer.a(), a, url);
-     Ey("uploadId", b);
+     SetExtraField("uploadId", b);
      doc.M("<CompleteMultipartUpload>");
      for(int i=0;i<ctx.N();i++) {
       var item=(TPart) ctx.k(i);
       doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.GetPartNumber(), item.GetETag());
      }
      doc.g("</CompleteMultipartUpload>");
-     C(url.a(), 2, doc.a());
+     SendText(url.a(), 2, doc.a());
      // A completion request can fail and still return 200, so the XML body is checked for an Error
      // element before the ETag is read.
      CheckErrorResponse();
@@ -968,7 +968,7 @@ namespace App.Uploads {
     }
     finally {
      beq = false;
-     this.ww();
+     this.FinishTransfer();
     }
    }
     public void ComposeObject (string a) {
@@ -982,10 +982,10 @@ namespace App.Uploads {
     var url = new TextBuilder();
     var doc = new ek();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    Ey("compose", "");
+    SetExtraField("compose", "");
     if (provider==2) {
      if (metadataItems.N()>0) {
-      t("x-amz-metadata-directive", "REPLACE");
+      AddFormField("x-amz-metadata-directive", "REPLACE");
      }
      if (sendObjectAcls) {
       AddAclHeader();
@@ -1003,11 +1003,11 @@ namespace App.Uploads {
      }
     }
     doc.g("</ComposeRequest>");
-    C(url.a(), 5, doc.a());
+    SendText(url.a(), 5, doc.a());
    }
     public void CopyObject (string a, string b, string c) {
     RequireBucket();
-    F(c, "DestObjectName must be specified when calling this method.", true);
+    RequireNonEmpty(c, "DestObjectName must be specified when calling this method.", true);
     if (M(b)==0) b = bucketBuffer.a();
     var src = new TextBuilder();
     var dest = new TextBuilder();
@@ -1022,52 +1022,52 @@ namespace App.Uploads {
       dest.JN(versionIdBuffer.a());
      }
      else {
-      t("x-goog-copy-source-generation", versionIdBuffer.a());
+      AddFormField("x-goog-copy-source-generation", versionIdBuffer.a());
      }
     }
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
     }
-    t("x-amz-copy-source", dest.a());
+    AddFormField("x-amz-copy-source", dest.a());
     if (storageClassBuffer.h()>0 && provider!=7) {
-     t("x-amz-storage-class", storageClassBuffer.a());
+     AddFormField("x-amz-storage-class", storageClassBuffer.a());
     }
     if (metadataItems.N()>0) {
-     t("x-amz-metadata-directive", "REPLACE");
+     AddFormField("x-amz-metadata-directive", "REPLACE");
      AddMetadataHeaders();
     }
     if (useServerSideEncryption && provider==0) {
-     t("x-amz-server-side-encryption", "AES256");
+     AddFormField("x-amz-server-side-encryption", "AES256");
     }
-    C(src.a(), 5, "");
+    SendText(src.a(), 5, "");
     CheckErrorResponse();
    }
     public void CopyPart (string a, string b, string c, int d, string e) {
     CheckProviderSupported(2);
     RequireBucket();
-    F(a, "SrcObjectName must be specified when calling this method.", true);
-    F(b, "DestBucket must be specified when calling this method.", true);
-    F(c, "DestObjectName must be specified when calling this method.", true);
-    Eh(e, "DestUploadId must be specified when calling this method.");
+    RequireNonEmpty(a, "SrcObjectName must be specified when calling this method.", true);
+    RequireNonEmpty(b, "DestBucket must be specified when calling this method.", true);
+    RequireNonEmpty(c, "DestObjectName must be specified when calling this method.", true);
+    RequireNonEmpty(e, "DestUploadId must be specified when calling this method.");
     var url = new TextBuilder();
     var src = new TextBuilder();
     BuildObjectUrl(b, c, url);
-    EE("partNumber", d);
-    Ey("uploadId", e);
+    SetExtraField("partNumber", d);
+    SetExtraField("uploadId", e);
     src.M("/");
     src.JN(bucketBuffer.a());
     src.N('/');
     src.JN(a);
-    t("x-amz-copy-source", src.a());
+    AddFormField("x-amz-copy-source", src.a());
     if (copyPartRangeBuffer.h()>0) {
      src.M("bytes=");
      src.g(copyPartRangeBuffer.a());
-     t("x-amz-copy-source-range", src.a());
+     AddFormField("x-amz-copy-source-range", src.a());
     }
     if (metadataItems.N()>0) {
-     t("x-amz-metadata-directive", "REPLACE");
+     AddFormField("x-amz-metadata-directive", "REPLACE");
     }
-    C(url.a(), 5, "");
+    SendText(url.a(), 5, "");
    }
     public void CreateBucket () {
     RequireBucket();
@@ -1079,29 +1079,29 @@ namespace App.Uploads {
      // IBM buckets take the location constraint from the region's last dotted label plus "-" and
      // the storage class, and only when a storage class is set.
      if (storageClassBuffer.h()>0) {
-      bev.M(regionBuffer.a());
-      var d=bev.JU('.');
+      ScratchBuffer.M(regionBuffer.a());
+      var d=ScratchBuffer.JU('.');
       if (d>=0) { 
-       bev.H(d+1);
+       ScratchBuffer.H(d+1);
       }
-      bev.N('-');
-      bev.g(storageClassBuffer.a());
-      doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", bev.a());
+      ScratchBuffer.N('-');
+      ScratchBuffer.g(storageClassBuffer.a());
+      doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", ScratchBuffer.a());
      }
     }
     else if ((provider!=1 && regionBuffer.h()>0) && !regionBuffer.W(GetDefaultRegion())) {
      doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", regionBuffer.a());
     }
-    C(url.a(), 5, doc.a());
+    SendText(url.a(), 5, doc.a());
    }
     public void PutObject (string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     // Bodies bigger than the simple limit are sent as a multipart upload instead; Google Storage
     // is always sent in one request.
     if (simpleUploadLimit!=-1 && provider!=2) {
-     base.wb();
-     var l = UH(contentBuffer);
+     base.CheckLocalFileReadable();
+     var l = GetRemainingUploadLength(contentBuffer);
      if (l>simpleUploadLimit) {
       UploadMultipart(a, l);
       return;
@@ -1115,63 +1115,63 @@ namespace App.Uploads {
      AddAclHeader();
     }
     if (storageClassBuffer.h()>0 && provider!=7) {
-     t("x-amz-storage-class", storageClassBuffer.a());
+     AddFormField("x-amz-storage-class", storageClassBuffer.a());
     }
     SendPayload(url.a(), 5, includeObjectMd5);
-    etagBuffer.M(Ug("ETag"));
+    etagBuffer.M(FindHeaderValue("ETag"));
    }
     public void DeleteBucket () {
     RequireBucket();
     var url = new TextBuilder();
     BuildUrl(bucketBuffer.a(), "", false, url);
     if (provider==3 && forceDeleteNonEmptyBuckets) {
-     Ey("force_delete", "true");
+     SetExtraField("force_delete", "true");
     }
-    C(url.a(), 6, "");
+    SendText(url.a(), 6, "");
    }
     public void DeleteObject(string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    EX(this.GetVersionParam(), versionIdBuffer.a());
-    C(url.a(), 6, "");
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+    SendText(url.a(), 6, "");
    }
     public string GetBucketLocation () {
     RequireBucket();
     if (provider!=7) {
      var url = new TextBuilder();
      BuildObjectUrl(bucketBuffer.a(), "", url);
-     Ey("location", "");
-     C(url.a(), 1, "");
+     SetExtraField("location", "");
+     SendText(url.a(), 1, "");
      base.SetPath(provider!=5 ?
       "/LocationConstraint" : "/CreateBucketConfiguration/LocationConstraint"
      );
-     bev.M(GetText());
-     bev.F();
+     ScratchBuffer.M(GetText());
+     ScratchBuffer.F();
      // For Linode an empty location means the bucket does not exist; otherwise the configured
      // region is returned instead of the one parsed.
      if (provider==9) {
-      if (bev.h()==0)
+      if (ScratchBuffer.h()==0)
        throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
-      bev.M(regionBuffer.a());
+      ScratchBuffer.M(regionBuffer.a());
      }
-     return bev.a();
+     return ScratchBuffer.a();
     }
     else {
-     Ey("extended", "");
-     C(GetServiceUrl(), 1, "");
+     SetExtraField("extended", "");
+     SendText(GetServiceUrl(), 1, "");
      base.SetPath("/ListAllMyBucketsResult/Buckets");
      var owner=GetChildCount();
      for(int i=1;i<=owner;i++) {
       SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/Name");
       if (bucketBuffer.W(GetText())) {
        SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/LocationConstraint");
-       bev.M(GetText());
+       ScratchBuffer.M(GetText());
        // IBM location constraints have the storage class added after a dash; cutting at the last
        // dash gives the region.
-       bev.h(0, bev.JU('-'));
-       return bev.a();
+       ScratchBuffer.h(0, ScratchBuffer.JU('-'));
+       return ScratchBuffer.a();
       }
      }
      throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
@@ -1181,52 +1181,52 @@ namespace App.Uploads {
     CheckProviderSupported(2);
     CheckProviderSupported(8);
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
-    bev.x();
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
+    ScratchBuffer.x();
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
     try {
      var da = new TextBuilder();
-     EX(this.GetVersionParam(), versionIdBuffer.a());
-     EX("response-cache-control", responseCacheControlBuffer.a());
-     EX("response-content-disposition", responseContentDispositionBuffer.a());
-     EX("response-content-encoding", responseContentEncodingBuffer.a());
-     EX("response-content-language", responseContentLanguageBuffer.a());
-     EX("response-content-type", responseContentTypeBuffer.a());
-     EX("response-expires", responseExpiresBuffer.a());
+     SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+     SetExtraFieldIfSet("response-cache-control", responseCacheControlBuffer.a());
+     SetExtraFieldIfSet("response-content-disposition", responseContentDispositionBuffer.a());
+     SetExtraFieldIfSet("response-content-encoding", responseContentEncodingBuffer.a());
+     SetExtraFieldIfSet("response-content-language", responseContentLanguageBuffer.a());
+     SetExtraFieldIfSet("response-content-type", responseContentTypeBuffer.a());
+     SetExtraFieldIfSet("response-expires", responseExpiresBuffer.a());
      AddQueryParams(true);
      DetectSigningRegion(url.a(), da);
      ConfigureSigner();
      signer.SetExpires(b);
-     signer.Sign(true, "GET", da.a(), url.a(), base.J, bep, "UNSIGNED-PAYLOAD", bev);
-     BuildRequestUrl(url.a(), bev);
+     signer.Sign(true, "GET", da.a(), url.a(), base.ExtraFields, FormFields, "UNSIGNED-PAYLOAD", ScratchBuffer);
+     BuildRequestUrl(url.a(), ScratchBuffer);
     }
     finally {
-     this.ww();
+     this.FinishTransfer();
     }
-    return bev.a();
+    return ScratchBuffer.a();
    }
     public void GetObject (string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     var range = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    EX(this.GetVersionParam(), versionIdBuffer.a());
-    Ev("If-Match", ifMatchBuffer.a());
-    UP(range);
-    Ev("Range", range.a());
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+    AddFormFieldIfSet("If-Match", ifMatchBuffer.a());
+    BuildRangeHeader(range);
+    AddFormFieldIfSet("Range", range.a());
     try {
-     UN(true);
-     UB(true);
-     this.M(url.a(), 1, "", false);
+     CheckResumeDownload(true);
+     StartDownload(true);
+     this.SendText(url.a(), 1, "", false);
     }
     finally {
-     base.wI();
+     base.ResetForNewTransfer();
     }
-    this.a(contentBuffer, true);
-    etagBuffer.M(Ug("ETag"));
-    contentRangeBuffer.M(Ug("Content-Range"));
+    this.CompleteDownload(contentBuffer, true);
+    etagBuffer.M(FindHeaderValue("ETag"));
+    contentRangeBuffer.M(FindHeaderValue("Content-Range"));
     if (contentRangeBuffer.h()>0) {
      // Keeps only the range part of the header, e.g. "bytes 0-99/200" becomes "0-99/200".
      var idx=contentRangeBuffer.JI("bytes ");
@@ -1237,7 +1237,7 @@ namespace App.Uploads {
    }
     public void GetObjectMetadata (string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var tx=this.CreateObjectInfoFromListing();
     this.FetchObjectHead(a, versionIdBuffer.a(), tx);
     this.ComposeObjects().Clear();
@@ -1252,20 +1252,20 @@ namespace App.Uploads {
    }
     public void GetTorrent (string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
     try {
-     Ey("torrent", "");
-     UB(false);
-     C(url.a(), 1, "");
+     SetExtraField("torrent", "");
+     StartDownload(false);
+     SendText(url.a(), 1, "");
     }
     finally {
-     base.wI();
+     base.ResetForNewTransfer();
     }
     // Torrent content is copied into the buffer only when no output file or stream is set.
-    if (base.E.H()==0&&ben==null)
-     UW(contentBuffer);
+    if (base.Headers.H()==0&&DownloadStream==null)
+     WriteTransferData(contentBuffer);
    }
     public void ConfigureServiceProvider () {
     if (provider==255 && serviceUrlBuffer.h()==0) {
@@ -1281,7 +1281,7 @@ namespace App.Uploads {
     else {
      tx.M(this.GetServiceUrl());
     }
-    C(tx.a(), 1, "");
+    SendText(tx.a(), 1, "");
     this.ObjectListing().Clear();
     this.ParseBucketList();
    }
@@ -1297,8 +1297,8 @@ namespace App.Uploads {
     public void ListParts (string a, string b) {
     CheckProviderSupported(2);
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
-    Eh(b, "UploadId must be specified when calling this method");
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(b, "UploadId must be specified when calling this method");
     ListPartsPage(a, b, maxParts, true, DefaultObjectList(), partNumberMarkerBuffer);
    }
 
@@ -1310,7 +1310,7 @@ namespace App.Uploads {
     int no;
     if (bucketBuffer.h()==0 && M(b)>0)
      throw new ProviderException(202, "The Bucket property must be set if ObjectName is non-empty.");
-    no=base.y(a,1);
+    no=base.ParseHttpMethod(a,1);
     switch (no) {
     case 1: case 3: case 2: case 5: case 6: break;
     default: throw new ProviderException(202, "HttpMethod must be GET, HEAD, POST, PUT, or DELETE.");
@@ -1324,25 +1324,25 @@ namespace App.Uploads {
       BuildObjectUrl(bucketBuffer.a(), b, url);
      }
      if (M(b)>0) {
-      EX(this.GetVersionParam(), versionIdBuffer.a());
+      SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
      }
-     Ev("Content-Disposition", contentDispositionBuffer.a());
+     AddFormFieldIfSet("Content-Disposition", contentDispositionBuffer.a());
      base.Tz(contentTypeBuffer.a());
      // An unsigned custom request sets skipSigning, and the finally block clears it so that later
      // requests are signed again.
      if (signCustomRequest) {
       if (includeContentMd5) includePayloadMd5 = true;
      } else skipSigning = true;
-     j(true, -1, false);
-     C(url.a(), no, c);
+     StartDownload(true, -1, false);
+     SendText(url.a(), no, c);
     }
     finally {
      skipSigning = false;
-     this.ww();
+     this.FinishTransfer();
     }
-    this.a(contentBuffer, true);
-    etagBuffer.M(Ug("ETag"));
-    contentRangeBuffer.M(Ug("Content-Range"));
+    this.CompleteDownload(contentBuffer, true);
+    etagBuffer.M(FindHeaderValue("ETag"));
+    contentRangeBuffer.M(FindHeaderValue("Content-Range"));
     if (contentRangeBuffer.h()>0) {
      var idx=contentRangeBuffer.JI("bytes ");
      if (idx>=0) {
@@ -1351,26 +1351,26 @@ namespace App.Uploads {
     }
     if (base.IsXmlContent()) {
      var h = new TextBuilder();
-     UQ(h);
-     this.RZ(h);
+     GetResponseText(h);
+     this.WriteResponseLog(h);
     }
    }
     public string InitiateMultipartUpload (string a) {
     CheckProviderSupported(2);
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    Ey("uploads", "");
+    SetExtraField("uploads", "");
     base.Tz(contentTypeBuffer.a());
     AddObjectHeaders();
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
     }
     if (storageClassBuffer.h()>0 && provider!=7) {
-     t ("x-amz-storage-class", storageClassBuffer.a());
+     AddFormField ("x-amz-storage-class", storageClassBuffer.a());
     }
-    C(url.a(), 2, "");
+    SendText(url.a(), 2, "");
     base.SetPath("/InitiateMultipartUploadResult/UploadId");
     uploadIdBuffer.M(GetText());
     return uploadIdBuffer.a();
@@ -1379,30 +1379,30 @@ namespace App.Uploads {
     RequireBucket();
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), "", url);
-    Ey("acl", "");
+    SetExtraField("acl", "");
     AddAclHeader();
-    C(url.a(), 5, "");
+    SendText(url.a(), 5, "");
    }
     public void SetObjectAcl (string a) {
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    EX(this.GetVersionParam(), versionIdBuffer.a());
-    Ey("acl", "");
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+    SetExtraField("acl", "");
     AddAclHeader();
-    C(url.a(), 5, "");
+    SendText(url.a(), 5, "");
    }
     public void UploadPart (string a, int b, string c) {
     CheckProviderSupported(2);
     RequireBucket();
-    F(a, "ObjectName must be specified when calling this method", true);
-    Eh(c, "UploadId must be specified when calling this method");
-    if (base.wy()) throw new ProviderException(601, "Encryption is not supported for multipart uploads.");
+    RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
+    RequireNonEmpty(c, "UploadId must be specified when calling this method");
+    if (base.HasEncryptionInput()) throw new ProviderException(601, "Encryption is not supported for multipart uploads.");
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    EE("partNumber", b);
-    Ey("uploadId", c);
+    SetExtraField("partNumber", b);
+    SetExtraField("uploadId", c);
     SendPayload(url.a(), 5, includePartMd5);
    }
    private string GetDefaultRegion() {
@@ -1473,9 +1473,9 @@ namespace App.Uploads {
    }
    private void CheckProviderSupported(int a) {
     if (provider==a) {
-     var vB=bev;
+     var vB=ScratchBuffer;
      vB.C("This method is not supported by the %s provider.", GetProviderName(a));
-     throw new ProviderException(601, bev.a());
+     throw new ProviderException(601, ScratchBuffer.a());
     }
    }
    private bool UseBucketInHost() {
@@ -1493,34 +1493,34 @@ namespace App.Uploads {
     if (aclLevel<0 || aclLevel>=6) return;
     switch (aclLevel) {
     case 1:
-     t("x-amz-acl", "public-read");
+     AddFormField("x-amz-acl", "public-read");
      break;
     case 2:
-     t("x-amz-acl", "public-read-write");
+     AddFormField("x-amz-acl", "public-read-write");
      break;
     case 3:
-     t("x-amz-acl", "authenticated-read");
+     AddFormField("x-amz-acl", "authenticated-read");
      break;
     // Header values for the ACL levels 1 to 5; level 0 and anything outside 0 to 5 falls through
     // to "private", though values below 0 or above 5 return earlier and send no header at all.
     case 4:
-     t("x-amz-acl", "bucket-owner-read");
+     AddFormField("x-amz-acl", "bucket-owner-read");
      break;
     case 5:
-     t("x-amz-acl", "bucket-owner-full-control");
+     AddFormField("x-amz-acl", "bucket-owner-full-control");
      break;
     default:
-     t("x-amz-acl", "private");
+     AddFormField("x-amz-acl", "private");
      break;
     }
    }
    private void AddObjectHeaders () {
     if (contentDispositionBuffer.h()>0) {
-     t("Content-Disposition", contentDispositionBuffer.a());
+     AddFormField("Content-Disposition", contentDispositionBuffer.a());
     }
     AddMetadataHeaders();
     if (useServerSideEncryption && provider==0) {
-     t("x-amz-server-side-encryption", "AES256");
+     AddFormField("x-amz-server-side-encryption", "AES256");
     }
    }
    private void AddMetadataHeaders () {
@@ -1529,7 +1529,7 @@ namespace App.Uploads {
      var item=(GG) metadataItems.k(i);
      tx.M("x-amz-meta-");
      tx.g(item.GetName());
-     t(tx.a(), item.GetValue());
+     AddFormField(tx.a(), item.GetValue());
     }
    }
    protected internal void BuildObjectUrl(string a, string b, TextBuilder c){
@@ -1622,19 +1622,19 @@ namespace App.Uploads {
    private void FetchObjectHead (string a, string b, TEntry c) {
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    EX(this.GetVersionParam(), b);
-    C(url.a(), 3, "");
+    SetExtraFieldIfSet(this.GetVersionParam(), b);
+    SendText(url.a(), 3, "");
     this.FillEntryFromHeaders(a, b, c);
    }
    private void ComputeDigest(int a, string b, ByteBuffer c, bool d, TextBuilder e) {
     // Without base.L the hash is computed locally; with it, the digest context is used and the
     // stream position is put back afterward.
-    if (!base.L) {
+    if (!base.UsePlatformHash) {
      ComputeLocalDigest(a, b, c, d, e);
      return;
     }
     digestContext.j();
-    digestContext.k(base.L);
+    digestContext.k(base.UsePlatformHash);
     digestContext.i(a);
     digestContext.u(!d);
     digestContext.i("CloseInputStreamAfterProcessing=False");
@@ -1645,18 +1645,18 @@ namespace App.Uploads {
     else if (M(b)>0) {
      digestContext.S(b);
     }
-    else if (beo!=null) {
-     len=base.wF();
-     digestContext.o(beo);
+    else if (UploadStream!=null) {
+     len=base.GetUploadPosition();
+     digestContext.o(UploadStream);
     }
-    else if (base.E.H()>0) {
-     digestContext.S(base.d());
+    else if (base.Headers.H()>0) {
+     digestContext.S(base.GetHeaderText());
     }
     else {
      digestContext.N(contentBuffer.m());
     }
     digestContext.C();
-    C(len);
+    SeekUploadStream(len);
     // d selects a base64-encoded digest, as Content-MD5 needs; otherwise a lower-case hex string,
     // as x-amz-content-sha256 needs.
     if (d) e.M(Codec.cF(Codec.j(digestContext.y(), false))); else {
@@ -1690,13 +1690,13 @@ namespace App.Uploads {
       stream=new EncryptStream(b);
       digest=hashAlgorithm.ComputeHash(stream);
      }
-     else if (beo!=null) {
-      var offset=base.wF();
-      digest=hashAlgorithm.ComputeHash(beo);
-      C(offset);
+     else if (UploadStream!=null) {
+      var offset=base.GetUploadPosition();
+      digest=hashAlgorithm.ComputeHash(UploadStream);
+      SeekUploadStream(offset);
      }
-     else if (base.E.H()>0) {
-      stream=new EncryptStream(base.d());
+     else if (base.Headers.H()>0) {
+      stream=new EncryptStream(base.GetHeaderText());
       digest=hashAlgorithm.ComputeHash(stream);
      }
      else {
@@ -1820,59 +1820,59 @@ namespace App.Uploads {
      (a==2 && versionMarkerBuffer.h()>0) ||
      markerBuffer.h()>0 );
     BuildObjectUrl(bucketBuffer.a(), "", url);
-    EX("delimiter", prefixBuffer.a());
-    EX("prefix", listPrefixBuffer.a());
+    SetExtraFieldIfSet("delimiter", prefixBuffer.a());
+    SetExtraFieldIfSet("prefix", listPrefixBuffer.a());
     StringList temp;
     TEntry item;
     switch (a) {
      case 0:
      if (doSimple) {
-      Ey(useLegacyListObjectsApi ? "marker" : "continuation-token", markerBuffer.a());
+      SetExtraField(useLegacyListObjectsApi ? "marker" : "continuation-token", markerBuffer.a());
      }
      if (!useLegacyListObjectsApi) {
-      Ey("fetch-owner", "true");
-      EE("list-type", 2);
+      SetExtraField("fetch-owner", "true");
+      SetExtraField("list-type", 2);
      }
-     W(maxObjects>0, "max-keys", maxObjects);
+     SetExtraFieldIf(maxObjects>0, "max-keys", maxObjects);
      break;
     case 1:
      if (doSimple) {
       temp=new StringList();
       // If the marker holds no separator, the whole value is sent as the key marker alone.
-      s(markerBuffer.a(), "<#[|]#>", temp);
+      SplitList(markerBuffer.a(), "<#[|]#>", temp);
       if (temp.A()>1) {
-       Ey("key-marker", temp.O(0));
-       Ey("upload-id-marker", temp.O(1));
+       SetExtraField("key-marker", temp.O(0));
+       SetExtraField("upload-id-marker", temp.O(1));
       }
       else {
-       Ey("key-marker", markerBuffer.a());
+       SetExtraField("key-marker", markerBuffer.a());
       }
      }
-     W(maxObjects>0, "max-uploads", maxObjects);
-     Ey("uploads", "");
+     SetExtraFieldIf(maxObjects>0, "max-uploads", maxObjects);
+     SetExtraField("uploads", "");
      break;
     case 2:
      if (doSimple) {
       temp=new StringList();
-      s(versionMarkerBuffer.a(), "<#[|]#>", temp);
+      SplitList(versionMarkerBuffer.a(), "<#[|]#>", temp);
       if (temp.A()>1) {
        // Google Storage uses marker and generation-marker for version paging, where the other
        // providers use key-marker and version-id-marker.
-       Ey(provider!=2 ? "key-marker" : "marker", temp.O(0));
-       Ey(provider!=2 ? "version-id-marker" : "generation-marker", temp.O(1));
+       SetExtraField(provider!=2 ? "key-marker" : "marker", temp.O(0));
+       SetExtraField(provider!=2 ? "version-id-marker" : "generation-marker", temp.O(1));
       }
       else {
-       Ey(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.a());
+       SetExtraField(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.a());
       }
      }
-     W(maxObjects>0, "max-keys", maxObjects);
-     Ey("versions", "");
+     SetExtraFieldIf(maxObjects>0, "max-keys", maxObjects);
+     SetExtraField("versions", "");
      break;
     }
-    C(url.a(), 1, "");
+    SendText(url.a(), 1, "");
     // Entries from the previous page are kept only for a continued listing of the same type, so
     // repeated calls add up the results instead of replacing them.
-    if (!(base.U && lastListType==a && doSimple)) {
+    if (!(base.AccumulatePages && lastListType==a && doSimple)) {
      this.ComposeObjects().Clear();
     }
     switch (a) {
@@ -1936,10 +1936,10 @@ namespace App.Uploads {
    private void ListPartsPage (string a, string b, int c, bool d, EntryList e, TextBuilder f) {
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.a(), a, url);
-    Ey("uploadId", b);
-    W(c>0, "max-parts", c);
-    EX("part-number-marker", f.a());
-    C(url.a(), 1, "");
+    SetExtraField("uploadId", b);
+    SetExtraFieldIf(c>0, "max-parts", c);
+    SetExtraFieldIfSet("part-number-marker", f.a());
+    SendText(url.a(), 1, "");
     if (f.h()==0) {
      e.Clear();
     }
@@ -2009,7 +2009,7 @@ namespace App.Uploads {
      FillBucket(ctx.a(), owner, dispName, item);
      this.ObjectListing().Add(item);
      this.FireBucketList(item.GetName(), item.GetCreationDate(), item.GetOwnerName(), item.GetOwnerId());
-     base.wo();
+     base.ThrowIfInterrupted();
     }
    }
    private void FillBucket(string a, string b, string c, TBucket d){
@@ -2044,7 +2044,7 @@ namespace App.Uploads {
       FillListEntry(url.a(), tx);
       this.ComposeObjects().Add(tx);
       FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
-      base.wo();
+      base.ThrowIfInterrupted();
      }
      else if (b && T("CommonPrefixes", GetName())==0) {
       for(int kdx=GetChildCount(), pdx=1;pdx<=kdx;pdx++) {
@@ -2060,7 +2060,7 @@ namespace App.Uploads {
     var doVersion = T("Version", GetName())==0;
     var version = "";
     if (!doVersion) {
-     version=Ug("x-amz-version-id");
+     version=FindHeaderValue("x-amz-version-id");
      if (M(version)>0) doVersion = true;
     }
     bool notDeleted;
@@ -2119,13 +2119,13 @@ namespace App.Uploads {
     }
    }
    private void FillEntryFromHeaders(string a, string b, TEntry c){
-    c.SetDeleteMarker(g("true", Ug("x-amz-delete-marker"))==0);
-    c.SetETag(Ug("ETag"));
-    c.SetLastModified(Ug("Last-Modified"));
+    c.SetDeleteMarker(g("true", FindHeaderValue("x-amz-delete-marker"))==0);
+    c.SetETag(FindHeaderValue("ETag"));
+    c.SetLastModified(FindHeaderValue("Last-Modified"));
     c.SetKey(a);
-    c.SetSize(base.e(Ug("Content-Length")));
-    c.SetStorageClass(Ug(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
-    c.SetVersionId(M(b)!=0 ? b : Ug("x-amz-version-id"));
+    c.SetSize(base.e(FindHeaderValue("Content-Length")));
+    c.SetStorageClass(FindHeaderValue(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
+    c.SetVersionId(M(b)!=0 ? b : FindHeaderValue("x-amz-version-id"));
     // An object with no storage-class header is reported as STANDARD.
     if (M(c.GetStorageClass())==0) {
      c.SetStorageClass("STANDARD");
@@ -2171,7 +2171,7 @@ namespace App.Uploads {
     bool mustAbort = false;
     try {
      beq = true;
-     base.wt();
+     base.ResetForNewTransfer();
      // An empty resume id starts a new multipart upload at part 1; a non-empty one, from
      // SetResumableUploadState, carries on the existing upload from resumePartNumber.
      if (resumeUploadIdBuffer.h()==0) {
@@ -2180,66 +2180,66 @@ namespace App.Uploads {
      }
      // bej counts the bytes already sent in earlier parts, so a resumed upload only sends the
      // rest; when every byte has gone it goes straight to completion.
-     if (bej<b) {
-      if ((b>0 || beo!=null) && base.wy()) {
-       UU(id);
-       t(id.a(), true, contentBuffer, beo);
+     if (StartByte<b) {
+      if ((b>0 || UploadStream!=null) && base.HasEncryptionInput()) {
+       LoadTempFileText(id);
+       ProcessEncryption(id.a(), true, contentBuffer, UploadStream);
        mustAbort = true;
-       b=US(id.a());
+       b=GetRemoteFileSize(id.a());
       }
       partObjectNameBuffer.M(a);
-      m(b, contentBuffer, id.a());
+      UploadFragments(b, contentBuffer, id.a());
      }
      // The counters are cleared only after completion succeeds, so if an exception is thrown,
      // GetResumableUploadState still returns a state that can resume the upload.
      CompleteUpload(a, resumeUploadIdBuffer.a());
-     bej = 0;
+     StartByte = 0;
      resumePartNumber = 0;
      resumeUploadIdBuffer.x();
     }
     finally {
      beq = false;
      partObjectNameBuffer.x();
-     if (mustAbort) Ue(id.a());
-     this.ww();
+     if (mustAbort) DeleteLocalFile(id.a());
+     this.FinishTransfer();
     }
    }
    protected internal void SendPayload (string a, int b, bool c) {
-    base.wb();
+    base.CheckLocalFileReadable();
     var id = new TextBuilder();
     bool mustAbort = false;
-    var l = UH(contentBuffer);
+    var l = GetRemainingUploadLength(contentBuffer);
     // For encrypted content the payload is written to a temporary store first, so its length and
     // hashes match the bytes actually sent; the store is dropped in finally.
-    if ((l>0 || beo!=null) && base.wy()) {
-     UU(id);
-     t (id.a(), true, contentBuffer, beo);
+    if ((l>0 || UploadStream!=null) && base.HasEncryptionInput()) {
+     LoadTempFileText(id);
+     ProcessEncryption (id.a(), true, contentBuffer, UploadStream);
      mustAbort = true;
-     l = US(id.a());
+     l = GetRemoteFileSize(id.a());
     }
     try {
-     UJ(l);
+     BeginProgress(l);
      if (c) {
       var s = new TextBuilder();
       ComputeDigest(7, id.a(), null, true, s);
-      t("Content-MD5", s.a());
+      AddFormField("Content-MD5", s.a());
      }
      // The SHA-256 payload hash is computed before sending because signing needs it;
      // AddContentHashHeaders computes it only when it is still empty.
      ComputeDigest(2, id.a(), null, false, payloadHashBuffer);
-     var hasData = Ui(id.a());
+     var hasData = TryReadLocalFile(id.a());
      if (hasData) {
-      p(a, b, contentBuffer.P(), contentBuffer.l(), true);
+      SendData(a, b, contentBuffer.P(), contentBuffer.l(), true);
      }
      else {
-      C(a, b, "");
+      SendText(a, b, "");
      }
     }
     finally {
-     base.wr();
-     if (mustAbort) Ue(id.a());
+     base.EndProgressScope();
+     if (mustAbort) DeleteLocalFile(id.a());
      beq = false;
-     this.ww();
+     this.FinishTransfer();
     }
    }
    protected internal void RequireBucket() {
@@ -2255,22 +2255,22 @@ namespace App.Uploads {
     try {
      var url = new TextBuilder();
      BuildObjectUrl(bucketBuffer.a(), partObjectNameBuffer.a(), url);
-     EE("partNumber", resumePartNumber);
-     Ey("uploadId", resumeUploadIdBuffer.a());
+     SetExtraField("partNumber", resumePartNumber);
+     SetExtraField("uploadId", resumeUploadIdBuffer.a());
      if (includeObjectMd5) {
       var s = new TextBuilder();
       ComputeDigest(7, "", a, true, s);
-      t("Content-MD5", s.a());
+      AddFormField("Content-MD5", s.a());
      }
      ComputeDigest(2, "", a, false, payloadHashBuffer);
-     p(url.a(), 5, a.m(), a.l(), true);
+     SendData(url.a(), 5, a.m(), a.l(), true);
      // Both counters advance only after the part request returns, so a failed part is not counted
      // and gets resent on resume.
-     bej += a.l();
+     StartByte += a.l();
      resumePartNumber++;
     }
     finally {
-     this.ww();
+     this.FinishTransfer();
     }
    }
    private string GetVersionParam() {
@@ -2280,8 +2280,8 @@ namespace App.Uploads {
     for(int i=0;i<queryParams.N();i++) {
      HeaderEntry pair=(HeaderEntry) queryParams.k(i);
      // For presigned URLs, query parameters already added are not added twice.
-     if (a && EC(base.J, pair.j())) continue;
-     Ey (pair.j(), pair.m());
+     if (a && ContainsEntry(base.ExtraFields, pair.j())) continue;
+     SetExtraField (pair.j(), pair.m());
     }
    }
    private void BuildRequestUrl (string a, TextBuilder b) {
@@ -2290,7 +2290,7 @@ namespace App.Uploads {
     int pos=b.JK('?');
     if (pos>-1) {
      var e1=new StringList();
-     s(b.JE(pos+1), "&", e1);
+     SplitList(b.JE(pos+1), "&", e1);
      b.h(0, pos);
      var item=new TextBuilder();
      var data=new TextBuilder();
@@ -2307,16 +2307,16 @@ namespace App.Uploads {
       }
       else
        continue;
-      Ey(item.a(), data.a());
+      SetExtraField(item.a(), data.a());
      }
     }
 
     // DigitalOcean upload ids are sent with "~" unescaped so the query string matches the one that
     // was signed.
     if (provider==1) {
-     int i=EI(base.J, "uploadId");
+     int i=IndexOfEntry(base.ExtraFields, "uploadId");
      if (i>-1) {
-      var field=(HeaderEntry) base.J.k(i);
+      var field=(HeaderEntry) base.ExtraFields.k(i);
       var n=new TextBuilder();
       n.M(field.m());
       n.j("%7E","~");
@@ -2324,8 +2324,8 @@ namespace App.Uploads {
      }
     }
 
-    for(int i=0;i<base.J.N();i++) {
-     var field=(HeaderEntry) base.J.k(i);
+    for(int i=0;i<base.ExtraFields.N();i++) {
+     var field=(HeaderEntry) base.ExtraFields.k(i);
      b.N ( i>0 ? '&' : '?' );
      b.JN(field.j());
      // Subresource names such as "acl" are written without "=value".
@@ -2339,8 +2339,8 @@ namespace App.Uploads {
     if (includePayloadMd5) {
      var stream=new ByteBuffer();
      stream.m(a, b);
-     ComputeDigest(7, "", stream, true, bev);
-     t("Content-MD5", bev.a());
+     ComputeDigest(7, "", stream, true, ScratchBuffer);
+     AddFormField("Content-MD5", ScratchBuffer.a());
     }
     // ww empties payloadHashBuffer after each request, so each request either reuses a hash
     // computed earlier or hashes its own body here.
@@ -2349,7 +2349,7 @@ namespace App.Uploads {
      h.X(a, b);
      SignatureBuilder.HashSha256Hex(h, payloadHashBuffer);
     }
-    t("x-amz-content-sha256", payloadHashBuffer.a());
+    AddFormField("x-amz-content-sha256", payloadHashBuffer.a());
    }
    private void AddRequestHeaders () {
     var v = new TextBuilder();
@@ -2361,19 +2361,19 @@ namespace App.Uploads {
     if (useEc2RoleCredentials && provider==0 && !profileCredentialsLoaded) {
      LoadInstanceCredentials();
     }
-    t("x-amz-s3-version", "2009-02-01");
+    AddFormField("x-amz-s3-version", "2009-02-01");
     if (userTokenBuffer.h()>0 && provider==0) {
      v.C("{UserToken}%s", userTokenBuffer.a());
-     t("x-amz-security-token", v.a());
+     AddFormField("x-amz-security-token", v.a());
     }
     if (productTokenBuffer.h()>0 && provider==0) {
      v.C("{ProductToken}%s", productTokenBuffer.a());
-     t("x-amz-security-token", v.a());
+     AddFormField("x-amz-security-token", v.a());
     }
     // A session token replaces any user or product token header set above, because t is called for
     // the same header name again.
     if (sessionTokenBuffer.h()>0 && provider!=2) {
-     t("x-amz-security-token", sessionTokenBuffer.a());
+     AddFormField("x-amz-security-token", sessionTokenBuffer.a());
     }
     var h = new LineReader();
     HeaderEntry item = null;
@@ -2390,7 +2390,7 @@ namespace App.Uploads {
       v.JA(pos+1);
       v.C();
       item.j(v.a());
-      this.bep.Add(item);
+      this.FormFields.Add(item);
      }
      else if (item!=null) {
       v.C();
@@ -2400,8 +2400,8 @@ namespace App.Uploads {
     }
     // For Google Storage with HMAC project credentials, x-amz- headers are renamed to x-goog-.
     if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
-     for(int i=0;i<this.bep.N();i++) {
-      item=(HeaderEntry) this.bep.k(i);
+     for(int i=0;i<this.FormFields.N();i++) {
+      item=(HeaderEntry) this.FormFields.k(i);
       item.S("x-amz-", "x-goog-");
      }
     }
@@ -2502,7 +2502,7 @@ namespace App.Uploads {
     // Google project credentials skip SigV4 and pass the secret directly; skipSigning only affects
     // the SigV4 path.
     if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
-     t("x-goog-project-id", projectIdBuffer.a());
+     AddFormField("x-goog-project-id", projectIdBuffer.a());
      bO(secretKeyBuffer.a());
     }
     else {
@@ -2510,18 +2510,18 @@ namespace App.Uploads {
      var doc = new TextBuilder();
      var host = new TextBuilder();
      var signature = new TextBuilder();
-     X(a, doc);
+     GetHttpMethodName(a, doc);
      DetectSigningRegion(b, host);
      ConfigureSigner();
-     signer.Sign(false, doc.a(), host.a(), b, base.J, bep, payloadHashBuffer.a(), signature);
+     signer.Sign(false, doc.a(), host.a(), b, base.ExtraFields, FormFields, payloadHashBuffer.a(), signature);
      bO(signature.a());
     }
    }
    private void ApplyHeaders () {
     var doc = new TextBuilder();
     HeaderEntry item = null;
-    for (int i=0;i<this.bep.N();i++) {
-     item=(HeaderEntry) this.bep.k(i);
+    for (int i=0;i<this.FormFields.N();i++) {
+     item=(HeaderEntry) this.FormFields.k(i);
      doc.g(item.j());
      doc.g(": ");
      doc.g(item.m());
@@ -2548,14 +2548,14 @@ namespace App.Uploads {
      else {
       this.TV(StorageParser.G);
      }
-     this.N(b, g);
+     this.SendRequest(b, g);
     }
     finally {
      // During multipart work beq is set so that per-part requests do not reset the shared upload
      // state.
-     if (!beq) base.wt();
-     base.wh();
-     this.ww();
+     if (!beq) base.ResetForNewTransfer();
+     base.LogExchange();
+     this.FinishTransfer();
     }
    }
    protected internal override void FinishTransfer() {
@@ -2597,10 +2597,10 @@ namespace App.Uploads {
    // AWS can return a 200 status code, even if the request failed. It will send the
    // error in XML though.
     if (base.MoveToPath("/Error/Code")) {
-     bev.x();
-     this.UQ(bev);
-     bev.C();
-     this.ThrowResponseError(bev);
+     ScratchBuffer.x();
+     this.GetResponseText(ScratchBuffer);
+     ScratchBuffer.C();
+     this.ThrowResponseError(ScratchBuffer);
     }
    }
     protected internal override string MaskAccessKey (string a) {

@@ -506,14 +506,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=s3Client.TV();
           s3Client.SetAccessKey(settings.e());
           s3Client.SetSessionToken(settings.UG());
-          s3Client.e(timeout);
-          s3Client.P(accessKey.a());
-          s3Client.S(encryptionIv.a());
-          s3Client.H(encryptionKey.a());
-          s3Client.W(overwrite);
+          s3Client.SetEncryptionAlgorithm(timeout);
+          s3Client.SetLocalFile(accessKey.a());
+          s3Client.SetEncryptionIV(encryptionIv.a());
+          s3Client.SetEncryptionKey(encryptionKey.a());
+          s3Client.SetOverwrite(overwrite);
           ApplyLocalHost(s3Client);
-          s3Client.l(localFile);
-          s3Client.V(startByte);
+          s3Client.SetHeaders(localFile);
+          s3Client.SetStartByte(startByte);
           s3Client.cG(d());
           break;
         case 6:
@@ -529,15 +529,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=azureBlobClient.TV();
           azureBlobClient.SetAccessKey(settings.e());
           azureBlobClient.SetAccountName(settings.i());
-          ((PathParser)azureBlobClient).e(timeout);
-          ((PathParser)azureBlobClient).P(accessKey.a());
-          azureBlobClient.S(encryptionIv.a());
-          ((PathParser)azureBlobClient).H(encryptionKey.a());
-          azureBlobClient.W(overwrite);
+          ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
+          ((PathParser)azureBlobClient).SetLocalFile(accessKey.a());
+          azureBlobClient.SetEncryptionIV(encryptionIv.a());
+          ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.a());
+          azureBlobClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureBlobClient);
-          azureBlobClient.l(localFile);
+          azureBlobClient.SetHeaders(localFile);
           azureBlobClient.SetPrefix("");
-          azureBlobClient.V(startByte);
+          azureBlobClient.SetStartByte(startByte);
           azureBlobClient.cG(d());
           break;
         case 11:
@@ -553,14 +553,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=azureFileClient.TV();
           ((FileStoreBase)azureFileClient).o(settings.e());
           azureFileClient.k(settings.i());
-          azureFileClient.e(timeout);
-          azureFileClient.P(accessKey.a());
-          ((PathParser)azureFileClient).S(encryptionIv.a());
-          azureFileClient.H(encryptionKey.a());
-          azureFileClient.W(overwrite);
+          azureFileClient.SetEncryptionAlgorithm(timeout);
+          azureFileClient.SetLocalFile(accessKey.a());
+          ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.a());
+          azureFileClient.SetEncryptionKey(encryptionKey.a());
+          azureFileClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureFileClient);
-          azureFileClient.l(localFile);
-          azureFileClient.V(startByte);
+          azureFileClient.SetHeaders(localFile);
+          azureFileClient.SetStartByte(startByte);
           azureFileClient.cG(d());
           break;
         case 12:
@@ -576,14 +576,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=b2Client.TV();
           ((B2Client)b2Client).SetApplicationKeyId(settings.m());
           b2Client.SetApplicationKey(settings.V());
-          b2Client.e(timeout);
-          b2Client.P(accessKey.a());
-          b2Client.S(encryptionIv.a());
-          ((PathParser)b2Client).H(encryptionKey.a());
-          ((PathParser)b2Client).W(overwrite);
-          b2Client.l(localFile);
+          b2Client.SetEncryptionAlgorithm(timeout);
+          b2Client.SetLocalFile(accessKey.a());
+          b2Client.SetEncryptionIV(encryptionIv.a());
+          ((PathParser)b2Client).SetEncryptionKey(encryptionKey.a());
+          ((PathParser)b2Client).SetOverwrite(overwrite);
+          b2Client.SetHeaders(localFile);
           ApplyLocalHost(b2Client);
-          b2Client.V(startByte);
+          b2Client.SetStartByte(startByte);
           b2Client.cG(d());
           break;
         case 1:
@@ -598,14 +598,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.pA(sslSettings);
           remoteInfo=cloudDriveClient.TV();
           cloudDriveClient.bO(localPath.a());
-          cloudDriveClient.e(timeout);
-          cloudDriveClient.P(accessKey.a());
-          cloudDriveClient.S(encryptionIv.a());
-          ((PathParser)cloudDriveClient).H(encryptionKey.a());
-          cloudDriveClient.W(overwrite);
-          cloudDriveClient.l(localFile);
+          cloudDriveClient.SetEncryptionAlgorithm(timeout);
+          cloudDriveClient.SetLocalFile(accessKey.a());
+          cloudDriveClient.SetEncryptionIV(encryptionIv.a());
+          ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.a());
+          cloudDriveClient.SetOverwrite(overwrite);
+          cloudDriveClient.SetHeaders(localFile);
           ApplyLocalHost(cloudDriveClient);
-          cloudDriveClient.V(startByte);
+          cloudDriveClient.SetStartByte(startByte);
           cloudDriveClient.cG(d());
           break;
         case 8:
@@ -621,14 +621,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=digitalOceanClient.TV();
           digitalOceanClient.SetAccessKey(settings.e());
           digitalOceanClient.SetSessionToken(settings.UG());
-          digitalOceanClient.e(timeout);
-          digitalOceanClient.P(accessKey.a());
-          digitalOceanClient.S(encryptionIv.a());
-          digitalOceanClient.H(encryptionKey.a());
-          digitalOceanClient.W(overwrite);
+          digitalOceanClient.SetEncryptionAlgorithm(timeout);
+          digitalOceanClient.SetLocalFile(accessKey.a());
+          digitalOceanClient.SetEncryptionIV(encryptionIv.a());
+          digitalOceanClient.SetEncryptionKey(encryptionKey.a());
+          digitalOceanClient.SetOverwrite(overwrite);
           ApplyLocalHost(digitalOceanClient);
-          digitalOceanClient.l(localFile);
-          digitalOceanClient.V(startByte);
+          digitalOceanClient.SetHeaders(localFile);
+          digitalOceanClient.SetStartByte(startByte);
           digitalOceanClient.cG(d());
           break;
         case 2:
@@ -643,14 +643,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudSyncClient.pA(sslSettings);
           remoteInfo=cloudSyncClient.TV();
           cloudSyncClient.bO(localPath.a());
-          cloudSyncClient.e(timeout);
-          cloudSyncClient.P(accessKey.a());
-          cloudSyncClient.S(encryptionIv.a());
-          ((PathParser)cloudSyncClient).H(encryptionKey.a());
-          cloudSyncClient.l(localFile);
+          cloudSyncClient.SetEncryptionAlgorithm(timeout);
+          cloudSyncClient.SetLocalFile(accessKey.a());
+          cloudSyncClient.SetEncryptionIV(encryptionIv.a());
+          ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.a());
+          cloudSyncClient.SetHeaders(localFile);
           ApplyLocalHost(cloudSyncClient);
-          cloudSyncClient.W(overwrite);
-          cloudSyncClient.V(startByte);
+          cloudSyncClient.SetOverwrite(overwrite);
+          cloudSyncClient.SetStartByte(startByte);
           cloudSyncClient.cG(d());
           break;
         case 3:
@@ -665,14 +665,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.pA(sslSettings);
           remoteInfo=googleDriveClient.TV();
           googleDriveClient.bO(localPath.a());
-          googleDriveClient.e(timeout);
-          googleDriveClient.P(accessKey.a());
-          ((PathParser)googleDriveClient).S(encryptionIv.a());
-          ((PathParser)googleDriveClient).H(encryptionKey.a());
-          googleDriveClient.l(localFile);
+          googleDriveClient.SetEncryptionAlgorithm(timeout);
+          googleDriveClient.SetLocalFile(accessKey.a());
+          ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.a());
+          ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.a());
+          googleDriveClient.SetHeaders(localFile);
           ApplyLocalHost(googleDriveClient);
-          googleDriveClient.W(overwrite);
-          googleDriveClient.V(startByte);
+          googleDriveClient.SetOverwrite(overwrite);
+          googleDriveClient.SetStartByte(startByte);
           googleDriveClient.cG(d());
           break;
         case 9:
@@ -689,15 +689,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetAccessKey(settings.e());
           googleStorageClient.SetSecretKeyBuffer(localPath.a());
           googleStorageClient.SetSessionToken(settings.UG());
-          googleStorageClient.e(timeout);
-          ((PathParser)googleStorageClient).P(accessKey.a());
-          googleStorageClient.S(encryptionIv.a());
-          googleStorageClient.H(encryptionKey.a());
-          googleStorageClient.W(overwrite);
+          googleStorageClient.SetEncryptionAlgorithm(timeout);
+          ((PathParser)googleStorageClient).SetLocalFile(accessKey.a());
+          googleStorageClient.SetEncryptionIV(encryptionIv.a());
+          googleStorageClient.SetEncryptionKey(encryptionKey.a());
+          googleStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(googleStorageClient);
-          googleStorageClient.l(localFile);
+          googleStorageClient.SetHeaders(localFile);
           googleStorageClient.SetResponseCacheControl(settings.W());
-          googleStorageClient.V(startByte);
+          googleStorageClient.SetStartByte(startByte);
           googleStorageClient.cG(d());
           break;
         case 10:
@@ -713,15 +713,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=hdfsClient.TV();
           hdfsClient.SetAuthMechanism(settings.b());
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.a());
-          hdfsClient.e(timeout);
-          hdfsClient.P(accessKey.a());
-          ((PathParser)hdfsClient).S(encryptionIv.a());
-          ((PathParser)hdfsClient).H(encryptionKey.a());
-          hdfsClient.W(overwrite);
+          hdfsClient.SetEncryptionAlgorithm(timeout);
+          hdfsClient.SetLocalFile(accessKey.a());
+          ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.a());
+          ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.a());
+          hdfsClient.SetOverwrite(overwrite);
           ApplyLocalHost(hdfsClient);
-          hdfsClient.l(localFile);
+          hdfsClient.SetHeaders(localFile);
           hdfsClient.SetGroup(settings.r());
-          hdfsClient.V(startByte);
+          hdfsClient.SetStartByte(startByte);
           hdfsClient.SetBasePath(settings.f());
           ((HdfsClientCore)hdfsClient).SetAuthUser(settings.UU());
           hdfsClient.cG(d());
@@ -739,14 +739,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=ibmClient.TV();
           ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.e());
           ibmClient.SetSessionToken(settings.UG());
-          ibmClient.e(timeout);
-          ibmClient.P(accessKey.a());
-          ibmClient.S(encryptionIv.a());
-          ibmClient.H(encryptionKey.a());
-          ibmClient.W(overwrite);
+          ibmClient.SetEncryptionAlgorithm(timeout);
+          ibmClient.SetLocalFile(accessKey.a());
+          ibmClient.SetEncryptionIV(encryptionIv.a());
+          ibmClient.SetEncryptionKey(encryptionKey.a());
+          ibmClient.SetOverwrite(overwrite);
           ApplyLocalHost(ibmClient);
-          ibmClient.l(localFile);
-          ibmClient.V(startByte);
+          ibmClient.SetHeaders(localFile);
+          ibmClient.SetStartByte(startByte);
           ibmClient.cG(d());
           break;
         case 14:
@@ -762,14 +762,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=linodeClient.TV();
           linodeClient.SetAccessKey(settings.e());
           linodeClient.SetSessionToken(settings.UG());
-          linodeClient.e(timeout);
-          linodeClient.P(accessKey.a());
-          linodeClient.S(encryptionIv.a());
-          linodeClient.H(encryptionKey.a());
-          linodeClient.W(overwrite);
+          linodeClient.SetEncryptionAlgorithm(timeout);
+          linodeClient.SetLocalFile(accessKey.a());
+          linodeClient.SetEncryptionIV(encryptionIv.a());
+          linodeClient.SetEncryptionKey(encryptionKey.a());
+          linodeClient.SetOverwrite(overwrite);
           ApplyLocalHost(linodeClient);
-          linodeClient.l(localFile);
-          linodeClient.V(startByte);
+          linodeClient.SetHeaders(localFile);
+          linodeClient.SetStartByte(startByte);
           linodeClient.cG(d());
           break;
         case 4:
@@ -784,14 +784,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.pA(sslSettings);
           remoteInfo=sessionClient.TV();
           sessionClient.bO(localPath.a());
-          sessionClient.e(timeout);
-          sessionClient.P(accessKey.a());
-          sessionClient.S(encryptionIv.a());
-          ((PathParser)sessionClient).H(encryptionKey.a());
-          sessionClient.l(localFile);
+          sessionClient.SetEncryptionAlgorithm(timeout);
+          sessionClient.SetLocalFile(accessKey.a());
+          sessionClient.SetEncryptionIV(encryptionIv.a());
+          ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.a());
+          sessionClient.SetHeaders(localFile);
           ApplyLocalHost(sessionClient);
-          ((PathParser)sessionClient).W(overwrite);
-          sessionClient.V(startByte);
+          ((PathParser)sessionClient).SetOverwrite(overwrite);
+          sessionClient.SetStartByte(startByte);
           sessionClient.cG(d());
           break;
         case 7:
@@ -807,14 +807,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=objectStorageClient.TV();
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.e());
           objectStorageClient.SetSessionToken(settings.UG());
-          objectStorageClient.e(timeout);
-          objectStorageClient.P(accessKey.a());
-          objectStorageClient.S(encryptionIv.a());
-          objectStorageClient.H(encryptionKey.a());
-          objectStorageClient.W(overwrite);
+          objectStorageClient.SetEncryptionAlgorithm(timeout);
+          objectStorageClient.SetLocalFile(accessKey.a());
+          objectStorageClient.SetEncryptionIV(encryptionIv.a());
+          objectStorageClient.SetEncryptionKey(encryptionKey.a());
+          objectStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(objectStorageClient);
-          objectStorageClient.l(localFile);
-          objectStorageClient.V(startByte);
+          objectStorageClient.SetHeaders(localFile);
+          objectStorageClient.SetStartByte(startByte);
           objectStorageClient.cG(d());
           break;
         default:throw new ProviderException(601,"The specified ServiceProvider is not supported.");
@@ -869,7 +869,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
           s3Client.SetBucketName(s3Bucket.a());
           s3Client.DeleteObject(s3Key.a());
@@ -889,7 +889,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           digitalOceanClient.DeleteObject(oceanKey.a());
@@ -918,7 +918,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           objectStorageClient.DeleteObject(storeKey.a());
@@ -947,70 +947,70 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder s3Key=new TextBuilder();
           // The stream is passed even when null, so a client reused from an earlier stream
           // download gets the current value.
-          s3Client.o(downloadStream);
-          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          s3Client.SetDownloadStream(downloadStream);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
           s3Client.SetBucketName(s3Bucket.a());
           s3Client.GetObject(s3Key.a());
           break;
         case 6:
-          azureBlobClient.o(downloadStream);
+          azureBlobClient.SetDownloadStream(downloadStream);
           azureBlobClient.SetMarker(path.a());
           break;
         case 11:
-          azureFileClient.o(downloadStream);
+          azureFileClient.SetDownloadStream(downloadStream);
           azureFileClient.RemoveFileObject(path.a());
           break;
         case 12:
-          b2Client.o(downloadStream);
+          b2Client.SetDownloadStream(downloadStream);
           b2Client.DeleteObject(path.a());
           break;
         case 1:
-          cloudDriveClient.o(downloadStream);
+          cloudDriveClient.SetDownloadStream(downloadStream);
           cloudDriveClient.e(path.a());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          digitalOceanClient.o(downloadStream);
-          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          digitalOceanClient.SetDownloadStream(downloadStream);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           digitalOceanClient.GetObject(oceanKey.a());
           break;
         case 2:
-          cloudSyncClient.o(downloadStream);
+          cloudSyncClient.SetDownloadStream(downloadStream);
           cloudSyncClient.b(path.a());
           break;
         case 3:
-          googleDriveClient.o(downloadStream);
+          googleDriveClient.SetDownloadStream(downloadStream);
           googleDriveClient.SetParentIds(path.a());
           break;
         case 9:
-          googleStorageClient.o(downloadStream);
+          googleStorageClient.SetDownloadStream(downloadStream);
           googleStorageClient.DeleteFolder(path.a());
           break;
         case 10:
-          hdfsClient.o(downloadStream);
+          hdfsClient.SetDownloadStream(downloadStream);
           hdfsClient.ContainsName(path.a());
           break;
         case 13:
-          ibmClient.o(downloadStream);
+          ibmClient.SetDownloadStream(downloadStream);
           ibmClient.SetAccessKey(path.a());
           break;
         case 14:
-          linodeClient.o(downloadStream);
+          linodeClient.SetDownloadStream(downloadStream);
           linodeClient.SetContentDisposition(path.a());
           break;
         case 4:
-          sessionClient.o(downloadStream);
+          sessionClient.SetDownloadStream(downloadStream);
           sessionClient.ReplaceHistory(path.a());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          objectStorageClient.o(downloadStream);
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          objectStorageClient.SetDownloadStream(downloadStream);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           objectStorageClient.GetObject(storeKey.a());
@@ -1027,7 +1027,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Prefix=new TextBuilder();
-          PathParser.b(path.a(),s3Bucket,s3Prefix,true);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Prefix,true);
           // An empty bucket part lists at account level through ConfigureServiceProvider, with no
           // prefix handling.
           if (s3Bucket.h()==0) {
@@ -1075,7 +1075,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanPrefix=new TextBuilder();
-          PathParser.b(path.a(),oceanBucket,oceanPrefix,true);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanPrefix,true);
           if (oceanBucket.h()==0) {
             digitalOceanClient.ConfigureServiceProvider();
           } else {
@@ -1126,7 +1126,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storePrefix=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storePrefix,true);
+          PathParser.SplitPath(path.a(),storeBucket,storePrefix,true);
           if (storeBucket.h()==0) {
             objectStorageClient.ConfigureServiceProvider();
           } else {
@@ -1166,10 +1166,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       ResolveRemotePath(directory,remoteDirectory.a(),path);
       switch (serviceProvider) {
         case 0:
-          ((PathParser)s3Client).r().S(); ((PathParser)s3Client).m((TransferStream)null);
+          ((PathParser)s3Client).r().S(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
           s3Client.SetBucketName(s3Bucket.a());
           if (s3Key.h()==0) {
             s3Client.CreateBucket();
@@ -1181,27 +1181,27 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
-          ((PathParser)azureBlobClient).r().S(); ((PathParser)azureBlobClient).m((TransferStream)null);
+          ((PathParser)azureBlobClient).r().S(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
           azureBlobClient.ClearDirectory(path.a());
           break;
         case 11:
           azureFileClient.DeleteItem(path.a());
           break;
         case 12:
-          ((PathParser)b2Client).r().S(); ((PathParser)b2Client).m((TransferStream)null);
+          ((PathParser)b2Client).r().S(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
           b2Client.SetRawResponseHeaders(path.a());
           break;
         case 1:
           TextBuilder cloudParent=new TextBuilder();
           TextBuilder cloudName=new TextBuilder();
-          PathParser.b(path.a(),cloudParent,cloudName,false);
+          PathParser.SplitPath(path.a(),cloudParent,cloudName,false);
           cloudDriveClient.u(cloudParent.a(),cloudName.a());
           break;
         case 8:
-          ((PathParser)digitalOceanClient).r().S(); ((PathParser)digitalOceanClient).m((TransferStream)null);
+          ((PathParser)digitalOceanClient).r().S(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           if (oceanKey.h()==0) {
             digitalOceanClient.CreateBucket();
@@ -1218,35 +1218,35 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 3:
           TextBuilder driveParent=new TextBuilder();
           TextBuilder driveName=new TextBuilder();
-          PathParser.b(path.a(),driveParent,driveName,false);
+          PathParser.SplitPath(path.a(),driveParent,driveName,false);
           googleDriveClient.Rename(driveParent.a(),driveName.a());
           break;
         case 9:
-          ((PathParser)googleStorageClient).r().S(); ((PathParser)googleStorageClient).m((TransferStream)null);
+          ((PathParser)googleStorageClient).r().S(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
           googleStorageClient.RemoveFolder(path.a());
           break;
         case 10:
           hdfsClient.IsDefined(path.a());
           break;
         case 13:
-          ((PathParser)ibmClient).r().S(); ((PathParser)ibmClient).m((TransferStream)null);
+          ((PathParser)ibmClient).r().S(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
           ibmClient.RemoveEmptyFolder(path.a());
           break;
         case 14:
-          ((PathParser)linodeClient).r().S(); ((PathParser)linodeClient).m((TransferStream)null);
+          ((PathParser)linodeClient).r().S(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
           linodeClient.RemoveEmptyFolder(path.a());
           break;
         case 4:
           TextBuilder sessionParent=new TextBuilder();
           TextBuilder sessionName=new TextBuilder();
-          PathParser.b(path.a(),sessionParent,sessionName,false);
+          PathParser.SplitPath(path.a(),sessionParent,sessionName,false);
           sessionClient.SelectItem(sessionParent.a(),sessionName.a());
           break;
         case 7:
-          ((PathParser)objectStorageClient).r().S(); ((PathParser)objectStorageClient).m((TransferStream)null);
+          ((PathParser)objectStorageClient).r().S(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           if (storeKey.h()==0) {
             objectStorageClient.CreateBucket();
@@ -1266,7 +1266,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
           s3Client.SetBucketName(s3Bucket.a());
           // An empty key part for provider 0 deletes the entries of every ListUploads page through
           // GetComposeObjects, then calls DeleteBucket.
@@ -1300,7 +1300,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           if (oceanKey.h()==0) {
             do {
@@ -1341,7 +1341,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           // Provider 7 calls DeleteBucket directly, without the per-entry deletes done for
           // providers 0 and 8.
@@ -1413,7 +1413,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           objectStorageClient.AddMetadata(storeKey.a(),newName);
@@ -1432,10 +1432,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.b(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
           // Every provider gets V(0) before uploading, whatever StartByte holds.
-          s3Client.V(0);
+          s3Client.SetStartByte(0);
           s3Client.SetBucketName(s3Bucket.a());
           // Existence probe. Any ProviderException from GetObjectMetadata counts as "not found",
           // and success throws 608.
@@ -1448,22 +1448,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
-          s3Client.m(uploadStream);
+          s3Client.SetUploadStream(uploadStream);
           s3Client.PutObject(s3Key.a());
           break;
         case 6:
-          azureBlobClient.m(uploadStream);
-          azureBlobClient.V(0);
+          azureBlobClient.SetUploadStream(uploadStream);
+          azureBlobClient.SetStartByte(0);
           azureBlobClient.UploadFile(path.a());
           break;
         case 11:
-          azureFileClient.m(uploadStream);
-          azureFileClient.V(0);
+          azureFileClient.SetUploadStream(uploadStream);
+          azureFileClient.SetStartByte(0);
           azureFileClient.UploadFileObject(path.a());
           break;
         case 12:
-          b2Client.m(uploadStream);
-          b2Client.V(0);
+          b2Client.SetUploadStream(uploadStream);
+          b2Client.SetStartByte(0);
           b2Client.MoveItem(path.a(),overwrite);
           break;
         case 1:
@@ -1482,21 +1482,21 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               }
             } else throw new ProviderException(608,"Item with the same name already exists.");
           }
-          cloudDriveClient.m(uploadStream);
-          cloudDriveClient.V(0);
+          cloudDriveClient.SetUploadStream(uploadStream);
+          cloudDriveClient.SetStartByte(0);
           if (createNewVersion) {
             cloudDriveClient.d(path.a());
           } else {
-            PathParser.b(path.a(),cloudParent,cloudName,false);
+            PathParser.SplitPath(path.a(),cloudParent,cloudName,false);
             cloudDriveClient.g(cloudParent.a(),cloudName.a());
           }
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.b(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
-          digitalOceanClient.V(0);
+          digitalOceanClient.SetStartByte(0);
           digitalOceanClient.SetBucketName(oceanBucket.a());
           if (!overwrite) {
             bool exists=false;
@@ -1507,13 +1507,13 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
-          digitalOceanClient.m(uploadStream);
+          digitalOceanClient.SetUploadStream(uploadStream);
           digitalOceanClient.PutObject(oceanKey.a());
           break;
         case 2:
           if ((!overwrite && cloudSyncClient.q(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
-          ((PathParser)cloudSyncClient).m(uploadStream);
-          cloudSyncClient.V(0);
+          ((PathParser)cloudSyncClient).SetUploadStream(uploadStream);
+          cloudSyncClient.SetStartByte(0);
           cloudSyncClient.y(path.a());
           break;
         case 3:
@@ -1526,47 +1526,47 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               googleDriveClient.Delete(path.a());
             } else throw new ProviderException(608,"Item with the same name already exists.");
           }
-          googleDriveClient.m(uploadStream);
-          googleDriveClient.V(0);
-          PathParser.b(path.a(),driveParent,driveName,false);
+          googleDriveClient.SetUploadStream(uploadStream);
+          googleDriveClient.SetStartByte(0);
+          PathParser.SplitPath(path.a(),driveParent,driveName,false);
           googleDriveClient.SetQueryParameter(driveParent.a(),driveName.a());
           break;
         case 9:
-          googleStorageClient.m(uploadStream);
-          googleStorageClient.V(0);
+          googleStorageClient.SetUploadStream(uploadStream);
+          googleStorageClient.SetStartByte(0);
           googleStorageClient.CopyFile(path.a(),overwrite);
           break;
         case 10:
           if ((!overwrite && hdfsClient.CreateFile(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
-          hdfsClient.m(uploadStream);
-          hdfsClient.V(0);
+          hdfsClient.SetUploadStream(uploadStream);
+          hdfsClient.SetStartByte(0);
           hdfsClient.CreateFileFromPath(path.a());
           break;
         case 13:
-          ibmClient.m(uploadStream);
-          ibmClient.V(0);
+          ibmClient.SetUploadStream(uploadStream);
+          ibmClient.SetStartByte(0);
           ibmClient.CreateFileNoOverwrite(path.a(),overwrite);
           break;
         case 14:
-          linodeClient.m(uploadStream);
-          linodeClient.V(0);
+          linodeClient.SetUploadStream(uploadStream);
+          linodeClient.SetStartByte(0);
           linodeClient.CreateFileNoOverwrite(path.a(),overwrite);
           break;
         case 4:
           TextBuilder sessionParent=new TextBuilder();
           TextBuilder sessionName=new TextBuilder();
           if ((!overwrite && sessionClient.TryExecute(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
-          sessionClient.m(uploadStream);
-          sessionClient.V(0);
-          PathParser.b(path.a(),sessionParent,sessionName,false);
+          sessionClient.SetUploadStream(uploadStream);
+          sessionClient.SetStartByte(0);
+          PathParser.SplitPath(path.a(),sessionParent,sessionName,false);
           sessionClient.ActivateWith(sessionParent.a(),sessionName.a());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.b(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          objectStorageClient.V(0);
+          objectStorageClient.SetStartByte(0);
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
           if (!overwrite) {
             bool exists=false;
@@ -1577,7 +1577,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
-          objectStorageClient.m(uploadStream);
+          objectStorageClient.SetUploadStream(uploadStream);
           objectStorageClient.PutObject(storeKey.a());
           break;
       }
