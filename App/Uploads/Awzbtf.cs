@@ -76,7 +76,7 @@ namespace App.Uploads
 					ListContainersPage();
 					// A non-empty marker means another page remains; the loop stops on an empty
 					// marker.
-					flag = this.M(this.GetContainerMarker()) > 0;
+					flag = this.TextLength(this.GetContainerMarker()) > 0;
 				}
 				while(flag);
 			}
@@ -106,7 +106,7 @@ namespace App.Uploads
 					do
 					{
 						ListBlobs();
-						flag = this.M(GetMarker()) > 0;
+						flag = this.TextLength(GetMarker()) > 0;
 					}
 					while(flag);
 				}
@@ -167,7 +167,7 @@ namespace App.Uploads
 					do
 					{
 						ListBlobs();
-						flag = this.M(GetMarker()) > 0;
+						flag = this.TextLength(GetMarker()) > 0;
 					}
 					while(flag);
 				}
@@ -277,7 +277,7 @@ namespace App.Uploads
 				do
 				{
 					hg();
-					flag = this.M(this.RP()) > 0;
+					flag = this.TextLength(this.RP()) > 0;
 				}
 				while(flag);
 			}
@@ -288,7 +288,7 @@ namespace App.Uploads
 				{
 					// The directory part may be empty, which lists at the share's top level.
 					wl(directory.a());
-					flag = this.M(this.RS()) > 0;
+					flag = this.TextLength(this.RS()) > 0;
 				}
 				while(flag);
 			}
@@ -387,7 +387,7 @@ namespace App.Uploads
 		private void CacheBucket(string bucketName, string bucketId)
 		{
 			// Empty names and a bare "/" are never cached.
-			bool flag = this.M(bucketName) != 0 && T("/", bucketName) != 0;
+			bool flag = this.TextLength(bucketName) != 0 && CompareStrings("/", bucketName) != 0;
 			if (!flag) return;
 			bucketName = TrimSlashes(bucketName);
 			// An existing name is left unchanged, so the first id stored for a name wins.
@@ -411,7 +411,7 @@ namespace App.Uploads
 		private bool TryGetCachedBucketId(string bucketName, TextBuilder bucketId)
 		{
 			int index;
-			bool flag = this.M(bucketName) != 0 && T("/", bucketName) != 0;
+			bool flag = this.TextLength(bucketName) != 0 && CompareStrings("/", bucketName) != 0;
 			if (!flag) return false;
 			else
 			{
@@ -534,7 +534,7 @@ namespace App.Uploads
 					do
 					{
 						ListFileNames(bucket.a());
-						flag = this.M(GetStartFileName()) > 0;
+						flag = this.TextLength(GetStartFileName()) > 0;
 					}
 					while(flag);
 				}
@@ -586,7 +586,7 @@ namespace App.Uploads
 				do
 				{
 					ListFileVersions(bucket.a());
-					flag = this.M(this.GetFileVersionCursor()) > 0;
+					flag = this.TextLength(this.GetFileVersionCursor()) > 0;
 				}
 				while(flag);
 				// Files are walked from the end. Entries whose GetPublisher equals "start" are
@@ -595,7 +595,7 @@ namespace App.Uploads
 				for (index = GetFiles().N() - 1; index >= 0; index--)
 				{
 					file = (TableInfo)GetFiles().k(index);
-					flag = !(T("start", file.GetPublisher()) == 0);
+					flag = !(CompareStrings("start", file.GetPublisher()) == 0);
 					if (!flag)
 					{
 						CancelLargeFile(file.GetAuthor());

@@ -513,11 +513,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(applicationKey.a(), "The ApplicationKey property must be set before calling this method.");
 
-    bq(0);
+    SetAuthScheme(0);
 
-    bs(applicationKeyId.a());
+    SetUser(applicationKeyId.a());
 
-    bK(applicationKey.a());
+    SetPassword(applicationKey.a());
 
     // Set to -1, not 0, so SendUploadPart does not replace the key credentials with the account
     // token.
@@ -659,7 +659,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(capabilities, "Capabilities cannot be empty.");
 
     // A prefix is accepted only together with a bucket id; a bucket id alone is allowed.
-    bool nfv = M(allowedBucketId) != 0 || M(allowedPrefix) <= 0;
+    bool nfv = TextLength(allowedBucketId) != 0 || TextLength(allowedPrefix) <= 0;
     if (!nfv) throw new ProviderException(202, "A value must be specified for AllowedBucketId in order to specify a value for AllowedPrefix.");
 
     TextBuilder nx = new TextBuilder();
@@ -705,7 +705,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(bucketName, "BucketName must be specified when calling this method.", true);
 
     // An empty bucket type becomes a private bucket.
-    if (M(bucketType) == 0) bucketType = "allPrivate";
+    if (TextLength(bucketType) == 0) bucketType = "allPrivate";
 
     TextBuilder nx = new TextBuilder();
     BuildApiUrl("b2_create_bucket", nx);
@@ -1095,7 +1095,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   public void UpdateBucket(String bucketId, String bucketType, bool bucketInfoExists) {
     // Nothing to change means no request, and no sign-in either.
-    bool nfv = M(bucketType) > 0 || bucketInfoExists;
+    bool nfv = TextLength(bucketType) > 0 || bucketInfoExists;
     if (!nfv) return;
 
     EnsureAuthorized();
@@ -1222,7 +1222,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void WriteFileInfo(String field, bool commaBefore) {
-    bool src = T("fileInfo", field) == 0 && clientModifiedTime.h() > 0;
+    bool src = CompareStrings("fileInfo", field) == 0 && clientModifiedTime.h() > 0;
 
     // With commaBefore false the object is left out entirely when there is nothing to write.
     bool nfv = !commaBefore && fileMetadata.N() == 0 && !src;
@@ -1264,7 +1264,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 		try {
 			CheckResumeDownload(true);
 			StartDownload(true);
-			bO(downloadAuthToken);
+			SetAuthorization(downloadAuthToken);
 
 			SendText(url, 1, "", false);
 		} finally {
@@ -1309,7 +1309,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       hashContext.N(sourceStream.m());
     }
     else {
-      nfv = M(filePath) <= 0;
+      nfv = TextLength(filePath) <= 0;
       if (!nfv) {
         hashContext.S(filePath);
       }
@@ -1361,7 +1361,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     StringList eeg;
 
     // With no prefix set, a key restricted to a name prefix at sign-in supplies it.
-    bool nfv = M(accountInfo.GetNotes()) <= 0 || namePrefix.h() != 0;
+    bool nfv = TextLength(accountInfo.GetNotes()) <= 0 || namePrefix.h() != 0;
     if (!nfv) {
       namePrefix.M(accountInfo.GetNotes());
     }
@@ -1491,7 +1491,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       for (iq = 1; iq <= rug; iq++) { // JSON arrays are 1-based
         WriteIndexedPath("/json/files", iq, "/fileName");
 
-        nfv = T(prefix, base.GetText()) == 0;
+        nfv = CompareStrings(prefix, base.GetText()) == 0;
         if (!nfv) {
           continue; // if file doesn't match the desired prefix, skip to the next file
         }
@@ -1770,7 +1770,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
     
     // A SHA-1 of "none" or null is not stored.
-    nfv = !(IsDefinedPair(baseJsonPath, "/contentSha1") && !IsNullLiteral()) || g("none", base.GetText()) == 0;
+    nfv = !(IsDefinedPair(baseJsonPath, "/contentSha1") && !IsNullLiteral()) || CompareIgnoreCase("none", base.GetText()) == 0;
     if (!nfv) {
       fdc.SetGenre(base.GetText());
     }
@@ -1783,7 +1783,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void ParseMetadata(String path, String fileId, String fileName, EntryList bucketInfo) {
     // Events are raised only when an id is given. The bucket path passes an empty file name.
-    bool fireEvents = M(fileId) > 0;
+    bool fireEvents = TextLength(fileId) > 0;
 
     SetPath(path);
 
@@ -1956,7 +1956,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       ComputeSha1(vy.a(), null, ScratchBuffer);
       AddFormField("X-Bz-Content-Sha1", ScratchBuffer.a());
 
-      bO(withAuthToken);
+      SetAuthorization(withAuthToken);
 
       // Sends from memory when there is no local file to stream from.
       bool nfjr = TryReadLocalFile(vy.a());
@@ -2006,7 +2006,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void SendPart(ByteBuffer sourceStream, String sha) {
     requestKind = 3;
-    bO(uploadPartAuthToken.a());
+    SetAuthorization(uploadPartAuthToken.a());
 
     // Part numbers start at 1, set when the large file starts, and go up by one per part sent.
     AddFormField("X-Bz-Part-Number", nextPartNumber);
@@ -2116,7 +2116,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       cvar.g("\r\n");
     }
 
-    bM(cvar.a());
+    SetOtherHeaders(cvar.a());
   }
 
   protected internal override void SendData(string url, int method, byte[] postData, int count, bool closeAfter) {
@@ -2131,14 +2131,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // token earlier.
       nfv = !(requestKind == 0);
       if (!nfv) {
-        bO(authToken.a());
+        SetAuthorization(authToken.a());
       }
 
       BuildRequestUrl(url, vy);
       ParseResponseHeaders();
       WriteHeaders();
-      TJ(vy.a());
-      k(postData, 0, count);
+      SetUrl(vy.a());
+      SetRequestBody(postData, 0, count);
       SendRequest(method, closeAfter);
     }
     finally {
@@ -2160,12 +2160,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
     else base.FinishTransfer();
 
-    bs("");
-    bK("");
-    bO("");
+    SetUser("");
+    SetPassword("");
+    SetAuthorization("");
     Tz("");
-    bM("");
-    ((IGlacierOperations) this).i("");
+    SetOtherHeaders("");
+    ((IGlacierOperations) this).SetCustomVerb("");
   }
 
   protected internal override void WriteRequestLog(TextBuilder result) {

@@ -248,7 +248,7 @@ namespace App.Uploads
                     ProcessEncryption(tempFile.GetString(), true, new ByteBuffer(), UploadStream);
                     source = tempFile.GetString();
                 }
-                if (M(source) > 0)
+                if (TextLength(source) > 0)
                 {
                     return File.ReadAllBytes(source);
                 }

@@ -168,7 +168,7 @@ namespace App.Uploads {
 	protected internal bool IsXmlContent()
 	{
 		// Return true if the content is application/xml data
-		textBuffer.M(LP());
+		textBuffer.M(GetResponseContentType());
 		return textBuffer.Jq("application/xml");
 	}
 
@@ -218,7 +218,7 @@ namespace App.Uploads {
 	/// </summary>
 	internal bool IsTrueValue()
 	{
-		return g("true", GetText()) == 0;
+		return CompareIgnoreCase("true", GetText()) == 0;
 	}
 
 	internal int CountNodes()

@@ -48,7 +48,7 @@ namespace App.Uploads
             {
                 ListFolderAll(path);
             }
-            while (M(GetNodes()) > 0);
+            while (TextLength(GetNodes()) > 0);
         }
 
         /// <summary>

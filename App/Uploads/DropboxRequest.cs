@@ -18,7 +18,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // A folder cursor and a change marker are never both held: setting either one to a
            // non-empty value clears the other. Setting an empty value clears nothing, so the two
            // setters cannot call each other in a loop.
-           if ((M(s) > 0) && (M(GetChangeMarker()) > 0)) {
+           if ((TextLength(s) > 0) && (TextLength(GetChangeMarker()) > 0)) {
                SetChangeMarker("");
            }
            folderCursor.M(s);
@@ -49,7 +49,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        public void SetRevisionId(string s) {
            // An empty value is allowed and clears the revision. Any other value must be longer
            // than "rev:" and start with it, so "rev:" on its own is rejected.
-           if ((M(s) > 0) && !IsRevision(s)) throw new ProviderException(202, "Invalid revision Id, must start with \"rev:\".");
+           if ((TextLength(s) > 0) && !IsRevision(s)) throw new ProviderException(202, "Invalid revision Id, must start with \"rev:\".");
            revisionId.M(s);
        }
 
@@ -103,7 +103,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        public void SetChangeMarker(string s) {
            // This mirrors SetFolderCursor. A non-empty change marker drops the folder cursor, so
            // the next ListFolderAll starts from the marker and not from a page cursor.
-           if ((M(s) > 0) && (M(GetNodes()) > 0)) {
+           if ((TextLength(s) > 0) && (TextLength(GetNodes()) > 0)) {
                SetFolderCursor("");
            }
            changeMarker.M(s);
@@ -440,7 +440,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (isFolder && !allowFolderDownloads) throw new ProviderException(607, "The AllowDownloadFolders configuration setting must be enabled before attempting to download a folder resource.");
            // A file whose metadata carries an export format goes through the export endpoint and
            // not the plain download endpoint.
-           bool isExport = !isFolder && (M(metaData.GetExportAs()) > 0);
+           bool isExport = !isFolder && (TextLength(metaData.GetExportAs()) > 0);
 
            SetupWriter();
            this.resultWriter.EV();
@@ -666,7 +666,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // one '/' between them.
            if (iMethod != 1 && iMethod != 2) throw new ProviderException(202, "HttpMethod must be GET or POST.");
 
-           if (M(p) == 0) throw new ProviderException(202, "RequestPath must not be empty.");
+           if (TextLength(p) == 0) throw new ProviderException(202, "RequestPath must not be empty.");
 
            TextBuilder url = new TextBuilder();
            url.M("https://api.dropboxapi.com/2");
@@ -678,7 +678,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            url.g(p);
 
            // An empty body is sent without a content type.
-           if (M(r) == 0) {
+           if (TextLength(r) == 0) {
                noContentType = true;
            }
 
@@ -739,7 +739,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // The HTTP timeout is set 90 seconds longer than the wait, so the connection
                // outlasts the server's hold. Example: a wait of 480 allows 570 seconds. The old
                // timeout is restored even on failure.
-               cG(iTimeout + 90);
+               SetTimeout(iTimeout + 90);
                // The long-poll request is sent without the authorization value.
                noAuthorization = true;
                SendText("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.V());
@@ -747,7 +747,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                bRet = IsDefined("/json/changes") && IsTrueLiteral();
            }
            finally {
-               cG(oldTimeout);
+               SetTimeout(oldTimeout);
            }
 
            return bRet;
@@ -787,7 +787,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // An update mode is sent as an object with ".tag" set to "update" and the revision to
            // replace. The other modes are sent as a plain string.
-           if (T(upMode, "update") == 0) {
+           if (CompareStrings(upMode, "update") == 0) {
                this.resultWriter.l("mode");
                this.resultWriter.EV();
                WriteAttribute(".tag", upMode);
@@ -889,10 +889,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // Example: with bej = 1024 the line "Range: bytes=1024-" asks for the rest of the
                // file.
                if (StartByte > 0) {
-                   tmpDwnld.M(LM());
+                   tmpDwnld.M(GetOtherHeaders());
                    // A copy taken before the Range line is added is put back in the finally block,
                    // so the Range header does not carry over to later requests.
-                   tmpUpld.M(LM());
+                   tmpUpld.M(GetOtherHeaders());
 
                    // If the existing header text does not end with CRLF, one is added so the Range
                    // line starts on its own line.
@@ -904,7 +904,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    tmpDwnld.Y(StartByte);
                    tmpDwnld.g("-\r\n");
 
-                   bM(tmpDwnld.a());
+                   SetOtherHeaders(tmpDwnld.a());
                }
 
                // Every request starts from a cleared flag set, so callers must set
@@ -916,7 +916,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SendText(m, 2, "", false);
            }
            finally {
-               bM(tmpUpld.a());
+               SetOtherHeaders(tmpUpld.a());
                ResetForNewTransfer();
            }
 
@@ -933,12 +933,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private MetadataEntry FindCachedMetadata(string resource) {
            // An empty key never matches. Otherwise, the first cached entry whose k(), r() or f()
            // matches is returned; r() is compared through g().
-           if (M(resource) == 0) return null;
+           if (TextLength(resource) == 0) return null;
 
            for (int i = 0; i < resources.N(); ++i) {
                MetadataEntry entry = (MetadataEntry)resources.k(i);
 
-               if (T(resource, entry.GetPath()) == 0 || g(resource, entry.GetId()) == 0 || T(resource, entry.GetSharedFolder()) == 0) {
+               if (CompareStrings(resource, entry.GetPath()) == 0 || CompareIgnoreCase(resource, entry.GetId()) == 0 || CompareStrings(resource, entry.GetSharedFolder()) == 0) {
                    return entry;
                }
            }
@@ -975,8 +975,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private int ParseAccountType(string sAccountType) {
            // Any type other than basic or pro, including an unknown one, maps to 2.
-           if (T(sAccountType, "basic") == 0) return 0;
-           else if (T(sAccountType, "pro") == 0) return 1;
+           if (CompareStrings(sAccountType, "basic") == 0) return 0;
+           else if (CompareStrings(sAccountType, "pro") == 0) return 1;
            else return 2;
        }
 
@@ -988,10 +988,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private int ParseVisibility(string sVisibility) {
            // Unknown visibility tags map to 4.
-           if (T(sVisibility, "public") == 0) return 0;
-           else if (T(sVisibility, "team_only") == 0) return 1;
-           else if (T(sVisibility, "password") == 0) return 2;
-           else if (T(sVisibility, "team_and_password") == 0) return 3;
+           if (CompareStrings(sVisibility, "public") == 0) return 0;
+           else if (CompareStrings(sVisibility, "team_only") == 0) return 1;
+           else if (CompareStrings(sVisibility, "password") == 0) return 2;
+           else if (CompareStrings(sVisibility, "team_and_password") == 0) return 3;
            else return 4;
        }
 
@@ -1147,11 +1147,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param resource the DropboxResource to verify as a path
 //***************************************************************************
        private bool IsPath(string resource) {
-           int resLen = M(resource);
+           int resLen = TextLength(resource);
            // An empty string counts as a path (the root). Otherwise, the text must be at least 2
            // characters long and must not contain "id:" anywhere, so "/" alone and "/a/id:x" are
            // both rejected.
-           return resLen == 0 || (resLen > 1 && b("/", resource, 1) == 0 && !resource.Contains("id:"));
+           return resLen == 0 || (resLen > 1 && ComparePrefix("/", resource, 1) == 0 && !resource.Contains("id:"));
        }
 
 //***************************************************************************
@@ -1164,7 +1164,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // The text needs more than 6 characters and a '/' at index 4 or later, so at least one
            // character must sit between "id:" and the slash. For example, "id:ab/c" (7 characters)
            // passes, while "id:a/b" (6 characters) fails the length test.
-           return M(resource) > 6 && b("id:", resource, 3) == 0 && resource.IndexOf('/', 4) >= 4;
+           return TextLength(resource) > 6 && ComparePrefix("id:", resource, 3) == 0 && resource.IndexOf('/', 4) >= 4;
        }
 
 //***************************************************************************
@@ -1176,7 +1176,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private bool IsId(string resource) {
            // A bare id is "id:" followed by at least one character and no '/' anywhere. For
            // example, "id:x" passes and "id:x/" fails.
-           return M(resource) > 3 && b("id:", resource, 3) == 0 && resource.IndexOf('/') == -1;
+           return TextLength(resource) > 3 && ComparePrefix("id:", resource, 3) == 0 && resource.IndexOf('/') == -1;
        }
 
 //***************************************************************************
@@ -1187,7 +1187,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private bool IsRevision(string resource) {
            // The text must be longer than the 4-character prefix, so "rev:" on its own is not a
            // revision.
-           return M(resource) > 4 && b("rev:", resource, 4) == 0;
+           return TextLength(resource) > 4 && ComparePrefix("rev:", resource, 4) == 0;
        }
 
 //***************************************************************************
@@ -1407,7 +1407,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            
            SetPath("/json/allocation/.tag");
            //if individual... otherwise it's "team" allocation
-           if (T("individual", GetText()) == 0) {
+           if (CompareStrings("individual", GetText()) == 0) {
                if (IsDefined("/json/allocation/allocated")) {
                    acctData.SetTotalSpace(GetLongValue());
                }
@@ -1593,7 +1593,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // value "file" maps to 0 and any other tag to 1.
            if (!IsDefinedPair(path, "/.tag")) throw new ProviderException(600, "Cannot parse shared link.");
 
-           entry.SetTypeCode(T("file", GetText()) == 0 ? 0 : 1);
+           entry.SetTypeCode(CompareStrings("file", GetText()) == 0 ? 0 : 1);
 
            if (IsDefinedPair(path, "/link_permissions/can_revoke")) {
                entry.SetCanRevoke(IsTrueLiteral());
@@ -1679,10 +1679,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // The content type, the extra header text and the timeout are saved before the upload
            // changes them. All three are restored in the finally block, even when the upload
            // fails.
-           tmpContentType.M(LJ());
-           fStream.M(LM());
+           tmpContentType.M(GetContentType());
+           fStream.M(GetOtherHeaders());
 
-           origTimeout = yN();
+           origTimeout = GetFollowRedirects();
            try {
                ResetForNewTransfer();
                Tz("application/octet-stream");
@@ -1694,7 +1694,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // finish call then carries only the JSON arguments, with the total length as the
                // commit offset.
                if (commitLength > 0 && bel) {
-                   bn(0);
+                   SetFollowRedirects(0);
                    UploadFragments(commitLength, content, tmpFile.a());
 
                    BuildUploadArgs(resource, mode, commitLength, jsonObj);
@@ -1716,8 +1716,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                if (inited) DeleteLocalFile(tmpFile.a());
 
                Tz(tmpContentType.a());
-               bM(fStream.a());
-               bn(origTimeout);
+               SetOtherHeaders(fStream.a());
+               SetFollowRedirects(origTimeout);
 
                beq = false;
 
@@ -1865,24 +1865,24 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // Each is put back in the finally block, but only when the saved copy was
                // non-empty.
                if (noAuthorization) {
-                   temp2.M(LQ());
-                   bO("");
+                   temp2.M(GetAuthorization());
+                   SetAuthorization("");
                }
 
                if (noContentType) {
-                   tempType.M(LJ());
+                   tempType.M(GetContentType());
                    Tz("");
                }
 
                BuildRequestUrl(m, temp);
-               TJ(temp.a());
+               SetUrl(temp.a());
 
-               k(s, 0, bLength);
+               SetRequestBody(s, 0, bLength);
                SendRequest(rType, WebRequest);
            }
            finally {
                if (temp2.h() > 0) {
-                   bO(temp2.a());
+                   SetAuthorization(temp2.a());
                }
 
                if (tempType.h() > 0) {

@@ -325,7 +325,7 @@ namespace App.Uploads
         protected internal override void OnErrorResponse()
         {
             string code = FindHeaderValue("x-ms-error-code");
-            if (M(code) > 0)
+            if (TextLength(code) > 0)
             {
                 throw new ProviderException(code == "AuthenticationFailed" ? 603 : 600, "Server Error [" + code + "]: " + DescribeStatus(GetStatusLine()));
             }

@@ -296,8 +296,8 @@ namespace App.Uploads
 			accountId.x();
 			accessKey.x();
 			SetRegion("us-east-1");
-			WB(64000);
-			bn(1);
+			SetBufferSize(64000);
+			SetFollowRedirects(1);
 			ResetSigner();
 		}
 
@@ -407,13 +407,13 @@ namespace App.Uploads
 			{
 				// The raw request can be read only after TransferredRequest is turned on.
 				// Otherwise error 602 is thrown.
-				if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+				if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
 				if(property.W()) return Codec.cF(ayy) + Codec.cF(ayz.S());
 				return "";
 			}
 			if(property.i("RawResponse") || property.i("FullResponse"))
 			{
-				if(property.W()) return Lv() + "\r\n" + yg() + "\r\n" + Codec.cx(yo());
+				if(property.W()) return GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cx(GetResponseBody());
 				return "";
 			}
 			if(property.i("LastCanonicalRequest") && property.W())
@@ -808,9 +808,9 @@ namespace App.Uploads
 		/// </summary>
 		private void ValidateVaultName(string vault)
 		{
-			if((vault == null) || (M(vault) == 0))
+			if((vault == null) || (TextLength(vault) == 0))
 				throw new ProviderException(202, "Vault name cannot be empty.");
-			if(M(vault) > 255)
+			if(TextLength(vault) > 255)
 				throw new ProviderException(202, "Vault name is too long (must be <= 255).");
 
 			TextBuilder name = new TextBuilder();
@@ -862,9 +862,9 @@ namespace App.Uploads
 		/// </summary>
 		private int ParseStatusCode(string status)
 		{
-			if(T(status, "InProgress") == 0) return 1;
-			if(T(status, "Succeeded") == 0) return 2;
-			if(T(status, "Failed") == 0) return 3;
+			if(CompareStrings(status, "InProgress") == 0) return 1;
+			if(CompareStrings(status, "Succeeded") == 0) return 2;
+			if(CompareStrings(status, "Failed") == 0) return 3;
 			return 0;
 		}
 
@@ -881,8 +881,8 @@ namespace App.Uploads
 		/// </summary>
 		private int ParseJobAction(string action)
 		{
-			if(T(action, "ArchiveRetrieval") == 0) return 0;
-			if(T(action, "InventoryRetrieval") == 0) return 1;
+			if(CompareStrings(action, "ArchiveRetrieval") == 0) return 0;
+			if(CompareStrings(action, "InventoryRetrieval") == 0) return 1;
 			return 0;
 		}
 
@@ -1249,7 +1249,7 @@ namespace App.Uploads
 			bool ownsStream = false;
 			try
 			{
-				if(M(fileName) > 0)
+				if(TextLength(fileName) > 0)
 				{
 					stream = new EncryptStream(fileName);
 					ownsStream = true;
@@ -1437,7 +1437,7 @@ namespace App.Uploads
 				headers.g(header.m());
 				headers.g("\r\n");
 			}
-			bM(headers.a());
+			SetOtherHeaders(headers.a());
 		}
 
 		private void BuildBody()
@@ -1522,7 +1522,7 @@ namespace App.Uploads
 				default:
 					break;
 			}
-			TV(Codec.cZ(body.a()));
+			SetBody(Codec.cZ(body.a()));
 			SignatureBuilder.HashSha256Hex(body, contentHash);
 			// Only the two upload operations send the body hash as its own header. The hash is
 			// still computed for every request because signing uses it.
@@ -1757,7 +1757,7 @@ namespace App.Uploads
 
 		private void ReadResponseText(TextBuilder output)
 		{
-			output.d(yo());
+			output.d(GetResponseBody());
 		}
 
 		/// <summary>
@@ -1786,7 +1786,7 @@ namespace App.Uploads
 			GetRegionFromUrl(url, urlRegion);
 			ResetSigner();
 			signer.Sign(false, method, urlRegion.a(), url, base.ExtraFields, FormFields, contentHash.a(), authorization);
-			bO(authorization.a());
+			SetAuthorization(authorization.a());
 		}
 
 		private void SendRequest()
@@ -1908,11 +1908,11 @@ namespace App.Uploads
 			{
 				// The verb decides the call, and HEAD is handled even though no operation code
 				// maps to it.
-				if(method.W("GET")) ((IGlacierOperations)this).u(url);
-				else if(method.W("POST")) ((IGlacierOperations)this).y(url);
-				else if(method.W("PUT")) g(url);
-				else if(method.W("DELETE")) ((IGlacierOperations)this).r(url);
-				else if(method.W("HEAD")) d(url);
+				if(method.W("GET")) ((IGlacierOperations)this).Get(url);
+				else if(method.W("POST")) ((IGlacierOperations)this).Post(url);
+				else if(method.W("PUT")) Put(url);
+				else if(method.W("DELETE")) ((IGlacierOperations)this).Delete(url);
+				else if(method.W("HEAD")) Head(url);
 			}
 			catch(ProviderException error)
 			{
@@ -1921,7 +1921,7 @@ namespace App.Uploads
 				// unchanged. Otherwise a new exception with code 600 carries the message.
 				TextBuilder response = new TextBuilder();
 				TextBuilder message = new TextBuilder();
-				response.d(yo());
+				response.d(GetResponseBody());
 				if(response.h() > 0)
 				{
 					isJson = IsJsonResponse();
@@ -1965,11 +1965,11 @@ namespace App.Uploads
 			isJson = IsJsonResponse();
 			if(isJson)
 			{
-				jsonReader.JR(Codec.cx(yo()));
+				jsonReader.JR(Codec.cx(GetResponseBody()));
 			}
 			else if(IsXmlResponse())
 			{
-				xmlReader.X(Codec.cx(yo()));
+				xmlReader.X(Codec.cx(GetResponseBody()));
 			}
 		}
 

@@ -85,7 +85,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 				do
 				{
 					ListUploads();
-				}while (this.M(this.GetIncludeContentMd5()) > 0);
+				}while (this.TextLength(this.GetIncludeContentMd5()) > 0);
 			}
 			finally
 			{
@@ -138,7 +138,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).GetKey());
 			}
 			}
-			while (M(GetIncludeContentMd5()) > 0);
+			while (TextLength(GetIncludeContentMd5()) > 0);
 			DeleteBucket();
 		}
 		else 

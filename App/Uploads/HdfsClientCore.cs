@@ -49,7 +49,7 @@ namespace App.Uploads
 			this.authMechanism = 0;
 			this.readLength = -1;
 			this.recursiveDelete = true;
-			base.bq(3);
+			base.SetAuthScheme(3);
 			this.createPermission.x();
 			this.contentSummary.Clear();
 			this.authToken.x();
@@ -312,7 +312,7 @@ namespace App.Uploads
 			this.RequireNonEmpty(sourceFilePaths, "SourceFilePaths must be specified when calling this method", true);
 			TextBuilder target = new TextBuilder();
 			StringList sources = new StringList();
-			if (this.b("/", targetFilePath, 1) != 0)
+			if (this.ComparePrefix("/", targetFilePath, 1) != 0)
 			{
 				target.N('/');
 			}
@@ -324,7 +324,7 @@ namespace App.Uploads
 			}
 			for (int i = 0; i < sources.A(); i++)
 			{
-				if (this.b("/", sources.O(i), 1) != 0)
+				if (this.ComparePrefix("/", sources.O(i), 1) != 0)
 				{
 					this.ScratchBuffer.M("/");
 					this.ScratchBuffer.g(sources.O(i));
@@ -390,7 +390,7 @@ namespace App.Uploads
 		public void SetOwnerGroup(string path, string owner, string group)
 		{
 			this.RequireNonEmpty(path, "Path must be specified when calling this method.", true);
-			if (this.M(owner) == 0 && this.M(group) == 0)
+			if (this.TextLength(owner) == 0 && this.TextLength(group) == 0)
 			{
 				return;
 			}
@@ -458,7 +458,7 @@ namespace App.Uploads
 			TextBuilder encodedPath = new TextBuilder();
 			encodedPath.M(path);
 			url.M(this.basePath.a());
-			if (this.b("/", path, 1) != 0)
+			if (this.ComparePrefix("/", path, 1) != 0)
 			{
 				url.N('/');
 			}
@@ -470,7 +470,7 @@ namespace App.Uploads
 		private void NormalizePath(string path, TextBuilder result)
 		{
 			result.x();
-			if (this.b("/", path, 1) != 0)
+			if (this.ComparePrefix("/", path, 1) != 0)
 			{
 				result.N('/');
 			}
@@ -497,7 +497,7 @@ namespace App.Uploads
 					this.SetExtraField("length", this.readLength);
 				}
 				this.StartDownload(true);
-				this.bn(1);
+				this.SetFollowRedirects(1);
 				this.SendText(url.a(), 1, "", false);
 			}
 			finally
@@ -512,7 +512,7 @@ namespace App.Uploads
 			for (int i = 0; i < this.fileStatuses.N(); i++)
 			{
 				FileStatusInfo status = (FileStatusInfo)this.fileStatuses.k(i);
-				if (this.T(path, status.GetPath()) == 0)
+				if (this.CompareStrings(path, status.GetPath()) == 0)
 				{
 					return status;
 				}
@@ -605,7 +605,7 @@ namespace App.Uploads
 		private void ParseDirectoryListing(string path)
 		{
 			TextBuilder directory = new TextBuilder();
-			if (this.b("/", path, 1) != 0)
+			if (this.ComparePrefix("/", path, 1) != 0)
 			{
 				directory.N('/');
 			}
@@ -681,11 +681,11 @@ namespace App.Uploads
 			}
 			if (this.IsDefinedPair(jsonPath, "/type"))
 			{
-				if (this.g("DIRECTORY", base.GetText()) == 0)
+				if (this.CompareIgnoreCase("DIRECTORY", base.GetText()) == 0)
 				{
 					status.SetType(1);
 				}
-				else if (this.g("SYMLINK", base.GetText()) == 0)
+				else if (this.CompareIgnoreCase("SYMLINK", base.GetText()) == 0)
 				{
 					status.SetType(2);
 				}
@@ -699,16 +699,16 @@ namespace App.Uploads
 		protected internal void GetWriteLocation(string path, string operation, TextBuilder location)
 		{
 			int method = 2;
-			if (this.T(operation, "CREATE") == 0)
+			if (this.CompareStrings(operation, "CREATE") == 0)
 			{
 				method = 5;
 			}
-			else if (this.T(operation, "OPEN") == 0)
+			else if (this.CompareStrings(operation, "OPEN") == 0)
 			{
 				method = 1;
 			}
 			this.BuildOperationPath(operation, path, location);
-			if (this.T(operation, "CREATE") == 0)
+			if (this.CompareStrings(operation, "CREATE") == 0)
 			{
 				this.SetExtraField("overwrite", this.Overwrite ? "true" : "false");
 				this.SetExtraFieldIfSet("permission", this.createPermission.a());
@@ -778,32 +778,32 @@ namespace App.Uploads
 		{
 			if (this.authMechanism == 0 || this.authMechanism == 1)
 			{
-				base.bq(3);
+				base.SetAuthScheme(3);
 			}
 			else
 			{
 				if (this.authMechanism == 5)
 				{
-					base.bq(6);
-					base.bO(this.authToken.a());
+					base.SetAuthScheme(6);
+					base.SetAuthorization(this.authToken.a());
 				}
 				else
 				{
 					if (this.authMechanism == 2)
 					{
-						base.bq(0);
+						base.SetAuthScheme(0);
 					}
 					else
 					{
 						if (this.authMechanism == 3)
 						{
-							base.bq(4);
+							base.SetAuthScheme(4);
 						}
 						else
 						{
 							if (this.authMechanism == 4)
 							{
-								base.bq(5);
+								base.SetAuthScheme(5);
 							}
 							else
 							{
@@ -811,8 +811,8 @@ namespace App.Uploads
 							}
 						}
 					}
-					base.bs(this.authUser.a());
-					base.bK(this.authPassword.a());
+					base.SetUser(this.authUser.a());
+					base.SetPassword(this.authPassword.a());
 				}
 			}
 		}
@@ -892,8 +892,8 @@ namespace App.Uploads
 			{
 				this.BuildRequestUrl(url, requestUrl);
 				((StorageParser)this).i(Codec.QL(requestUrl.a()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
-				base.TJ(requestUrl.a());
-				this.k(data, 0, length);
+				base.SetUrl(requestUrl.a());
+				this.SetRequestBody(data, 0, length);
 				this.SendRequest(method, flag);
 			}
 			finally
@@ -910,7 +910,7 @@ namespace App.Uploads
 		protected internal override void FinishTransfer()
 		{
 			this.usingDataNodeUrl = false;
-			this.bn(0);
+			this.SetFollowRedirects(0);
 			base.FinishTransfer();
 		}
 

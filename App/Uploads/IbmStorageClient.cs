@@ -84,7 +84,7 @@ namespace App.Uploads
 					do
 					{
 						this.ListUploads();
-						hasMore = this.M(this.GetIncludeContentMd5()) > 0;
+						hasMore = this.TextLength(this.GetIncludeContentMd5()) > 0;
 					}
 					while (hasMore);
 				}
@@ -135,7 +135,7 @@ namespace App.Uploads
 					this.DeleteObject(entry.GetKey());
 				}
 				}
-				while (this.M(this.GetIncludeContentMd5()) > 0);
+				while (this.TextLength(this.GetIncludeContentMd5()) > 0);
 				this.DeleteBucket();
 			}
 			else

@@ -78,7 +78,7 @@ namespace App.Uploads
       requestLogging = false;
       EndProgressScope();
       ClearExchangeLogs();
-      WB(1048576);
+      SetBufferSize(1048576);
       DownloadTempFile.x();
       EncryptionIV.x();
       EncryptionKey.x();
@@ -236,7 +236,7 @@ namespace App.Uploads
     public override void ResetTransfer()
     {
       base.ResetTransfer();
-      bF(0);
+      SetDataLimit(0);
       InitializeDefaults();
     }
 
@@ -294,12 +294,12 @@ namespace App.Uploads
       {
         // The raw exchange text is kept only while the transfer log switch is on, so reading it
         // earlier is an error.
-        if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+        if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
         if (property.W()) return Request.a();
       }
       else if (property.i("RawResponse") || property.i("FullResponse"))
       {
-        if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
+        if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
         if (property.W()) return Response.a();
       }
       else if (property.i("TempPath"))
@@ -360,13 +360,13 @@ namespace App.Uploads
     /// </summary>
     protected internal int ParseHttpMethod(String method, int defaultValue)
     {
-      if (T("GET", method) == 0) return 1;
-      if (T("POST", method) == 0) return 2;
-      if (T("HEAD", method) == 0) return 3;
-      if (T("PUT", method) == 0) return 5;
-      if (T("DELETE", method) == 0) return 6;
-      if (T("PATCH", method) == 0) return 7;
-      if (T("MOVE", method) == 0) return 8;
+      if (CompareStrings("GET", method) == 0) return 1;
+      if (CompareStrings("POST", method) == 0) return 2;
+      if (CompareStrings("HEAD", method) == 0) return 3;
+      if (CompareStrings("PUT", method) == 0) return 5;
+      if (CompareStrings("DELETE", method) == 0) return 6;
+      if (CompareStrings("PATCH", method) == 0) return 7;
+      if (CompareStrings("MOVE", method) == 0) return 8;
       return defaultValue;
     }
 
@@ -427,7 +427,7 @@ namespace App.Uploads
 
     protected internal void ApplyTransferLimit(bool enabled)
     {
-      bF(enabled ? TransferredDataLimit : 0);
+      SetDataLimit(enabled ? TransferredDataLimit : 0);
     }
 
     protected internal bool HasEncryptionInput()
@@ -442,7 +442,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void ProcessEncryption(String target, bool encrypt, ByteBuffer data, TransferStream stream)
     {
-      if (data == null && M(GetHeaderText()) == 0)
+      if (data == null && TextLength(GetHeaderText()) == 0)
         throw new ProviderException(508, "Must provide either a file or data to encrypt/decrypt.");
       EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
       if (encrypt)
@@ -466,7 +466,7 @@ namespace App.Uploads
       else
       {
         context.d(target);
-        if (M(GetHeaderText()) > 0)
+        if (TextLength(GetHeaderText()) > 0)
         {
           ((CryptoSettings)context).N(GetOverwrite());
           context.o(GetHeaderText());
@@ -494,7 +494,7 @@ namespace App.Uploads
       else
       {
         context.r();
-        if (M(GetHeaderText()) == 0)
+        if (TextLength(GetHeaderText()) == 0)
         {
           data.a(context.g());
         }
@@ -678,7 +678,7 @@ namespace App.Uploads
 
     protected internal long GetRemoteFileSize(string path)
     {
-      if (M(path) > 0)
+      if (TextLength(path) > 0)
         return new LocalFileHandle(path).x();
       return 0;
     }
@@ -773,14 +773,14 @@ namespace App.Uploads
         {
           if (Headers.H() > 0)
           {
-            q(true);
+            SetAppendDownload(true);
           }
         }
         else if (DownloadStream != null)
           throw new ProviderException(609, "Resuming a download of an encrypted file to a stream is not supported.");
         else if (DownloadTempFile.h() > 0)
         {
-          q(true);
+          SetAppendDownload(true);
         }
       }
     }
@@ -809,7 +809,7 @@ namespace App.Uploads
       if (decrypt && HasEncryptionInput())
       {
         if (DownloadStream != null)
-          base.Ti(new DecryptionStream(DownloadStream, CreateDecryptor()));
+          base.SetDownloadTarget(new DecryptionStream(DownloadStream, CreateDecryptor()));
         else
         {
           // Without a resume, a temp file name is generated so the ciphertext can be gathered and
@@ -820,16 +820,16 @@ namespace App.Uploads
               throw new ProviderException(610, "DownloadTempFile must be specified when resuming download of an encrypted file.");
             LoadTempFileText(DownloadTempFile);
           }
-          base.o(DownloadTempFile.a());
+          base.SetDownloadFile(DownloadTempFile.a());
         }
       }
       else
       {
         if (DownloadStream != null)
-          base.Ti(DownloadStream);
+          base.SetDownloadTarget(DownloadStream);
         else if (Headers.H() > 0)
         {
-          base.o(GetLocalPath());
+          base.SetDownloadFile(GetLocalPath());
         }
       }
       if (beginProgress)
@@ -839,7 +839,7 @@ namespace App.Uploads
     protected internal void ResetForNewTransfer()
     {
       EndProgressScope();
-      q(false);
+      SetAppendDownload(false);
       ApplyTransferLimit(false);
       FinishTransfer();
     }
@@ -876,12 +876,12 @@ namespace App.Uploads
     /// </summary>
     protected internal bool TryReadLocalFile(String path)
     {
-      if (M(path) > 0)
-        ((TransferStatus)this).i(path);
+      if (TextLength(path) > 0)
+        ((TransferStatus)this).SetUploadFile(path);
       else if (UploadStream != null)
-        base.z(UploadStream);
+        base.SetUploadSource(UploadStream);
       else if (Headers.H() > 0)
-        ((TransferStatus)this).i(GetHeaderText());
+        ((TransferStatus)this).SetUploadFile(GetHeaderText());
       else 
         return true;
       return false;
@@ -947,9 +947,9 @@ namespace App.Uploads
         ReadStream file = null;
         // An explicit path wins over UploadStream, and UploadStream wins over the LocalFile path
         // in Headers.
-        if (M(path) > 0 || (UploadStream == null && Headers.H() > 0))
+        if (TextLength(path) > 0 || (UploadStream == null && Headers.H() > 0))
         {
-          string fileName = M(path) > 0 ? path : GetHeaderText();
+          string fileName = TextLength(path) > 0 ? path : GetHeaderText();
           try
           {
             file = new ReadStream(fileName);
@@ -1218,7 +1218,7 @@ namespace App.Uploads
           // part.
           if (progressTotal < 0)
           {
-            if (W() == 2 && S() == 2)
+            if (GetLengthState() == 2 && GetLengthState() == 2)
             {
               progressTotal = -1;
             }
@@ -1282,11 +1282,11 @@ namespace App.Uploads
     {
       FormFields.Clear();
       ExtraFields.Clear();
-      base.o("");
-      ((TransferStatus)this).i("");
-      TransferStream stream = ((TransferStatus)this).y();
-      base.Ti(null);
-      base.z((TransferStream)null);
+      base.SetDownloadFile("");
+      ((TransferStatus)this).SetUploadFile("");
+      TransferStream stream = ((TransferStatus)this).GetDownloadTarget();
+      base.SetDownloadTarget(null);
+      base.SetUploadSource((TransferStream)null);
       FinishDecryption(stream);
     }
 
@@ -1295,7 +1295,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void GetResponseText(TextBuilder text)
     {
-      byte[] data = yo();
+      byte[] data = GetResponseBody();
       if (ByteUtil.i(data, Utf8Bom))
         text.M(un.p(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
       else
@@ -1304,7 +1304,7 @@ namespace App.Uploads
     protected internal virtual void OnErrorResponse() { }
     protected internal void WriteTransferData(ByteBuffer data)
     {
-      byte[] bytes = yo();
+      byte[] bytes = GetResponseBody();
       data.a(bytes);
     }
 
@@ -1319,15 +1319,15 @@ namespace App.Uploads
       {
         if (action == 7)
         {
-          by("PATCH");
+          SetCustomVerb("PATCH");
           action = 5;
         }
         else if (action == 8)
         {
-          by("MOVE");
+          SetCustomVerb("MOVE");
           action = 5;
         }
-        Th(action);
+        Perform(action);
       }
       catch (ProviderException e)
       {
@@ -1335,7 +1335,7 @@ namespace App.Uploads
       }
       finally
       {
-        by("");
+        SetCustomVerb("");
       }
       TextBuilder text = new TextBuilder();
       if (error != null)
@@ -1365,19 +1365,19 @@ namespace App.Uploads
     }
     void AppendRequestLog(TextBuilder text)
     {
-      if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
+      if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
       text.g((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.S()));
     }
 
     void AppendResponseLog(TextBuilder text)
     {
-      if (!LT()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.g(Lv() + "\r\n" + yg() + "\r\n" + Codec.cF(yo()));
+      if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
+      text.g(GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cF(GetResponseBody()));
     }
 
     protected internal String FindHeaderValue(String name)
     {
-      EntryList headers = yy();
+      EntryList headers = GetResponseHeaderList();
       for (int i = 0; i < headers.N();i++ )
       {
         NamedValue item = (NamedValue) headers.k(i);
@@ -1394,7 +1394,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void LogExchange()
     {
-      if (LT())
+      if (IsCapturing())
       {
         try
         {
@@ -1442,7 +1442,7 @@ namespace App.Uploads
 
     protected internal void AddFormFieldIfSet(String name, String value)
     {
-      if (!(value == null || M(value) <= 0)) AddFormField(name, value);
+      if (!(value == null || TextLength(value) <= 0)) AddFormField(name, value);
     }
 
     protected internal void SetExtraField(String name, int value)
@@ -1481,7 +1481,7 @@ namespace App.Uploads
     /// </summary>
     void AddEntry(EntryList list, HeaderEntry entry, bool allowDuplicates)
     {
-      if (M(entry.j()) == 0)
+      if (TextLength(entry.j()) == 0)
         return;
       int index = allowDuplicates ? -1 : IndexOfEntry(list, entry.j());
       if (index >= 0) ((HeaderEntry) list.k(index)).j(entry.m()); else list.Add(entry);
@@ -1501,7 +1501,7 @@ namespace App.Uploads
 
     protected internal void SetExtraFieldIfSet(String name, String value)
     {
-      SetExtraFieldIf(value != null && M(value) > 0, name, value);
+      SetExtraFieldIf(value != null && TextLength(value) > 0, name, value);
     }
 
     protected internal bool ContainsEntry(EntryList list, String name)
@@ -1514,7 +1514,7 @@ namespace App.Uploads
       for (int i = 0; i < list.N(); i++)
       {
         HeaderEntry entry = (HeaderEntry) list.k(i);
-        if (g(name, entry.j()) == 0)
+        if (CompareIgnoreCase(name, entry.j()) == 0)
         {
           return i;
         }
@@ -1555,7 +1555,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void SplitList(String text, String separator, StringList list, bool trim, bool keepEmpty, bool allowDuplicates)
     {
-      if (M(text) == 0)
+      if (TextLength(text) == 0)
         return;
       LineReader reader = new LineReader(text, separator, false);
       reader.a(!keepEmpty);
@@ -1579,7 +1579,7 @@ namespace App.Uploads
 
     protected internal void NormalizeList(String text, String separator, TextBuilder output)
     {
-      if (M(text) == 0)
+      if (TextLength(text) == 0)
         return;
       StringList list = new StringList();
       SplitList(text, separator, list);
@@ -1625,7 +1625,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void RequireNonEmpty(String value, String message, bool missingArgument)
     {
-      if (value == null || (M(value) == 0))
+      if (value == null || (TextLength(value) == 0))
         throw new ProviderException(missingArgument ? 604 : 202, message);
     }
     public override void FireEndTransfer(int direction)
@@ -1676,10 +1676,10 @@ namespace App.Uploads
     public override void FireTransfer(int direction, long bytesTransferred, int percentDone, byte[] text)
     {
       if (allowTransferEventOnly)
-        yK();
+        DiscardChunk();
       if (apiParameters != null)
         apiParameters.FireTransfer(direction, bytesTransferred, percentDone, text);
-      UpdateProgress(direction, g());
+      UpdateProgress(direction, GetTransferred());
     }
 
     public static byte[] Utf8Bom = new byte[] { 239, 187, 191 };

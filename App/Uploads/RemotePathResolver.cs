@@ -78,7 +78,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	void LookupCachedId(string path, TextBuilder id)
 	{
 		// An empty path is treated as the root.
-		if (this.M(path) == 0) path = "/";
+		if (this.TextLength(path) == 0) path = "/";
 		int position = pathCache.t(path);
 		if (position > -1)
 		{
@@ -145,7 +145,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 							break;
 						}
 					}
-				}while (this.M(this.GetFileListPageToken()) > 0);
+				}while (this.TextLength(this.GetFileListPageToken()) > 0);
 				if (!found)
 				{
 					// The id is cleared before throwing so the caller's builder does not hold a
@@ -223,7 +223,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			do
 			{
 				this.ListNextResources();
-			}while (this.M(this.GetFileListPageToken()) > 0);
+			}while (this.TextLength(this.GetFileListPageToken()) > 0);
 		}
 	}
 

@@ -40,7 +40,7 @@ namespace App.Uploads {
       // The do-while calls LA at least once, even when LC already yields zero.
       do {
         ListResources();
-      } while(M(GetResourceMarker())>0);
+      } while(TextLength(GetResourceMarker())>0);
     }
 
     public void SelectItem(string target,string item) {

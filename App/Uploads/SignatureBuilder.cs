@@ -196,7 +196,7 @@ namespace App.Uploads
 		    {
 			    // The host entry added above is needed only for the canonical form; the first
 			    // entry named host is taken back out of the caller's header list.
-			    if (0 == g("host", ((HeaderEntry)headers.k(index)).j()))
+			    if (0 == CompareIgnoreCase("host", ((HeaderEntry)headers.k(index)).j()))
 			    {
 				    headers.e(index);
 				    break;
@@ -354,10 +354,10 @@ namespace App.Uploads
 		this.ClearProfileValues();
 
 		// An empty profile name only clears earlier profile values.
-		if (0 != this.M(profile))
+		if (0 != this.TextLength(profile))
 		{
 			TextBuilder folder = new TextBuilder();
-			if (this.M(directory) > 0)
+			if (this.TextLength(directory) > 0)
 			{
 				folder.M(directory);
 				folder.j("\\", "/");
@@ -414,7 +414,7 @@ namespace App.Uploads
 
 	private bool ReadProfileFile(string directory, string fileName, string profile)
 	{
-		bool isConfig = (0 == T("config", fileName));
+		bool isConfig = (0 == CompareStrings("config", fileName));
 		TextBuilder filePath = new TextBuilder();
 		TextBuilder line = new TextBuilder();
 		StringList lines = new StringList();
@@ -430,7 +430,7 @@ namespace App.Uploads
 
 			// The config file names sections "[profile name]", except "[default]"; the credentials
 			// file always uses "[name]".
-			line.C("[%s%s]", (isConfig && 0 != T("default", profile) ? "profile " : ""), profile);
+			line.C("[%s%s]", (isConfig && 0 != CompareStrings("default", profile) ? "profile " : ""), profile);
 
 			int start = lines.t(line.a());
 			// A missing header, or a header on the last line with nothing under it, counts as not
@@ -524,7 +524,7 @@ namespace App.Uploads
 
 	private void SplitLines(string text, string separator, StringList lines, bool trim, bool keepEmpty, bool allowDuplicates)
 	{
-		if (0 == this.M(text))
+		if (0 == this.TextLength(text))
 		{
 			return;
 		}

@@ -228,7 +228,7 @@ namespace App.Uploads {
     return bucketBuffer.a();
    }
     public void SetBucketName(string a) {
-     if (a == null || M(a) == 0) {
+     if (a == null || TextLength(a) == 0) {
       bucketBuffer.M("");
      }
      else {
@@ -300,7 +300,7 @@ namespace App.Uploads {
      // replace of "%region%" still matches.
      int idx=serviceUrlBuffer.Jg("%region%");
      if (idx>=0) {
-      for(int i=0;i<this.M("%region%");i++) {
+      for(int i=0;i<this.TextLength("%region%");i++) {
        serviceUrlBuffer.I(i+idx, "%region%"[i]);
       }
      }
@@ -316,7 +316,7 @@ namespace App.Uploads {
     SendText(vB.a(), 1, "");
     // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
     // only works with the bucket in the host.
-    if (TryMoveTo("/AccelerateConfiguration/Status") && T("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
+    if (TryMoveTo("/AccelerateConfiguration/Status") && CompareStrings("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
     return useTransferAcceleration;
    }
     public void SetAccelerateEnabled(bool a) {
@@ -545,7 +545,7 @@ namespace App.Uploads {
      BuildUrl(bucketBuffer.a(), "", false, vB);
      SetExtraField("versioning", "");
      SendText(vB.a(), 1, "");
-     return TryMoveTo("/VersioningConfiguration/Status") && T("Enabled", GetText())== 0;
+     return TryMoveTo("/VersioningConfiguration/Status") && CompareStrings("Enabled", GetText())== 0;
     }
     catch (System.Exception) { return false; }
    }
@@ -567,7 +567,7 @@ namespace App.Uploads {
     metadataItems.Clear();
     queryParams.Clear(); 
     extraHeadersBuffer.x();
-    this.e();
+    this.ClearHttpState();
    }
    protected internal override string GetAttributeValue(ConfigProperty a) {
    int no;
@@ -929,9 +929,9 @@ namespace App.Uploads {
     catch (ProviderException e) {
      // A HEAD error with a status code is read as a status instead of being thrown again, so a 404
      // returns false.
-     if (M(Lv())== 0) throw e;
+     if (TextLength(GetStatusLine())== 0) throw e;
     }
-    return ((StorageParser) this).f (Tr(Lv())) == 200;
+    return ((StorageParser) this).ParseInt (DescribeStatus(GetStatusLine())) == 200;
    }
 
     public void CompleteUpload (string a, string b) {
@@ -1008,7 +1008,7 @@ namespace App.Uploads {
     public void CopyObject (string a, string b, string c) {
     RequireBucket();
     RequireNonEmpty(c, "DestObjectName must be specified when calling this method.", true);
-    if (M(b)==0) b = bucketBuffer.a();
+    if (TextLength(b)==0) b = bucketBuffer.a();
     var src = new TextBuilder();
     var dest = new TextBuilder();
     BuildObjectUrl(b, c, src);
@@ -1308,7 +1308,7 @@ namespace App.Uploads {
    }
     public void PutObjectRequest (string a, string b, string c) {
     int no;
-    if (bucketBuffer.h()==0 && M(b)>0)
+    if (bucketBuffer.h()==0 && TextLength(b)>0)
      throw new ProviderException(202, "The Bucket property must be set if ObjectName is non-empty.");
     no=base.ParseHttpMethod(a,1);
     switch (no) {
@@ -1323,7 +1323,7 @@ namespace App.Uploads {
      else {
       BuildObjectUrl(bucketBuffer.a(), b, url);
      }
-     if (M(b)>0) {
+     if (TextLength(b)>0) {
       SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
      }
      AddFormFieldIfSet("Content-Disposition", contentDispositionBuffer.a());
@@ -1542,7 +1542,7 @@ namespace App.Uploads {
     if (provider==8 && oracleNamespaceBuffer.h()==0) {
      throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
     }
-    if (M(a)==0) {
+    if (TextLength(a)==0) {
      throw new ProviderException(508, "Virtual hosting is enabled, but no bucket name provided!");
     }
     var tx = new TextBuilder();
@@ -1576,7 +1576,7 @@ namespace App.Uploads {
      tx.N('/');
     }
     d.M(tx.a());
-    if (M(b)>0) {
+    if (TextLength(b)>0) {
      // For these providers, or when slash encoding is off, "%2F" is turned back into "/" after
      // encoding so that object names keep their path separators.
      if (provider==5 || provider==10 || provider==1 || !encodeSlashInObjectName) {
@@ -1642,7 +1642,7 @@ namespace App.Uploads {
     if (c!=null) {
      digestContext.N(c.m());
     }
-    else if (M(b)>0) {
+    else if (TextLength(b)>0) {
      digestContext.S(b);
     }
     else if (UploadStream!=null) {
@@ -1791,22 +1791,22 @@ namespace App.Uploads {
     string item;
     if (!label.l()) return false;
     item=label.X();
-    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
     if (!label.l()) return false;
     item=label.X();
-    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
     if (!label.l()) return false;
     item=label.X();
-    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
     if (!label.l()) return false;
     item=label.X();
-    if (!(IsNumeric(item) && M(item)<=3)) return false;
+    if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
     if (label.l()) return false;
     return true;
    }
    private bool IsNumeric (string s) {
-    if (M(s)==0) return false;
-    for(int i=0;i<M(s);i++) {
+    if (TextLength(s)==0) return false;
+    for(int i=0;i<TextLength(s);i++) {
      char c=s[i];
      if (!(c>='0' && c<='9')) return false;
     }
@@ -1958,15 +1958,15 @@ namespace App.Uploads {
     signer.LoadProfile(a, profileDirBuffer.a());
     // Profile credentials count as loaded only when the profile gives an access key; this decides
     // whether EC2 instance credentials are used instead.
-    profileCredentialsLoaded = M(signer.GetProfileAccessKey())>0;
+    profileCredentialsLoaded = TextLength(signer.GetProfileAccessKey())>0;
     if (profileCredentialsLoaded) {
      SetAccessKey(signer.GetProfileAccessKey());
      SetSessionToken(signer.GetProfileSecretKey());
-     if (M(signer.GetSessionToken())>0) {
+     if (TextLength(signer.GetSessionToken())>0) {
       sessionTokenBuffer.M(signer.GetSessionToken());
      }
     }
-    if (M(signer.GetRegion())>0) {
+    if (TextLength(signer.GetRegion())>0) {
      SetRegion(signer.GetRegion());
     }
    }
@@ -1975,17 +1975,17 @@ namespace App.Uploads {
     IGlacierOperations http=new IGlacierOperations(null, this);
     JsonPathReader json=new JsonPathReader(null, this);
     if (useFirewallForEc2Credentials) {
-     http.Wp(this.bb());
-     http.Tp(this.Le());
+     http.SetProxy(this.GetProxy());
+     http.SetFirewall(this.GetFirewall());
     }
     try {
      json.H(true);
      json.a(3);
      url.M("http://169.254.169.254/latest/meta-data/iam/security-credentials/");
-     http.u(url.a());
-     url.q(http.yo());
-     http.u(url.a());
-     url.d(http.yo());
+     http.Get(url.a());
+     url.q(http.GetResponseBody());
+     http.Get(url.a());
+     url.d(http.GetResponseBody());
      json.JR(url.a());
      json.JH("/json/AccessKeyId");
      SetAccessKey(json.Ja());
@@ -2023,12 +2023,12 @@ namespace App.Uploads {
     d.SetOwnerId(b);
    }
    private void ReadMetadataHeaders() {
-    var ctx = yy();
+    var ctx = GetResponseHeaderList();
     for(int i=0;i<ctx.N();i++) {
      var pair=(KeyValueItem) ctx.k(i);
      var key = pair.GetKey();
      // Only x-amz-meta- and x-goog-meta- response headers are collected as user metadata.
-     if (b("x-amz-meta-", key, 11)==0 || b("x-goog-meta-", key, 12)==0) {
+     if (ComparePrefix("x-amz-meta-", key, 11)==0 || ComparePrefix("x-goog-meta-", key, 12)==0) {
       AddMetadata(key, pair.GetValue());
      }
     }
@@ -2046,7 +2046,7 @@ namespace App.Uploads {
       FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
       base.ThrowIfInterrupted();
      }
-     else if (b && T("CommonPrefixes", GetName())==0) {
+     else if (b && CompareStrings("CommonPrefixes", GetName())==0) {
       for(int kdx=GetChildCount(), pdx=1;pdx<=kdx;pdx++) {
        this.SetIndexed(url.a(), pdx);
        RenameFile(bucketBuffer.a(), GetText());
@@ -2057,18 +2057,18 @@ namespace App.Uploads {
    }
    private void FillListEntry(string a, TEntry b) {
     base.SetPath(a);
-    var doVersion = T("Version", GetName())==0;
+    var doVersion = CompareStrings("Version", GetName())==0;
     var version = "";
     if (!doVersion) {
      version=FindHeaderValue("x-amz-version-id");
-     if (M(version)>0) doVersion = true;
+     if (TextLength(version)>0) doVersion = true;
     }
     bool notDeleted;
     // An entry is marked deleted when it carries no version data and is not a DeleteMarker, or
     // when it has a non-empty DeletedTime.
-    if (doVersion || T("DeleteMarker", GetName())!=0) {
+    if (doVersion || CompareStrings("DeleteMarker", GetName())!=0) {
      if (doVersion && TryMoveToJoined(a, "/DeletedTime")) {
-      notDeleted = M(GetText())<=0;
+      notDeleted = TextLength(GetText())<=0;
      }
      else {
       notDeleted = true;
@@ -2113,21 +2113,21 @@ namespace App.Uploads {
       b.SetVersionId(GetText());
      }
      // When the XML has no version id, the x-amz-version-id response header is used instead.
-     if (M(b.GetVersionId())==0) {
+     if (TextLength(b.GetVersionId())==0) {
       b.SetVersionId(version);
      }
     }
    }
    private void FillEntryFromHeaders(string a, string b, TEntry c){
-    c.SetDeleteMarker(g("true", FindHeaderValue("x-amz-delete-marker"))==0);
+    c.SetDeleteMarker(CompareIgnoreCase("true", FindHeaderValue("x-amz-delete-marker"))==0);
     c.SetETag(FindHeaderValue("ETag"));
     c.SetLastModified(FindHeaderValue("Last-Modified"));
     c.SetKey(a);
-    c.SetSize(base.e(FindHeaderValue("Content-Length")));
+    c.SetSize(base.ParseLong(FindHeaderValue("Content-Length")));
     c.SetStorageClass(FindHeaderValue(provider==2 ? "x-goog-storage-class" : "x-amz-storage-class"));
-    c.SetVersionId(M(b)!=0 ? b : FindHeaderValue("x-amz-version-id"));
+    c.SetVersionId(TextLength(b)!=0 ? b : FindHeaderValue("x-amz-version-id"));
     // An object with no storage-class header is reported as STANDARD.
-    if (M(c.GetStorageClass())==0) {
+    if (TextLength(c.GetStorageClass())==0) {
      c.SetStorageClass("STANDARD");
     }
    }
@@ -2140,7 +2140,7 @@ namespace App.Uploads {
     for(int idx=1, l=GetChildCount();idx<=l;idx++) {
      ctx.C("/ListPartsResult/[%d]", idx);
      base.SetPath(ctx.a());
-     if (T("Part", GetName())!=0) {
+     if (CompareStrings("Part", GetName())!=0) {
       continue;
      }
      TPart p=CreatePartInfo();
@@ -2468,12 +2468,12 @@ namespace App.Uploads {
        h.H(pos+3);
       }
      }
-     if (M(GetServicePrefix())>0 && (pos=h.JI(GetServicePrefix()))>=0) {
-      h.H(pos+M(GetServicePrefix()));
+     if (TextLength(GetServicePrefix())>0 && (pos=h.JI(GetServicePrefix()))>=0) {
+      h.H(pos+TextLength(GetServicePrefix()));
      }
      // The region is whatever lies before the provider suffix, e.g. "us-west-2.amazonaws.com"
      // gives "us-west-2"; "external-1" is mapped to us-east-1.
-     if(M(GetProviderHostSuffix(provider))>0&&((pos=h.JI(GetProviderHostSuffix(provider)))>0)) {
+     if(TextLength(GetProviderHostSuffix(provider))>0&&((pos=h.JI(GetProviderHostSuffix(provider)))>0)) {
       h.h(0, pos);
       b.M(h.a());
       if (provider==0&&b.W("external-1")) {
@@ -2503,7 +2503,7 @@ namespace App.Uploads {
     // the SigV4 path.
     if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
      AddFormField("x-goog-project-id", projectIdBuffer.a());
-     bO(secretKeyBuffer.a());
+     SetAuthorization(secretKeyBuffer.a());
     }
     else {
      if (skipSigning) return;
@@ -2514,7 +2514,7 @@ namespace App.Uploads {
      DetectSigningRegion(b, host);
      ConfigureSigner();
      signer.Sign(false, doc.a(), host.a(), b, base.ExtraFields, FormFields, payloadHashBuffer.a(), signature);
-     bO(signature.a());
+     SetAuthorization(signature.a());
     }
    }
    private void ApplyHeaders () {
@@ -2527,7 +2527,7 @@ namespace App.Uploads {
      doc.g(item.m());
      doc.g("\r\n");
     }
-    base.bM(doc.a());
+    base.SetOtherHeaders(doc.a());
    }
    protected internal override void SendData(string a, int b, byte[] c, int d, bool g) {
     if (d<0) d=c.Length;
@@ -2541,12 +2541,12 @@ namespace App.Uploads {
      this.AddRequestHeaders();
      this.SignRequest(b, doc.a());
      this.ApplyHeaders();
-     base.TJ(doc.a());
+     base.SetUrl(doc.a());
      if (d>0) {
-      this.u(new Lx(c,0,d));
+      this.SetBody(new Lx(c,0,d));
      }
      else {
-      this.TV(StorageParser.G);
+      this.SetBody(StorageParser.G);
      }
      this.SendRequest(b, g);
     }
@@ -2562,10 +2562,10 @@ namespace App.Uploads {
     base.FinishTransfer();
     payloadHashBuffer.x();
     includePayloadMd5 = false;
-    bO("");
+    SetAuthorization("");
     base.Tz("");
-    base.bM("");
-    base.i("");
+    base.SetOtherHeaders("");
+    base.SetUploadFile("");
    }
    protected internal override void WriteRequestLog (TextBuilder a) {
     var msg = new TextBuilder();
@@ -2604,7 +2604,7 @@ namespace App.Uploads {
     }
    }
     protected internal override string MaskAccessKey (string a) {
-     if (this.TO() && M(this.accessKeyBuffer.a())>0) return a.Replace(this.accessKeyBuffer.a(), "******");
+     if (this.IsMaskingSecrets() && TextLength(this.accessKeyBuffer.a())>0) return a.Replace(this.accessKeyBuffer.a(), "******");
      else return a;
     }
    public virtual void FireBucketList (string a, string b, string c, string d) {

@@ -235,8 +235,8 @@ namespace App.Uploads {
           for (int i=0; i<parts.A(); i++) {
             // "." leaves the position unchanged. ".." removes the last segment, and at the root it
             // throws 604 without changing the stored directory for the remaining segments.
-            if (T(".",parts.O(i))==0) {
-            } else if (T("..",parts.O(i))==0) {
+            if (CompareStrings(".",parts.O(i))==0) {
+            } else if (CompareStrings("..",parts.O(i))==0) {
               if (remotePathParts.A()>0) {
                 remotePathParts.l(remotePathParts.A() - 1);
               } else {
@@ -413,20 +413,20 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     public override void Cancel(){
       switch (serviceProvider) {
-        case 0:if (s3Client!=null) {s3Client.cG();} break;
-        case 6:if (azureBlobClient!=null) {azureBlobClient.cG();} break;
-        case 11:if (azureFileClient!=null) {azureFileClient.cG();} break;
-        case 12:if (b2Client!=null) {b2Client.cG();} break;
-        case 1:if (cloudDriveClient!=null) {cloudDriveClient.cG();} break;
-        case 8:if (digitalOceanClient!=null) {digitalOceanClient.cG();} break;
-        case 2:if (cloudSyncClient!=null) {cloudSyncClient.cG();} break;
-        case 3:if (googleDriveClient!=null) {googleDriveClient.cG();} break;
-        case 9:if (googleStorageClient!=null) {googleStorageClient.cG();} break;
-        case 10:if (hdfsClient!=null) {hdfsClient.cG();} break;
-        case 13:if (ibmClient!=null) {ibmClient.cG();} break;
-        case 14:if (linodeClient!=null) {linodeClient.cG();} break;
-        case 4:if (sessionClient!=null) {sessionClient.cG();} break;
-        case 7:if (objectStorageClient!=null) {objectStorageClient.cG();} break;
+        case 0:if (s3Client!=null) {s3Client.Abort();} break;
+        case 6:if (azureBlobClient!=null) {azureBlobClient.Abort();} break;
+        case 11:if (azureFileClient!=null) {azureFileClient.Abort();} break;
+        case 12:if (b2Client!=null) {b2Client.Abort();} break;
+        case 1:if (cloudDriveClient!=null) {cloudDriveClient.Abort();} break;
+        case 8:if (digitalOceanClient!=null) {digitalOceanClient.Abort();} break;
+        case 2:if (cloudSyncClient!=null) {cloudSyncClient.Abort();} break;
+        case 3:if (googleDriveClient!=null) {googleDriveClient.Abort();} break;
+        case 9:if (googleStorageClient!=null) {googleStorageClient.Abort();} break;
+        case 10:if (hdfsClient!=null) {hdfsClient.Abort();} break;
+        case 13:if (ibmClient!=null) {ibmClient.Abort();} break;
+        case 14:if (linodeClient!=null) {linodeClient.Abort();} break;
+        case 4:if (sessionClient!=null) {sessionClient.Abort();} break;
+        case 7:if (objectStorageClient!=null) {objectStorageClient.Abort();} break;
       }
     }
     public void ListDirectory(){
@@ -500,10 +500,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           // Proxy and local host go through helpers that may drop the client's current connection
           // when the change is refused with code 211.
           ApplyProxySettings((IGlacierOperations)s3Client);
-          s3Client.Tp(firewall);
-          s3Client.cB(sslProvider);
-          s3Client.pA(sslSettings);
-          remoteInfo=s3Client.TV();
+          s3Client.SetFirewall(firewall);
+          s3Client.SetSslProvider(sslProvider);
+          s3Client.SetSslCert(sslSettings);
+          remoteInfo=s3Client.GetServerCert();
           s3Client.SetAccessKey(settings.e());
           s3Client.SetSessionToken(settings.UG());
           s3Client.SetEncryptionAlgorithm(timeout);
@@ -514,7 +514,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(s3Client);
           s3Client.SetHeaders(localFile);
           s3Client.SetStartByte(startByte);
-          s3Client.cG(d());
+          s3Client.SetTimeout(d());
           break;
         case 6:
           if (azureBlobClient==null) {
@@ -523,10 +523,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.g(azureBlobClient);
           }
           ApplyProxySettings((IGlacierOperations)azureBlobClient);
-          azureBlobClient.Tp(firewall);
-          azureBlobClient.cB(sslProvider);
-          azureBlobClient.pA(sslSettings);
-          remoteInfo=azureBlobClient.TV();
+          azureBlobClient.SetFirewall(firewall);
+          azureBlobClient.SetSslProvider(sslProvider);
+          azureBlobClient.SetSslCert(sslSettings);
+          remoteInfo=azureBlobClient.GetServerCert();
           azureBlobClient.SetAccessKey(settings.e());
           azureBlobClient.SetAccountName(settings.i());
           ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
@@ -538,7 +538,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureBlobClient.SetHeaders(localFile);
           azureBlobClient.SetPrefix("");
           azureBlobClient.SetStartByte(startByte);
-          azureBlobClient.cG(d());
+          azureBlobClient.SetTimeout(d());
           break;
         case 11:
           if (azureFileClient==null) {
@@ -547,10 +547,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.wn(azureFileClient);
           }
           ApplyProxySettings((IGlacierOperations)azureFileClient);
-          azureFileClient.Tp(firewall);
-          azureFileClient.cB(sslProvider);
-          azureFileClient.pA(sslSettings);
-          remoteInfo=azureFileClient.TV();
+          azureFileClient.SetFirewall(firewall);
+          azureFileClient.SetSslProvider(sslProvider);
+          azureFileClient.SetSslCert(sslSettings);
+          remoteInfo=azureFileClient.GetServerCert();
           ((FileStoreBase)azureFileClient).o(settings.e());
           azureFileClient.k(settings.i());
           azureFileClient.SetEncryptionAlgorithm(timeout);
@@ -561,7 +561,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(azureFileClient);
           azureFileClient.SetHeaders(localFile);
           azureFileClient.SetStartByte(startByte);
-          azureFileClient.cG(d());
+          azureFileClient.SetTimeout(d());
           break;
         case 12:
           if (b2Client==null) {
@@ -570,10 +570,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.a(b2Client);
           }
           ApplyProxySettings((IGlacierOperations)b2Client);
-          b2Client.Tp(firewall);
-          b2Client.cB(sslProvider);
-          b2Client.pA(sslSettings);
-          remoteInfo=b2Client.TV();
+          b2Client.SetFirewall(firewall);
+          b2Client.SetSslProvider(sslProvider);
+          b2Client.SetSslCert(sslSettings);
+          remoteInfo=b2Client.GetServerCert();
           ((B2Client)b2Client).SetApplicationKeyId(settings.m());
           b2Client.SetApplicationKey(settings.V());
           b2Client.SetEncryptionAlgorithm(timeout);
@@ -584,7 +584,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.SetHeaders(localFile);
           ApplyLocalHost(b2Client);
           b2Client.SetStartByte(startByte);
-          b2Client.cG(d());
+          b2Client.SetTimeout(d());
           break;
         case 1:
           if (cloudDriveClient==null) {
@@ -593,11 +593,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.q(cloudDriveClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudDriveClient);
-          cloudDriveClient.Tp(firewall);
-          cloudDriveClient.cB(sslProvider);
-          cloudDriveClient.pA(sslSettings);
-          remoteInfo=cloudDriveClient.TV();
-          cloudDriveClient.bO(localPath.a());
+          cloudDriveClient.SetFirewall(firewall);
+          cloudDriveClient.SetSslProvider(sslProvider);
+          cloudDriveClient.SetSslCert(sslSettings);
+          remoteInfo=cloudDriveClient.GetServerCert();
+          cloudDriveClient.SetAuthorization(localPath.a());
           cloudDriveClient.SetEncryptionAlgorithm(timeout);
           cloudDriveClient.SetLocalFile(accessKey.a());
           cloudDriveClient.SetEncryptionIV(encryptionIv.a());
@@ -606,7 +606,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.SetHeaders(localFile);
           ApplyLocalHost(cloudDriveClient);
           cloudDriveClient.SetStartByte(startByte);
-          cloudDriveClient.cG(d());
+          cloudDriveClient.SetTimeout(d());
           break;
         case 8:
           if (digitalOceanClient==null) {
@@ -615,10 +615,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(digitalOceanClient);
           }
           ApplyProxySettings((IGlacierOperations)digitalOceanClient);
-          digitalOceanClient.Tp(firewall);
-          digitalOceanClient.cB(sslProvider);
-          digitalOceanClient.pA(sslSettings);
-          remoteInfo=digitalOceanClient.TV();
+          digitalOceanClient.SetFirewall(firewall);
+          digitalOceanClient.SetSslProvider(sslProvider);
+          digitalOceanClient.SetSslCert(sslSettings);
+          remoteInfo=digitalOceanClient.GetServerCert();
           digitalOceanClient.SetAccessKey(settings.e());
           digitalOceanClient.SetSessionToken(settings.UG());
           digitalOceanClient.SetEncryptionAlgorithm(timeout);
@@ -629,7 +629,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(digitalOceanClient);
           digitalOceanClient.SetHeaders(localFile);
           digitalOceanClient.SetStartByte(startByte);
-          digitalOceanClient.cG(d());
+          digitalOceanClient.SetTimeout(d());
           break;
         case 2:
           if (cloudSyncClient==null) {
@@ -638,11 +638,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(cloudSyncClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudSyncClient);
-          cloudSyncClient.Tp(firewall);
-          cloudSyncClient.cB(sslProvider);
-          cloudSyncClient.pA(sslSettings);
-          remoteInfo=cloudSyncClient.TV();
-          cloudSyncClient.bO(localPath.a());
+          cloudSyncClient.SetFirewall(firewall);
+          cloudSyncClient.SetSslProvider(sslProvider);
+          cloudSyncClient.SetSslCert(sslSettings);
+          remoteInfo=cloudSyncClient.GetServerCert();
+          cloudSyncClient.SetAuthorization(localPath.a());
           cloudSyncClient.SetEncryptionAlgorithm(timeout);
           cloudSyncClient.SetLocalFile(accessKey.a());
           cloudSyncClient.SetEncryptionIV(encryptionIv.a());
@@ -651,7 +651,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(cloudSyncClient);
           cloudSyncClient.SetOverwrite(overwrite);
           cloudSyncClient.SetStartByte(startByte);
-          cloudSyncClient.cG(d());
+          cloudSyncClient.SetTimeout(d());
           break;
         case 3:
           if (googleDriveClient==null) {
@@ -660,11 +660,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.m(googleDriveClient);
           }
           ApplyProxySettings((IGlacierOperations)googleDriveClient);
-          googleDriveClient.Tp(firewall);
-          googleDriveClient.cB(sslProvider);
-          googleDriveClient.pA(sslSettings);
-          remoteInfo=googleDriveClient.TV();
-          googleDriveClient.bO(localPath.a());
+          googleDriveClient.SetFirewall(firewall);
+          googleDriveClient.SetSslProvider(sslProvider);
+          googleDriveClient.SetSslCert(sslSettings);
+          remoteInfo=googleDriveClient.GetServerCert();
+          googleDriveClient.SetAuthorization(localPath.a());
           googleDriveClient.SetEncryptionAlgorithm(timeout);
           googleDriveClient.SetLocalFile(accessKey.a());
           ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.a());
@@ -673,7 +673,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(googleDriveClient);
           googleDriveClient.SetOverwrite(overwrite);
           googleDriveClient.SetStartByte(startByte);
-          googleDriveClient.cG(d());
+          googleDriveClient.SetTimeout(d());
           break;
         case 9:
           if (googleStorageClient==null) {
@@ -682,10 +682,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(googleStorageClient);
           }
           ApplyProxySettings((IGlacierOperations)googleStorageClient);
-          googleStorageClient.Tp(firewall);
-          googleStorageClient.cB(sslProvider);
-          googleStorageClient.pA(sslSettings);
-          remoteInfo=googleStorageClient.TV();
+          googleStorageClient.SetFirewall(firewall);
+          googleStorageClient.SetSslProvider(sslProvider);
+          googleStorageClient.SetSslCert(sslSettings);
+          remoteInfo=googleStorageClient.GetServerCert();
           googleStorageClient.SetAccessKey(settings.e());
           googleStorageClient.SetSecretKeyBuffer(localPath.a());
           googleStorageClient.SetSessionToken(settings.UG());
@@ -698,7 +698,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetHeaders(localFile);
           googleStorageClient.SetResponseCacheControl(settings.W());
           googleStorageClient.SetStartByte(startByte);
-          googleStorageClient.cG(d());
+          googleStorageClient.SetTimeout(d());
           break;
         case 10:
           if (hdfsClient==null) {
@@ -707,10 +707,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.C(hdfsClient);
           }
           ApplyProxySettings((IGlacierOperations)hdfsClient);
-          hdfsClient.Tp(firewall);
-          hdfsClient.cB(sslProvider);
-          hdfsClient.pA(sslSettings);
-          remoteInfo=hdfsClient.TV();
+          hdfsClient.SetFirewall(firewall);
+          hdfsClient.SetSslProvider(sslProvider);
+          hdfsClient.SetSslCert(sslSettings);
+          remoteInfo=hdfsClient.GetServerCert();
           hdfsClient.SetAuthMechanism(settings.b());
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.a());
           hdfsClient.SetEncryptionAlgorithm(timeout);
@@ -724,7 +724,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetStartByte(startByte);
           hdfsClient.SetBasePath(settings.f());
           ((HdfsClientCore)hdfsClient).SetAuthUser(settings.UU());
-          hdfsClient.cG(d());
+          hdfsClient.SetTimeout(d());
           break;
         case 13:
           if (ibmClient==null) {
@@ -733,10 +733,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(ibmClient);
           }
           ApplyProxySettings((IGlacierOperations)ibmClient);
-          ibmClient.Tp(firewall);
-          ibmClient.cB(sslProvider);
-          ibmClient.pA(sslSettings);
-          remoteInfo=ibmClient.TV();
+          ibmClient.SetFirewall(firewall);
+          ibmClient.SetSslProvider(sslProvider);
+          ibmClient.SetSslCert(sslSettings);
+          remoteInfo=ibmClient.GetServerCert();
           ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.e());
           ibmClient.SetSessionToken(settings.UG());
           ibmClient.SetEncryptionAlgorithm(timeout);
@@ -747,7 +747,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(ibmClient);
           ibmClient.SetHeaders(localFile);
           ibmClient.SetStartByte(startByte);
-          ibmClient.cG(d());
+          ibmClient.SetTimeout(d());
           break;
         case 14:
           if (linodeClient==null) {
@@ -756,10 +756,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(linodeClient);
           }
           ApplyProxySettings((IGlacierOperations)linodeClient);
-          linodeClient.Tp(firewall);
-          linodeClient.cB(sslProvider);
-          linodeClient.pA(sslSettings);
-          remoteInfo=linodeClient.TV();
+          linodeClient.SetFirewall(firewall);
+          linodeClient.SetSslProvider(sslProvider);
+          linodeClient.SetSslCert(sslSettings);
+          remoteInfo=linodeClient.GetServerCert();
           linodeClient.SetAccessKey(settings.e());
           linodeClient.SetSessionToken(settings.UG());
           linodeClient.SetEncryptionAlgorithm(timeout);
@@ -770,7 +770,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(linodeClient);
           linodeClient.SetHeaders(localFile);
           linodeClient.SetStartByte(startByte);
-          linodeClient.cG(d());
+          linodeClient.SetTimeout(d());
           break;
         case 4:
           if (sessionClient==null) {
@@ -779,11 +779,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.o(sessionClient);
           }
           ApplyProxySettings((IGlacierOperations)sessionClient);
-          sessionClient.Tp(firewall);
-          sessionClient.cB(sslProvider);
-          sessionClient.pA(sslSettings);
-          remoteInfo=sessionClient.TV();
-          sessionClient.bO(localPath.a());
+          sessionClient.SetFirewall(firewall);
+          sessionClient.SetSslProvider(sslProvider);
+          sessionClient.SetSslCert(sslSettings);
+          remoteInfo=sessionClient.GetServerCert();
+          sessionClient.SetAuthorization(localPath.a());
           sessionClient.SetEncryptionAlgorithm(timeout);
           sessionClient.SetLocalFile(accessKey.a());
           sessionClient.SetEncryptionIV(encryptionIv.a());
@@ -792,7 +792,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(sessionClient);
           ((PathParser)sessionClient).SetOverwrite(overwrite);
           sessionClient.SetStartByte(startByte);
-          sessionClient.cG(d());
+          sessionClient.SetTimeout(d());
           break;
         case 7:
           if (objectStorageClient==null) {
@@ -801,10 +801,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             events.H(objectStorageClient);
           }
           ApplyProxySettings((IGlacierOperations)objectStorageClient);
-          objectStorageClient.Tp(firewall);
-          objectStorageClient.cB(sslProvider);
-          objectStorageClient.pA(sslSettings);
-          remoteInfo=objectStorageClient.TV();
+          objectStorageClient.SetFirewall(firewall);
+          objectStorageClient.SetSslProvider(sslProvider);
+          objectStorageClient.SetSslCert(sslSettings);
+          remoteInfo=objectStorageClient.GetServerCert();
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.e());
           objectStorageClient.SetSessionToken(settings.UG());
           objectStorageClient.SetEncryptionAlgorithm(timeout);
@@ -815,7 +815,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(objectStorageClient);
           objectStorageClient.SetHeaders(localFile);
           objectStorageClient.SetStartByte(startByte);
-          objectStorageClient.cG(d());
+          objectStorageClient.SetTimeout(d());
           break;
         default:throw new ProviderException(601,"The specified ServiceProvider is not supported.");
       }
@@ -825,18 +825,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// client's settings still differ from this proxy.
     /// </summary>
     private void ApplyProxySettings(IGlacierOperations client){
-      client.bb().r(proxy.g());
-      if (!client.bb().Equals(proxy)) {
+      client.GetProxy().Restore(proxy.Snapshot());
+      if (!client.GetProxy().Equals(proxy)) {
         try {
-          client.Wp(proxy);
+          client.SetProxy(proxy);
         } catch (ProviderException ex) {
           // Code 211 triggers a log entry, bT on the client, and one retry of Wp. A
           // ProviderException with any other code is caught and not rethrown, so the action
           // continues.
           if (ex.j()==211) {
 		    FireLog(1,"Firewall changed, disconnect the current connection","Info");
-            client.bT();
-            client.Wp(proxy);
+            client.Disconnect();
+            client.SetProxy(proxy);
           }
         }
       }
@@ -846,14 +846,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       // Nothing is applied when the value already matches.
       if (!((PR)client).c.Equals(this.localHost.a())) {
         try {
-          client.cT(this.localHost.a());
+          client.SetLocalHost(this.localHost.a());
         } catch (ProviderException ex) {
           // Same 211 handling as ApplyProxySettings: log, bT, then one retry. Other
           // ProviderException codes are caught and not rethrown.
           if (ex.j()==211) {
 		    FireLog(1,"LocalHost changed, disconnect the current connection","Info");
-            client.bT();
-            client.cT(this.localHost.a());
+            client.Disconnect();
+            client.SetLocalHost(this.localHost.a());
           }
         }
       }
@@ -1051,7 +1051,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
               // built from several successive calls.
               do {
                 s3Client.ListUploads();
-              } while (M(s3Client.GetIncludeContentMd5())>0);
+              } while (TextLength(s3Client.GetIncludeContentMd5())>0);
             } finally {
               s3Client.SetMaxObjects("");
               s3Client.SetStorePrefixList(false);
@@ -1093,7 +1093,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             try {
               do {
                 digitalOceanClient.ListUploads();
-              } while (M(digitalOceanClient.GetIncludeContentMd5())>0);
+              } while (TextLength(digitalOceanClient.GetIncludeContentMd5())>0);
             } finally {
               digitalOceanClient.SetMaxObjects("");
               digitalOceanClient.SetStorePrefixList(false);
@@ -1144,7 +1144,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             try {
               do {
                 objectStorageClient.ListUploads();
-              } while (M(objectStorageClient.GetIncludeContentMd5())>0);
+              } while (TextLength(objectStorageClient.GetIncludeContentMd5())>0);
             } finally {
               objectStorageClient.SetMaxObjects("");
               objectStorageClient.SetStorePrefixList(false);
@@ -1276,7 +1276,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             for (int i=0; i<s3Client.GetComposeObjects().N(); i++) {
               s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).GetKey());
             }
-            } while (M(s3Client.GetIncludeContentMd5())>0);
+            } while (TextLength(s3Client.GetIncludeContentMd5())>0);
             s3Client.DeleteBucket();
           } else {
             if (!s3Key.Jp("/")) {
@@ -1308,7 +1308,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             for (int i=0; i<digitalOceanClient.GetComposeObjects().N(); i++) {
               digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).GetKey());
             }
-            } while (M(digitalOceanClient.GetIncludeContentMd5())>0);
+            } while (TextLength(digitalOceanClient.GetIncludeContentMd5())>0);
             digitalOceanClient.DeleteBucket();
           } else {
             if (!oceanKey.Jp("/")) {
@@ -1706,46 +1706,46 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       if (allowTransferEventOnly) {
         switch (serviceProvider) {
           case 0:
-            s3Client.yK();
+            s3Client.DiscardChunk();
             break;
           case 6:
-            azureBlobClient.yK();
+            azureBlobClient.DiscardChunk();
             break;
           case 11:
-            azureFileClient.yK();
+            azureFileClient.DiscardChunk();
             break;
           case 12:
-            b2Client.yK();
+            b2Client.DiscardChunk();
             break;
           case 1:
-            cloudDriveClient.yK();
+            cloudDriveClient.DiscardChunk();
             break;
           case 8:
-            digitalOceanClient.yK();
+            digitalOceanClient.DiscardChunk();
             break;
           case 2:
-            cloudSyncClient.yK();
+            cloudSyncClient.DiscardChunk();
             break;
           case 3:
-            googleDriveClient.yK();
+            googleDriveClient.DiscardChunk();
             break;
           case 9:
-            googleStorageClient.yK();
+            googleStorageClient.DiscardChunk();
             break;
           case 10:
-            hdfsClient.yK();
+            hdfsClient.DiscardChunk();
             break;
           case 13:
-            ibmClient.yK();
+            ibmClient.DiscardChunk();
             break;
           case 14:
-            linodeClient.yK();
+            linodeClient.DiscardChunk();
             break;
           case 4:
-            sessionClient.yK();
+            sessionClient.DiscardChunk();
             break;
           case 7:
-            objectStorageClient.yK();
+            objectStorageClient.DiscardChunk();
             break;
         }
       }

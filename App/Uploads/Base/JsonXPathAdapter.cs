@@ -86,7 +86,7 @@ namespace App.Uploads
         /// <summary>True when the response Content-Type is JSON.</summary>
         public bool IsJson()
         {
-            scratch.M(LP());
+            scratch.M(GetResponseContentType());
             scratch.F();
             return scratch.Jq("json");
         }
@@ -144,7 +144,7 @@ namespace App.Uploads
         public int GetIntValue() { scratch.M(GetText()); return scratch.d(); }
 
         /// <summary>True when the current text is "true".</summary>
-        public bool IsTrueLiteral() { return T(GetText(), "true") == 0; }
+        public bool IsTrueLiteral() { return CompareStrings(GetText(), "true") == 0; }
 
         /// <summary>True when the current value is a JSON null.</summary>
         public bool IsNullLiteral() { return document.IsNull; }

@@ -60,31 +60,25 @@ namespace App.Uploads
 
         /// <summary>Null-safe length.</summary>
         public int TextLength(string s) { return s == null ? 0 : s.Length; }
-        public int M(string s) { return TextLength(s); }
         public int SafeLength(string s) { return TextLength(s); }
 
         /// <summary>Ordinal comparison, 0 = equal (null counts as "").</summary>
         public int CompareStrings(string a, string b) { return string.CompareOrdinal(a ?? "", b ?? ""); }
-        public int T(string a, string b) { return CompareStrings(a, b); }
         public int CompareText(string a, string b) { return CompareStrings(a, b); }
 
         /// <summary>Comparison ignoring case, 0 = equal.</summary>
         public int CompareIgnoreCase(string a, string b) { return string.Compare(a ?? "", b ?? "", StringComparison.OrdinalIgnoreCase); }
-        public int g(string a, string b) { return CompareIgnoreCase(a, b); }
         public int CompareNoCase(string a, string b) { return CompareIgnoreCase(a, b); }
 
         /// <summary>Compares the first n characters, 0 = equal.</summary>
         public int ComparePrefix(string a, string b, int n) { return string.CompareOrdinal(a ?? "", 0, b ?? "", 0, n); }
-        public int b(string a, string b, int n) { return ComparePrefix(a, b, n); }
         public int CompareStart(string a, string b, int n) { return ComparePrefix(a, b, n); }
 
         /// <summary>Parses an int (0 when not a number); a status line gives its code.</summary>
         public int ParseInt(string s) { int v; return int.TryParse((s ?? "").Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public int f(string s) { return ParseInt(s); }
 
         /// <summary>Parses a long (0 when not a number).</summary>
         public long ParseLong(string s) { long v; return long.TryParse((s ?? "").Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public long e(string s) { return ParseLong(s); }
     }
 
     /// <summary>Name of the root as seen by the signer and the clients.</summary>
@@ -132,7 +126,6 @@ namespace App.Uploads
 
         /// <summary>A copy of these settings.</summary>
         public object Snapshot() { return MemberwiseClone(); }
-        public object g() { return Snapshot(); }
 
         /// <summary>Copies settings from a snapshot.</summary>
         public void Restore(object snapshot)
@@ -140,7 +133,6 @@ namespace App.Uploads
             ProxySettings s = (ProxySettings)snapshot;
             Server = s.Server; Port = s.Port; User = s.User; Password = s.Password;
         }
-        public void r(object snapshot) { Restore(snapshot); }
 
         public override bool Equals(object obj)
         {
@@ -248,41 +240,32 @@ namespace App.Uploads
 
         /// <summary>Sets the request URL.</summary>
         public void SetUrl(string value) { url = value ?? ""; }
-        public void TJ(string value) { SetUrl(value); }
         public void SetRequestUrl(string value) { SetUrl(value); }
 
         /// <summary>Extra request header lines ("Name: value\r\n").</summary>
         public string GetOtherHeaders() { return otherHeaders; }
-        public string LM() { return GetOtherHeaders(); }
 
         /// <summary>Sets the extra request header lines.</summary>
         public void SetOtherHeaders(string value) { otherHeaders = value ?? ""; }
-        public void bM(string value) { SetOtherHeaders(value); }
         public void SetRequestHeaderText(string value) { SetOtherHeaders(value); }
 
         /// <summary>Authorization header value.</summary>
         public string GetAuthorization() { return authorization; }
-        public string LQ() { return GetAuthorization(); }
 
         /// <summary>Sets the Authorization header value.</summary>
         public void SetAuthorization(string value) { authorization = value ?? ""; }
-        public void bO(string value) { SetAuthorization(value); }
 
         /// <summary>Auth scheme for user/password: 0 Basic, 1 Digest, 2 proprietary, 3 none, 4 NTLM, 5 Negotiate.</summary>
         public void SetAuthScheme(int value) { authScheme = value; }
-        public void bq(int value) { SetAuthScheme(value); }
 
         /// <summary>HTTP user.</summary>
         public void SetUser(string value) { user = value ?? ""; }
-        public void bs(string value) { SetUser(value); }
 
         /// <summary>HTTP password.</summary>
         public void SetPassword(string value) { password = value ?? ""; }
-        public void bK(string value) { SetPassword(value); }
 
         /// <summary>Request Content-Type.</summary>
         public string GetContentType() { return contentType; }
-        public string LJ() { return GetContentType(); }
 
         /// <summary>Sets the request Content-Type.</summary>
         public void SetContentType(string value) { contentType = value ?? ""; }
@@ -290,50 +273,38 @@ namespace App.Uploads
 
         /// <summary>Custom verb used in place of PUT ("" = none).</summary>
         public void SetCustomVerb(string value) { customVerb = value ?? ""; }
-        public void by(string value) { SetCustomVerb(value); }
         public void SetOperation(string value) { SetCustomVerb(value); }
-        public void i(string value) { SetCustomVerb(value); }
 
         /// <summary>Request body.</summary>
         public void SetBody(byte[] data) { body = data; bodyRange = null; }
-        public void TV(byte[] data) { SetBody(data); }
 
         /// <summary>Request body from a byte range.</summary>
         public void SetBody(Lx range) { bodyRange = range; body = null; }
-        public void u(Lx range) { SetBody(range); }
 
         /// <summary>Request body from part of an array.</summary>
         public void SetRequestBody(byte[] data, int offset, int length) { SetBody(new Lx(data, offset, length)); }
-        public void k(byte[] data, int offset, int length) { SetRequestBody(data, offset, length); }
         public void SetBody(byte[] data, int offset, int length) { SetRequestBody(data, offset, length); }
 
         /// <summary>Upload body from a stream (null detaches).</summary>
         public void SetUploadSource(TransferStream stream) { uploadStream = stream; }
-        public void z(TransferStream stream) { SetUploadSource(stream); }
 
         /// <summary>Download target file ("" detaches).</summary>
         public void SetDownloadFile(string path) { downloadFile = path ?? ""; }
-        public void o(string path) { SetDownloadFile(path); }
 
         /// <summary>Appends to the download file instead of replacing it.</summary>
         public void SetAppendDownload(bool value) { appendDownload = value; }
-        public void q(bool value) { SetAppendDownload(value); }
 
         /// <summary>Download target stream (null detaches).</summary>
         public void SetDownloadTarget(TransferStream stream) { downloadStream = stream; }
-        public void Ti(TransferStream stream) { SetDownloadTarget(stream); }
 
         /// <summary>Stops a download after this many bytes (0 = no limit).</summary>
         public void SetDataLimit(long value) { dataLimit = value; }
-        public void bF(long value) { SetDataLimit(value); }
 
         /// <summary>Transfer buffer size.</summary>
         public void SetBufferSize(int value) { bufferSize = Math.Max(1024, value); }
-        public void WB(int value) { SetBufferSize(value); }
 
         /// <summary>Drops the data of the current transfer chunk (it reaches only the Transfer event).</summary>
         public void DiscardChunk() { discardChunk = true; }
-        public void yK() { DiscardChunk(); }
 
         /// <summary>True when a target stream is left open after the transfer.</summary>
         public bool KeepStreamOpen() { return true; }
@@ -342,19 +313,15 @@ namespace App.Uploads
 
         /// <summary>True when request and response are captured for the log.</summary>
         public bool IsCapturing() { return capture; }
-        public bool LT() { return IsCapturing(); }
 
         /// <summary>Redirect mode: 0 never follow, otherwise follow.</summary>
         public int GetFollowRedirects() { return followRedirects; }
-        public int yN() { return GetFollowRedirects(); }
 
         /// <summary>Sets the redirect mode.</summary>
         public void SetFollowRedirects(int value) { followRedirects = value; }
-        public void bn(int value) { SetFollowRedirects(value); }
 
         /// <summary>Sets the HTTP timeout in seconds.</summary>
         public override void SetTimeout(int seconds) { base.SetTimeout(seconds); httpTimeout = seconds; }
-        public void cG(int seconds) { SetTimeout(seconds); }
 
         /// <summary>Aborts the running request.</summary>
         public void Abort()
@@ -363,35 +330,27 @@ namespace App.Uploads
             HttpWebRequest request = current;
             if (request != null) request.Abort();
         }
-        public void cG() { Abort(); }
 
         /// <summary>Current proxy settings.</summary>
         public ProxySettings GetProxy() { return proxy; }
-        public ProxySettings bb() { return GetProxy(); }
 
         /// <summary>Applies proxy settings.</summary>
         public void SetProxy(ProxySettings value) { proxy.Restore(value.Snapshot()); }
-        public void Wp(ProxySettings value) { SetProxy(value); }
 
         /// <summary>Current firewall settings.</summary>
         public FirewallSettings GetFirewall() { return firewall; }
-        public FirewallSettings Le() { return GetFirewall(); }
 
         /// <summary>Applies firewall settings.</summary>
         public void SetFirewall(FirewallSettings value) { firewall = value ?? new FirewallSettings(); }
-        public void Tp(FirewallSettings value) { SetFirewall(value); }
 
         /// <summary>SSL provider settings.</summary>
         public void SetSslProvider(SslSettings value) { sslProvider = value; }
-        public void cB(SslSettings value) { SetSslProvider(value); }
 
         /// <summary>Client SSL certificate.</summary>
         public void SetSslCert(SslSettings value) { sslCert = value; }
-        public void pA(SslSettings value) { SetSslCert(value); }
 
         /// <summary>Server certificate of the last secure request.</summary>
         public SslSettings GetServerCert() { return serverCert; }
-        public SslSettings TV() { return GetServerCert(); }
 
         /// <summary>Closes kept connections (the next request opens a new one).</summary>
         public void Disconnect()
@@ -402,21 +361,17 @@ namespace App.Uploads
                 catch (UriFormatException) { }
             }
         }
-        public void bT() { Disconnect(); }
 
         /// <summary>Sets the local host requests go out from.</summary>
         public void SetLocalHost(string value) { c = value ?? ""; }
-        public void cT(string value) { SetLocalHost(value); }
 
         // ---- response ----
 
         /// <summary>Response body in memory.</summary>
         public byte[] GetResponseBody() { return responseBody.ToArray(); }
-        public byte[] yo() { return GetResponseBody(); }
 
         /// <summary>Status line of the last response.</summary>
         public string GetStatusLine() { return statusLine; }
-        public string Lv() { return GetStatusLine(); }
         public string GetStatusCode() { return GetStatusLine(); }
 
         /// <summary>Resets the status line.</summary>
@@ -428,50 +383,38 @@ namespace App.Uploads
             string[] parts = (line ?? "").Split(' ');
             return parts.Length > 1 ? parts[1] : "";
         }
-        public string Tr(string line) { return DescribeStatus(line); }
 
         /// <summary>Raw response header lines.</summary>
         public string GetRawHeaders() { return rawHeaders; }
-        public string yg() { return GetRawHeaders(); }
 
         /// <summary>Response headers (NamedValue items).</summary>
         public EntryList GetResponseHeaderList() { return responseHeaders; }
-        public EntryList yy() { return GetResponseHeaderList(); }
 
         /// <summary>Response Content-Type.</summary>
         public string GetResponseContentType() { return responseContentType; }
-        public string LP() { return GetResponseContentType(); }
 
         /// <summary>2 when the response length was unknown (chunked), else 0.</summary>
         public int GetLengthState() { return w[1].O <= 0 ? 2 : 0; }
-        public int W() { return GetLengthState(); }
-        public int S() { return GetLengthState(); }
 
         /// <summary>Bytes transferred so far in the current direction.</summary>
         public long GetTransferred() { return transferred; }
-        public long g() { return GetTransferred(); }
 
         // ---- verbs ----
 
         /// <summary>HTTP GET.</summary>
         public void Get(string value) { SetUrl(value); Execute("GET"); }
-        public void u(string value) { Get(value); }
 
         /// <summary>HTTP POST.</summary>
         public void Post(string value) { SetUrl(value); Execute("POST"); }
-        public void y(string value) { Post(value); }
 
         /// <summary>HTTP PUT.</summary>
         public void Put(string value) { SetUrl(value); Execute("PUT"); }
-        public void g(string value) { Put(value); }
 
         /// <summary>HTTP DELETE.</summary>
         public void Delete(string value) { SetUrl(value); Execute("DELETE"); }
-        public void r(string value) { Delete(value); }
 
         /// <summary>HTTP HEAD.</summary>
         public void Head(string value) { SetUrl(value); Execute("HEAD"); }
-        public void d(string value) { Head(value); }
 
         /// <summary>Performs the request: 1 GET, 2 POST, 3 HEAD, 5 PUT (or the custom verb), 6 DELETE.</summary>
         public void Perform(int verb)
@@ -486,7 +429,6 @@ namespace App.Uploads
                 default: throw new ProviderException(202, "Invalid HTTP action.");
             }
         }
-        public void Th(int verb) { Perform(verb); }
 
         // ---- events ----
 
@@ -519,11 +461,9 @@ namespace App.Uploads
 
         /// <summary>True when secrets are masked in logged text (config MaskSensitiveData).</summary>
         public bool IsMaskingSecrets() { return maskSecrets; }
-        public bool TO() { return IsMaskingSecrets(); }
 
         /// <summary>Clears request and response state.</summary>
         public void ClearHttpState() { ResetHttp(); }
-        public void e() { ClearHttpState(); }
 
         /// <summary>Masks secrets in logged text.</summary>
         protected internal virtual string MaskAccessKey(string text) { return text; }
@@ -784,11 +724,9 @@ namespace App.Uploads
 
         /// <summary>Sets the upload source file ("" detaches).</summary>
         public void SetUploadFile(string path) { uploadFile = path ?? ""; }
-        public new void i(string path) { SetUploadFile(path); }
 
         /// <summary>Current download stream.</summary>
         public TransferStream GetDownloadTarget() { return downloadStream; }
-        public TransferStream y() { return GetDownloadTarget(); }
     }
 
     /// <summary>
