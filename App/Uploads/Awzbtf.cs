@@ -178,9 +178,9 @@ namespace App.Uploads
 				}
 				// Deletion walks the accumulated item list; the entry whose name matches the
 				// directory is skipped here and deleted last, after its contents.
-				for (index = 0; index < this.GetBlobItems().N(); index++)
+				for (index = 0; index < this.GetBlobItems().Size(); index++)
 				{
-					blobName = ((ListingItem)this.GetBlobItems().k(index)).GetName();
+					blobName = ((ListingItem)this.GetBlobItems().ItemAt(index)).GetName();
 					flag = directory.W(blobName);
 					if (!flag)
 					{
@@ -391,21 +391,21 @@ namespace App.Uploads
 			if (!flag) return;
 			bucketName = TrimSlashes(bucketName);
 			// An existing name is left unchanged, so the first id stored for a name wins.
-			flag = bucketNames.t(bucketName) >= 0;
+			flag = bucketNames.IndexOf(bucketName) >= 0;
 			if (!flag)
 			{
-				bucketNames.C(bucketName);
-				bucketIds.C(bucketId);
+				bucketNames.Append(bucketName);
+				bucketIds.Append(bucketId);
 			}
 		}
 		private void RemoveCachedBucket(string bucketId)
 		{
 			// Looked up by id; both lists are cut at the same index to keep them aligned.
-			int index = bucketIds.t(bucketId);
+			int index = bucketIds.IndexOf(bucketId);
 			if (index > -1)
 			{
-				bucketNames.l(index);
-				bucketIds.l(index);
+				bucketNames.RemoveAt(index);
+				bucketIds.RemoveAt(index);
 			}
 		}
 		private bool TryGetCachedBucketId(string bucketName, TextBuilder bucketId)
@@ -416,11 +416,11 @@ namespace App.Uploads
 			else
 			{
 				bucketName = TrimSlashes(bucketName);
-				index = bucketNames.t(bucketName);
+				index = bucketNames.IndexOf(bucketName);
 				flag = index <= -1;
 				if (!flag)
 				{
-					bucketId.M(bucketIds.O(index));
+					bucketId.M(bucketIds.ItemAt(index));
 					return true;
 				}
 				else return false;
@@ -445,9 +445,9 @@ namespace App.Uploads
 				PathParser.SplitPath(trimmed.a(), bucketName, rest, true);
 				ListBuckets();
 				found = false;
-				for (index = 0; index < GetBuckets().N(); index++)
+				for (index = 0; index < GetBuckets().Size(); index++)
 				{
-					bucket = (ItemInfo)GetBuckets().k(index);
+					bucket = (ItemInfo)GetBuckets().ItemAt(index);
 					this.CacheBucket(bucket.GetCode(), bucket.GetCaption());
 					// Only the bucket part of the path is compared, so trailing path segments are
 					// ignored.
@@ -592,9 +592,9 @@ namespace App.Uploads
 				// Files are walked from the end. Entries whose GetPublisher equals "start" are
 				// cancelled as large files; all others are deleted as versions. This happens
 				// before the bucket itself is deleted.
-				for (index = GetFiles().N() - 1; index >= 0; index--)
+				for (index = GetFiles().Size() - 1; index >= 0; index--)
 				{
-					file = (TableInfo)GetFiles().k(index);
+					file = (TableInfo)GetFiles().ItemAt(index);
 					flag = !(CompareStrings("start", file.GetPublisher()) == 0);
 					if (!flag)
 					{

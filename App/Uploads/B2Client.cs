@@ -85,7 +85,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     delimiter.x();
     downloadAuthToken.x();
     downloadUrl.x();
-    fileData.t();
+    fileData.Clear();
     startFileName.x();
     files.Clear();
     hashContext.j();
@@ -160,11 +160,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public byte[] GetFileData() {
-    return fileData.m();
+    return fileData.ToArray();
   }
 
   public void SetFileData(byte[] value) {
-    fileData.a(value);
+    fileData.Set(value);
   }
 
   public String GetStartFileName() {
@@ -294,20 +294,20 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     // Only the 2-field and 4-field forms from GetResumableUploadState are accepted. A 3-field
     // value is rejected.
-    bool nfv = eeg.A() == 2 || eeg.A() == 4;
+    bool nfv = eeg.Size() == 2 || eeg.Size() == 4;
     if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
 
-    largeFileId.M(eeg.O(0));
-    nextPartNumber = eeg.m(1);
+    largeFileId.M(eeg.ItemAt(0));
+    nextPartNumber = eeg.IntAt(1);
     
     // Part numbers start at 1, so zero or negative would not name a part to resume from.
     nfv = nextPartNumber > 0;
     if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
 
-    nfv = eeg.A() == 4;
+    nfv = eeg.Size() == 4;
     if (nfv) {
-      uploadPartUrl.M(eeg.O(2));
-      uploadPartAuthToken.M(eeg.O(3));
+      uploadPartUrl.M(eeg.ItemAt(2));
+      uploadPartAuthToken.M(eeg.ItemAt(3));
     }
   }
 
@@ -340,127 +340,127 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   protected internal override String GetAttributeValue(ConfigProperty oew) {
     // The account authorization URL; empty for Backblaze's own (a local stand-in sets its URL).
-    if (oew.i("AuthorizeURL")) {
-      if (oew.W()) return authorizeUrl.a();
-      authorizeUrl.M(oew.y());
+    if (oew.IsNamed("AuthorizeURL")) {
+      if (oew.IsQuery()) return authorizeUrl.a();
+      authorizeUrl.M(oew.GetValue());
       return "";
     }
 
-    bool nfv = !oew.i("APIURL") || !oew.W();
+    bool nfv = !oew.IsNamed("APIURL") || !oew.IsQuery();
     if (!nfv) {
       return apiUrl.a();
     }
 
-    nfv = !oew.i("APIVersion") || !oew.W();
+    nfv = !oew.IsNamed("APIVersion") || !oew.IsQuery();
     if (!nfv) {
       return "v2";
     }
 
-    nfv = !oew.i("ClientModifiedTime");
+    nfv = !oew.IsNamed("ClientModifiedTime");
     if (!nfv) {
-      nfv = !oew.W();
+      nfv = !oew.IsQuery();
       if (!nfv) return clientModifiedTime.a();
 
-      clientModifiedTime.M(oew.y());
+      clientModifiedTime.M(oew.GetValue());
 
     }
     else {
-      nfv = !oew.i("DownloadAuthToken");
+      nfv = !oew.IsNamed("DownloadAuthToken");
       if (!nfv) {
-        nfv = !oew.W();
+        nfv = !oew.IsQuery();
         if (!nfv) return downloadAuthToken.a();
 
-        downloadAuthToken.M(oew.y());
+        downloadAuthToken.M(oew.GetValue());
 
       }
       else {
-        nfv = !oew.i("DownloadURL");
+        nfv = !oew.IsNamed("DownloadURL");
         if (!nfv) {
-          nfv = !oew.W();
+          nfv = !oew.IsQuery();
           if (!nfv) return downloadUrl.a();
 
-          downloadUrl.M(oew.y());
+          downloadUrl.M(oew.GetValue());
 
         }
         else {
-          nfv = !oew.i("FragmentSize");
+          nfv = !oew.IsNamed("FragmentSize");
           if (!nfv) {
-            nfv = !oew.W();
+            nfv = !oew.IsQuery();
             if (!nfv) return GetFragmentSize().ToString();
 
-            SetFragmentSize(oew.u());
+            SetFragmentSize(oew.GetIntValue());
 
           }
           else {
-            nfv = !oew.i("IfRevision");
+            nfv = !oew.IsNamed("IfRevision");
             if (!nfv) {
-              nfv = !oew.W();
+              nfv = !oew.IsQuery();
               if (!nfv) return ifRevision.a();
 
-              ifRevision.M(oew.y());
+              ifRevision.M(oew.GetValue());
 
             }
             else {
-              nfv = !oew.i("ListWithMetadata");
+              nfv = !oew.IsNamed("ListWithMetadata");
               if (!nfv) {
-                nfv = !oew.W();
+                nfv = !oew.IsQuery();
                 if (!nfv) return listWithMetadata ? "True" : "False";
 
-                listWithMetadata = oew.m();
+                listWithMetadata = oew.GetBoolValue();
 
               }
               else {
-                nfv = !oew.i("MaxAppKeyResults");
+                nfv = !oew.IsNamed("MaxAppKeyResults");
                 if (!nfv) {
-                  nfv = !oew.W();
+                  nfv = !oew.IsQuery();
                   if (!nfv) return GetMaxAppKeyResults().ToString();
 
-                  SetMaxAppKeyResults(oew.u());
+                  SetMaxAppKeyResults(oew.GetIntValue());
 
                 }
                 else {
-                  nfv = !oew.i("MaxPartResults");
+                  nfv = !oew.IsNamed("MaxPartResults");
                   if (!nfv) {
-                    nfv = !oew.W();
+                    nfv = !oew.IsQuery();
                     if (!nfv) return GetMaxPartResults().ToString();
 
-                    SetMaxPartResults(oew.u());
+                    SetMaxPartResults(oew.GetIntValue());
 
                   }
                   else {
-                    nfv = !oew.i("MaxResults");
+                    nfv = !oew.IsNamed("MaxResults");
                     if (!nfv) {
-                      nfv = !oew.W();
+                      nfv = !oew.IsQuery();
                       if (!nfv) return GetMaxResults().ToString();
 
-                      SetMaxResults(oew.u());
+                      SetMaxResults(oew.GetIntValue());
 
                     }
                     else {
-                      nfv = !oew.i("ResumableUploadState");
+                      nfv = !oew.IsNamed("ResumableUploadState");
                       if (!nfv) {
-                        nfv = !oew.W();
+                        nfv = !oew.IsQuery();
                         if (!nfv) return GetResumableUploadState();
 
-                        ApplyResumableUploadState(oew.y());
+                        ApplyResumableUploadState(oew.GetValue());
 
                       }
                       else {
-                        nfv = !oew.i("SendMetadataOnCopy");
+                        nfv = !oew.IsNamed("SendMetadataOnCopy");
                         if (!nfv) {
-                          nfv = !oew.W();
+                          nfv = !oew.IsQuery();
                           if (!nfv) return sendMetadataOnCopy ? "True" : "False";
 
-                          sendMetadataOnCopy = oew.m();
+                          sendMetadataOnCopy = oew.GetBoolValue();
 
                         }
                         else {
-                          nfv = !oew.i("SimpleUploadLimit");
+                          nfv = !oew.IsNamed("SimpleUploadLimit");
                           if (!nfv) {
-                            nfv = !oew.W();
+                            nfv = !oew.IsQuery();
                             if (!nfv) return GetSimpleUploadLimit().ToString();
 
-                            SetSimpleUploadLimit(oew.V());
+                            SetSimpleUploadLimit(oew.GetLongValue());
 
                           }
                           else {
@@ -570,8 +570,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       mgb = null;
 
-      for (iq = 0; iq < vxb.N(); iq++) {
-        mgb = (ElementState) vxb.k(iq);
+      for (iq = 0; iq < vxb.Size(); iq++) {
+        mgb = (ElementState) vxb.ItemAt(iq);
           resultWriter.j(mgb.GetDescription(), 2);
       }
 
@@ -606,7 +606,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     // Metadata is replaced only when SendMetadataOnCopy is on and there is a content type, time or
     // metadata to send. Otherwise the source's metadata is copied.
-    bool nfv = !sendMetadataOnCopy || !(contentType.h() > 0 || clientModifiedTime.h() > 0 || fileMetadata.N() > 0);
+    bool nfv = !sendMetadataOnCopy || !(contentType.h() > 0 || clientModifiedTime.h() > 0 || fileMetadata.Size() > 0);
     if (!nfv) {
       WriteAttribute("metadataDirective", "REPLACE");
       // Without a content type the service is asked to detect one.
@@ -775,9 +775,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       BuildApiUrl("b2_delete_file_version", nx);
       
       // Ids are deleted in the reverse of the order they were listed.
-      for (int iq = eeg.A() - 1; iq >= 0; iq--) {
+      for (int iq = eeg.Size() - 1; iq >= 0; iq--) {
         SetExtraField("fileName", fileName);
-        SetExtraField("fileId", eeg.O(iq));
+        SetExtraField("fileId", eeg.ItemAt(iq));
 
         SendText(nx.a(), 1, "");
       }
@@ -1167,8 +1167,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.a());
 
       ValuePair eg;
-      for (int iq = 0; iq < fileMetadata.N(); iq++) {
-        eg = (ValuePair) fileMetadata.k(iq);
+      for (int iq = 0; iq < fileMetadata.Size(); iq++) {
+        eg = (ValuePair) fileMetadata.ItemAt(iq);
 
         ScratchBuffer.M("X-Bz-Info-");
         ScratchBuffer.g(eg.GetLabel());
@@ -1225,7 +1225,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool src = CompareStrings("fileInfo", field) == 0 && clientModifiedTime.h() > 0;
 
     // With commaBefore false the object is left out entirely when there is nothing to write.
-    bool nfv = !commaBefore && fileMetadata.N() == 0 && !src;
+    bool nfv = !commaBefore && fileMetadata.Size() == 0 && !src;
     if (nfv) return;
 
     resultWriter.l(field);
@@ -1237,8 +1237,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
 
     ValuePair eg;
-    for (int iq = 0; iq < fileMetadata.N(); iq++) {
-      eg = (ValuePair) fileMetadata.k(iq);
+    for (int iq = 0; iq < fileMetadata.Size(); iq++) {
+      eg = (ValuePair) fileMetadata.ItemAt(iq);
       WriteAttribute(eg.GetLabel(), eg.GetText());
     }
 
@@ -1306,7 +1306,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // stored file data.
     bool nfv = sourceStream == null;
     if (!nfv) {
-      hashContext.N(sourceStream.m());
+      hashContext.N(sourceStream.ToArray());
     }
     else {
       nfv = TextLength(filePath) <= 0;
@@ -1320,12 +1320,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           hashContext.o(UploadStream);
         }
         else {
-          nfv = Headers.H() <= 0;
+          nfv = Headers.GetLength() <= 0;
           if (!nfv) {
             hashContext.S(GetHeaderText());
           }
           else {
-            hashContext.N(fileData.m());
+            hashContext.N(fileData.ToArray());
           }
         }
       }
@@ -1385,9 +1385,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           SplitList(fileVersionCursor.a(), "<#[|]#>", eeg);
 
           // startFileId is sent only when the cursor held both parts.
-          SetExtraField("startFileName", eeg.O(0));
+          SetExtraField("startFileName", eeg.ItemAt(0));
 
-          SetExtraFieldIf(eeg.A() == 2, "startFileId", eeg.O(1));
+          SetExtraFieldIf(eeg.Size() == 2, "startFileId", eeg.ItemAt(1));
         }
 
         break;
@@ -1497,7 +1497,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         }
 
         WriteIndexedPath("/json/files", iq, "/fileId");
-        allFiles.C(base.GetText());
+        allFiles.Append(base.GetText());
       }
 
       nfv = TryGetValueAt("/json/nextFileName", true, eeg);
@@ -1961,7 +1961,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // Sends from memory when there is no local file to stream from.
       bool nfjr = TryReadLocalFile(vy.a());
       if (nfjr) {
-        SendUploadPart(url, 2, fileData.m(), fileData.l(), true);
+        SendUploadPart(url, 2, fileData.ToArray(), fileData.GetLength(), true);
       }
       else {
         SendText(url, 2, "");
@@ -2011,11 +2011,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // Part numbers start at 1, set when the large file starts, and go up by one per part sent.
     AddFormField("X-Bz-Part-Number", nextPartNumber);
     AddFormField("X-Bz-Content-Sha1", sha);
-    SendUploadPart(uploadPartUrl.a(), 2, sourceStream.m(), sourceStream.l(), true);
+    SendUploadPart(uploadPartUrl.a(), 2, sourceStream.ToArray(), sourceStream.GetLength(), true);
 
     // Byte count and part number advance only after SendUploadPart returns. A part that throws is
     // neither counted nor skipped.
-    StartByte += sourceStream.l();
+    StartByte += sourceStream.GetLength();
 
     nextPartNumber++;
   }
@@ -2026,9 +2026,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     int jep;
     HeaderEntry dgj;
-    for (jep = 0; jep < customHeaders.N(); jep++) {
-      dgj = (HeaderEntry) customHeaders.k(jep);
-      SetExtraField(dgj.j(), dgj.m());
+    for (jep = 0; jep < customHeaders.Size(); jep++) {
+      dgj = (HeaderEntry) customHeaders.ItemAt(jep);
+      SetExtraField(dgj.GetName(), dgj.GetValue());
     }
 
     int eq = cvar.JK('?');
@@ -2039,8 +2039,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       TextBuilder nx = new TextBuilder();
       TextBuilder vy = new TextBuilder();
 
-      for (jep = 0; jep < eeg.A(); jep++) {  
-        nx.M(eeg.O(jep));
+      for (jep = 0; jep < eeg.Size(); jep++) {  
+        nx.M(eeg.ItemAt(jep));
 
         eq = nx.JK('=');
 
@@ -2060,14 +2060,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       }
     }
 
-    for (jep = 0; jep < ExtraFields.N(); jep++) {
-      dgj = (HeaderEntry) ExtraFields.k(jep);
+    for (jep = 0; jep < ExtraFields.Size(); jep++) {
+      dgj = (HeaderEntry) ExtraFields.ItemAt(jep);
 
       // The first parameter starts with '?', the rest with '&'.
       cvar.N(jep > 0 ? '&' : '?');
-      cvar.JN(dgj.j());
+      cvar.JN(dgj.GetName());
       cvar.N('=');
-      cvar.JN(dgj.m());
+      cvar.JN(dgj.GetValue());
     }
   }
 
@@ -2076,28 +2076,28 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     LineReader wpo = new LineReader();
     HeaderEntry dgj = null;
 
-    wpo.N(rawResponseHeaders.a(), "\r\n");
-    wpo.a(true);
+    wpo.Load(rawResponseHeaders.a(), "\r\n");
+    wpo.SetSkipEmpty(true);
 
-    while (wpo.l()) {
-      cvar.M(wpo.a());
+    while (wpo.MoveNext()) {
+      cvar.M(wpo.Current());
 
       // A line without a colon continues the previous header and is joined with a space. Such a
       // line before any header is ignored.
       int wz = cvar.JK(':');
       if (wz >= 0) {
         dgj = new HeaderEntry();
-        dgj.H(cvar.a(), wz);
+        dgj.SetNameFromPrefix(cvar.a(), wz);
         cvar.JA(wz + 1);
         cvar.C();
-        dgj.j(cvar.a());
+        dgj.SetValue(cvar.a());
         FormFields.Add(dgj);
       }
       else {
         if (dgj != null) {
           cvar.C();
-          dgj.m(" ");
-          dgj.m(cvar.a());
+          dgj.AppendValue(" ");
+          dgj.AppendValue(cvar.a());
         }
       }
     }
@@ -2108,11 +2108,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     HeaderEntry dgj = null;
 
-    for (int i = 0; i < FormFields.N(); i++) {
-      dgj = (HeaderEntry) FormFields.k(i);
-      cvar.g(dgj.j());
+    for (int i = 0; i < FormFields.Size(); i++) {
+      dgj = (HeaderEntry) FormFields.ItemAt(i);
+      cvar.g(dgj.GetName());
       cvar.g(": ");
-      cvar.g(dgj.m());
+      cvar.g(dgj.GetValue());
       cvar.g("\r\n");
     }
 

@@ -81,78 +81,78 @@ namespace App.Uploads {
 		int index;
 
 		// ChildCount property
-		if (property.i("XChildCount"))
+		if (property.IsNamed("XChildCount"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return "" + GetChildCount();
 			}
 		}
 		// ChildName property
-		else if (property.i("XChildName"))
+		else if (property.IsNamed("XChildName"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
-				index = property.H();
+				index = property.GetIndex();
 				// Any index outside 0 to GetChildCount() - 1 falls through and returns "".
 				if (index >= 0 && index < GetChildCount())
 				{
-					return ((NodeItem)GetNodeSet().k(index)).a();
+					return ((NodeItem)GetNodeSet().ItemAt(index)).GetName();
 				}
 			}
 		}
 		// ChildXText property
-		else if (property.i("XChildXText"))
+		else if (property.IsNamed("XChildXText"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
-				index = property.H();
+				index = property.GetIndex();
 				if (index >= 0 && index < GetChildCount())
 				{
-					return ((NodeItem)GetNodeSet().k(index)).Yk();
+					return ((NodeItem)GetNodeSet().ItemAt(index)).GetText();
 				}
 			}
 		}
 		// Element property
-		else if (property.i("XElement"))
+		else if (property.IsNamed("XElement"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return GetName();
 			}
 		}
 		// Parent property
-		else if (property.i("XParent"))
+		else if (property.IsNamed("XParent"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return GetParentPath();
 			}
 		}
 		// Path property
-		else if (property.i("XPath"))
+		else if (property.IsNamed("XPath"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return GetXPath();
 			}
 			else
 			{
-				SetPath(property.y());
+				SetPath(property.GetValue());
 			}
 		}
 		// Subtree property
-		else if (property.i("XSubTree"))
+		else if (property.IsNamed("XSubTree"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return GetSubTree();
 			}
 		}
 		// Text property
-		else if (property.i("XText"))
+		else if (property.IsNamed("XText"))
 		{
-			if (property.W())
+			if (property.IsQuery())
 			{
 				return GetText();
 			}

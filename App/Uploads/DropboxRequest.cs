@@ -122,11 +122,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public byte[] GetContent() {
-           return content.m();
+           return content.ToArray();
        }
 
        public void SetContent(byte[] value) {
-           content.a(value);
+           content.Set(value);
        }
 
        public string GetFolderPath() {
@@ -240,102 +240,102 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
             // Each branch below returns the current value when its W() check holds. Otherwise it
             // stores the new value and falls through to the empty return. The three account
             // entries are read-only.
-            if (ln.i("AccountHomeNamespace") && ln.W()) {
+            if (ln.IsNamed("AccountHomeNamespace") && ln.IsQuery()) {
                 return accountInfo.GetHomeNamespace();
             }
-            else if (ln.i("AccountHomePath") && ln.W()) {
+            else if (ln.IsNamed("AccountHomePath") && ln.IsQuery()) {
                 return accountInfo.GetHomePath();
             }
-            else if (ln.i("AccountRootNamespace") && ln.W()) {
+            else if (ln.IsNamed("AccountRootNamespace") && ln.IsQuery()) {
                 return accountInfo.GetRootNamespace();
             }
-            else if (ln.i("AllowCopySharedFolders")) {
-                if (ln.W()) return this.allowCopySharedFolders ? "True" : "False";
-                this.allowCopySharedFolders = ln.m();
+            else if (ln.IsNamed("AllowCopySharedFolders")) {
+                if (ln.IsQuery()) return this.allowCopySharedFolders ? "True" : "False";
+                this.allowCopySharedFolders = ln.GetBoolValue();
             }
-            else if (ln.i("AllowFolderDownloads")) {
-                if (ln.W()) return this.allowFolderDownloads ? "True" : "False";
-                allowFolderDownloads = ln.m();
+            else if (ln.IsNamed("AllowFolderDownloads")) {
+                if (ln.IsQuery()) return this.allowFolderDownloads ? "True" : "False";
+                allowFolderDownloads = ln.GetBoolValue();
             }
-            else if (ln.i("AllowOwnershipTransfers")) {
-                if (ln.W()) return this.allowOwnershipTransfers ? "True" : "False";
-                this.allowOwnershipTransfers = ln.m();
+            else if (ln.IsNamed("AllowOwnershipTransfers")) {
+                if (ln.IsQuery()) return this.allowOwnershipTransfers ? "True" : "False";
+                this.allowOwnershipTransfers = ln.GetBoolValue();
             }
-            else if (ln.i("ClientModifiedTime")) {
-                if (ln.W()) return clientModifiedTime.a();
-                clientModifiedTime.M(ln.y());
+            else if (ln.IsNamed("ClientModifiedTime")) {
+                if (ln.IsQuery()) return clientModifiedTime.a();
+                clientModifiedTime.M(ln.GetValue());
             }
-            else if (ln.i("CreateLinkExpiration")) {
-                if (ln.W()) return this.createLinkExpiration.a();
-                this.createLinkExpiration.M(ln.y());
+            else if (ln.IsNamed("CreateLinkExpiration")) {
+                if (ln.IsQuery()) return this.createLinkExpiration.a();
+                this.createLinkExpiration.M(ln.GetValue());
             }
-            else if (ln.i("CreateLinkPassword")) {
-                if (ln.W()) return this.createLinkPassword.a();
-                this.createLinkPassword.M(ln.y());
+            else if (ln.IsNamed("CreateLinkPassword")) {
+                if (ln.IsQuery()) return this.createLinkPassword.a();
+                this.createLinkPassword.M(ln.GetValue());
             }
-            else if (ln.i("CreateLinkVisibility")) {
-                if (ln.W()) return GetCreateLinkVisibility().ToString();
-                SetCreateLinkVisibility(ln.u());
+            else if (ln.IsNamed("CreateLinkVisibility")) {
+                if (ln.IsQuery()) return GetCreateLinkVisibility().ToString();
+                SetCreateLinkVisibility(ln.GetIntValue());
             }
-            else if (ln.i("Endpoint")) {
-                if (ln.W()) return endpoint.a();
-                endpoint.M(ln.y());
+            else if (ln.IsNamed("Endpoint")) {
+                if (ln.IsQuery()) return endpoint.a();
+                endpoint.M(ln.GetValue());
             }
-            else if (ln.i("IfRevision")) {
-                if (ln.W()) return GetRevisionId();
-                SetRevisionId(ln.y());
+            else if (ln.IsNamed("IfRevision")) {
+                if (ln.IsQuery()) return GetRevisionId();
+                SetRevisionId(ln.GetValue());
             }
-            else if (ln.i("IncludeDeleted")) {
-                if (ln.W()) return includeDeleted ? "True" : "False";
-                includeDeleted = ln.m();
+            else if (ln.IsNamed("IncludeDeleted")) {
+                if (ln.IsQuery()) return includeDeleted ? "True" : "False";
+                includeDeleted = ln.GetBoolValue();
             }
-            else if (ln.i("IncludeMounted")) {
-                if (ln.W()) return includeMounted ? "True" : "False";
-                includeMounted = ln.m();
+            else if (ln.IsNamed("IncludeMounted")) {
+                if (ln.IsQuery()) return includeMounted ? "True" : "False";
+                includeMounted = ln.GetBoolValue();
             }
-            else if (ln.i("ListRevisionsMode")) {
-                if (ln.W()) return GetListRevisionsMode().ToString();
-                SetListRevisionsMode(ln.u());
+            else if (ln.IsNamed("ListRevisionsMode")) {
+                if (ln.IsQuery()) return GetListRevisionsMode().ToString();
+                SetListRevisionsMode(ln.GetIntValue());
             }
-            else if (ln.i("MaxResults")) {
-                if (ln.W()) return GetMaxResults().ToString();
-                SetMaxResults(ln.u());
+            else if (ln.IsNamed("MaxResults")) {
+                if (ln.IsQuery()) return GetMaxResults().ToString();
+                SetMaxResults(ln.GetIntValue());
             }
-            else if (ln.i("MaxRevisionResults")) {
-                if (ln.W()) return GetMaxRevisionResults().ToString();
-                SetMaxRevisionResults(ln.u());
+            else if (ln.IsNamed("MaxRevisionResults")) {
+                if (ln.IsQuery()) return GetMaxRevisionResults().ToString();
+                SetMaxRevisionResults(ln.GetIntValue());
             }
-            else if (ln.i("MaxSearchResults")) {
-                if (ln.W()) return GetMaxSearchResults().ToString();
-                SetMaxSearchResults(ln.u());
+            else if (ln.IsNamed("MaxSearchResults")) {
+                if (ln.IsQuery()) return GetMaxSearchResults().ToString();
+                SetMaxSearchResults(ln.GetIntValue());
             }
-            else if (ln.i("MuteFileUploads")) {
-                if (ln.W()) return muteFileUploads ? "True" : "False";
-                muteFileUploads = ln.m();
+            else if (ln.IsNamed("MuteFileUploads")) {
+                if (ln.IsQuery()) return muteFileUploads ? "True" : "False";
+                muteFileUploads = ln.GetBoolValue();
             }
-            else if (ln.i("PermanentlyDelete")) {
-                if (ln.W()) return permanentlyDelete ? "True" : "False";
-                permanentlyDelete = ln.m();
+            else if (ln.IsNamed("PermanentlyDelete")) {
+                if (ln.IsQuery()) return permanentlyDelete ? "True" : "False";
+                permanentlyDelete = ln.GetBoolValue();
             }
-            else if (ln.i("RecurseSubfolders")) {
-                if (ln.W()) return recurseSubfolders ? "True" : "False";
-                recurseSubfolders = ln.m();
+            else if (ln.IsNamed("RecurseSubfolders")) {
+                if (ln.IsQuery()) return recurseSubfolders ? "True" : "False";
+                recurseSubfolders = ln.GetBoolValue();
             }
-            else if (ln.i("RenameIfExists")) {
-                if (ln.W()) return IsRenameIfExists() ? "True" : "False";
-                SetRenameIfExists(ln.m());
+            else if (ln.IsNamed("RenameIfExists")) {
+                if (ln.IsQuery()) return IsRenameIfExists() ? "True" : "False";
+                SetRenameIfExists(ln.GetBoolValue());
             }
-            else if (ln.i("ThumbnailFormat")) {
-                if (ln.W()) return GetThumbnailFormat().ToString();
-                SetThumbnailFormat(ln.u());
+            else if (ln.IsNamed("ThumbnailFormat")) {
+                if (ln.IsQuery()) return GetThumbnailFormat().ToString();
+                SetThumbnailFormat(ln.GetIntValue());
             }
-            else if (ln.i("ThumbnailMode")) {
-                if (ln.W()) return GetThumbnailMode().ToString();
-                SetThumbnailMode(ln.u());
+            else if (ln.IsNamed("ThumbnailMode")) {
+                if (ln.IsQuery()) return GetThumbnailMode().ToString();
+                SetThumbnailMode(ln.GetIntValue());
             }
-            else if (ln.i("ThumbnailSize")) {
-                if (ln.W()) return GetThumbnailSize().ToString();
-                SetThumbnailSize(ln.u());
+            else if (ln.IsNamed("ThumbnailSize")) {
+                if (ln.IsQuery()) return GetThumbnailSize().ToString();
+                SetThumbnailSize(ln.GetIntValue());
             }
             else {
                 return base.GetAttributeValue(ln);
@@ -467,18 +467,18 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // The export extension is built as "." plus the export format, compared in the case
                // form given by s(), and appended to the local name only when the Jp test on the
                // current name fails.
-               if (isExport && (this.Headers.H() > 0) && (DownloadStream == null)) {
+               if (isExport && (this.Headers.GetLength() > 0) && (DownloadStream == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
                    tmp.M(".");
                    tmp.g(metaData.GetExportAs());
                    tmp.s();
 
-                   inp.M(this.Headers.C());
+                   inp.M(this.Headers.GetPath());
                    inp.s();
 
                    if (!inp.Jp(tmp.a())) {
-                       this.Headers.H(".");
-                       this.Headers.H(metaData.GetExportAs());
+                       this.Headers.AddExtension(".");
+                       this.Headers.AddExtension(metaData.GetExportAs());
 
                        SetHeaders(this.Headers);
                    }
@@ -935,8 +935,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // matches is returned; r() is compared through g().
            if (TextLength(resource) == 0) return null;
 
-           for (int i = 0; i < resources.N(); ++i) {
-               MetadataEntry entry = (MetadataEntry)resources.k(i);
+           for (int i = 0; i < resources.Size(); ++i) {
+               MetadataEntry entry = (MetadataEntry)resources.ItemAt(i);
 
                if (CompareStrings(resource, entry.GetPath()) == 0 || CompareIgnoreCase(resource, entry.GetId()) == 0 || CompareStrings(resource, entry.GetSharedFolder()) == 0) {
                    return entry;
@@ -1735,7 +1735,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                BeginProgress(oldEndOffset);
 
                if (TryReadLocalFile(fileName)) {
-                   SendRequestBody("https://content.dropboxapi.com/2/files/upload", 2, content.m(), content.l(), true);
+                   SendRequestBody("https://content.dropboxapi.com/2/files/upload", 2, content.ToArray(), content.GetLength(), true);
                }
                else {
                    SendText("https://content.dropboxapi.com/2/files/upload", 2, "");
@@ -1764,7 +1764,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SetExtraField("arg", tmpArg.a());
            }
 
-           SendRequestBody(uploadSessionId.h() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.m(), b.l(), uploadSessionId.h() == 0);
+           SendRequestBody(uploadSessionId.h() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.ToArray(), b.GetLength(), uploadSessionId.h() == 0);
 
            if (uploadSessionId.h() == 0) {
                // A start call that returns no session id would leave later chunks with nowhere to
@@ -1776,7 +1776,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // The offset grows by each chunk's length. Example: with 4 MB chunks, the appends go
            // out at 4194304, 8388608 and so on.
-           StartByte += b.l();
+           StartByte += b.GetLength();
        }
 
 //***************************************************************************
@@ -1797,9 +1797,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // headers nor query values are added.
            if (skipHeaders) return;
 
-           for (int i = 0; i < headers.N(); ++i) {
-               HeaderEntry temp = (HeaderEntry)headers.k(i);
-               SetExtraField(temp.j(), temp.m());
+           for (int i = 0; i < headers.Size(); ++i) {
+               HeaderEntry temp = (HeaderEntry)headers.ItemAt(i);
+               SetExtraField(temp.GetName(), temp.GetValue());
            }
 
            int qIndex = APIHeaders.JK('?');
@@ -1813,8 +1813,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SplitList(APIHeaders.JE(qIndex + 1), "&", strList);
                APIHeaders.h(0, qIndex);
 
-               for (int i = 0; i < strList.A(); ++i) {
-                   nvPair.M(strList.O(i));
+               for (int i = 0; i < strList.Size(); ++i) {
+                   nvPair.M(strList.ItemAt(i));
 
                    int eqIndex = nvPair.JK('=');
 
@@ -1835,13 +1835,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
 
            //append appropriate GET params if need be
-           for (int i = 0; i < base.ExtraFields.N(); ++i) {
-               HeaderEntry tmpQP = (HeaderEntry)base.ExtraFields.k(i);
+           for (int i = 0; i < base.ExtraFields.Size(); ++i) {
+               HeaderEntry tmpQP = (HeaderEntry)base.ExtraFields.ItemAt(i);
 
                APIHeaders.N(i > 0 ? '&' : '?');
-               APIHeaders.JN(tmpQP.j());
+               APIHeaders.JN(tmpQP.GetName());
                APIHeaders.N('=');
-               APIHeaders.JN(tmpQP.m());
+               APIHeaders.JN(tmpQP.GetValue());
            }
        }
 
@@ -2054,7 +2054,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
       changeMarker.x();
       headers.Clear();
       resources.Clear();
-      content.t();
+      content.Clear();
       folderPath.x();
       fileCategories.x();
       fileExtensions.x();

@@ -106,12 +106,12 @@ namespace App.Uploads
 
 		public byte[] ReadPayload()
 		{
-			return payload.m();
+			return payload.ToArray();
 		}
 
 		public void SetPayload(byte[] value)
 		{
-			payload.a(value);
+			payload.Set(value);
 		}
 
 		public string GetBaseUrl()
@@ -275,7 +275,7 @@ namespace App.Uploads
 			vaults.Clear();
 			notificationConfig.Clear();
 			requestId.x();
-			payload.t();
+			payload.Clear();
 			responseText.x();
 			vaultMarker.x();
 			jobMarker.x();
@@ -307,120 +307,120 @@ namespace App.Uploads
 		/// </summary>
 		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
-			if(property.i("RequestId") && property.W())
+			if(property.IsNamed("RequestId") && property.IsQuery())
 			{
 				return requestId.a();
 			}
-			if(property.i("LocationURI") && property.W())
+			if(property.IsNamed("LocationURI") && property.IsQuery())
 			{
 				return location.a();
 			}
-			if(property.i("IsVaultPaged") && property.W())
+			if(property.IsNamed("IsVaultPaged") && property.IsQuery())
 			{
 				return (HasVaults() ? "True" : "False");
 			}
-			if(property.i("IsJobPaged") && property.W())
+			if(property.IsNamed("IsJobPaged") && property.IsQuery())
 			{
 				return (HasJobs() ? "True" : "False");
 			}
-			if(property.i("IsPartPaged") && property.W())
+			if(property.IsNamed("IsPartPaged") && property.IsQuery())
 			{
 				return (HasParts() ? "True" : "False");
 			}
-			if(property.i("IsMultipartUploadPaged") && property.W())
+			if(property.IsNamed("IsMultipartUploadPaged") && property.IsQuery())
 			{
 				return (HasMultipartUploads() ? "True" : "False");
 			}
-			if(property.i("MaxListVaultResults"))
+			if(property.IsNamed("MaxListVaultResults"))
 			{
-				if(property.W()) return "" + maxVaultResults;
-				maxVaultResults = property.u();
+				if(property.IsQuery()) return "" + maxVaultResults;
+				maxVaultResults = property.GetIntValue();
 				return "";
 			}
-			if(property.i("MaxListJobResults"))
+			if(property.IsNamed("MaxListJobResults"))
 			{
-				if(property.W()) return "" + maxJobResults;
-				maxJobResults = property.u();
+				if(property.IsQuery()) return "" + maxJobResults;
+				maxJobResults = property.GetIntValue();
 				return "";
 			}
-			if(property.i("MaxListPartResults"))
+			if(property.IsNamed("MaxListPartResults"))
 			{
-				if(property.W()) return "" + maxPartResults;
-				maxPartResults = property.u();
+				if(property.IsQuery()) return "" + maxPartResults;
+				maxPartResults = property.GetIntValue();
 				return "";
 			}
-			if(property.i("MaxListMultipartUploadResults"))
+			if(property.IsNamed("MaxListMultipartUploadResults"))
 			{
-				if(property.W()) return "" + maxUploadResults;
-				maxUploadResults = property.u();
+				if(property.IsQuery()) return "" + maxUploadResults;
+				maxUploadResults = property.GetIntValue();
 				return "";
 			}
-			if(property.i("JobRetrievalByteRange"))
+			if(property.IsNamed("JobRetrievalByteRange"))
 			{
-				if(property.W()) return retrievalByteRange.a();
-				retrievalByteRange.M(property.y());
+				if(property.IsQuery()) return retrievalByteRange.a();
+				retrievalByteRange.M(property.GetValue());
 				return "";
 			}
-			if(property.i("JobOutputByteRange"))
+			if(property.IsNamed("JobOutputByteRange"))
 			{
-				if(property.W()) return outputByteRange.a();
-				outputByteRange.M(property.y());
+				if(property.IsQuery()) return outputByteRange.a();
+				outputByteRange.M(property.GetValue());
 				return "";
 			}
-			if(property.i("JobDescription"))
+			if(property.IsNamed("JobDescription"))
 			{
-				if(property.W()) return jobDescription.a();
-				jobDescription.M(property.y());
+				if(property.IsQuery()) return jobDescription.a();
+				jobDescription.M(property.GetValue());
 				return "";
 			}
-			if(property.i("JobInventoryFormat"))
+			if(property.IsNamed("JobInventoryFormat"))
 			{
-				if(property.W()) return "" + inventoryFormat;
-				inventoryFormat = property.u();
+				if(property.IsQuery()) return "" + inventoryFormat;
+				inventoryFormat = property.GetIntValue();
 				return "";
 			}
-			if(property.i("PartSize"))
+			if(property.IsNamed("PartSize"))
 			{
-				if(property.W()) return "" + partSizeMb;
-				partSizeMb = property.u();
+				if(property.IsQuery()) return "" + partSizeMb;
+				partSizeMb = property.GetIntValue();
 				return "";
 			}
-			if(property.i("JobCompletionFilter"))
+			if(property.IsNamed("JobCompletionFilter"))
 			{
-				if(property.W()) return "" + completionFilter;
-				completionFilter = property.u();
+				if(property.IsQuery()) return "" + completionFilter;
+				completionFilter = property.GetIntValue();
 				return "";
 			}
-			if(property.i("JobStatusFilter"))
+			if(property.IsNamed("JobStatusFilter"))
 			{
-				if(property.W()) return "" + statusFilter;
-				statusFilter = property.u();
+				if(property.IsQuery()) return "" + statusFilter;
+				statusFilter = property.GetIntValue();
 				return "";
 			}
-			if(property.i("URL"))
+			if(property.IsNamed("URL"))
 			{
-				if(property.W()) return GetBaseUrl();
-				SetBaseUrl(property.y());
+				if(property.IsQuery()) return GetBaseUrl();
+				SetBaseUrl(property.GetValue());
 				return "";
 			}
-			if(property.i("RawRequest") || property.i("FullRequest"))
+			if(property.IsNamed("RawRequest") || property.IsNamed("FullRequest"))
 			{
 				// The raw request can be read only after TransferredRequest is turned on.
 				// Otherwise error 602 is thrown.
 				if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-				if(property.W()) return Codec.cF(ayy) + Codec.cF(ayz.S());
+				if(property.IsQuery()) return Codec.cF(ayy) + Codec.cF(ayz.ToArray());
 				return "";
 			}
-			if(property.i("RawResponse") || property.i("FullResponse"))
+			if(property.IsNamed("RawResponse") || property.IsNamed("FullResponse"))
 			{
-				if(property.W()) return GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cx(GetResponseBody());
+				if(property.IsQuery()) return GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cx(GetResponseBody());
 				return "";
 			}
-			if(property.i("LastCanonicalRequest") && property.W())
+			if(property.IsNamed("LastCanonicalRequest") && property.IsQuery())
 			{
 				return signer.GetCanonicalRequest();
 			}
-			if(property.i("LastStringToSign") && property.W())
+			if(property.IsNamed("LastStringToSign") && property.IsQuery())
 			{
 				return signer.GetStringToSign();
 			}
@@ -518,7 +518,7 @@ namespace App.Uploads
 			jobId.M(job);
 			ValidateVaultName(vault);
 			StartDownload(true);
-			payload.t();
+			payload.Clear();
 			try
 			{
 				SendRequest();
@@ -536,7 +536,7 @@ namespace App.Uploads
 			}
 			if(false == (DownloadTempFile.h() > 0 || DownloadStream != null))
 			{
-				if(base.Headers.H() > 0)
+				if(base.Headers.GetLength() > 0)
 				{
 					EnsureLocalFileExists();
 					if(isBinary)
@@ -545,7 +545,7 @@ namespace App.Uploads
 					}
 					else
 					{
-						payload.t();
+						payload.Clear();
 					}
 				}
 			}
@@ -553,7 +553,7 @@ namespace App.Uploads
 			// then cleared so the next call does not reuse it.
 			if(DownloadTempFile.h() > 0)
 			{
-				payload.t();
+				payload.Clear();
 				responseText.x();
 				ProcessEncryption(DownloadTempFile.a(), false, payload, null);
 				DeleteLocalFile(DownloadTempFile.a());
@@ -625,7 +625,7 @@ namespace App.Uploads
 			string result = "";
 			operation = 14;
 			archiveSize = 0;
-			partHashes.o();
+			partHashes.RemoveAll();
 			vaultName.M(vault);
 			archiveDescription.M(description);
 			ValidateVaultName(vault);
@@ -674,9 +674,9 @@ namespace App.Uploads
 		private void ComputeTreeHashFromParts(TextBuilder output)
 		{
 			TextBuilder hashes = new TextBuilder();
-			for(int i = 0; i < partHashes.A(); i++)
+			for(int i = 0; i < partHashes.Size(); i++)
 			{
-				hashes.v(partHashes.O(i), partHashes.P(i));
+				hashes.v(partHashes.ItemAt(i), partHashes.LengthAt(i));
 			}
 			this.CombineHashes(hashes, output, true);
 		}
@@ -768,22 +768,22 @@ namespace App.Uploads
 		/// </summary>
 		private void CollectPartHashes()
 		{
-			if(parts.N() == 0)
+			if(parts.Size() == 0)
 			{
 				return;
 			}
 			archiveSize = 0;
-			partHashes.o();
+			partHashes.RemoveAll();
 
-			for(int i = 0; i < parts.N(); i++)
+			for(int i = 0; i < parts.Size(); i++)
 			{
-				PartInfo part = (PartInfo)parts.k(i);
+				PartInfo part = (PartInfo)parts.ItemAt(i);
 				TextBuilder hash = new TextBuilder();
 				TextBuilder hexHash = new TextBuilder();
 				archiveSize += part.GetLength();
 				hexHash.M(part.GetTreeHash());
 				SignatureBuilder.Sha256Latin1(hexHash, hash);
-				partHashes.v(hash.a(), hash.h());
+				partHashes.AppendPart(hash.a(), hash.h());
 			}
 		}
 
@@ -1076,7 +1076,7 @@ namespace App.Uploads
 				itemPath.N(']');
 				itemPath.N('/');
 				ReadValue(itemPath.a(), output);
-				items.C(output.a());
+				items.Append(output.a());
 			}
 			TextBuilder joined = new TextBuilder();
 			JoinList(items, ",", joined);
@@ -1254,7 +1254,7 @@ namespace App.Uploads
 					stream = new EncryptStream(fileName);
 					ownsStream = true;
 				}
-				else if(null == stream && base.Headers.H() > 0)
+				else if(null == stream && base.Headers.GetLength() > 0)
 				{
 					stream = new EncryptStream(GetHeaderText());
 					ownsStream = true;
@@ -1333,26 +1333,26 @@ namespace App.Uploads
 			HeaderEntry header = null;
 			// A line without a colon is a continuation line. It is added to the previous header
 			// after a space. A continuation line before any header is ignored.
-			lines.N(rawHeaders.a(), "\r\n");
-			lines.a(true);
-			while(lines.l())
+			lines.Load(rawHeaders.a(), "\r\n");
+			lines.SetSkipEmpty(true);
+			while(lines.MoveNext())
 			{
-				value.M(lines.a());
+				value.M(lines.Current());
 				int colon = value.JK(':');
 				if(colon >= 0)
 				{
 					header = new HeaderEntry();
-					header.H(value.a(), colon);
+					header.SetNameFromPrefix(value.a(), colon);
 					value.JA(colon + 1);
 					value.C();
-					header.j(value.a());
+					header.SetValue(value.a());
 					FormFields.Add(header);
 				}
 				else if(header != null)
 				{
 					value.C();
-					header.m(" ");
-					header.m(value.a());
+					header.AppendValue(" ");
+					header.AppendValue(value.a());
 				}
 			}
 		}
@@ -1429,12 +1429,12 @@ namespace App.Uploads
 			TextBuilder headers = new TextBuilder();
 			HeaderEntry header = null;
 
-			for(int i = 0; i < FormFields.N(); i++)
+			for(int i = 0; i < FormFields.Size(); i++)
 			{
-				header = (HeaderEntry)FormFields.k(i);
-				headers.g(header.j());
+				header = (HeaderEntry)FormFields.ItemAt(i);
+				headers.g(header.GetName());
 				headers.g(": ");
-				headers.g(header.m());
+				headers.g(header.GetValue());
 				headers.g("\r\n");
 			}
 			SetOtherHeaders(headers.a());
@@ -1507,7 +1507,7 @@ namespace App.Uploads
 					// be uploaded in sequence from the time InitiateMultipartUpload is called.
 					archiveSize += body.h();
 					ComputeTreeHash(body, partHash, false);
-					partHashes.v(partHash.a(), partHash.h());
+					partHashes.AppendPart(partHash.a(), partHash.h());
 					SignatureBuilder.Sha256HexString(partHash, hash);
 					AddFormField("x-amz-sha256-tree-hash", hash.a());
 
@@ -1550,9 +1550,9 @@ namespace App.Uploads
 				TextBuilder name = new TextBuilder();
 				TextBuilder value = new TextBuilder();
 
-				for(int index = 0; index < pairs.A(); index++)
+				for(int index = 0; index < pairs.Size(); index++)
 				{
-					name.M(pairs.O(index));
+					name.M(pairs.ItemAt(index));
 					int equals = name.JK('=');
 					if(equals > 0 && equals < name.h() - 1)
 					{
@@ -1647,13 +1647,13 @@ namespace App.Uploads
 			url.j("[JOBID]", UrlEncode(jobId.a()));
 			url.j("[MULUPLOADID]", UrlEncode(uploadId.a()));
 
-			for(int i = 0; i < base.ExtraFields.N(); i++)
+			for(int i = 0; i < base.ExtraFields.Size(); i++)
 			{
-				HeaderEntry parameter = (HeaderEntry)base.ExtraFields.k(i);
+				HeaderEntry parameter = (HeaderEntry)base.ExtraFields.ItemAt(i);
 				url.N(i > 0 ? '&' : '?');
-				url.JN(parameter.j());
+				url.JN(parameter.GetName());
 				url.N('=');
-				url.JN(parameter.m());
+				url.JN(parameter.GetValue());
 			}
 		}
 
@@ -1671,7 +1671,7 @@ namespace App.Uploads
 			{
 				ReadEncryptedData(data, "");
 			}
-			else if(base.Headers.H() > 0)
+			else if(base.Headers.GetLength() > 0)
 			{
 				// The file is checked first, so a missing file gives error 611 with its name
 				// instead of the generic code 2801.
@@ -1681,7 +1681,7 @@ namespace App.Uploads
 				}
 				ReadEncryptedData(data, "");
 			}
-			else data.d(payload.m());
+			else data.d(payload.ToArray());
 
 			BeginProgress(data.h());
 		}
@@ -1867,7 +1867,7 @@ namespace App.Uploads
 					else
 					{
 						ReadResponseText(responseText);
-						payload.t();
+						payload.Clear();
 					}
 					break;
 				case 13:

@@ -133,9 +133,9 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 			do
 			{
 			ListUploads();
-			for (int index = 0; index < this.ComposeObjects().N(); index++)
+			for (int index = 0; index < this.ComposeObjects().Size(); index++)
 			{
-				DeleteObject(((ListEntry)this.ComposeObjects().k(index)).GetKey());
+				DeleteObject(((ListEntry)this.ComposeObjects().ItemAt(index)).GetKey());
 			}
 			}
 			while (TextLength(GetIncludeContentMd5()) > 0);

@@ -38,26 +38,26 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 	}
     protected internal override string GetAttributeValue(ConfigProperty property)
 	{
-		if (property.i("AccessKey"))
+		if (property.IsNamed("AccessKey"))
 		{
 			// Each named property is read when it carries no value and written when it does; a
 			// write falls through to return an empty string.
-			if (!property.W()) return GetAccessKey();
-			SetAccessKey(property.y());
+			if (!property.IsQuery()) return GetAccessKey();
+			SetAccessKey(property.GetValue());
 		}
-		else if (property.i("SecretKey"))
+		else if (property.IsNamed("SecretKey"))
 		{
-			if (!property.W()) return GetSessionToken();
-			SetSessionToken(property.y());
+			if (!property.IsQuery()) return GetSessionToken();
+			SetSessionToken(property.GetValue());
 		}
-		else if (property.i("StorageClass"))
+		else if (property.IsNamed("StorageClass"))
 		{
-			if (!property.W()) return "" + GetStorageClass();
-			this.SetStorageClass(property.u());
+			if (!property.IsQuery()) return "" + GetStorageClass();
+			this.SetStorageClass(property.GetIntValue());
 		}
-		else if (property.i("CopyPartRange") || property.i("EnableTransferAcceleration") || property.i("IncludePartMD5") || property.i("MaxParts") || property.i("PartNumberMarker") || property.i("ProductToken") || property.i("ResponseCacheControl") || property.i("ResponseContentDisposition") || property.i("ResponseContentEncoding") || property.i("ResponseContentLanguage") || property.i("ResponseContentType") || property.i("ResponseExpires") || property.i("SessionToken") || property.i("SimpleUploadLimit") || property.i("UserToken") || property.i("UseServerSideEncryption") || property.i("UseTransferAcceleration"))
+		else if (property.IsNamed("CopyPartRange") || property.IsNamed("EnableTransferAcceleration") || property.IsNamed("IncludePartMD5") || property.IsNamed("MaxParts") || property.IsNamed("PartNumberMarker") || property.IsNamed("ProductToken") || property.IsNamed("ResponseCacheControl") || property.IsNamed("ResponseContentDisposition") || property.IsNamed("ResponseContentEncoding") || property.IsNamed("ResponseContentLanguage") || property.IsNamed("ResponseContentType") || property.IsNamed("ResponseExpires") || property.IsNamed("SessionToken") || property.IsNamed("SimpleUploadLimit") || property.IsNamed("UserToken") || property.IsNamed("UseServerSideEncryption") || property.IsNamed("UseTransferAcceleration"))
 		{
-			throw new ProviderException(202, "Unknown config property name \"" + property.q() + "\".");
+			throw new ProviderException(202, "Unknown config property name \"" + property.GetName() + "\".");
 		}
 		else
 		{

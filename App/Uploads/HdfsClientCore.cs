@@ -56,7 +56,7 @@ namespace App.Uploads
 			this.authPassword.x();
 			this.basePath.x();
 			this.authUser.x();
-			this.dataBuffer.t();
+			this.dataBuffer.Clear();
 			this.customParams.Clear();
 			this.fileStatuses.Clear();
 		}
@@ -129,12 +129,12 @@ namespace App.Uploads
 
 		public byte[] GetText()
 		{
-			return this.dataBuffer.m();
+			return this.dataBuffer.ToArray();
 		}
 
 		public void SetBuffer(byte[] value)
 		{
-			this.dataBuffer.a(value);
+			this.dataBuffer.Set(value);
 		}
 
 		public EntryList IsJson()
@@ -188,33 +188,33 @@ namespace App.Uploads
 
 		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
-			bool skip = !property.i("CreatePermission");
+			bool skip = !property.IsNamed("CreatePermission");
 			if (!skip)
 			{
-				skip = !property.W();
+				skip = !property.IsQuery();
 				if (!skip)
 				{
 					return this.createPermission.a();
 				}
-				this.createPermission.M(property.y());
+				this.createPermission.M(property.GetValue());
 			}
 			else
 			{
-				skip = !property.i("HomeDir") || !property.W();
+				skip = !property.IsNamed("HomeDir") || !property.IsQuery();
 				if (!skip)
 				{
 					this.ReadHomeDirectory(this.ScratchBuffer);
 					return this.ScratchBuffer.a();
 				}
-				skip = !property.i("RecursiveDelete");
+				skip = !property.IsNamed("RecursiveDelete");
 				if (!skip)
 				{
-					skip = !property.W();
+					skip = !property.IsQuery();
 					if (!skip)
 					{
 						return this.recursiveDelete ? "True" : "False";
 					}
-					this.recursiveDelete = property.m();
+					this.recursiveDelete = property.GetBoolValue();
 				}
 				else
 				{
@@ -318,17 +318,17 @@ namespace App.Uploads
 			}
 			target.g(targetFilePath);
 			this.SplitList(sourceFilePaths, ",", sources, true, false, true);
-			if (sources.A() == 0)
+			if (sources.Size() == 0)
 			{
 				throw new ProviderException(202, "Invalid SourceFilePaths value; must contain at least one non-empty path.");
 			}
-			for (int i = 0; i < sources.A(); i++)
+			for (int i = 0; i < sources.Size(); i++)
 			{
-				if (this.ComparePrefix("/", sources.O(i), 1) != 0)
+				if (this.ComparePrefix("/", sources.ItemAt(i), 1) != 0)
 				{
 					this.ScratchBuffer.M("/");
-					this.ScratchBuffer.g(sources.O(i));
-					sources.E(i, this.ScratchBuffer.a());
+					this.ScratchBuffer.g(sources.ItemAt(i));
+					sources.SetAt(i, this.ScratchBuffer.a());
 				}
 			}
 			this.JoinList(sources, ",", this.ScratchBuffer);
@@ -509,9 +509,9 @@ namespace App.Uploads
 
 		private FileStatusInfo FindCachedStatus(string path)
 		{
-			for (int i = 0; i < this.fileStatuses.N(); i++)
+			for (int i = 0; i < this.fileStatuses.Size(); i++)
 			{
-				FileStatusInfo status = (FileStatusInfo)this.fileStatuses.k(i);
+				FileStatusInfo status = (FileStatusInfo)this.fileStatuses.ItemAt(i);
 				if (this.CompareStrings(path, status.GetPath()) == 0)
 				{
 					return status;
@@ -746,7 +746,7 @@ namespace App.Uploads
 				this.BeginProgress(length);
 				if (sendBuffer)
 				{
-					this.SendPayload(location.a(), method, this.dataBuffer.m(), this.dataBuffer.l(), true);
+					this.SendPayload(location.a(), method, this.dataBuffer.ToArray(), this.dataBuffer.GetLength(), true);
 				}
 				else
 				{
@@ -819,14 +819,14 @@ namespace App.Uploads
 
 		private void AddCustomParams(bool skipExisting)
 		{
-			for (int i = 0; i < this.customParams.N(); i++)
+			for (int i = 0; i < this.customParams.Size(); i++)
 			{
-				HeaderEntry param = (HeaderEntry)this.customParams.k(i);
-				if (skipExisting && this.ContainsEntry(this.ExtraFields, param.j()))
+				HeaderEntry param = (HeaderEntry)this.customParams.ItemAt(i);
+				if (skipExisting && this.ContainsEntry(this.ExtraFields, param.GetName()))
 				{
 					continue;
 				}
-				this.SetExtraField(param.j(), param.m());
+				this.SetExtraField(param.GetName(), param.GetValue());
 			}
 		}
 
@@ -851,9 +851,9 @@ namespace App.Uploads
 				result.h(0, queryIndex);
 				TextBuilder name = new TextBuilder();
 				TextBuilder value = new TextBuilder();
-				for (int i = 0; i < pairs.A(); i++)
+				for (int i = 0; i < pairs.Size(); i++)
 				{
-					name.M(pairs.O(i));
+					name.M(pairs.ItemAt(i));
 					int separator = name.JK('=');
 					if (separator >= 0 && separator < name.h() - 1)
 					{
@@ -871,13 +871,13 @@ namespace App.Uploads
 					this.SetExtraField(name.a(), value.a());
 				}
 			}
-			for (int i = 0; i < this.ExtraFields.N(); i++)
+			for (int i = 0; i < this.ExtraFields.Size(); i++)
 			{
-				HeaderEntry param = (HeaderEntry)this.ExtraFields.k(i);
+				HeaderEntry param = (HeaderEntry)this.ExtraFields.ItemAt(i);
 				result.N(i > 0 ? '&' : '?');
-				result.JN(param.j());
+				result.JN(param.GetName());
 				result.N('=');
-				result.JN(param.m());
+				result.JN(param.GetValue());
 			}
 		}
 

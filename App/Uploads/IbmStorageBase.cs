@@ -52,10 +52,10 @@ namespace App.Uploads
 
 		protected internal override string GetAttributeValue(ConfigProperty property)
 		{
-			bool supported = !property.i("EnableTransferAcceleration") && !property.i("UseTransferAcceleration") && !property.i("ProductToken") && !property.i("UserToken") && !property.i("UseServerSideEncryption");
+			bool supported = !property.IsNamed("EnableTransferAcceleration") && !property.IsNamed("UseTransferAcceleration") && !property.IsNamed("ProductToken") && !property.IsNamed("UserToken") && !property.IsNamed("UseServerSideEncryption");
 			if (!supported)
 			{
-				throw new ProviderException(202, "Unknown config property name \"" + property.q() + "\".");
+				throw new ProviderException(202, "Unknown config property name \"" + property.GetName() + "\".");
 			}
 			return base.GetAttributeValue(property);
 		}

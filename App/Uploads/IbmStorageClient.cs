@@ -129,9 +129,9 @@ namespace App.Uploads
 				do
 				{
 				this.ListUploads();
-				for (int i = 0; i < this.ComposeObjects().N(); i++)
+				for (int i = 0; i < this.ComposeObjects().Size(); i++)
 				{
-					ListEntry entry = (ListEntry)this.ComposeObjects().k(i);
+					ListEntry entry = (ListEntry)this.ComposeObjects().ItemAt(i);
 					this.DeleteObject(entry.GetKey());
 				}
 				}

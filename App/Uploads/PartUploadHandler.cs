@@ -43,11 +43,11 @@ namespace App.Uploads {
 		/// decimal string, a write stores it and returns an empty string.
 		/// </summary>
 		protected internal override string GetAttributeValue(ConfigProperty property) {
-			if (property.i("StorageClass")) {
-				if (property.W()) {
+			if (property.IsNamed("StorageClass")) {
+				if (property.IsQuery()) {
 					return GetStorageClassIndex().ToString();
 				}
-				SetStorageClassIndex(property.u());
+				SetStorageClassIndex(property.GetIntValue());
 			} else {
 				return base.GetAttributeValue(property);
 			}

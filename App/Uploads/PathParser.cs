@@ -83,7 +83,7 @@ namespace App.Uploads
       EncryptionIV.x();
       EncryptionKey.x();
       LocalFile.x();
-      Headers.S();
+      Headers.Clear();
       FormFields.Clear();
       ExtraFields.Clear();
       Range.x();
@@ -157,8 +157,8 @@ namespace App.Uploads
     /// </summary>
     public void SetHeaderText(String value)
     {
-      Headers.N(value);
-      if (Headers.H() != 0)
+      Headers.SetPath(value);
+      if (Headers.GetLength() != 0)
       {
         SetDownloadStream(null);
         SetUploadStream(null);
@@ -167,7 +167,7 @@ namespace App.Uploads
 
     public String GetHeaderText()
     {
-      return Headers.u();
+      return Headers.GetPath();
     }
 
     public LocalFileInfo GetHeaders()
@@ -177,8 +177,8 @@ namespace App.Uploads
 
     public void SetHeaders(LocalFileInfo value)
     {
-      Headers.j(value);
-      if (Headers.H() != 0)
+      Headers.CopyFrom(value);
+      if (Headers.GetLength() != 0)
       {
         SetDownloadStream(null);
         SetUploadStream(null);
@@ -246,76 +246,76 @@ namespace App.Uploads
     /// </summary>
     protected internal override String GetAttributeValue(ConfigProperty property)
     {
-      if (property.i("AccumulatePages"))
+      if (property.IsNamed("AccumulatePages"))
       {
-        if (property.W()) return AccumulatePages ? "True" : "False";
-        AccumulatePages = property.m();
+        if (property.IsQuery()) return AccumulatePages ? "True" : "False";
+        AccumulatePages = property.GetBoolValue();
       }
-      else if (property.i("AllowTransferEventOnly"))
+      else if (property.IsNamed("AllowTransferEventOnly"))
       {
-        if (property.W()) return allowTransferEventOnly ? "True" : "False";
-        allowTransferEventOnly = property.m();
+        if (property.IsQuery()) return allowTransferEventOnly ? "True" : "False";
+        allowTransferEventOnly = property.GetBoolValue();
       }
-      else if (property.i("DownloadTempFile"))
+      else if (property.IsNamed("DownloadTempFile"))
       {
-        if (property.W()) return DownloadTempFile.a();
-        DownloadTempFile.M(property.y());
+        if (property.IsQuery()) return DownloadTempFile.a();
+        DownloadTempFile.M(property.GetValue());
       }
-      else if (property.i("EncryptionIV"))
+      else if (property.IsNamed("EncryptionIV"))
       {
-        if (property.W()) return IsXmlContent();
-        SetEncryptionIV(property.y());
+        if (property.IsQuery()) return IsXmlContent();
+        SetEncryptionIV(property.GetValue());
       }
-      else if (property.i("EncryptionKey"))
+      else if (property.IsNamed("EncryptionKey"))
       {
-        if (property.W()) return GetEncryptionKey();
-        SetEncryptionKey(property.y());
+        if (property.IsQuery()) return GetEncryptionKey();
+        SetEncryptionKey(property.GetValue());
       }
-      else if (property.i("FragmentSize"))
+      else if (property.IsNamed("FragmentSize"))
       {
-        if (property.W()) return "" + GetFragmentSize();
-        SetFragmentSize(property.u());
+        if (property.IsQuery()) return "" + GetFragmentSize();
+        SetFragmentSize(property.GetIntValue());
       }
-      else if (property.i("Interrupt"))
+      else if (property.IsNamed("Interrupt"))
       {
-        if (property.W()) base.Interrupt();
+        if (property.IsQuery()) base.Interrupt();
       }
-      else if (property.i("ProgressAbsolute"))
+      else if (property.IsNamed("ProgressAbsolute"))
       {
-        if (property.W()) return ProgressAbsolute ? "True" : "False";
-        ProgressAbsolute = property.m();
+        if (property.IsQuery()) return ProgressAbsolute ? "True" : "False";
+        ProgressAbsolute = property.GetBoolValue();
       }
-      else if (property.i("ProgressStep"))
+      else if (property.IsNamed("ProgressStep"))
       {
-        if (property.W()) return "" + GetProgressStep();
-        SetProgressStep(property.u());
+        if (property.IsQuery()) return "" + GetProgressStep();
+        SetProgressStep(property.GetIntValue());
       }
-      else if (property.i("RawRequest") || property.i("FullRequest"))
+      else if (property.IsNamed("RawRequest") || property.IsNamed("FullRequest"))
       {
         // The raw exchange text is kept only while the transfer log switch is on, so reading it
         // earlier is an error.
         if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-        if (property.W()) return Request.a();
+        if (property.IsQuery()) return Request.a();
       }
-      else if (property.i("RawResponse") || property.i("FullResponse"))
+      else if (property.IsNamed("RawResponse") || property.IsNamed("FullResponse"))
       {
         if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-        if (property.W()) return Response.a();
+        if (property.IsQuery()) return Response.a();
       }
-      else if (property.i("TempPath"))
+      else if (property.IsNamed("TempPath"))
       {
-        if (property.W()) return TempPath.a();
-        TempPath.M(property.y());
+        if (property.IsQuery()) return TempPath.a();
+        TempPath.M(property.GetValue());
       }
-      else if (property.i("TransferredDataLimit"))
+      else if (property.IsNamed("TransferredDataLimit"))
       {
-        if (property.W()) return "" + TransferredDataLimit;
-        TransferredDataLimit = property.V();
+        if (property.IsQuery()) return "" + TransferredDataLimit;
+        TransferredDataLimit = property.GetLongValue();
       }
-      else if (property.i("UsePlatformHash"))
+      else if (property.IsNamed("UsePlatformHash"))
       {
-        if (property.W()) return UsePlatformHash ? "True" : "False";
-        UsePlatformHash = property.m();
+        if (property.IsQuery()) return UsePlatformHash ? "True" : "False";
+        UsePlatformHash = property.GetBoolValue();
       }
       else return base.GetAttributeValue(property);
       return "";
@@ -331,14 +331,14 @@ namespace App.Uploads
     {
       DownloadStream = stream;
       if (DownloadStream != null)
-        Headers.S();
+        Headers.Clear();
     }
 
     public void SetUploadStream(TransferStream stream)
     {
       UploadStream = stream;
       if (UploadStream != null)
-        Headers.S();
+        Headers.Clear();
     }
 
     /// <summary>
@@ -454,9 +454,9 @@ namespace App.Uploads
           context.SC(Tx());
           context.Sk(stream);
         }
-        else if (data != null && data.l() > 0)
+        else if (data != null && data.GetLength() > 0)
         {
-          context.q(data.m());
+          context.q(data.ToArray());
         }
         else
         {
@@ -496,7 +496,7 @@ namespace App.Uploads
         context.r();
         if (TextLength(GetHeaderText()) == 0)
         {
-          data.a(context.g());
+          data.Set(context.g());
         }
       }
     }
@@ -692,21 +692,21 @@ namespace App.Uploads
     {
       if (UploadStream != null)
         return UploadStream.g.Length - UploadStream.g.Position;
-      else if (Headers.H() != 0)
+      else if (Headers.GetLength() != 0)
         return new LocalFileHandle(GetHeaderText()).x();
-      else if (data.l() != 0)
-        return data.l();
+      else if (data.GetLength() != 0)
+        return data.GetLength();
       return 0;
     }
     protected internal void CheckLocalFileReadable()
     {
-      if (Headers.H() <= 0) return;
+      if (Headers.GetLength() <= 0) return;
       if (!new LocalFileHandle(GetHeaderText()).C())
         throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
     }
     protected internal void CheckOverwriteAllowed()
     {
-      if (Headers.H() <= 0) return;
+      if (Headers.GetLength() <= 0) return;
       bool exists = new LocalFileHandle(GetHeaderText()).C();
       // An existing file blocks the download only when it would be written from the start. A
       // resumed or partial-range download may write into the existing file.
@@ -771,7 +771,7 @@ namespace App.Uploads
         // DownloadTempFile instead, because decryption runs only over the complete ciphertext.
         if (!(decrypt && HasEncryptionInput()))
         {
-          if (Headers.H() > 0)
+          if (Headers.GetLength() > 0)
           {
             SetAppendDownload(true);
           }
@@ -801,7 +801,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void StartDownload(bool decrypt, long total, bool beginProgress)
     {
-      if (DownloadStream == null && Headers.H() > 0)
+      if (DownloadStream == null && Headers.GetLength() > 0)
       {
         CheckOverwriteAllowed();
       }
@@ -827,7 +827,7 @@ namespace App.Uploads
       {
         if (DownloadStream != null)
           base.SetDownloadTarget(DownloadStream);
-        else if (Headers.H() > 0)
+        else if (Headers.GetLength() > 0)
         {
           base.SetDownloadFile(GetLocalPath());
         }
@@ -854,7 +854,7 @@ namespace App.Uploads
       if ((!completed || DownloadTempFile.h() == 0) && DownloadStream == null)
       {
         // With no local file and no stream, the response body is copied into data.
-        if (Headers.H() == 0)
+        if (Headers.GetLength() == 0)
         {
           WriteTransferData(data);
         }
@@ -880,7 +880,7 @@ namespace App.Uploads
         ((TransferStatus)this).SetUploadFile(path);
       else if (UploadStream != null)
         base.SetUploadSource(UploadStream);
-      else if (Headers.H() > 0)
+      else if (Headers.GetLength() > 0)
         ((TransferStatus)this).SetUploadFile(GetHeaderText());
       else 
         return true;
@@ -894,7 +894,7 @@ namespace App.Uploads
       int length = (int) ((total - StartByte) > FragmentSize ? FragmentSize : (total - StartByte));
       if (UploadStream != null || fromFile)
       {
-        fragment.W(length);
+        fragment.SetLength(length);
         int remaining = length;
         // Reads repeat until the fragment is full, because one read may return fewer bytes than
         // asked for.
@@ -902,11 +902,11 @@ namespace App.Uploads
         {
           try
           {
-            remaining -= source.w(fragment.P(), length - remaining, remaining);
+            remaining -= source.w(fragment.GetStorage(), length - remaining, remaining);
           }
           catch (System.IO.IOException e)
           {
-            fragment.t();
+            fragment.Clear();
             if (fromFile)
               throw new ProviderException(611, "Error when reading file: " + ProviderException.t(e));
             else throw new ProviderException(612, "Error when reading stream: " + ProviderException.t(e));
@@ -916,7 +916,7 @@ namespace App.Uploads
       else
       {
         // In-memory data is sliced from the current StartByte offset.
-        fragment.m(data.X((int) StartByte), length);
+        fragment.Set(data.CopyFrom((int) StartByte), length);
       }
     }
 
@@ -947,7 +947,7 @@ namespace App.Uploads
         ReadStream file = null;
         // An explicit path wins over UploadStream, and UploadStream wins over the LocalFile path
         // in Headers.
-        if (TextLength(path) > 0 || (UploadStream == null && Headers.H() > 0))
+        if (TextLength(path) > 0 || (UploadStream == null && Headers.GetLength() > 0))
         {
           string fileName = TextLength(path) > 0 ? path : GetHeaderText();
           try
@@ -1305,7 +1305,7 @@ namespace App.Uploads
     protected internal void WriteTransferData(ByteBuffer data)
     {
       byte[] bytes = GetResponseBody();
-      data.a(bytes);
+      data.Set(bytes);
     }
 
     /// <summary>
@@ -1366,7 +1366,7 @@ namespace App.Uploads
     void AppendRequestLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.g((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.S()));
+      text.g((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.ToArray()));
     }
 
     void AppendResponseLog(TextBuilder text)
@@ -1378,10 +1378,10 @@ namespace App.Uploads
     protected internal String FindHeaderValue(String name)
     {
       EntryList headers = GetResponseHeaderList();
-      for (int i = 0; i < headers.N();i++ )
+      for (int i = 0; i < headers.Size();i++ )
       {
-        NamedValue item = (NamedValue) headers.k(i);
-        if (item.g(name))
+        NamedValue item = (NamedValue) headers.ItemAt(i);
+        if (item.IsNamed(name))
           return item.GetValue();
       }
       return "";
@@ -1427,7 +1427,7 @@ namespace App.Uploads
     protected internal void AddFormField(String name, int value)
     {
       HeaderEntry entry = new HeaderEntry();
-      entry.e(name);
+      entry.SetName(name);
       entry.a(value);
       AddEntry(FormFields, entry, true);
     }
@@ -1435,7 +1435,7 @@ namespace App.Uploads
     protected internal void AddFormField(String name, long value)
     {
       HeaderEntry entry = new HeaderEntry();
-      entry.e(name);
+      entry.SetName(name);
       entry.b(value);
       AddEntry(FormFields, entry, true);
     }
@@ -1448,7 +1448,7 @@ namespace App.Uploads
     protected internal void SetExtraField(String name, int value)
     {
       HeaderEntry entry = new HeaderEntry();
-      entry.e(name);
+      entry.SetName(name);
       entry.a(value);
       AddEntry(ExtraFields, entry, false);
     }
@@ -1456,7 +1456,7 @@ namespace App.Uploads
     protected internal void SetExtraField(String name, long value)
     {
       HeaderEntry entry = new HeaderEntry();
-      entry.e(name);
+      entry.SetName(name);
       entry.b(value);
       AddEntry(ExtraFields, entry, false);
     }
@@ -1469,8 +1469,8 @@ namespace App.Uploads
     protected internal void AddEntry(EntryList list, String name, String value, bool allowDuplicates)
     {
       HeaderEntry entry = new HeaderEntry();
-      entry.e(name);
-      entry.j(value);
+      entry.SetName(name);
+      entry.SetValue(value);
       AddEntry(list, entry, allowDuplicates);
     }
 
@@ -1481,10 +1481,10 @@ namespace App.Uploads
     /// </summary>
     void AddEntry(EntryList list, HeaderEntry entry, bool allowDuplicates)
     {
-      if (TextLength(entry.j()) == 0)
+      if (TextLength(entry.GetName()) == 0)
         return;
-      int index = allowDuplicates ? -1 : IndexOfEntry(list, entry.j());
-      if (index >= 0) ((HeaderEntry) list.k(index)).j(entry.m()); else list.Add(entry);
+      int index = allowDuplicates ? -1 : IndexOfEntry(list, entry.GetName());
+      if (index >= 0) ((HeaderEntry) list.ItemAt(index)).SetValue(entry.GetValue()); else list.Add(entry);
     }
 
     protected internal void SetExtraFieldIf(bool condition, String name, int value)
@@ -1511,10 +1511,10 @@ namespace App.Uploads
 
     protected internal int IndexOfEntry(EntryList list, String name)
     {
-      for (int i = 0; i < list.N(); i++)
+      for (int i = 0; i < list.Size(); i++)
       {
-        HeaderEntry entry = (HeaderEntry) list.k(i);
-        if (CompareIgnoreCase(name, entry.j()) == 0)
+        HeaderEntry entry = (HeaderEntry) list.ItemAt(i);
+        if (CompareIgnoreCase(name, entry.GetName()) == 0)
         {
           return i;
         }
@@ -1534,13 +1534,13 @@ namespace App.Uploads
     protected internal void JoinList(StringList list, String separator, TextBuilder output)
     {
       output.x();
-      if (list.A() == 0)
+      if (list.Size() == 0)
         return;
-      for (int i = 0; i < list.A(); i++)
+      for (int i = 0; i < list.Size(); i++)
       {
         if (i > 0)
           output.g(separator);
-        output.g(list.O(i));
+        output.g(list.ItemAt(i));
       }
     }
 
@@ -1558,21 +1558,21 @@ namespace App.Uploads
       if (TextLength(text) == 0)
         return;
       LineReader reader = new LineReader(text, separator, false);
-      reader.a(!keepEmpty);
-      list.o();
+      reader.SetSkipEmpty(!keepEmpty);
+      list.RemoveAll();
       TextBuilder item = new TextBuilder();
-      while (reader.l())
+      while (reader.MoveNext())
       {
-        item.M(reader.a());
+        item.M(reader.Current());
         if (trim)
         {
           item.I();
           if (!keepEmpty && item.h() == 0)
             continue;
         }
-        if (allowDuplicates || list.t(item.a()) < 0)
+        if (allowDuplicates || list.IndexOf(item.a()) < 0)
         {
-          list.C(item.a());
+          list.Append(item.a());
         }
       }
     }

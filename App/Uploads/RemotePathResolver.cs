@@ -24,12 +24,12 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		// Clearing and then reseeding the root ensures "/" is always at index 0 after a reset, so
 		// lookups of the root never go to the service.
-		idCache.o();
-		pathCache.o();
+		idCache.RemoveAll();
+		pathCache.RemoveAll();
 		RemoteItem root = new RemoteItem();
 		this.LoadResourceMetadata("root", "id", root);
-		idCache.C(root.GetId());
-		pathCache.C("/");
+		idCache.Append(root.GetId());
+		pathCache.Append("/");
 	}
 
 	private
@@ -37,10 +37,10 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		// An already cached path is not added again, so a duplicate listing never creates a second
 		// entry and the first id stays.
-		if (pathCache.t(path) < 0)
+		if (pathCache.IndexOf(path) < 0)
 		{
-			pathCache.C(path);
-			idCache.C(id);
+			pathCache.Append(path);
+			idCache.Append(id);
 		}
 	}
 
@@ -50,26 +50,26 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		if (withChildren)
 		{
 			TextBuilder cachedPath = new TextBuilder();
-			for (int index = 0; index < pathCache.A(); index++)
+			for (int index = 0; index < pathCache.Size(); index++)
 			{
-				cachedPath.M(pathCache.O(index));
+				cachedPath.M(pathCache.ItemAt(index));
 				// The index is stepped back after a removal because the following entry moves into
 				// this slot; without it, adjacent matches would be skipped.
 				if (cachedPath.JJ(path))
 				{
-					pathCache.l(index);
-					idCache.l(index);
+					pathCache.RemoveAt(index);
+					idCache.RemoveAt(index);
 					index--;
 				}
 			}
 		}
 		else
 		{
-			int position = pathCache.t(path);
+			int position = pathCache.IndexOf(path);
 			if (position > -1)
 			{
-				pathCache.l(position);
-				idCache.l(position);
+				pathCache.RemoveAt(position);
+				idCache.RemoveAt(position);
 			}
 		}
 	}
@@ -79,10 +79,10 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		// An empty path is treated as the root.
 		if (this.TextLength(path) == 0) path = "/";
-		int position = pathCache.t(path);
+		int position = pathCache.IndexOf(path);
 		if (position > -1)
 		{
-			id.M(idCache.O(position));
+			id.M(idCache.ItemAt(position));
 		}
 	}
 
@@ -91,7 +91,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		// The cache is rebuilt on request or when it is empty, so the first call always seeds the
 		// root.
-		if (refresh ? true : pathCache.A() == 0)
+		if (refresh ? true : pathCache.Size() == 0)
 		{
 			try
 			{
@@ -129,9 +129,9 @@ internal sealed class RemotePathResolver : DriveResourceClient
 					finally
 					{
 					}
-					for (int index = 0; index < GetResourceItems().N(); index++)
+					for (int index = 0; index < GetResourceItems().Size(); index++)
 					{
-						RemoteItem item = (RemoteItem)GetResourceItems().k(index);
+						RemoteItem item = (RemoteItem)GetResourceItems().ItemAt(index);
 						childPath.M(parentPath.a());
 						childPath.N('/');
 						childPath.g(item.GetName());

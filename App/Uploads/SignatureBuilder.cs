@@ -192,13 +192,13 @@ namespace App.Uploads
 	    {
 		    AppendSignedHeaders(headers, signedHeaders, canonicalRequest);
 
-		    for (int index = 0; index < headers.N(); index++)
+		    for (int index = 0; index < headers.Size(); index++)
 		    {
 			    // The host entry added above is needed only for the canonical form; the first
 			    // entry named host is taken back out of the caller's header list.
-			    if (0 == CompareIgnoreCase("host", ((HeaderEntry)headers.k(index)).j()))
+			    if (0 == CompareIgnoreCase("host", ((HeaderEntry)headers.ItemAt(index)).GetName()))
 			    {
-				    headers.e(index);
+				    headers.RemoveAt(index);
 				    break;
 			    }
 		    }
@@ -256,19 +256,19 @@ namespace App.Uploads
     {
 	    HeaderEntry entry = null;
 
-	    for (int index = 0; index < list.N(); index++)
+	    for (int index = 0; index < list.Size(); index++)
 	    {
-		    entry = (HeaderEntry)list.k(index);
+		    entry = (HeaderEntry)list.ItemAt(index);
 		    if (index > 0)
 		    {
 			    names.N(';');
 		    }
-		    work.M(entry.j());
+		    work.M(entry.GetName());
 		    work.F();
 		    names.g(work.a());
 		    target.g(work.a());
 		    target.N(':');
-		    target.g(entry.m());
+		    target.g(entry.GetValue());
 		    target.N('\n');
 	    }
 
@@ -279,16 +279,16 @@ namespace App.Uploads
     {
 	    HeaderEntry entry = null;
 
-	    for (int index = 0; index < list.N(); index++)
+	    for (int index = 0; index < list.Size(); index++)
 	    {
-		    entry = (HeaderEntry)list.k(index);
+		    entry = (HeaderEntry)list.ItemAt(index);
 		    if (index > 0)
 		    {
 			    target.N('&');
 		    }
-		    UriEncodeInto(entry.j(), target);
+		    UriEncodeInto(entry.GetName(), target);
 		    target.N('=');
-		    UriEncodeInto(entry.m(), target);
+		    UriEncodeInto(entry.GetValue(), target);
 	    }
     }
     private void GetTimestamps(TextBuilder date, TextBuilder amzDate)
@@ -432,15 +432,15 @@ namespace App.Uploads
 			// file always uses "[name]".
 			line.C("[%s%s]", (isConfig && 0 != CompareStrings("default", profile) ? "profile " : ""), profile);
 
-			int start = lines.t(line.a());
+			int start = lines.IndexOf(line.a());
 			// A missing header, or a header on the last line with nothing under it, counts as not
 			// found.
-			if (start < 0 || start == lines.A() - 1)
+			if (start < 0 || start == lines.Size() - 1)
 				return false;
 			start++;
-			for (int index = start; index < lines.A(); index++)
+			for (int index = start; index < lines.Size(); index++)
 			{
-				line.M(lines.O(index));
+				line.M(lines.ItemAt(index));
 				if (line.JJ("aws_access_key_id"))
 				{
 					TrimToValue(line);
@@ -496,8 +496,8 @@ namespace App.Uploads
 	private static void AddEntry(EntryList list, string name, string value)
 	{
 		HeaderEntry entry = new HeaderEntry();
-		entry.e(name);
-		entry.j(value);
+		entry.SetName(name);
+		entry.SetValue(value);
 		list.Add(entry);
 	}
 
@@ -530,13 +530,13 @@ namespace App.Uploads
 		}
 
 		LineReader reader = new LineReader(text, separator, false);
-		reader.a(!keepEmpty);
+		reader.SetSkipEmpty(!keepEmpty);
 
-		lines.o();
+		lines.RemoveAll();
 		TextBuilder line = new TextBuilder();
-		while (reader.l())
+		while (reader.MoveNext())
 		{
-			line.M(reader.a());
+			line.M(reader.Current());
 			if (trim)
 			{
 				line.I();
@@ -545,9 +545,9 @@ namespace App.Uploads
 					continue;
 				}
 			}
-			if (allowDuplicates || lines.t(line.a()) < 0)
+			if (allowDuplicates || lines.IndexOf(line.a()) < 0)
 			{
-				lines.C(line.a());
+				lines.Append(line.a());
 			}
 		}
 	}
@@ -644,7 +644,7 @@ namespace App.Uploads
 
 	private static void SortEntries(EntryList list, bool headerMode)
 	{
-		int count = list.N();
+		int count = list.Size();
 		if (!(count > 1))
 		{
 			return;
@@ -658,10 +658,10 @@ namespace App.Uploads
 			swapped = false;
 			for (int j = count - 1; j > i; j--)
 			{
-				if (((HeaderEntry)list.k(j - 1)).u((HeaderEntry)list.k(j), headerMode) > 0)
+				if (((HeaderEntry)list.ItemAt(j - 1)).CompareTo((HeaderEntry)list.ItemAt(j), headerMode) > 0)
 				{
-					HeaderEntry entry = (HeaderEntry)list.k(j);
-					list.e(j);
+					HeaderEntry entry = (HeaderEntry)list.ItemAt(j);
+					list.RemoveAt(j);
 					list.I(entry, j - 1);
 					swapped = true;
 				}

@@ -131,7 +131,7 @@ namespace App.Uploads {
     maxObjects = -1; 
     maxParts = -1;
     resumePartNumber = 0; 
-    prefixList.o();
+    prefixList.RemoveAll();
     profileCredentialsLoaded = false; 
     ProgressAbsolute = true;
     sendObjectAcls = true; 
@@ -172,7 +172,7 @@ namespace App.Uploads {
     secretKeyBuffer.x(); 
     digestContext.j();
     ifMatchBuffer.x(); 
-    contentBuffer.t(); 
+    contentBuffer.Clear(); 
     prefixBuffer.x(); 
     markerBuffer.x(); 
     listPrefixBuffer.x(); 
@@ -347,10 +347,10 @@ namespace App.Uploads {
     return this.ComposeObjects();
    }
    public byte[] GetContentBytes() {
-    return contentBuffer.m();
+    return contentBuffer.ToArray();
    }
    public void SetContentBytes(byte [] a){
-    contentBuffer.a(a);
+    contentBuffer.Set(a);
    }
    public string GetIfMatch() {
     return prefixBuffer.a();
@@ -451,10 +451,10 @@ namespace App.Uploads {
      SplitList(a, "<#[|]#>", l);
      // The state must have exactly two parts, an upload id and a part number above zero, as
      // GetResumableUploadState writes them, e.g. "abc<#[|]#>4".
-     if (l.A()!=2)
+     if (l.Size()!=2)
       throw new ProviderException(202, "Invalid ResumableUploadState value.");
-     resumeUploadIdBuffer.M(l.O(0));
-     resumePartNumber = l.m(1);
+     resumeUploadIdBuffer.M(l.ItemAt(0));
+     resumePartNumber = l.IntAt(1);
      if (resumePartNumber<=0)
       throw new ProviderException(202, "Invalid ResumableUploadState value.");
    }
@@ -563,7 +563,7 @@ namespace App.Uploads {
    }
    public override void ResetTransfer() { base.ResetTransfer(); this.ResetFields(); }
    public void ClearState() {
-    base.Headers.S(); 
+    base.Headers.Clear(); 
     metadataItems.Clear();
     queryParams.Clear(); 
     extraHeadersBuffer.x();
@@ -571,323 +571,323 @@ namespace App.Uploads {
    }
    protected internal override string GetAttributeValue(ConfigProperty a) {
    int no;
-    if (a.i("AWSProfile")) {
-     if (!a.W()) {
-      SetProfile(a.y());
+    if (a.IsNamed("AWSProfile")) {
+     if (!a.IsQuery()) {
+      SetProfile(a.GetValue());
      } else {
       return GetUploadIdBuffer(); 
      }
     }
-    else if (a.i("AWSProfileDir")) {
-     if (!a.W()) {
-      profileDirBuffer.M(a.y());
+    else if (a.IsNamed("AWSProfileDir")) {
+     if (!a.IsQuery()) {
+      profileDirBuffer.M(a.GetValue());
      } else {
       return profileDirBuffer.a(); 
      }
     }
-    else if (a.i("AutoDetectSigningRegion")) {
-     if (!a.W()) {
-      autoDetectSigningRegion = a.m();
+    else if (a.IsNamed("AutoDetectSigningRegion")) {
+     if (!a.IsQuery()) {
+      autoDetectSigningRegion = a.GetBoolValue();
      } else {
       return autoDetectSigningRegion ? "True" : "False"; 
      }
     }
-    else if (a.i("ContentDisposition")) {
-     if (!a.W()) {
-      SetContentDisposition(a.y());
+    else if (a.IsNamed("ContentDisposition")) {
+     if (!a.IsQuery()) {
+      SetContentDisposition(a.GetValue());
      } else {
       return GetContentDisposition(); 
      }
     }
-    else if (a.i("ContentRange") && a.W()) {
+    else if (a.IsNamed("ContentRange") && a.IsQuery()) {
      return contentRangeBuffer.a();
    }
-   else if (a.i("ContentType")) {
-    if (!a.W()) {
-     SetContentType(a.y());
+   else if (a.IsNamed("ContentType")) {
+    if (!a.IsQuery()) {
+     SetContentType(a.GetValue());
     } else {
      return GetContentType(); 
     }
    }
-   else if (a.i("CopyPartRange")) {
-    if (!a.W()) {
-     copyPartRangeBuffer.M(a.y());
+   else if (a.IsNamed("CopyPartRange")) {
+    if (!a.IsQuery()) {
+     copyPartRangeBuffer.M(a.GetValue());
     } else {
      return copyPartRangeBuffer.a()!=null ? copyPartRangeBuffer.a() : ""; 
     }
    }
-   else if (a.i("CustomHTTPMethod")) {
-    if (!a.W()) {
-     customHttpMethodBuffer.M(a.y());
+   else if (a.IsNamed("CustomHTTPMethod")) {
+    if (!a.IsQuery()) {
+     customHttpMethodBuffer.M(a.GetValue());
     } else {
      return customHttpMethodBuffer.a(); 
     }
    }
-   else if (a.i("EnableTransferAcceleration")) {
-    if (!a.W()) {
-     SetAccelerateEnabled(a.m());
+   else if (a.IsNamed("EnableTransferAcceleration")) {
+    if (!a.IsQuery()) {
+     SetAccelerateEnabled(a.GetBoolValue());
     } else {
      return IsAccelerateEnabled() ? "True" : "False"; 
     }
    }
-   else if (a.i("EnforceBucketNameRestrictions")) {
-    if (!a.W()) {
-     enforceBucketNameRestrictions = a.m();
+   else if (a.IsNamed("EnforceBucketNameRestrictions")) {
+    if (!a.IsQuery()) {
+     enforceBucketNameRestrictions = a.GetBoolValue();
     } else {
      return enforceBucketNameRestrictions ? "True" : "False"; 
     }
    }
-   else if (a.i("ETag") && a.W()) {
+   else if (a.IsNamed("ETag") && a.IsQuery()) {
      return etagBuffer.a();
    }
-   else if (a.i("ForceDeleteNonEmptyBuckets")) {
-    if (!a.W()) {
-     forceDeleteNonEmptyBuckets = a.m();
+   else if (a.IsNamed("ForceDeleteNonEmptyBuckets")) {
+    if (!a.IsQuery()) {
+     forceDeleteNonEmptyBuckets = a.GetBoolValue();
     } else {
      return Convert.ToString(forceDeleteNonEmptyBuckets); 
     }
    }
-   else if (a.i("FragmentSize")) {
-    if (!a.W()) {
-     SetFragmentSize(a.u());
+   else if (a.IsNamed("FragmentSize")) {
+    if (!a.IsQuery()) {
+     SetFragmentSize(a.GetIntValue());
     } else {
      return Convert.ToString(GetFragmentSize()); 
     }
    }
-   else if (a.i("IfMatch")) {
-    if (!a.W()) {
-     ifMatchBuffer.M(a.y());
+   else if (a.IsNamed("IfMatch")) {
+    if (!a.IsQuery()) {
+     ifMatchBuffer.M(a.GetValue());
     } else {
      return ifMatchBuffer.a(); 
     }
    }
-   else if (a.i("IncludeContentMD5")) {
-    if (!a.W()) {
-     includeContentMd5 = a.m();
+   else if (a.IsNamed("IncludeContentMD5")) {
+    if (!a.IsQuery()) {
+     includeContentMd5 = a.GetBoolValue();
     } else {
      return includeContentMd5 ? "True" : "False"; 
     }
    }
-   else if (a.i("IncludeObjectMD5")) {
-    if (!a.W()) {
-     includeObjectMd5 = a.m();
+   else if (a.IsNamed("IncludeObjectMD5")) {
+    if (!a.IsQuery()) {
+     includeObjectMd5 = a.GetBoolValue();
     } else {
      return includeObjectMd5 ? "True" : "False"; 
     }
    }
-   else if (a.i("IncludePartMD5")) {
-    if (!a.W()) {
-     includePartMd5 = a.m();
+   else if (a.IsNamed("IncludePartMD5")) {
+    if (!a.IsQuery()) {
+     includePartMd5 = a.GetBoolValue();
     } else {
      return includePartMd5 ? "True" : "False"; 
     }
    }
-   else if (a.i("LastCanonicalRequest") && a.W()) {
+   else if (a.IsNamed("LastCanonicalRequest") && a.IsQuery()) {
      return signer.GetCanonicalRequest();
    }
-   else if (a.i("LastStringToSign") && a.W()) {
+   else if (a.IsNamed("LastStringToSign") && a.IsQuery()) {
      return signer.GetStringToSign();
    }
-   else if (a.i("MaxObjects")) {
-    if (!a.W()) {
-     maxObjects = a.u();
+   else if (a.IsNamed("MaxObjects")) {
+    if (!a.IsQuery()) {
+     maxObjects = a.GetIntValue();
     } else {
      return Convert.ToString(maxObjects); 
     }
    }
-   else if (a.i("MaxParts")) {
-    if (!a.W()) {
-     maxParts = a.u();
+   else if (a.IsNamed("MaxParts")) {
+    if (!a.IsQuery()) {
+     maxParts = a.GetIntValue();
     } else {
      return Convert.ToString(maxParts); 
     }
    }
-   else if (a.i("OracleNamespace")) {
-    if (!a.W()) {
-     SetOracleNamespace(a.y());
+   else if (a.IsNamed("OracleNamespace")) {
+    if (!a.IsQuery()) {
+     SetOracleNamespace(a.GetValue());
     } else {
      return GetOracleNamespace(); 
     }
    }
-   else if (a.i("PrefixCount") && a.W()) {
-     return Convert.ToString(prefixList.A());
+   else if (a.IsNamed("PrefixCount") && a.IsQuery()) {
+     return Convert.ToString(prefixList.Size());
    }
-   else if (a.i("Prefix") && a.W()) {
-     no=a.H();
-     if(no>=0 && no<prefixList.A()) return prefixList.O(no);
+   else if (a.IsNamed("Prefix") && a.IsQuery()) {
+     no=a.GetIndex();
+     if(no>=0 && no<prefixList.Size()) return prefixList.ItemAt(no);
    }
-   else if (a.i("ProductToken")) {
-    if (!a.W()) {
-     productTokenBuffer.M(a.y());
+   else if (a.IsNamed("ProductToken")) {
+    if (!a.IsQuery()) {
+     productTokenBuffer.M(a.GetValue());
     } else {
      return productTokenBuffer.a(); 
     }
    }
-   else if (a.i("Region")) {
-    if (!a.W()) {
-     SetRegion(a.y());
+   else if (a.IsNamed("Region")) {
+    if (!a.IsQuery()) {
+     SetRegion(a.GetValue());
     } else {
      return GetRegion(); 
     }
    }
-   else if (a.i("ResponseCacheControl")) {
-    if (!a.W()) {
-     responseCacheControlBuffer.M(a.y());
+   else if (a.IsNamed("ResponseCacheControl")) {
+    if (!a.IsQuery()) {
+     responseCacheControlBuffer.M(a.GetValue());
     } else {
      return responseCacheControlBuffer.a(); 
     }
    }
-   else if (a.i("ResponseContentDisposition")) {
-    if (!a.W()) {
-     responseContentDispositionBuffer.M(a.y());
+   else if (a.IsNamed("ResponseContentDisposition")) {
+    if (!a.IsQuery()) {
+     responseContentDispositionBuffer.M(a.GetValue());
     } else {
      return responseContentDispositionBuffer.a(); 
     }
    }
-   else if (a.i("ResponseContentEncoding")) {
-    if (!a.W()) {
-     responseContentEncodingBuffer.M(a.y());
+   else if (a.IsNamed("ResponseContentEncoding")) {
+    if (!a.IsQuery()) {
+     responseContentEncodingBuffer.M(a.GetValue());
     } else {
      return responseContentEncodingBuffer.a(); 
     }
    }
-   else if (a.i("ResponseContentLanguage")) {
-    if (!a.W()) {
-     responseContentLanguageBuffer.M(a.y());
+   else if (a.IsNamed("ResponseContentLanguage")) {
+    if (!a.IsQuery()) {
+     responseContentLanguageBuffer.M(a.GetValue());
     } else {
      return responseContentLanguageBuffer.a(); 
     }
    }
-   else if (a.i("ResponseContentType")) {
-    if (!a.W()) {
-     responseContentTypeBuffer.M(a.y());
+   else if (a.IsNamed("ResponseContentType")) {
+    if (!a.IsQuery()) {
+     responseContentTypeBuffer.M(a.GetValue());
     } else {
      return responseContentTypeBuffer.a(); 
     }
    }
-   else if (a.i("ResponseExpires")) {
-    if (!a.W()) {
-     responseExpiresBuffer.M(a.y());
+   else if (a.IsNamed("ResponseExpires")) {
+    if (!a.IsQuery()) {
+     responseExpiresBuffer.M(a.GetValue());
     } else {
      return responseExpiresBuffer.a(); 
     }
    }
-   else if (a.i("ResumableUploadState")) {
-    if (!a.W()) {
-     SetResumableUploadState(a.y());
+   else if (a.IsNamed("ResumableUploadState")) {
+    if (!a.IsQuery()) {
+     SetResumableUploadState(a.GetValue());
     } else {
      return GetResumableUploadState(); 
     }
    }
-   else if (a.i("SendObjectACLs")) {
-    if (!a.W()) {
-     sendObjectAcls = a.m();
+   else if (a.IsNamed("SendObjectACLs")) {
+    if (!a.IsQuery()) {
+     sendObjectAcls = a.GetBoolValue();
     } else {
      return sendObjectAcls ? "True" : "False"; 
     }
    }
-   else if (a.i("SessionToken")) {
-    if (!a.W()) {
-     sessionTokenBuffer.M(a.y());
+   else if (a.IsNamed("SessionToken")) {
+    if (!a.IsQuery()) {
+     sessionTokenBuffer.M(a.GetValue());
     } else {
      return sessionTokenBuffer.a(); 
     }
    }
-   else if (a.i("SignCustomRequest")) {
-    if (!a.W()) {
-     signCustomRequest = a.m();
+   else if (a.IsNamed("SignCustomRequest")) {
+    if (!a.IsQuery()) {
+     signCustomRequest = a.GetBoolValue();
     } else {
      return signCustomRequest ? "True" : "False"; 
     }
    }
-   else if (a.i("SigningTime")) {
-    if (!a.W()) {
-     signingTime = a.V();
+   else if (a.IsNamed("SigningTime")) {
+    if (!a.IsQuery()) {
+     signingTime = a.GetLongValue();
     } else {
      return Convert.ToString(signingTime); 
     }
    }
-   else if (a.i("SimpleUploadLimit")) {
-    if (!a.W()) {
-     SetSimpleUploadLimit(a.V());
+   else if (a.IsNamed("SimpleUploadLimit")) {
+    if (!a.IsQuery()) {
+     SetSimpleUploadLimit(a.GetLongValue());
     } else {
      return Convert.ToString(GetSimpleUploadLimit()); 
     }
    }
-   else if (a.i("StorageClass")) {
-    if (!a.W()) {
-     storageClassBuffer.M(a.y());
+   else if (a.IsNamed("StorageClass")) {
+    if (!a.IsQuery()) {
+     storageClassBuffer.M(a.GetValue());
     } else {
      return storageClassBuffer.a(); 
     }
    }
-   else if (a.i("StorePrefixList")) {
-    if (!a.W()) {
-     SetStorePrefixList(a.m());
+   else if (a.IsNamed("StorePrefixList")) {
+    if (!a.IsQuery()) {
+     SetStorePrefixList(a.GetBoolValue());
     } else {
      return GetStorePrefixList() ? "True" : "False"; 
     }
    }
-   else if (a.i("URL")) {
-    if (!a.W()) {
-     SetUrl(a.y());
+   else if (a.IsNamed("URL")) {
+    if (!a.IsQuery()) {
+     SetUrl(a.GetValue());
     } else {
      return GetUrl(); 
     }
    }
-   else if (a.i("UseEC2RoleCreds") || 
-    a.i("UseEC2RoleCredentials")) {
-     if (!a.W()) {
-      useEc2RoleCredentials = a.m();
+   else if (a.IsNamed("UseEC2RoleCreds") || 
+    a.IsNamed("UseEC2RoleCredentials")) {
+     if (!a.IsQuery()) {
+      useEc2RoleCredentials = a.GetBoolValue();
      } else {
       return useEc2RoleCredentials ? "True" : "False"; 
      }
     }
-    else if (a.i("UseFirewallForEC2CredsRetrieval")) {
-     if (!a.W()) {
-      useFirewallForEc2Credentials = a.m();
+    else if (a.IsNamed("UseFirewallForEC2CredsRetrieval")) {
+     if (!a.IsQuery()) {
+      useFirewallForEc2Credentials = a.GetBoolValue();
      } else {
       return useFirewallForEc2Credentials ? "True" : "False"; 
      }
     }
-    else if (a.i("UseLegacyListObjectsAPI")) {
-     if (!a.W()) {
-      useLegacyListObjectsApi = a.m();
+    else if (a.IsNamed("UseLegacyListObjectsAPI")) {
+     if (!a.IsQuery()) {
+      useLegacyListObjectsApi = a.GetBoolValue();
      } else {
       return useLegacyListObjectsApi ? "True" : "False"; 
      }
     }
-    else if (a.i("UseServerSideEncryption")) {
-     if (!a.W()) {
-      SetUseServerSideEncryption(a.m());
+    else if (a.IsNamed("UseServerSideEncryption")) {
+     if (!a.IsQuery()) {
+      SetUseServerSideEncryption(a.GetBoolValue());
      } else {
       return GetUseServerSideEncryption() ? "True" : "False"; 
      }
     }
-    else if (a.i("UserToken")) {
-     if (!a.W()) {
-      userTokenBuffer.M(a.y());
+    else if (a.IsNamed("UserToken")) {
+     if (!a.IsQuery()) {
+      userTokenBuffer.M(a.GetValue());
      } else {
       return userTokenBuffer.a(); 
      }
     }
-    else if (a.i("UseTransferAcceleration")) {
-     if (!a.W()) {
-      SetUseTransferAcceleration(a.m());
+    else if (a.IsNamed("UseTransferAcceleration")) {
+     if (!a.IsQuery()) {
+      SetUseTransferAcceleration(a.GetBoolValue());
      } else {
       return useTransferAcceleration ? "True" : "False"; 
      }
     }
-    else if (a.i("UseVirtualHosting")) {
-     if (!a.W()) {
-      SetUseVirtualHosting(a.m());
+    else if (a.IsNamed("UseVirtualHosting")) {
+     if (!a.IsQuery()) {
+      SetUseVirtualHosting(a.GetBoolValue());
      } else {
       return GetUseVirtualHosting() ? "True" : "False"; 
      }
     }
-    else if (a.i("EncodeSlashInObjectName")) {
-     if (!a.W()) {
-      encodeSlashInObjectName = a.m();
+    else if (a.IsNamed("EncodeSlashInObjectName")) {
+     if (!a.IsQuery()) {
+      encodeSlashInObjectName = a.GetBoolValue();
      } else {
       return encodeSlashInObjectName ? "True" : "False"; 
      }
@@ -954,8 +954,8 @@ namespace App.Uploads {
      BuildObjectUrl(bucketBuffer.a(), a, url);
      SetExtraField("uploadId", b);
      doc.M("<CompleteMultipartUpload>");
-     for(int i=0;i<ctx.N();i++) {
-      var item=(TPart) ctx.k(i);
+     for(int i=0;i<ctx.Size();i++) {
+      var item=(TPart) ctx.ItemAt(i);
       doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.GetPartNumber(), item.GetETag());
      }
      doc.g("</CompleteMultipartUpload>");
@@ -977,14 +977,14 @@ namespace App.Uploads {
     if (provider!=2 && provider!=3)
      CheckProviderSupported(provider);
     RequireBucket();
-    if (this.ComposeObjects().N()==0)
+    if (this.ComposeObjects().Size()==0)
      throw new ProviderException(700, "You must supply the names of the Objects to compose together when calling this method.");
     var url = new TextBuilder();
     var doc = new ek();
     BuildObjectUrl(bucketBuffer.a(), a, url);
     SetExtraField("compose", "");
     if (provider==2) {
-     if (metadataItems.N()>0) {
+     if (metadataItems.Size()>0) {
       AddFormField("x-amz-metadata-directive", "REPLACE");
      }
      if (sendObjectAcls) {
@@ -993,8 +993,8 @@ namespace App.Uploads {
      AddObjectHeaders();
     }
     doc.M("<ComposeRequest>");
-    for(int i=0;i<ComposeObjects().N();i++) {
-     TEntry item=(TEntry) ComposeObjects().k(i);
+    for(int i=0;i<ComposeObjects().Size();i++) {
+     TEntry item=(TEntry) ComposeObjects().ItemAt(i);
      if (provider==2) {
       doc.M("<Component><Name>%s</Name></Component>", item.GetKey());
      }
@@ -1032,7 +1032,7 @@ namespace App.Uploads {
     if (storageClassBuffer.h()>0 && provider!=7) {
      AddFormField("x-amz-storage-class", storageClassBuffer.a());
     }
-    if (metadataItems.N()>0) {
+    if (metadataItems.Size()>0) {
      AddFormField("x-amz-metadata-directive", "REPLACE");
      AddMetadataHeaders();
     }
@@ -1064,7 +1064,7 @@ namespace App.Uploads {
      src.g(copyPartRangeBuffer.a());
      AddFormField("x-amz-copy-source-range", src.a());
     }
-    if (metadataItems.N()>0) {
+    if (metadataItems.Size()>0) {
      AddFormField("x-amz-metadata-directive", "REPLACE");
     }
     SendText(url.a(), 5, "");
@@ -1245,8 +1245,8 @@ namespace App.Uploads {
     metadataItems.Clear();
     this.ReadMetadataHeaders();
     FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
-    for (int i=0;i<metadataItems.N();i++) {
-     var meta=(GG)metadataItems.k(i);
+    for (int i=0;i<metadataItems.Size();i++) {
+     var meta=(GG)metadataItems.ItemAt(i);
      this.FireMetadataList(meta.GetName(), meta.GetValue());
     }
    }
@@ -1264,7 +1264,7 @@ namespace App.Uploads {
      base.ResetForNewTransfer();
     }
     // Torrent content is copied into the buffer only when no output file or stream is set.
-    if (base.Headers.H()==0&&DownloadStream==null)
+    if (base.Headers.GetLength()==0&&DownloadStream==null)
      WriteTransferData(contentBuffer);
    }
     public void ConfigureServiceProvider () {
@@ -1525,8 +1525,8 @@ namespace App.Uploads {
    }
    private void AddMetadataHeaders () {
     var tx=new TextBuilder();
-    for(int i=0;i<metadataItems.N();i++) {
-     var item=(GG) metadataItems.k(i);
+    for(int i=0;i<metadataItems.Size();i++) {
+     var item=(GG) metadataItems.ItemAt(i);
      tx.M("x-amz-meta-");
      tx.g(item.GetName());
      AddFormField(tx.a(), item.GetValue());
@@ -1640,7 +1640,7 @@ namespace App.Uploads {
     digestContext.i("CloseInputStreamAfterProcessing=False");
     long len=-1;
     if (c!=null) {
-     digestContext.N(c.m());
+     digestContext.N(c.ToArray());
     }
     else if (TextLength(b)>0) {
      digestContext.S(b);
@@ -1649,11 +1649,11 @@ namespace App.Uploads {
      len=base.GetUploadPosition();
      digestContext.o(UploadStream);
     }
-    else if (base.Headers.H()>0) {
+    else if (base.Headers.GetLength()>0) {
      digestContext.S(base.GetHeaderText());
     }
     else {
-     digestContext.N(contentBuffer.m());
+     digestContext.N(contentBuffer.ToArray());
     }
     digestContext.C();
     SeekUploadStream(len);
@@ -1684,7 +1684,7 @@ namespace App.Uploads {
     TransferStream stream=null;
     try {
      if (c!=null) {
-      digest=hashAlgorithm.ComputeHash(c.P(), 0, c.l());
+      digest=hashAlgorithm.ComputeHash(c.GetStorage(), 0, c.GetLength());
      }
      else if (b.Length>0) {
       stream=new EncryptStream(b);
@@ -1695,12 +1695,12 @@ namespace App.Uploads {
       digest=hashAlgorithm.ComputeHash(UploadStream);
       SeekUploadStream(offset);
      }
-     else if (base.Headers.H()>0) {
+     else if (base.Headers.GetLength()>0) {
       stream=new EncryptStream(base.GetHeaderText());
       digest=hashAlgorithm.ComputeHash(stream);
      }
      else {
-      digest=hashAlgorithm.ComputeHash(contentBuffer.P(), 0, contentBuffer.l());
+      digest=hashAlgorithm.ComputeHash(contentBuffer.GetStorage(), 0, contentBuffer.GetLength());
      }
     }
     catch (System.Exception e1) {
@@ -1759,49 +1759,49 @@ namespace App.Uploads {
     signer.SetFixedTime(signingTime);
    }
    private void InitSubresources () {
-    subresourceNames.o();
-    subresourceNames.C("acl");
-    subresourceNames.C("versions");
-    subresourceNames.C("versioning");
+    subresourceNames.RemoveAll();
+    subresourceNames.Append("acl");
+    subresourceNames.Append("versions");
+    subresourceNames.Append("versioning");
     switch (provider) {
     case 7:
-     subresourceNames.C("extended");
+     subresourceNames.Append("extended");
      break;
     case 8:
-     subresourceNames.C("delete");
-     subresourceNames.C("location");
-     subresourceNames.C("restore");
-     subresourceNames.C("tagging");
-     subresourceNames.C("uploads");
+     subresourceNames.Append("delete");
+     subresourceNames.Append("location");
+     subresourceNames.Append("restore");
+     subresourceNames.Append("tagging");
+     subresourceNames.Append("uploads");
      break;
     case 3:
-     subresourceNames.C("append");
-     subresourceNames.C("compliance");
-     subresourceNames.C("compose");
+     subresourceNames.Append("append");
+     subresourceNames.Append("compliance");
+     subresourceNames.Append("compose");
      break;
     case 5: case 6: case 10:
-     subresourceNames.C("location");
+     subresourceNames.Append("location");
      break;
     }
    }
    private bool IsIpAddress(string s) {
     var label=new LineReader();
-    label.a(false);
-    label.N(s, ".");
+    label.SetSkipEmpty(false);
+    label.Load(s, ".");
     string item;
-    if (!label.l()) return false;
-    item=label.X();
+    if (!label.MoveNext()) return false;
+    item=label.Current();
     if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
-    if (!label.l()) return false;
-    item=label.X();
+    if (!label.MoveNext()) return false;
+    item=label.Current();
     if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
-    if (!label.l()) return false;
-    item=label.X();
+    if (!label.MoveNext()) return false;
+    item=label.Current();
     if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
-    if (!label.l()) return false;
-    item=label.X();
+    if (!label.MoveNext()) return false;
+    item=label.Current();
     if (!(IsNumeric(item) && TextLength(item)<=3)) return false;
-    if (label.l()) return false;
+    if (label.MoveNext()) return false;
     return true;
    }
    private bool IsNumeric (string s) {
@@ -1840,9 +1840,9 @@ namespace App.Uploads {
       temp=new StringList();
       // If the marker holds no separator, the whole value is sent as the key marker alone.
       SplitList(markerBuffer.a(), "<#[|]#>", temp);
-      if (temp.A()>1) {
-       SetExtraField("key-marker", temp.O(0));
-       SetExtraField("upload-id-marker", temp.O(1));
+      if (temp.Size()>1) {
+       SetExtraField("key-marker", temp.ItemAt(0));
+       SetExtraField("upload-id-marker", temp.ItemAt(1));
       }
       else {
        SetExtraField("key-marker", markerBuffer.a());
@@ -1855,11 +1855,11 @@ namespace App.Uploads {
      if (doSimple) {
       temp=new StringList();
       SplitList(versionMarkerBuffer.a(), "<#[|]#>", temp);
-      if (temp.A()>1) {
+      if (temp.Size()>1) {
        // Google Storage uses marker and generation-marker for version paging, where the other
        // providers use key-marker and version-id-marker.
-       SetExtraField(provider!=2 ? "key-marker" : "marker", temp.O(0));
-       SetExtraField(provider!=2 ? "version-id-marker" : "generation-marker", temp.O(1));
+       SetExtraField(provider!=2 ? "key-marker" : "marker", temp.ItemAt(0));
+       SetExtraField(provider!=2 ? "version-id-marker" : "generation-marker", temp.ItemAt(1));
       }
       else {
        SetExtraField(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.a());
@@ -1877,7 +1877,7 @@ namespace App.Uploads {
     }
     switch (a) {
     case 0:
-     if (storePrefixList) prefixList.o();
+     if (storePrefixList) prefixList.RemoveAll();
      ParseListResult("/ListBucketResult", true);
      if (TryMoveTo("/ListBucketResult/IsTruncated") && IsTrueValue()) {
       // The legacy API may leave out NextMarker, and in that case the last key returned becomes
@@ -1887,8 +1887,8 @@ namespace App.Uploads {
         markerBuffer.M(GetText());
        }
        else {
-        if (this.ComposeObjects().N()>0) {
-         item=(TEntry) this.ComposeObjects().k(this.ComposeObjects().N()-1);
+        if (this.ComposeObjects().Size()>0) {
+         item=(TEntry) this.ComposeObjects().ItemAt(this.ComposeObjects().Size()-1);
          markerBuffer.M(item.GetKey());
         }
         else
@@ -2024,8 +2024,8 @@ namespace App.Uploads {
    }
    private void ReadMetadataHeaders() {
     var ctx = GetResponseHeaderList();
-    for(int i=0;i<ctx.N();i++) {
-     var pair=(KeyValueItem) ctx.k(i);
+    for(int i=0;i<ctx.Size();i++) {
+     var pair=(KeyValueItem) ctx.ItemAt(i);
      var key = pair.GetKey();
      // Only x-amz-meta- and x-goog-meta- response headers are collected as user metadata.
      if (ComparePrefix("x-amz-meta-", key, 11)==0 || ComparePrefix("x-goog-meta-", key, 12)==0) {
@@ -2050,7 +2050,7 @@ namespace App.Uploads {
       for(int kdx=GetChildCount(), pdx=1;pdx<=kdx;pdx++) {
        this.SetIndexed(url.a(), pdx);
        RenameFile(bucketBuffer.a(), GetText());
-       if (storePrefixList) prefixList.C(GetText());
+       if (storePrefixList) prefixList.Append(GetText());
       }
      }
     }
@@ -2229,7 +2229,7 @@ namespace App.Uploads {
      ComputeDigest(2, id.a(), null, false, payloadHashBuffer);
      var hasData = TryReadLocalFile(id.a());
      if (hasData) {
-      SendData(a, b, contentBuffer.P(), contentBuffer.l(), true);
+      SendData(a, b, contentBuffer.GetStorage(), contentBuffer.GetLength(), true);
      }
      else {
       SendText(a, b, "");
@@ -2263,10 +2263,10 @@ namespace App.Uploads {
       AddFormField("Content-MD5", s.a());
      }
      ComputeDigest(2, "", a, false, payloadHashBuffer);
-     SendData(url.a(), 5, a.m(), a.l(), true);
+     SendData(url.a(), 5, a.ToArray(), a.GetLength(), true);
      // Both counters advance only after the part request returns, so a failed part is not counted
      // and gets resent on resume.
-     StartByte += a.l();
+     StartByte += a.GetLength();
      resumePartNumber++;
     }
     finally {
@@ -2277,11 +2277,11 @@ namespace App.Uploads {
     return provider!=2 ? "versionId" : "generation";
    }
    private void AddQueryParams(bool a) {
-    for(int i=0;i<queryParams.N();i++) {
-     HeaderEntry pair=(HeaderEntry) queryParams.k(i);
+    for(int i=0;i<queryParams.Size();i++) {
+     HeaderEntry pair=(HeaderEntry) queryParams.ItemAt(i);
      // For presigned URLs, query parameters already added are not added twice.
-     if (a && ContainsEntry(base.ExtraFields, pair.j())) continue;
-     SetExtraField (pair.j(), pair.m());
+     if (a && ContainsEntry(base.ExtraFields, pair.GetName())) continue;
+     SetExtraField (pair.GetName(), pair.GetValue());
     }
    }
    private void BuildRequestUrl (string a, TextBuilder b) {
@@ -2294,8 +2294,8 @@ namespace App.Uploads {
      b.h(0, pos);
      var item=new TextBuilder();
      var data=new TextBuilder();
-     for(int j=0;j<e1.A();j++) {
-      item.M(e1.O(j));
+     for(int j=0;j<e1.Size();j++) {
+      item.M(e1.ItemAt(j));
       int k=item.JK('=');
       // "key" and "key=" get an empty value; "=value" with no key is dropped.
       if (k<0 || k>=(item.h()-1)) {
@@ -2316,29 +2316,29 @@ namespace App.Uploads {
     if (provider==1) {
      int i=IndexOfEntry(base.ExtraFields, "uploadId");
      if (i>-1) {
-      var field=(HeaderEntry) base.ExtraFields.k(i);
+      var field=(HeaderEntry) base.ExtraFields.ItemAt(i);
       var n=new TextBuilder();
-      n.M(field.m());
+      n.M(field.GetValue());
       n.j("%7E","~");
-      field.j(n.a());
+      field.SetValue(n.a());
      }
     }
 
-    for(int i=0;i<base.ExtraFields.N();i++) {
-     var field=(HeaderEntry) base.ExtraFields.k(i);
+    for(int i=0;i<base.ExtraFields.Size();i++) {
+     var field=(HeaderEntry) base.ExtraFields.ItemAt(i);
      b.N ( i>0 ? '&' : '?' );
-     b.JN(field.j());
+     b.JN(field.GetName());
      // Subresource names such as "acl" are written without "=value".
-     if(subresourceNames.t(field.j())<0) {
+     if(subresourceNames.IndexOf(field.GetName())<0) {
       b.N('=');
-      b.JN(field.m());
+      b.JN(field.GetValue());
      }
     }
    }
    private void AddContentHashHeaders (byte[] a, int b) {
     if (includePayloadMd5) {
      var stream=new ByteBuffer();
-     stream.m(a, b);
+     stream.Set(a, b);
      ComputeDigest(7, "", stream, true, ScratchBuffer);
      AddFormField("Content-MD5", ScratchBuffer.a());
     }
@@ -2377,32 +2377,32 @@ namespace App.Uploads {
     }
     var h = new LineReader();
     HeaderEntry item = null;
-    h.N(extraHeadersBuffer.a(), "\r\n");
-    h.a(true);
+    h.Load(extraHeadersBuffer.a(), "\r\n");
+    h.SetSkipEmpty(true);
     // A line without a colon is a folded continuation of the previous header and is joined with a
     // space.
-    while (h.l()) {
-     v.M(h.a());
+    while (h.MoveNext()) {
+     v.M(h.Current());
      int pos=v.JK(':');
      if (pos>=0) {
       item=new HeaderEntry();
-      item.H(v.a(), pos);
+      item.SetNameFromPrefix(v.a(), pos);
       v.JA(pos+1);
       v.C();
-      item.j(v.a());
+      item.SetValue(v.a());
       this.FormFields.Add(item);
      }
      else if (item!=null) {
       v.C();
-      item.m(" ");
-      item.m(v.a());
+      item.AppendValue(" ");
+      item.AppendValue(v.a());
      }
     }
     // For Google Storage with HMAC project credentials, x-amz- headers are renamed to x-goog-.
     if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
-     for(int i=0;i<this.FormFields.N();i++) {
-      item=(HeaderEntry) this.FormFields.k(i);
-      item.S("x-amz-", "x-goog-");
+     for(int i=0;i<this.FormFields.Size();i++) {
+      item=(HeaderEntry) this.FormFields.ItemAt(i);
+      item.ReplaceNamePrefix("x-amz-", "x-goog-");
      }
     }
    }
@@ -2520,11 +2520,11 @@ namespace App.Uploads {
    private void ApplyHeaders () {
     var doc = new TextBuilder();
     HeaderEntry item = null;
-    for (int i=0;i<this.FormFields.N();i++) {
-     item=(HeaderEntry) this.FormFields.k(i);
-     doc.g(item.j());
+    for (int i=0;i<this.FormFields.Size();i++) {
+     item=(HeaderEntry) this.FormFields.ItemAt(i);
+     doc.g(item.GetName());
      doc.g(": ");
-     doc.g(item.m());
+     doc.g(item.GetValue());
      doc.g("\r\n");
     }
     base.SetOtherHeaders(doc.a());

@@ -105,7 +105,7 @@ namespace App.Uploads {
       newVersionOnOverwrite=false;
       overwrite=false;
       recursiveDirList=false;
-      remotePathParts.o();
+      remotePathParts.RemoveAll();
       serviceProvider=0;
       startByte=0;
       uploadStream=null;
@@ -132,7 +132,7 @@ namespace App.Uploads {
       accessKey.x();
       encryptionIv.x();
       encryptionKey.x();
-      localFile.S();
+      localFile.Clear();
       this.localHost.x();
       remoteFile.x();
       remoteDirectory.x();
@@ -174,16 +174,16 @@ namespace App.Uploads {
       return GetLocalFilePath();
     }
     public void SetLocalFilePath(string value){
-      localFile.N(value);
+      localFile.SetPath(value);
     }
     public string GetLocalFilePath(){
-      return localFile.u();
+      return localFile.GetPath();
     }
     /// <summary>
     /// Same backing object as SetLocalFilePath. Both setters write through localFile.
     /// </summary>
     public void SetLocalFile(LocalFileInfo value){
-      localFile.j(value);
+      localFile.CopyFrom(value);
     }
     public string GetLocalHost(){
       return this.localHost.a();
@@ -227,36 +227,36 @@ namespace App.Uploads {
         // An absolute path replaces the current segments completely. A relative path is applied on
         // top of them.
         if (isAbsolute) {
-          remotePathParts.o();
-          for (int i=0; i<parts.A(); i++) {
-            remotePathParts.C(parts.O(i));
+          remotePathParts.RemoveAll();
+          for (int i=0; i<parts.Size(); i++) {
+            remotePathParts.Append(parts.ItemAt(i));
           }
         } else {
-          for (int i=0; i<parts.A(); i++) {
+          for (int i=0; i<parts.Size(); i++) {
             // "." leaves the position unchanged. ".." removes the last segment, and at the root it
             // throws 604 without changing the stored directory for the remaining segments.
-            if (CompareStrings(".",parts.O(i))==0) {
-            } else if (CompareStrings("..",parts.O(i))==0) {
-              if (remotePathParts.A()>0) {
-                remotePathParts.l(remotePathParts.A() - 1);
+            if (CompareStrings(".",parts.ItemAt(i))==0) {
+            } else if (CompareStrings("..",parts.ItemAt(i))==0) {
+              if (remotePathParts.Size()>0) {
+                remotePathParts.RemoveAt(remotePathParts.Size() - 1);
               } else {
                 throw new ProviderException(604,"Cannot change to parent directory. The current directory is the root.");
               }
             } else {
-              remotePathParts.C(parts.O(i));
+              remotePathParts.Append(parts.ItemAt(i));
             }
           }
         }
         // Rebuilt from the segment list, so each segment gets a leading "/". With no segments left
         // the directory is empty, meaning the root.
         remoteDirectory.x();
-        for (int i=0; i<remotePathParts.A(); i++) {
+        for (int i=0; i<remotePathParts.Size(); i++) {
           remoteDirectory.g("/");
-          remoteDirectory.g(remotePathParts.O(i));
+          remoteDirectory.g(remotePathParts.ItemAt(i));
         }
       } else {
         remoteDirectory.M("");
-        remotePathParts.o();
+        remotePathParts.RemoveAll();
       }
     }
     public int GetServiceProvider(){
@@ -319,66 +319,66 @@ namespace App.Uploads {
     /// current provider's client.
     /// </summary>
     protected internal override string GetConfigurationValue(ConfigProperty property){
-      if (property.i("AllowTransferEventOnly")) {
-        if (property.W()) {
+      if (property.IsNamed("AllowTransferEventOnly")) {
+        if (property.IsQuery()) {
           // Concatenating a bool with "" gives "True" or "False", the same text the
           // NewVersionOnOverwrite branch returns explicitly.
           return this.allowTransferEventOnly+"";
         }
-        this.allowTransferEventOnly=property.m();
+        this.allowTransferEventOnly=property.GetBoolValue();
         return "";
       }
-      if (property.i("DateFormat")) {
-        if (property.W()) {
+      if (property.IsNamed("DateFormat")) {
+        if (property.IsQuery()) {
           return dateFormat.a();
         }
-        dateFormat.M(property.y());
+        dateFormat.M(property.GetValue());
         return "";
       }
-      if (property.i("EncryptionIV")) {
-        if (property.W()) {
+      if (property.IsNamed("EncryptionIV")) {
+        if (property.IsQuery()) {
           return GetEncryptionIv();
         }
-        SetEncryptionIv(property.y());
+        SetEncryptionIv(property.GetValue());
         return "";
       }
-      if (property.i("EncryptionKey")) {
-        if (property.W()) {
+      if (property.IsNamed("EncryptionKey")) {
+        if (property.IsQuery()) {
           return this.GetEncryptionKey();
         }
-        this.SetEncryptionKey(property.y());
+        this.SetEncryptionKey(property.GetValue());
         return "";
       }
-      if (property.i("IgnoreFileMaskCasing")) {
-        if (property.W()) {
+      if (property.IsNamed("IgnoreFileMaskCasing")) {
+        if (property.IsQuery()) {
           return ignoreFileMaskCasing+"";
         }
-        ignoreFileMaskCasing=property.m();
+        ignoreFileMaskCasing=property.GetBoolValue();
         return "";
       }
-      if (property.i("NewVersionOnOverwrite")) {
-        if (property.W()) {
+      if (property.IsNamed("NewVersionOnOverwrite")) {
+        if (property.IsQuery()) {
           return newVersionOnOverwrite?"True":"False";
         }
-        newVersionOnOverwrite=property.m();
+        newVersionOnOverwrite=property.GetBoolValue();
         return "";
       }
       // Read-only and valid only for provider 3, where it throws 601 otherwise. property.H() is
       // treated as an index into dirList. An index outside the list returns "" instead of
       // throwing.
-      if (property.i("NormalizedFileName") && property.W()) {
+      if (property.IsNamed("NormalizedFileName") && property.IsQuery()) {
         if (serviceProvider!=3) throw new ProviderException(601,"NormalizedFileName can only be used with the GoogleDrive provider.");
-        int index=property.H();
-        if (index >= 0 && index < dirList.N()) {
-          return ((DirListItem)dirList.k(index)).W();
+        int index=property.GetIndex();
+        if (index >= 0 && index < dirList.Size()) {
+          return ((DirListItem)dirList.ItemAt(index)).W();
         }
         return "";
       }
-      if (property.i("RecursiveDirList")) {
-        if (property.W()) {
+      if (property.IsNamed("RecursiveDirList")) {
+        if (property.IsQuery()) {
           return recursiveDirList+"";
         }
-        recursiveDirList=property.m();
+        recursiveDirList=property.GetBoolValue();
         return "";
       }
       // Creates the provider client here with the same event wiring as PrepareProvider, so
@@ -933,10 +933,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       TextBuilder path=new TextBuilder();
       if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for download.");
       // A target is required unless AllowTransferEventOnly is set or a download stream is given.
-      if ((!this.allowTransferEventOnly && localFile.H()==0) && downloadStream==null) throw new ProviderException(611,"Please specify a local file for download");
+      if ((!this.allowTransferEventOnly && localFile.GetLength()==0) && downloadStream==null) throw new ProviderException(611,"Please specify a local file for download");
       // An existing local file blocks only a download from byte 0 with Overwrite false. With
       // StartByte above 0 the existing file is expected.
-      if ((startByte==0 && localFile.H()>0 && LocalFileExists(localFile)) && !overwrite) throw new ProviderException(608,"LocalFile already exists and Overwrite is False.");
+      if ((startByte==0 && localFile.GetLength()>0 && LocalFileExists(localFile)) && !overwrite) throw new ProviderException(608,"LocalFile already exists and Overwrite is False.");
       // Resuming requires the local file to exist, unless any of AccessKey, EncryptionKey or
       // EncryptionIV is set. In that case this check is skipped.
       if ((startByte>0 && ((accessKey.h()==0 && encryptionKey.h()==0) && encryptionIv.h()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
@@ -1166,7 +1166,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       ResolveRemotePath(directory,remoteDirectory.a(),path);
       switch (serviceProvider) {
         case 0:
-          ((PathParser)s3Client).r().S(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
+          ((PathParser)s3Client).r().Clear(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
           PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
@@ -1181,14 +1181,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
-          ((PathParser)azureBlobClient).r().S(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
+          ((PathParser)azureBlobClient).r().Clear(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
           azureBlobClient.ClearDirectory(path.a());
           break;
         case 11:
           azureFileClient.DeleteItem(path.a());
           break;
         case 12:
-          ((PathParser)b2Client).r().S(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
+          ((PathParser)b2Client).r().Clear(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
           b2Client.SetRawResponseHeaders(path.a());
           break;
         case 1:
@@ -1198,7 +1198,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.u(cloudParent.a(),cloudName.a());
           break;
         case 8:
-          ((PathParser)digitalOceanClient).r().S(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
+          ((PathParser)digitalOceanClient).r().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
           PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
@@ -1222,18 +1222,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.Rename(driveParent.a(),driveName.a());
           break;
         case 9:
-          ((PathParser)googleStorageClient).r().S(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
+          ((PathParser)googleStorageClient).r().Clear(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
           googleStorageClient.RemoveFolder(path.a());
           break;
         case 10:
           hdfsClient.IsDefined(path.a());
           break;
         case 13:
-          ((PathParser)ibmClient).r().S(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
+          ((PathParser)ibmClient).r().Clear(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
           ibmClient.RemoveEmptyFolder(path.a());
           break;
         case 14:
-          ((PathParser)linodeClient).r().S(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
+          ((PathParser)linodeClient).r().Clear(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
           linodeClient.RemoveEmptyFolder(path.a());
           break;
         case 4:
@@ -1243,7 +1243,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SelectItem(sessionParent.a(),sessionName.a());
           break;
         case 7:
-          ((PathParser)objectStorageClient).r().S(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
+          ((PathParser)objectStorageClient).r().Clear(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
@@ -1273,8 +1273,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           if (s3Key.h()==0) {
             do {
             s3Client.ListUploads();
-            for (int i=0; i<s3Client.GetComposeObjects().N(); i++) {
-              s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().k(i)).GetKey());
+            for (int i=0; i<s3Client.GetComposeObjects().Size(); i++) {
+              s3Client.DeleteObject(((ListEntry)s3Client.GetComposeObjects().ItemAt(i)).GetKey());
             }
             } while (TextLength(s3Client.GetIncludeContentMd5())>0);
             s3Client.DeleteBucket();
@@ -1305,8 +1305,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           if (oceanKey.h()==0) {
             do {
             digitalOceanClient.ListUploads();
-            for (int i=0; i<digitalOceanClient.GetComposeObjects().N(); i++) {
-              digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().k(i)).GetKey());
+            for (int i=0; i<digitalOceanClient.GetComposeObjects().Size(); i++) {
+              digitalOceanClient.DeleteObject(((ListEntry)digitalOceanClient.GetComposeObjects().ItemAt(i)).GetKey());
             }
             } while (TextLength(digitalOceanClient.GetIncludeContentMd5())>0);
             digitalOceanClient.DeleteBucket();
@@ -1380,24 +1380,24 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 12:
           throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
         case 1:
-          ((PathParser)cloudDriveClient).r().S();
+          ((PathParser)cloudDriveClient).r().Clear();
           cloudDriveClient.r(path.a(),newName);
           break;
         case 8:
           throw new ProviderException(601,"RenameFile is not supported for DigitalOcean.");
         case 2:
-          cloudSyncClient.r().S();
+          cloudSyncClient.r().Clear();
           cloudSyncClient.C(path.a(),newName);
           break;
         case 3:
-          ((PathParser)googleDriveClient).r().S();
+          ((PathParser)googleDriveClient).r().Clear();
           googleDriveClient.IsDefinedPair(path.a(),newName);
           break;
         case 9:
           googleStorageClient.RenameFile(path.a(),newName);
           break;
         case 10:
-          hdfsClient.r().S();
+          hdfsClient.r().Clear();
           hdfsClient.RenameFile(path.a(),newName);
           break;
         case 13:
@@ -1407,7 +1407,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.ListParts(path.a(),newName);
           break;
         case 4:
-          ((PathParser)sessionClient).r().S();
+          ((PathParser)sessionClient).r().Clear();
           sessionClient.AppendWithValue(path.a(),newName);
           break;
         case 7:
@@ -1426,7 +1426,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     private void UploadRemoteFile(){
       TextBuilder path=new TextBuilder();
       if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for upload.");
-      if ((localFile.H()==0) && uploadStream==null) throw new ProviderException(611,"Please specify a local file for upload.");
+      if ((localFile.GetLength()==0) && uploadStream==null) throw new ProviderException(611,"Please specify a local file for upload.");
       ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
       switch (serviceProvider) {
         case 0:
@@ -1614,7 +1614,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private bool LocalFileExists(LocalFileInfo file){
       bool exists=false;
-      FileReader reader=new FileReader(file.u());
+      FileReader reader=new FileReader(file.GetPath());
       if (reader.C()) {
         exists=true;
       }
@@ -1647,11 +1647,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       return bD.N(name.a(),mask.a(),ignoreCase);
     }
     private void SplitPath(string path,string separator,StringList result){
-      result.o();
+      result.RemoveAll();
       string[] parts=Codec.y(path,separator);
       for (int i=0; i<parts.Length; i++) {
         if (parts[i].Length>0) {
-          result.C(parts[i]);
+          result.Append(parts[i]);
         }
       }
     }

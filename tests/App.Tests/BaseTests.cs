@@ -85,10 +85,10 @@ namespace AppTests
                 client.SetEncryptionAlgorithm(algorithm);
                 client.SetLocalFile("pass phrase");
                 ByteBuffer plain = new ByteBuffer();
-                plain.a(Encoding.UTF8.GetBytes("seventeen bytes!! and more"));
+                plain.Set(Encoding.UTF8.GetBytes("seventeen bytes!! and more"));
                 File.Delete(file);
                 client.ProcessEncryption(file, true, plain, null);
-                Assert.NotEqual(plain.m(), File.ReadAllBytes(file));
+                Assert.NotEqual(plain.ToArray(), File.ReadAllBytes(file));
 
                 MemoryStream target = new MemoryStream();
                 TransferStream decrypting = new DecryptionStream(new TransferStream(target), client.CreateDecryptor());

@@ -50,20 +50,20 @@ namespace App.Uploads
 
         protected internal override string GetAttributeValue(ConfigProperty property)
         {
-            if (property.i("UseResumableUpload"))
+            if (property.IsNamed("UseResumableUpload"))
             {
-                if (property.W()) return resumableUpload ? "True" : "False";
-                resumableUpload = property.m();
+                if (property.IsQuery()) return resumableUpload ? "True" : "False";
+                resumableUpload = property.GetBoolValue();
                 return "";
             }
-            if (property.i("XPath"))
+            if (property.IsNamed("XPath"))
             {
-                if (property.W()) return GetPath();
-                SetPath(property.y());
+                if (property.IsQuery()) return GetPath();
+                SetPath(property.GetValue());
                 return "";
             }
-            if (property.i("XText")) return property.W() ? GetText() : "";
-            if (property.i("XChildCount")) return property.W() ? "" + GetChildCount() : "";
+            if (property.IsNamed("XText")) return property.IsQuery() ? GetText() : "";
+            if (property.IsNamed("XChildCount")) return property.IsQuery() ? "" + GetChildCount() : "";
             return base.GetAttributeValue(property);
         }
 
@@ -158,7 +158,7 @@ namespace App.Uploads
         /// <summary>Copies the items of the array at the current path.</summary>
         public void CopyItemsTo(StringList items)
         {
-            foreach (PathDocument.Element e in document.Children) items.C(e.Text);
+            foreach (PathDocument.Element e in document.Children) items.Append(e.Text);
         }
 
         /// <summary>Resets the reader of error bodies.</summary>
@@ -193,7 +193,7 @@ namespace App.Uploads
         public void WriteArrayItems(string name, StringList items, int kind)
         {
             resultWriter.ED();
-            for (int i = 0; i < items.A(); i++) resultWriter.j(items.O(i), kind);
+            for (int i = 0; i < items.Size(); i++) resultWriter.j(items.ItemAt(i), kind);
             resultWriter.Ek();
         }
     }

@@ -12,12 +12,10 @@ namespace App.Uploads
     {
         /// <summary>Number of items.</summary>
         public int Size() { return base.Count; }
-        public int N() { return Size(); }
         public new int Count() { return base.Count; }
 
         /// <summary>Item at an index.</summary>
         public object ItemAt(int index) { return this[index]; }
-        public object k(int index) { return ItemAt(index); }
         public object Get(int index) { return ItemAt(index); }
 
         /// <summary>Adds an item.</summary>
@@ -25,9 +23,6 @@ namespace App.Uploads
 
         /// <summary>Inserts an item at an index.</summary>
         public void I(object item, int index) { Insert(index, item); }
-
-        /// <summary>Removes the item at an index.</summary>
-        public void e(int index) { RemoveAt(index); }
     }
 
     /// <summary>
@@ -39,46 +34,36 @@ namespace App.Uploads
 
         /// <summary>Number of strings.</summary>
         public int Size() { return items.Count; }
-        public int A() { return Size(); }
         public int Count() { return Size(); }
 
         /// <summary>Adds a string.</summary>
         public void Append(string value) { items.Add(value ?? ""); }
-        public void C(string value) { Append(value); }
         public void Add(string value) { Append(value); }
 
         /// <summary>Adds the first n characters of a string.</summary>
         public void AppendPart(string value, int n) { Append(value.Substring(0, Math.Min(n, value.Length))); }
-        public void v(string value, int n) { AppendPart(value, n); }
 
         /// <summary>String at an index.</summary>
         public string ItemAt(int index) { return items[index]; }
-        public string O(int index) { return ItemAt(index); }
         public string Get(int index) { return ItemAt(index); }
 
         /// <summary>Replaces the string at an index.</summary>
         public void SetAt(int index, string value) { items[index] = value ?? ""; }
-        public void E(int index, string value) { SetAt(index, value); }
 
         /// <summary>Length of the string at an index.</summary>
         public int LengthAt(int index) { return items[index].Length; }
-        public int P(int index) { return LengthAt(index); }
 
         /// <summary>The string at an index as an int (0 when not a number).</summary>
         public int IntAt(int index) { int v; return int.TryParse(items[index].Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public int m(int index) { return IntAt(index); }
 
         /// <summary>Index of a string, -1 when absent.</summary>
         public int IndexOf(string value) { return items.IndexOf(value); }
-        public int t(string value) { return IndexOf(value); }
 
         /// <summary>Removes the string at an index.</summary>
         public void RemoveAt(int index) { items.RemoveAt(index); }
-        public void l(int index) { RemoveAt(index); }
 
         /// <summary>Removes all strings.</summary>
         public void RemoveAll() { items.Clear(); }
-        public void o() { RemoveAll(); }
     }
 
     /// <summary>
@@ -91,39 +76,30 @@ namespace App.Uploads
 
         /// <summary>Number of bytes held.</summary>
         public int GetLength() { return length; }
-        public int l() { return GetLength(); }
         public int Length() { return GetLength(); }
 
         /// <summary>Copy of the contents.</summary>
         public byte[] ToArray() { byte[] copy = new byte[length]; Array.Copy(data, copy, length); return copy; }
-        public byte[] m() { return ToArray(); }
-        public byte[] S() { return ToArray(); }
         public byte[] GetBytes() { return ToArray(); }
 
         /// <summary>The storage array itself (valid up to the length).</summary>
         public byte[] GetStorage() { return data; }
-        public byte[] P() { return GetStorage(); }
 
         /// <summary>Copy of the contents from an offset on.</summary>
         public byte[] CopyFrom(int offset) { byte[] copy = new byte[Math.Max(0, length - offset)]; Array.Copy(data, offset, copy, 0, copy.Length); return copy; }
-        public byte[] X(int offset) { return CopyFrom(offset); }
 
         /// <summary>Sets the length, growing the storage when needed.</summary>
         public void SetLength(int size) { if (data.Length < size) Array.Resize(ref data, size); length = size; }
-        public void W(int size) { SetLength(size); }
 
         /// <summary>Replaces the contents.</summary>
         public void Set(byte[] value) { Set(value, value == null ? 0 : value.Length); }
-        public void a(byte[] value) { Set(value); }
         public void SetBytes(byte[] value) { Set(value); }
 
         /// <summary>Replaces the contents with the first count bytes.</summary>
         public void Set(byte[] value, int count) { SetLength(count); if (count > 0) Array.Copy(value, data, count); }
-        public void m(byte[] value, int count) { Set(value, count); }
 
         /// <summary>Empties the buffer.</summary>
         public void Clear() { length = 0; }
-        public void t() { Clear(); }
         public void Reset() { Clear(); }
     }
 
@@ -137,36 +113,29 @@ namespace App.Uploads
 
         /// <summary>Name.</summary>
         public string GetName() { return name; }
-        public string j() { return GetName(); }
 
         /// <summary>Sets the name.</summary>
         public void SetName(string v) { name = v ?? ""; }
-        public void e(string v) { SetName(v); }
 
         /// <summary>Sets the name to the first n characters of a string.</summary>
         public void SetNameFromPrefix(string line, int n) { SetName(line.Substring(0, n)); }
-        public void H(string line, int n) { SetNameFromPrefix(line, n); }
 
         /// <summary>Replaces a name prefix.</summary>
         public void ReplaceNamePrefix(string oldPrefix, string newPrefix)
         {
             if (name.StartsWith(oldPrefix, StringComparison.OrdinalIgnoreCase)) name = newPrefix + name.Substring(oldPrefix.Length);
         }
-        public void S(string oldPrefix, string newPrefix) { ReplaceNamePrefix(oldPrefix, newPrefix); }
 
         /// <summary>Value.</summary>
         public string GetValue() { return value; }
-        public string m() { return GetValue(); }
 
         /// <summary>Sets the value.</summary>
         public void SetValue(string v) { value = v ?? ""; }
-        public void j(string v) { SetValue(v); }
         public void a(int v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
         public void b(long v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
 
         /// <summary>Appends to the value.</summary>
         public void AppendValue(string v) { value += v; }
-        public void m(string v) { AppendValue(v); }
 
         /// <summary>Orders entries by name (case-insensitive for headers), then by value.</summary>
         public int CompareTo(HeaderEntry other, bool headerRules)
@@ -175,7 +144,6 @@ namespace App.Uploads
                 : string.Compare(name, other.name, StringComparison.Ordinal);
             return c != 0 ? c : string.Compare(value, other.value, StringComparison.Ordinal);
         }
-        public int u(HeaderEntry other, bool headerRules) { return CompareTo(other, headerRules); }
     }
 
     /// <summary>
@@ -187,28 +155,21 @@ namespace App.Uploads
 
         /// <summary>Path ("" when none).</summary>
         public string GetPath() { return path; }
-        public string u() { return GetPath(); }
-        public string C() { return GetPath(); }
 
         /// <summary>Length of the path (0 = not set).</summary>
         public int GetLength() { return path.Length; }
-        public int H() { return GetLength(); }
 
         /// <summary>Sets the path.</summary>
         public void SetPath(string value) { path = value ?? ""; }
-        public void N(string value) { SetPath(value); }
 
         /// <summary>Clears the path.</summary>
         public void Clear() { path = ""; }
-        public void S() { Clear(); }
 
         /// <summary>Copies another file's path.</summary>
         public void CopyFrom(LocalFileInfo other) { path = other == null ? "" : other.path; }
-        public void j(LocalFileInfo other) { CopyFrom(other); }
 
         /// <summary>Appends an extension to the path.</summary>
         public void AddExtension(string extension) { path += extension; }
-        public void H(string extension) { AddExtension(extension); }
     }
 
     /// <summary>
@@ -239,43 +200,35 @@ namespace App.Uploads
 
         /// <summary>True for a query, false for a set.</summary>
         public bool IsQuery() { return query; }
-        public bool W() { return IsQuery(); }
         public bool IsGet() { return IsQuery(); }
         public bool IsRead() { return IsQuery(); }
 
         /// <summary>True when the name equals the given name, ignoring case.</summary>
         public bool IsNamed(string other) { return string.Equals(name, other, StringComparison.OrdinalIgnoreCase); }
-        public bool i(string other) { return IsNamed(other); }
         public bool Is(string other) { return IsNamed(other); }
         public bool NameIs(string other) { return IsNamed(other); }
 
         /// <summary>The name.</summary>
         public string GetName() { return name; }
-        public string q() { return GetName(); }
 
         /// <summary>The index of "Name[index]" (-1 when none).</summary>
         public int GetIndex() { return index; }
-        public int H() { return GetIndex(); }
 
         /// <summary>The value.</summary>
         public string GetValue() { return value; }
-        public string y() { return GetValue(); }
         public string GetString() { return GetValue(); }
         public string GetRawValue() { return GetValue(); }
 
         /// <summary>The value as a bool ("True", "1").</summary>
         public bool GetBoolValue() { string v = value.Trim(); return v == "1" || string.Equals(v, "true", StringComparison.OrdinalIgnoreCase); }
-        public bool m() { return GetBoolValue(); }
         public bool GetBool() { return GetBoolValue(); }
 
         /// <summary>The value as an int.</summary>
         public int GetIntValue() { int v; return int.TryParse(value.Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public int u() { return GetIntValue(); }
         public int GetInt() { return GetIntValue(); }
 
         /// <summary>The value as a long.</summary>
         public long GetLongValue() { long v; return long.TryParse(value.Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public long V() { return GetLongValue(); }
         public long GetLong() { return GetLongValue(); }
     }
 
@@ -303,11 +256,9 @@ namespace App.Uploads
             parts = (text ?? "").Split(new[] { separator }, StringSplitOptions.None);
             position = -1;
         }
-        public void N(string text, string separator) { Load(text, separator); }
 
         /// <summary>Sets whether empty parts are skipped.</summary>
         public void SetSkipEmpty(bool value) { skipEmpty = value; }
-        public void a(bool value) { SetSkipEmpty(value); }
 
         /// <summary>Moves to the next part; false at the end.</summary>
         public bool MoveNext()
@@ -315,12 +266,9 @@ namespace App.Uploads
             do position++; while (skipEmpty && position < parts.Length && parts[position].Length == 0);
             return position < parts.Length;
         }
-        public bool l() { return MoveNext(); }
 
         /// <summary>The current part.</summary>
         public string Current() { return position >= 0 && position < parts.Length ? parts[position] : ""; }
-        public string a() { return Current(); }
-        public string X() { return Current(); }
     }
 
     /// <summary>Child of an XML node as listed by <see cref="XPathCursor.u"/>.</summary>
@@ -333,11 +281,9 @@ namespace App.Uploads
 
         /// <summary>Node name.</summary>
         public string GetName() { return name; }
-        public string a() { return GetName(); }
 
         /// <summary>Node text.</summary>
         public string GetText() { return text; }
-        public string Yk() { return GetText(); }
     }
 
     /// <summary>A response header (read as a KeyValueItem by the storage clients).</summary>
@@ -347,7 +293,6 @@ namespace App.Uploads
 
         /// <summary>True when the name matches, ignoring case.</summary>
         public bool IsNamed(string other) { return string.Equals(GetKey(), other, StringComparison.OrdinalIgnoreCase); }
-        public bool g(string other) { return IsNamed(other); }
     }
 
     /// <summary>A byte range used as a request body.</summary>

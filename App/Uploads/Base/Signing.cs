@@ -37,7 +37,7 @@ namespace App.Uploads
             string text = option as string;
             if (text == null) { algorithm = Convert.ToInt32(option, CultureInfo.InvariantCulture); return; }
             ConfigProperty p = new ConfigProperty(text);
-            if (p.i("CloseInputStreamAfterProcessing")) closeInput = p.m();
+            if (p.IsNamed("CloseInputStreamAfterProcessing")) closeInput = p.GetBoolValue();
         }
         public void i(object option) { Configure(option); }
 
@@ -131,8 +131,8 @@ namespace App.Uploads
             if (Find(headers, "x-ms-date") == null)
             {
                 HeaderEntry date = new HeaderEntry();
-                date.e("x-ms-date");
-                date.j(DateTime.UtcNow.ToString("R", CultureInfo.InvariantCulture));
+                date.SetName("x-ms-date");
+                date.SetValue(DateTime.UtcNow.ToString("R", CultureInfo.InvariantCulture));
                 headers.Add(date);
             }
             StringBuilder sts = new StringBuilder();
@@ -148,18 +148,18 @@ namespace App.Uploads
             SortedDictionary<string, string> ms = new SortedDictionary<string, string>(StringComparer.Ordinal);
             foreach (HeaderEntry h in headers)
             {
-                string name = h.j().ToLowerInvariant().Trim();
-                if (name.StartsWith("x-ms-")) ms[name] = h.m().Trim();
+                string name = h.GetName().ToLowerInvariant().Trim();
+                if (name.StartsWith("x-ms-")) ms[name] = h.GetValue().Trim();
             }
             foreach (KeyValuePair<string, string> h in ms) sts.Append(h.Key).Append(':').Append(h.Value).Append('\n');
             sts.Append('/').Append(account).Append(PathOf(url));
             SortedDictionary<string, List<string>> q = new SortedDictionary<string, List<string>>(StringComparer.Ordinal);
             foreach (HeaderEntry p in query)
             {
-                string name = p.j().ToLowerInvariant();
+                string name = p.GetName().ToLowerInvariant();
                 List<string> values;
                 if (!q.TryGetValue(name, out values)) q[name] = values = new List<string>();
-                values.Add(p.m());
+                values.Add(p.GetValue());
             }
             foreach (KeyValuePair<string, List<string>> p in q)
             {
@@ -205,14 +205,14 @@ namespace App.Uploads
 
         private static HeaderEntry Find(EntryList list, string name)
         {
-            foreach (HeaderEntry e in list) if (string.Equals(e.j(), name, StringComparison.OrdinalIgnoreCase)) return e;
+            foreach (HeaderEntry e in list) if (string.Equals(e.GetName(), name, StringComparison.OrdinalIgnoreCase)) return e;
             return null;
         }
 
         private static string Value(EntryList list, string name)
         {
             HeaderEntry e = Find(list, name);
-            return e == null ? "" : e.m().Trim();
+            return e == null ? "" : e.GetValue().Trim();
         }
     }
 }

@@ -471,11 +471,11 @@ namespace App.Uploads
         /// <summary>Runs a Config request: AlwaysFireStartTransfer, FollowRedirects, Timeout, TransferredRequest.</summary>
         protected internal override string GetConfigurationValue(ConfigProperty p)
         {
-            if (p.i("AlwaysFireStartTransfer")) { if (p.W()) return alwaysFireStartTransfer ? "True" : "False"; alwaysFireStartTransfer = p.m(); }
-            else if (p.i("FollowRedirects")) { if (p.W()) return "" + followRedirects; followRedirects = p.u(); }
-            else if (p.i("MaskSensitiveData")) { if (p.W()) return maskSecrets ? "True" : "False"; maskSecrets = p.m(); }
-            else if (p.i("Timeout")) { if (p.W()) return "" + d(); SetTimeout(p.u()); }
-            else if (p.i("TransferredRequest")) { if (p.W()) return capture ? "ON" : "OFF"; capture = string.Equals(p.y().Trim(), "on", StringComparison.OrdinalIgnoreCase) || p.m(); }
+            if (p.IsNamed("AlwaysFireStartTransfer")) { if (p.IsQuery()) return alwaysFireStartTransfer ? "True" : "False"; alwaysFireStartTransfer = p.GetBoolValue(); }
+            else if (p.IsNamed("FollowRedirects")) { if (p.IsQuery()) return "" + followRedirects; followRedirects = p.GetIntValue(); }
+            else if (p.IsNamed("MaskSensitiveData")) { if (p.IsQuery()) return maskSecrets ? "True" : "False"; maskSecrets = p.GetBoolValue(); }
+            else if (p.IsNamed("Timeout")) { if (p.IsQuery()) return "" + d(); SetTimeout(p.GetIntValue()); }
+            else if (p.IsNamed("TransferredRequest")) { if (p.IsQuery()) return capture ? "ON" : "OFF"; capture = string.Equals(p.GetValue().Trim(), "on", StringComparison.OrdinalIgnoreCase) || p.GetBoolValue(); }
             else return base.GetConfigurationValue(p);
             return "";
         }
@@ -645,7 +645,7 @@ namespace App.Uploads
                     {
                         if (interrupted) throw new ProviderException(301, "Interrupted.");
                         output.Write(buffer, 0, read);
-                        if (capture) { byte[] all = new byte[ayz.l() + read]; Array.Copy(ayz.P(), all, ayz.l()); Array.Copy(buffer, 0, all, ayz.l(), read); ayz.a(all); }
+                        if (capture) { byte[] all = new byte[ayz.GetLength() + read]; Array.Copy(ayz.GetStorage(), all, ayz.GetLength()); Array.Copy(buffer, 0, all, ayz.GetLength(), read); ayz.Set(all); }
                         transferred += read;
                         byte[] chunk = new byte[read];
                         Array.Copy(buffer, chunk, read);
