@@ -40,8 +40,8 @@ namespace App.Uploads
 		private void SelectContainer(TextBuilder container)
 		{
 			// An empty container part is rejected before any request is made.
-			if (container.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
-			SetContainerName(container.a());
+			if (container.Length() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+			SetContainerName(container.GetString());
 		}
 		public void SetClientRequestId(string path)
 		{
@@ -49,8 +49,8 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
-			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
-			DeleteBlob(name.a(), 0);
+			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
+			DeleteBlob(name.GetString(), 0);
 		}
 		public void SetMarker(string path)
 		{
@@ -58,8 +58,8 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
-			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
-			DownloadBlob(name.a());
+			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
+			DownloadBlob(name.GetString());
 		}
 		public void PurgeDirectory(string path, bool recursive)
 		{
@@ -68,7 +68,7 @@ namespace App.Uploads
 			PathParser.SplitPath(path, container, prefix, true);
 			// With no container part, all containers are listed page by page until the container
 			// marker comes back empty.
-			bool flag = !(container.h() == 0);
+			bool flag = !(container.Length() == 0);
 			if (!flag)
 			{
 				do
@@ -82,21 +82,21 @@ namespace App.Uploads
 			}
 			else
 			{
-				SetContainerName(container.a());
+				SetContainerName(container.GetString());
 				flag = recursive;
 				if (!flag)
 				{
 					SetDelimiter("/");
 				}
-				flag = prefix.h() <= 0;
+				flag = prefix.Length() <= 0;
 				if (!flag)
 				{
-					flag = prefix.Jp("/");
+					flag = prefix.EndsWith("/");
 					if (!flag)
 					{
-						prefix.g("/");
+						prefix.Append("/");
 					}
-					this.SetPrefix(prefix.a());
+					this.SetPrefix(prefix.GetString());
 					this.SetStorePrefixList(true);
 				}
 				// Delimiter, prefix and prefix-list storage are reset in finally so later listings
@@ -126,16 +126,16 @@ namespace App.Uploads
 			SelectContainer(container);
 			// An empty name creates the container itself; otherwise a zero-length blob ending in
 			// "/" is written as a directory marker.
-			bool flag = !(name.h() == 0);
+			bool flag = !(name.Length() == 0);
 			if (!flag) this.CreateContainer();
 			else
 			{
-				flag = name.Jp("/");
+				flag = name.EndsWith("/");
 				if (!flag)
 				{
-					name.g("/");
+					name.Append("/");
 				}
-				this.PutBlob(name.a(), 0, -1L);
+				this.PutBlob(name.GetString(), 0, -1L);
 			}
 		}
 		public void DeleteDirectoryRecursive(string path)
@@ -146,22 +146,22 @@ namespace App.Uploads
 			SelectContainer(container);
 			string blobName;
 			int index;
-			bool flag = !(directory.h() == 0);
+			bool flag = !(directory.Length() == 0);
 			// An empty directory part deletes the whole container.
 			if (!flag) DeleteContainer();
 			else
 			{
 				// The trailing "/" keeps the prefix from matching sibling names that share its
 				// start, e.g. "dir" and "dir2".
-				flag = directory.Jp("/");
+				flag = directory.EndsWith("/");
 				if (!flag)
 				{
-					directory.g("/");
+					directory.Append("/");
 				}
 				IsBusy = true;
 				try
 				{
-					this.SetPrefix(directory.a());
+					this.SetPrefix(directory.GetString());
 					// All pages are listed first so the deletions below do not disturb the
 					// marker-driven paging.
 					do
@@ -181,7 +181,7 @@ namespace App.Uploads
 				for (index = 0; index < this.GetBlobItems().Size(); index++)
 				{
 					blobName = ((ListingItem)this.GetBlobItems().ItemAt(index)).GetName();
-					flag = directory.W(blobName);
+					flag = directory.EqualsText(blobName);
 					if (!flag)
 					{
 						DeleteBlob(blobName, 0);
@@ -191,7 +191,7 @@ namespace App.Uploads
 				// names of its blobs has none.
 				try
 				{
-					DeleteBlob(directory.a(), 0);
+					DeleteBlob(directory.GetString(), 0);
 				}
 				catch (ProviderException ex)
 				{
@@ -205,13 +205,13 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, container, name, true);
 			SelectContainer(container);
-			bool flag = !(name.h() == 0);
+			bool flag = !(name.Length() == 0);
 			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureBlob account.");
 			// The existence check is skipped when bee is set; otherwise an existing blob stops the
 			// upload with error 608.
-			flag = Overwrite || !BlobExists(name.a());
+			flag = Overwrite || !BlobExists(name.GetString());
 			if (!flag) throw new ProviderException(608, "Item with the same name already exists.");
-			this.PutBlob(name.a(), 0, -1L);
+			this.PutBlob(name.GetString(), 0, -1L);
 		}
 	}
 	/// <summary>
@@ -244,8 +244,8 @@ namespace App.Uploads
 		}
 		private void SelectShare(TextBuilder share)
 		{
-			if (share.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
-			r(share.a());
+			if (share.Length() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+			r(share.GetString());
 		}
 		public void DeleteFileObject(string path)
 		{
@@ -253,8 +253,8 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
-			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
-			this.ww(name.a());
+			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
+			this.ww(name.GetString());
 		}
 		public void RemoveFileObject(string path)
 		{
@@ -262,8 +262,8 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
-			if (name.h() == 0) throw new ProviderException(604, "Invalid file name.");
-			this.wo(name.a());
+			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
+			this.wo(name.GetString());
 		}
 		public void PurgeShareDirectory(string path)
 		{
@@ -271,7 +271,7 @@ namespace App.Uploads
 			TextBuilder directory = new TextBuilder();
 			PathParser.SplitPath(path, share, directory, true);
 			// With no share part, shares are listed page by page until RP returns empty.
-			bool flag = !(share.h() == 0);
+			bool flag = !(share.Length() == 0);
 			if (!flag)
 			{
 				do
@@ -283,11 +283,11 @@ namespace App.Uploads
 			}
 			else
 			{
-				r(share.a());
+				r(share.GetString());
 				do
 				{
 					// The directory part may be empty, which lists at the share's top level.
-					wl(directory.a());
+					wl(directory.GetString());
 					flag = this.TextLength(this.RS()) > 0;
 				}
 				while(flag);
@@ -300,8 +300,8 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share itself through hw.
-			if (name.h() == 0) hw();
-			else this.V(name.a());
+			if (name.Length() == 0) hw();
+			else this.V(name.GetString());
 		}
 		public void DeleteFolder(string path)
 		{
@@ -310,8 +310,8 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share through hR.
-			if (name.h() == 0) hR();
-			else wA(name.a());
+			if (name.Length() == 0) hR();
+			else wA(name.GetString());
 		}
 		public void UploadFileObject(string path)
 		{
@@ -319,21 +319,21 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
-			bool flag = !(name.h() == 0);
+			bool flag = !(name.Length() == 0);
 			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureFile account.");
 			// When the file already exists, it is removed with ww first if bee is set, otherwise
 			// the call fails with 608; wb runs only after that.
-			flag = !this.FileExists(name.a());
+			flag = !this.FileExists(name.GetString());
 			if (!flag)
 			{
 				flag = !Overwrite;
 				if (!flag)
 				{
-					this.ww(name.a());
+					this.ww(name.GetString());
 				}
 				else throw new ProviderException(608, "Item with the same name already exists.");
 			}
-			this.wb(name.a());
+			this.wb(name.GetString());
 		}
 	}
 	/// <summary>
@@ -354,9 +354,9 @@ namespace App.Uploads
 		}
 		public string FormatTimestamp(long timestamp)
 		{
-			timestampBuffer.x();
+			timestampBuffer.Clear();
 			// A zero timestamp yields an empty string.
-			if (timestamp == 0L) return timestampBuffer.a();
+			if (timestamp == 0L) return timestampBuffer.GetString();
 			else
 			{
 				try
@@ -366,9 +366,9 @@ namespace App.Uploads
 				}
 				catch (System.Exception)
 				{
-					timestampBuffer.V(timestamp);
+					timestampBuffer.SetLong(timestamp);
 				}
-				return timestampBuffer.a();
+				return timestampBuffer.GetString();
 			}
 		}
 		/// <summary>
@@ -377,12 +377,12 @@ namespace App.Uploads
 		/// </summary>
 		private string TrimSlashes(string path)
 		{
-			pathBuffer.M(path);
-			bool flag = !pathBuffer.JJ("/");
-			if (!flag) pathBuffer.H(1);
-			flag = !pathBuffer.Jp("/");
-			if (!flag) pathBuffer.h(0, pathBuffer.h() - 1);
-			return pathBuffer.a();
+			pathBuffer.Assign(path);
+			bool flag = !pathBuffer.StartsWith("/");
+			if (!flag) pathBuffer.RemoveStart(1);
+			flag = !pathBuffer.EndsWith("/");
+			if (!flag) pathBuffer.KeepRange(0, pathBuffer.Length() - 1);
+			return pathBuffer.GetString();
 		}
 		private void CacheBucket(string bucketName, string bucketId)
 		{
@@ -420,7 +420,7 @@ namespace App.Uploads
 				flag = index <= -1;
 				if (!flag)
 				{
-					bucketId.M(bucketIds.ItemAt(index));
+					bucketId.Assign(bucketIds.ItemAt(index));
 					return true;
 				}
 				else return false;
@@ -429,7 +429,7 @@ namespace App.Uploads
 		private void ResolveBucketId(string path, TextBuilder bucketId)
 		{
 			TextBuilder trimmed = new TextBuilder();
-			trimmed.M(TrimSlashes(path));
+			trimmed.Assign(TrimSlashes(path));
 			TextBuilder bucketName, rest;
 			bool found;
 			int index;
@@ -437,12 +437,12 @@ namespace App.Uploads
 			TextBuilder message;
 			// A cache hit returns without a network call; on a miss every listed bucket is cached
 			// as the list is walked.
-			bool flag = this.TryGetCachedBucketId(trimmed.a(), bucketId);
+			bool flag = this.TryGetCachedBucketId(trimmed.GetString(), bucketId);
 			if (!flag)
 			{
 				bucketName = new TextBuilder();
 				rest = new TextBuilder();
-				PathParser.SplitPath(trimmed.a(), bucketName, rest, true);
+				PathParser.SplitPath(trimmed.GetString(), bucketName, rest, true);
 				ListBuckets();
 				found = false;
 				for (index = 0; index < GetBuckets().Size(); index++)
@@ -451,10 +451,10 @@ namespace App.Uploads
 					this.CacheBucket(bucket.GetCode(), bucket.GetCaption());
 					// Only the bucket part of the path is compared, so trailing path segments are
 					// ignored.
-					flag = !bucketName.W(bucket.GetCode());
+					flag = !bucketName.EqualsText(bucket.GetCode());
 					if (!flag)
 					{
-						bucketId.M(bucket.GetCaption());
+						bucketId.Assign(bucket.GetCaption());
 						found = true;
 						break;
 					}
@@ -463,11 +463,11 @@ namespace App.Uploads
 				if (!flag)
 				{
 					// The output is cleared so a failed lookup never leaves a stale id.
-					bucketId.x();
+					bucketId.Clear();
 					message = new TextBuilder();
-					message.M("Bucket not found: ");
-					message.g(bucketName.a());
-					throw new ProviderException(604, message.a());
+					message.Assign("Bucket not found: ");
+					message.Append(bucketName.GetString());
+					throw new ProviderException(604, message.GetString());
 				}
 			}
 		}
@@ -479,8 +479,8 @@ namespace App.Uploads
 			PathParser.SplitPath(path, bucket, name, true);
 			// The bucket builder is overwritten in place: it goes in holding the name and comes
 			// out holding the id.
-			this.ResolveBucketId(bucket.a(), bucket);
-			this.DeleteFileVersions(bucket.a(), name.a());
+			this.ResolveBucketId(bucket.GetString(), bucket);
+			this.DeleteFileVersions(bucket.GetString(), name.GetString());
 		}
 		public void DeleteObject(string path)
 		{
@@ -488,7 +488,7 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			path = TrimSlashes(path);
 			PathParser.SplitPath(path, bucket, name, true);
-			DownloadFileByName(bucket.a(), name.a());
+			DownloadFileByName(bucket.GetString(), name.GetString());
 		}
 		public void PurgeContainer(string path, bool recursive)
 		{
@@ -496,7 +496,7 @@ namespace App.Uploads
 			TextBuilder prefix = new TextBuilder();
 			path = TrimSlashes(path);
 			PathParser.SplitPath(path, bucket, prefix, true);
-			bool flag = !(bucket.h() == 0);
+			bool flag = !(bucket.Length() == 0);
 			if (!flag)
 			{
 				ListBuckets();
@@ -508,7 +508,7 @@ namespace App.Uploads
 					IsTransferring = true;
 					// A failed lookup throws out of the method before any listing settings are
 					// changed.
-					this.ResolveBucketId(bucket.a(), bucket);
+					this.ResolveBucketId(bucket.GetString(), bucket);
 				}
 				finally
 				{
@@ -519,21 +519,21 @@ namespace App.Uploads
 				{
 					SetDelimiter("/");
 				}
-				flag = prefix.h() <= 0;
+				flag = prefix.Length() <= 0;
 				if (!flag)
 				{
-					flag = prefix.Jp("/");
+					flag = prefix.EndsWith("/");
 					if (!flag)
 					{
-						prefix.g("/");
+						prefix.Append("/");
 					}
-					SetNamePrefix(prefix.a());
+					SetNamePrefix(prefix.GetString());
 				}
 				try
 				{
 					do
 					{
-						ListFileNames(bucket.a());
+						ListFileNames(bucket.GetString());
 						flag = this.TextLength(GetStartFileName()) > 0;
 					}
 					while(flag);
@@ -553,22 +553,22 @@ namespace App.Uploads
 			path = TrimSlashes(path);
 			PathParser.SplitPath(path, bucket, folder, true);
 			string bucketId;
-			bool flag = !(folder.h() == 0);
+			bool flag = !(folder.Length() == 0);
 			if (!flag)
 			{
 				// An empty folder part creates the bucket and caches its new id at once.
-				bucketId = this.CreateBucket(bucket.a(), "");
-				this.CacheBucket(bucket.a(), bucketId);
+				bucketId = this.CreateBucket(bucket.GetString(), "");
+				this.CacheBucket(bucket.GetString(), bucketId);
 			}
 			else
 			{
-				flag = folder.Jp("/");
+				flag = folder.EndsWith("/");
 				if (!flag)
 				{
-					folder.g("/");
+					folder.Append("/");
 				}
-				this.ResolveBucketId(bucket.a(), bucket);
-				UploadFile(bucket.a(), folder.a());
+				this.ResolveBucketId(bucket.GetString(), bucket);
+				UploadFile(bucket.GetString(), folder.GetString());
 			}
 		}
 		public void SetApplicationKeyId(string path)
@@ -577,15 +577,15 @@ namespace App.Uploads
 			TextBuilder folder = new TextBuilder();
 			path = TrimSlashes(path);
 			PathParser.SplitPath(path, bucket, folder, true);
-			this.ResolveBucketId(bucket.a(), bucket);
+			this.ResolveBucketId(bucket.GetString(), bucket);
 			TableInfo file;
 			int index;
-			bool flag = !(folder.h() == 0);
+			bool flag = !(folder.Length() == 0);
 			if (!flag)
 			{
 				do
 				{
-					ListFileVersions(bucket.a());
+					ListFileVersions(bucket.GetString());
 					flag = this.TextLength(this.GetFileVersionCursor()) > 0;
 				}
 				while(flag);
@@ -605,19 +605,19 @@ namespace App.Uploads
 						DeleteFileVersion(file.GetAuthor());
 					}
 				}
-				DeleteBucket(bucket.a());
+				DeleteBucket(bucket.GetString());
 				// RemoveCachedBucket is called with what is now the resolved id, matching how the
 				// cache is keyed by id.
-				RemoveCachedBucket(bucket.a());
+				RemoveCachedBucket(bucket.GetString());
 			}
 			else
 			{
-				flag = folder.Jp("/");
+				flag = folder.EndsWith("/");
 				if (!flag)
 				{
-					folder.g("/");
+					folder.Append("/");
 				}
-				this.DeleteFileVersions(bucket.a(), folder.a());
+				this.DeleteFileVersions(bucket.GetString(), folder.GetString());
 			}
 		}
 		public void MoveItem(string path, bool overwrite)
@@ -628,9 +628,9 @@ namespace App.Uploads
 			PathParser.SplitPath(path, bucket, name, true);
 			// The existence check uses the bucket name, before it is resolved to an id on the next
 			// line.
-			if (!(overwrite ? true : !FileExists(bucket.a(), name.a()))) throw new ProviderException(608, "Item with the same name already exists.");
-			this.ResolveBucketId(bucket.a(), bucket);
-			UploadFile(bucket.a(), name.a());
+			if (!(overwrite ? true : !FileExists(bucket.GetString(), name.GetString()))) throw new ProviderException(608, "Item with the same name already exists.");
+			this.ResolveBucketId(bucket.GetString(), bucket);
+			UploadFile(bucket.GetString(), name.GetString());
 		}
 	}
 }

@@ -70,34 +70,34 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     retryingPart = false;
 
     accountInfo.Reset();
-    apiUrl.x();
-    appKeyCursor.x();
+    apiUrl.Clear();
+    appKeyCursor.Clear();
     appKeys.Clear();
-    applicationKey.x();
-    applicationKeyId.x();
-    authToken.x();
-    uploadPartAuthToken.x();
-    largeFileId.x();
-    uploadPartUrl.x();
+    applicationKey.Clear();
+    applicationKeyId.Clear();
+    authToken.Clear();
+    uploadPartAuthToken.Clear();
+    largeFileId.Clear();
+    uploadPartUrl.Clear();
     buckets.Clear();
-    clientModifiedTime.x();
-    contentType.x();
-    delimiter.x();
-    downloadAuthToken.x();
-    downloadUrl.x();
+    clientModifiedTime.Clear();
+    contentType.Clear();
+    delimiter.Clear();
+    downloadAuthToken.Clear();
+    downloadUrl.Clear();
     fileData.Clear();
-    startFileName.x();
+    startFileName.Clear();
     files.Clear();
     hashContext.j();
-    ifRevision.x();
+    ifRevision.Clear();
 
     fileMetadata.Clear();
-    partCursor.x();
+    partCursor.Clear();
     parts.Clear();
-    namePrefix.x();
+    namePrefix.Clear();
     customHeaders.Clear();
-    rawResponseHeaders.x();
-    fileVersionCursor.x();
+    rawResponseHeaders.Clear();
+    fileVersionCursor.Clear();
   }
 
   
@@ -106,11 +106,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String SetupWriter() {
-    return appKeyCursor.a();
+    return appKeyCursor.GetString();
   }
 
   public void SetApplicationKeyCursor(String value) {
-    appKeyCursor.M(value);
+    appKeyCursor.Assign(value);
   }
 
   public EntryList GetAppKeys() {
@@ -118,25 +118,25 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetApplicationKey() {
-    return applicationKey.a();
+    return applicationKey.GetString();
   }
 
   public void SetApplicationKey(String value) {
     // Flags a change only when an earlier non-empty value is being replaced by a different one.
     // The first assignment does not count.
-    if (!(applicationKey.h() <= 0 || applicationKey.W(value))) credentialsChanged = true;
+    if (!(applicationKey.Length() <= 0 || applicationKey.EqualsText(value))) credentialsChanged = true;
 
-    applicationKey.M(value);
+    applicationKey.Assign(value);
   }
 
   public String GetApplicationKeyId() {
-    return applicationKeyId.a();
+    return applicationKeyId.GetString();
   }
 
   public void SetApplicationKeyId(String value) {
-    if (!(applicationKeyId.h() <= 0 || applicationKeyId.W(value))) credentialsChanged = true;
+    if (!(applicationKeyId.Length() <= 0 || applicationKeyId.EqualsText(value))) credentialsChanged = true;
 
-    applicationKeyId.M(value);
+    applicationKeyId.Assign(value);
   }
 
   public EntryList GetBuckets() {
@@ -144,19 +144,19 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetText() {
-    return contentType.a();
+    return contentType.GetString();
   }
 
   public void SetContentType(String value) {
-    contentType.M(value);
+    contentType.Assign(value);
   }
 
   public String GetSubTree() {
-    return delimiter.a();
+    return delimiter.GetString();
   }
 
   public void SetDelimiter(String value) {
-    delimiter.M(value);
+    delimiter.Assign(value);
   }
 
   public byte[] GetFileData() {
@@ -168,11 +168,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetStartFileName() {
-    return startFileName.a();
+    return startFileName.GetString();
   }
 
   public void IsDefined(String value) {
-    startFileName.M(value);
+    startFileName.Assign(value);
   }
 
   public EntryList GetFiles() {
@@ -225,19 +225,19 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetRawResponseHeaders() {
-    return rawResponseHeaders.a();
+    return rawResponseHeaders.GetString();
   }
 
   public void SetRawResponseHeaders(String value) {
-    rawResponseHeaders.M(value);
+    rawResponseHeaders.Assign(value);
   }
 
   public String GetPartCursor() {
-    return partCursor.a();
+    return partCursor.GetString();
   }
 
   public void SetPartCursor(String value) {
-    partCursor.M(value);
+    partCursor.Assign(value);
   }
 
   public EntryList GetParts() {
@@ -245,11 +245,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetNamePrefix() {
-    return namePrefix.a();
+    return namePrefix.GetString();
   }
 
   public void SetNamePrefix(String value) {
-    namePrefix.M(value);
+    namePrefix.Assign(value);
   }
 
   public EntryList GetCustomHeaders() {
@@ -257,11 +257,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetRange() {
-    return Range.a();
+    return Range.GetString();
   }
 
   public void SetRange(String value) {
-    Range.M(value);
+    Range.Assign(value);
   }
 
   /// <summary>
@@ -270,22 +270,22 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   /// "abc&lt;#[|]#&gt;3&lt;#[|]#&gt;url&lt;#[|]#&gt;tok".
   /// </summary>
   public String GetResumableUploadState() {
-    bool nfv = nextPartNumber > 0 && largeFileId.h() != 0;
+    bool nfv = nextPartNumber > 0 && largeFileId.Length() != 0;
     if (!nfv) return "";
 
-    ScratchBuffer.JR(largeFileId);
-    ScratchBuffer.g("<#[|]#>");
-    ScratchBuffer.O(nextPartNumber);
+    ScratchBuffer.CopyFrom(largeFileId);
+    ScratchBuffer.Append("<#[|]#>");
+    ScratchBuffer.AppendInt(nextPartNumber);
 
-    nfv = uploadPartUrl.h() > 0 && uploadPartAuthToken.h() > 0;
+    nfv = uploadPartUrl.Length() > 0 && uploadPartAuthToken.Length() > 0;
     if (nfv) {
-      ScratchBuffer.g("<#[|]#>");
-      ScratchBuffer.g(uploadPartUrl.a());
-      ScratchBuffer.g("<#[|]#>");
-      ScratchBuffer.g(uploadPartAuthToken.a());
+      ScratchBuffer.Append("<#[|]#>");
+      ScratchBuffer.Append(uploadPartUrl.GetString());
+      ScratchBuffer.Append("<#[|]#>");
+      ScratchBuffer.Append(uploadPartAuthToken.GetString());
     }
 
-    return ScratchBuffer.a();
+    return ScratchBuffer.GetString();
   }
 
   public void ApplyResumableUploadState(String value) {
@@ -297,7 +297,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv = eeg.Size() == 2 || eeg.Size() == 4;
     if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
 
-    largeFileId.M(eeg.ItemAt(0));
+    largeFileId.Assign(eeg.ItemAt(0));
     nextPartNumber = eeg.IntAt(1);
     
     // Part numbers start at 1, so zero or negative would not name a part to resume from.
@@ -306,8 +306,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     nfv = eeg.Size() == 4;
     if (nfv) {
-      uploadPartUrl.M(eeg.ItemAt(2));
-      uploadPartAuthToken.M(eeg.ItemAt(3));
+      uploadPartUrl.Assign(eeg.ItemAt(2));
+      uploadPartAuthToken.Assign(eeg.ItemAt(3));
     }
   }
 
@@ -323,11 +323,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public String GetFileVersionCursor() {
-    return fileVersionCursor.a();
+    return fileVersionCursor.GetString();
   }
 
   public void SetFileVersionCursor(String value) {
-    fileVersionCursor.M(value);
+    fileVersionCursor.Assign(value);
   }
 
   /// <summary>
@@ -341,14 +341,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   protected internal override String GetAttributeValue(ConfigProperty oew) {
     // The account authorization URL; empty for Backblaze's own (a local stand-in sets its URL).
     if (oew.IsNamed("AuthorizeURL")) {
-      if (oew.IsQuery()) return authorizeUrl.a();
-      authorizeUrl.M(oew.GetValue());
+      if (oew.IsQuery()) return authorizeUrl.GetString();
+      authorizeUrl.Assign(oew.GetValue());
       return "";
     }
 
     bool nfv = !oew.IsNamed("APIURL") || !oew.IsQuery();
     if (!nfv) {
-      return apiUrl.a();
+      return apiUrl.GetString();
     }
 
     nfv = !oew.IsNamed("APIVersion") || !oew.IsQuery();
@@ -359,27 +359,27 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     nfv = !oew.IsNamed("ClientModifiedTime");
     if (!nfv) {
       nfv = !oew.IsQuery();
-      if (!nfv) return clientModifiedTime.a();
+      if (!nfv) return clientModifiedTime.GetString();
 
-      clientModifiedTime.M(oew.GetValue());
+      clientModifiedTime.Assign(oew.GetValue());
 
     }
     else {
       nfv = !oew.IsNamed("DownloadAuthToken");
       if (!nfv) {
         nfv = !oew.IsQuery();
-        if (!nfv) return downloadAuthToken.a();
+        if (!nfv) return downloadAuthToken.GetString();
 
-        downloadAuthToken.M(oew.GetValue());
+        downloadAuthToken.Assign(oew.GetValue());
 
       }
       else {
         nfv = !oew.IsNamed("DownloadURL");
         if (!nfv) {
           nfv = !oew.IsQuery();
-          if (!nfv) return downloadUrl.a();
+          if (!nfv) return downloadUrl.GetString();
 
-          downloadUrl.M(oew.GetValue());
+          downloadUrl.Assign(oew.GetValue());
 
         }
         else {
@@ -395,9 +395,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
             nfv = !oew.IsNamed("IfRevision");
             if (!nfv) {
               nfv = !oew.IsQuery();
-              if (!nfv) return ifRevision.a();
+              if (!nfv) return ifRevision.GetString();
 
-              ifRevision.M(oew.GetValue());
+              ifRevision.Assign(oew.GetValue());
 
             }
             else {
@@ -491,7 +491,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraField("fileId", multipartFileId);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
   }
 
   public void AddFileMetadata(String name, String value) {
@@ -509,21 +509,21 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public void Authorize2() {
-    RequireNonEmpty(applicationKeyId.a(), "The ApplicationKeyId property must be set before calling this method.");
+    RequireNonEmpty(applicationKeyId.GetString(), "The ApplicationKeyId property must be set before calling this method.");
 
-    RequireNonEmpty(applicationKey.a(), "The ApplicationKey property must be set before calling this method.");
+    RequireNonEmpty(applicationKey.GetString(), "The ApplicationKey property must be set before calling this method.");
 
     SetAuthScheme(0);
 
-    SetUser(applicationKeyId.a());
+    SetUser(applicationKeyId.GetString());
 
-    SetPassword(applicationKey.a());
+    SetPassword(applicationKey.GetString());
 
     // Set to -1, not 0, so SendUploadPart does not replace the key credentials with the account
     // token.
     requestKind = -1;
 
-    SendText(authorizeUrl.h() > 0 ? authorizeUrl.a() : "https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
+    SendText(authorizeUrl.Length() > 0 ? authorizeUrl.GetString() : "https://api.backblazeb2.com/b2api/v2/b2_authorize_account", 1, "");
 
     ParseAuthorization();
   }
@@ -542,7 +542,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       // bev serves as the part cursor here and must start empty so listing begins at the first
       // part.
-      ScratchBuffer.x();
+      ScratchBuffer.Clear();
 
       TextBuilder nx;
       
@@ -555,7 +555,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         // below is built in the order the server lists them.
         ListPartsPage(multipartFileId, 1000, false, vxb, ScratchBuffer);
 
-        nfv = ScratchBuffer.h() > 0;
+        nfv = ScratchBuffer.Length() > 0;
       } while (nfv);
 
       nx = new TextBuilder();
@@ -579,7 +579,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       resultWriter.EJ();
 
-      SendText(nx.a(), 2, resultWriter.V());
+      SendText(nx.GetString(), 2, resultWriter.V());
     }
     finally {
       beq = false;
@@ -602,15 +602,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     WriteAttribute("sourceFileId", srcFileId);
     WriteValue("destinationBucketId", destBucketId, 2);
     WriteAttribute("fileName", destFileName);
-    WriteValue("range", Range.a(), 2);
+    WriteValue("range", Range.GetString(), 2);
 
     // Metadata is replaced only when SendMetadataOnCopy is on and there is a content type, time or
     // metadata to send. Otherwise the source's metadata is copied.
-    bool nfv = !sendMetadataOnCopy || !(contentType.h() > 0 || clientModifiedTime.h() > 0 || fileMetadata.Size() > 0);
+    bool nfv = !sendMetadataOnCopy || !(contentType.Length() > 0 || clientModifiedTime.Length() > 0 || fileMetadata.Size() > 0);
     if (!nfv) {
       WriteAttribute("metadataDirective", "REPLACE");
       // Without a content type the service is asked to detect one.
-      WriteAttribute("contentType", contentType.h() > 0 ? contentType.a() : "b2/x-auto");
+      WriteAttribute("contentType", contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
 
       WriteFileInfo("fileInfo", false);
     }
@@ -620,7 +620,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
 
     SetPath("/json/fileId");
 
@@ -644,11 +644,11 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     WriteInt("partNumber", partNumber);
 
-    WriteValue("range", Range.a(), 2);
+    WriteValue("range", Range.GetString(), 2);
 
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
   }
 
   public String CreateKey(String keyName, String capabilities, String allowedBucketId, String allowedPrefix, long validDuration) {
@@ -685,18 +685,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
 
     SetPath("/json/applicationKeyId");
     // Returns id and secret on two lines, id first.
-    ScratchBuffer.M(base.GetText());
+    ScratchBuffer.Assign(base.GetText());
 
-    ScratchBuffer.N('\n');
+    ScratchBuffer.AppendChar('\n');
 
     SetPath("/json/applicationKey");
-    ScratchBuffer.g(base.GetText());
+    ScratchBuffer.Append(base.GetText());
 
-    return ScratchBuffer.a();
+    return ScratchBuffer.GetString();
   }
 
   public String CreateBucket(String bucketName, String bucketType) {
@@ -720,7 +720,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
 
     SetPath("/json/bucketId");
 
@@ -737,7 +737,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraField("applicationKeyId", keyId);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
   }
 
   public void DeleteBucket(String bucketId) {
@@ -751,7 +751,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraField("bucketId", bucketId);
     
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
   }
 
   public void DeleteFileVersions(String bucketId, String fileName) {
@@ -779,7 +779,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         SetExtraField("fileName", fileName);
         SetExtraField("fileId", eeg.ItemAt(iq));
 
-        SendText(nx.a(), 1, "");
+        SendText(nx.GetString(), 1, "");
       }
     }
     finally {
@@ -809,7 +809,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       SetExtraField("fileName", saiv.GetIsbn());
       SetExtraField("fileId", fileId);
 
-      SendText(nx.a(), 1, "");
+      SendText(nx.GetString(), 1, "");
     }
     finally {
       beq = false;
@@ -820,29 +820,29 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void DownloadFileByName(String bucketName, String fileName) {
     // With no account token, download may use only the DownloadURL and DownloadAuthToken configs.
     // The two must be set together, or both left empty, which triggers a sign-in.
-    bool nfv = !(authToken.h() == 0);
+    bool nfv = !(authToken.Length() == 0);
     if (!nfv) {
-      nfv = !(downloadAuthToken.h() > 0 && downloadUrl.h() == 0);
+      nfv = !(downloadAuthToken.Length() > 0 && downloadUrl.Length() == 0);
       if (!nfv) throw new ProviderException(202, "The DownloadURL config must be set if the DownloadAuthToken config is set.");
 
-      nfv = !(downloadAuthToken.h() == 0 && downloadUrl.h() > 0);
+      nfv = !(downloadAuthToken.Length() == 0 && downloadUrl.Length() > 0);
       if (!nfv) {
         // If only DownloadURL is set, signing in with keys is still allowed. With no keys either,
         // this fails.
-        nfv = !(applicationKeyId.h() == 0 && applicationKey.h() == 0);
+        nfv = !(applicationKeyId.Length() == 0 && applicationKey.Length() == 0);
         if (!nfv) throw new ProviderException(202, "The DownloadAuthToken config must be set if the DownloadURL config is set.");
 
         Authorize2();
       }
 
-      nfv = !(downloadAuthToken.h() == 0 && downloadUrl.h() == 0);
+      nfv = !(downloadAuthToken.Length() == 0 && downloadUrl.Length() == 0);
       if (!nfv) {
         Authorize2();
       }
     }
     else {
       // With an account token, DownloadURL comes from sign-in or was set by hand.
-      nfv = !(downloadUrl.h() == 0);
+      nfv = !(downloadUrl.Length() == 0);
       if (!nfv) throw new ProviderException(202, "The DownloadURL config cannot be empty; call Authorize() or set it manually.");
     }
 
@@ -851,17 +851,17 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     TextBuilder nx = new TextBuilder();
-    nx.M(downloadUrl.a());
-    nx.g("/file/");
-    nx.JN(bucketName);
-    nx.N('/');
-    nx.JN(fileName);
+    nx.Assign(downloadUrl.GetString());
+    nx.Append("/file/");
+    nx.AppendEncoded(bucketName);
+    nx.AppendChar('/');
+    nx.AppendEncoded(fileName);
 
-    nfv = downloadAuthToken.h() > 0;
+    nfv = downloadAuthToken.Length() > 0;
     // Makes a token error here report code 701, and no token is cleared.
     if (nfv) requestKind = 1;
 
-    Download(nx.a(), downloadAuthToken.h() > 0 ? downloadAuthToken.a() : authToken.a());
+    Download(nx.GetString(), downloadAuthToken.Length() > 0 ? downloadAuthToken.GetString() : authToken.GetString());
   }
 
   public void DownloadFileById(String fileId) {
@@ -874,7 +874,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraField("fileId", fileId);
 
-    Download(nx.a(), authToken.a());
+    Download(nx.GetString(), authToken.GetString());
   }
 
   public void ListBucketById(String bucketId) {
@@ -888,7 +888,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraField("bucketId", bucketId);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     SetPath("/json/buckets");
 
@@ -918,7 +918,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetExtraField("fileNamePrefix", allowedPrefix);
     SetExtraField("validDurationInSeconds", validDuration);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     SetPath("/json/authorizationToken");
 
@@ -955,7 +955,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetExtraField("bucketId", bucketId);
     SetExtraField("fileName", fileName);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     SetPath("/json/fileId");
 
@@ -972,12 +972,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraFieldIf(maxAppKeyResults != -1, "maxKeyCount", maxAppKeyResults);
 
-    SetExtraFieldIfSet("startApplicationKeyId", appKeyCursor.a());
+    SetExtraFieldIfSet("startApplicationKeyId", appKeyCursor.GetString());
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     // Key results are appended only when continuing from a cursor and the base flag U is set.
-    bool nfv = base.AccumulatePages && appKeyCursor.h() != 0;
+    bool nfv = base.AccumulatePages && appKeyCursor.Length() != 0;
     if (!nfv) {
       appKeys.Clear();
     }
@@ -986,7 +986,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     nfv = TryGetValueAt("/json/nextApplicationKeyId", true, appKeyCursor);
     if (!nfv) {
-      appKeyCursor.x();
+      appKeyCursor.Clear();
     }
   }
 
@@ -999,7 +999,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraFieldIfSet("bucketId", accountInfo.GetFooter());
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     buckets.Clear();
 
@@ -1052,7 +1052,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     StartDownload(false, -1L, false);
 
-    SendText(nx.a(), method, data, false);
+    SendText(nx.GetString(), method, data, false);
 
     CompleteDownload(fileData, false);
 
@@ -1080,13 +1080,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     WriteAttribute("bucketId", bucketId);
     WriteAttribute("fileName", fileName);
-    WriteAttribute("contentType", contentType.h() > 0 ? contentType.a() : "b2/x-auto");
+    WriteAttribute("contentType", contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
 
     WriteFileInfo("fileInfo", false);
 
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
 
     SetPath("/json/fileId");
 
@@ -1119,14 +1119,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
 
     // ifRevisionIs is sent only when IfRevision is set.
-    nfv = !(ifRevision.h() > 0);
+    nfv = !(ifRevision.Length() > 0);
     if (!nfv) {
-      WriteLong("ifRevisionIs", ifRevision.Y());
+      WriteLong("ifRevisionIs", ifRevision.ParseLong());
     }
 
     resultWriter.EJ();
 
-    SendText(nx.a(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.V());
   }
 
   public String UploadFile(String bucketId, String fileName) {
@@ -1160,29 +1160,29 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       GetUploadUrl(bucketId, false, nx, eeg);
 
-      mgb.JN(fileName);
+      mgb.AppendEncoded(fileName);
 
-      AddFormField("X-Bz-File-Name", mgb.a());
-      Tz(contentType.h() > 0 ? contentType.a() : "b2/x-auto");
-      AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.a());
+      AddFormField("X-Bz-File-Name", mgb.GetString());
+      Tz(contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
+      AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.GetString());
 
       ValuePair eg;
       for (int iq = 0; iq < fileMetadata.Size(); iq++) {
         eg = (ValuePair) fileMetadata.ItemAt(iq);
 
-        ScratchBuffer.M("X-Bz-Info-");
-        ScratchBuffer.g(eg.GetLabel());
+        ScratchBuffer.Assign("X-Bz-Info-");
+        ScratchBuffer.Append(eg.GetLabel());
 
-        mgb.x();
-        mgb.JN(eg.GetText());
+        mgb.Clear();
+        mgb.AppendEncoded(eg.GetText());
 
-        AddFormField(ScratchBuffer.a(), mgb.a());
+        AddFormField(ScratchBuffer.GetString(), mgb.GetString());
       }
 
       // Kind 2 makes a token error report 702 without clearing any stored token.
       requestKind = 2;
 
-      UploadData(nx.a(), eeg.a(), true);
+      UploadData(nx.GetString(), eeg.GetString(), true);
     }
     finally {
       beq = false;
@@ -1213,7 +1213,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // Same as in UploadFile: a token error here reports 702.
       requestKind = 2;
 
-      UploadData(nx.a(), eeg.a(), false);
+      UploadData(nx.GetString(), eeg.GetString(), false);
     }
     finally {
       beq = false;
@@ -1222,7 +1222,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void WriteFileInfo(String field, bool commaBefore) {
-    bool src = CompareStrings("fileInfo", field) == 0 && clientModifiedTime.h() > 0;
+    bool src = CompareStrings("fileInfo", field) == 0 && clientModifiedTime.Length() > 0;
 
     // With commaBefore false the object is left out entirely when there is nothing to write.
     bool nfv = !commaBefore && fileMetadata.Size() == 0 && !src;
@@ -1233,7 +1233,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     nfv = !src;
     if (!nfv) {
-      WriteAttribute("src_last_modified_millis", clientModifiedTime.a());
+      WriteAttribute("src_last_modified_millis", clientModifiedTime.GetString());
     }
 
     ValuePair eg;
@@ -1246,20 +1246,20 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void EnsureAuthorized() {
-    if (authToken.h() == 0) Authorize2();
+    if (authToken.Length() == 0) Authorize2();
   }
 	
 	private void BuildApiUrl(String operation, TextBuilder url) {
-    url.M(apiUrl.a());
-    url.g("/b2api/");
-    url.g("v2");
-    url.N('/');
-    url.g(operation);
+    url.Assign(apiUrl.GetString());
+    url.Append("/b2api/");
+    url.Append("v2");
+    url.AppendChar('/');
+    url.Append(operation);
 	}
 
 	private void Download(String url, String downloadAuthToken) {
 		BuildRangeHeader(ScratchBuffer);
-		AddFormFieldIfSet("Range", ScratchBuffer.a());
+		AddFormFieldIfSet("Range", ScratchBuffer.GetString());
 
 		try {
 			CheckResumeDownload(true);
@@ -1279,14 +1279,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     TextBuilder nx = new TextBuilder();
     
-    nx.M(downloadUrl.a());
-    nx.g("/file/");
-    nx.JN(bucketName);
-    nx.N('/');
-    nx.JN(fileName);
+    nx.Assign(downloadUrl.GetString());
+    nx.Append("/file/");
+    nx.AppendEncoded(bucketName);
+    nx.AppendChar('/');
+    nx.AppendEncoded(fileName);
     
     try {
-      SendText(nx.a(), 3, "");
+      SendText(nx.GetString(), 3, "");
       return true;
     }
     catch (ProviderException) {}
@@ -1336,8 +1336,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // Passes the stream length, -1 unless the base input stream was hashed.
     base.SeekUploadStream(sourceStreamLength);
 
-    result.d(hashContext.y());
-    result.F();
+    result.SetBytes(hashContext.y());
+    result.ToLower();
   }
   
   private void FetchFileInfo(String fileId, TableInfo fdc) {
@@ -1346,7 +1346,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraField("fileId", fileId);
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     ParseFileInfo("/json", fdc);
   }
@@ -1356,33 +1356,33 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     // A call continues from the saved cursor only when it lists the same kind as the previous call
     // and a cursor is present. Switching kinds starts again from the first page.
-    bool more = lastListType == listType && ((listType == 2 && fileVersionCursor.h() > 0) || startFileName.h() > 0);
+    bool more = lastListType == listType && ((listType == 2 && fileVersionCursor.Length() > 0) || startFileName.Length() > 0);
     	
     StringList eeg;
 
     // With no prefix set, a key restricted to a name prefix at sign-in supplies it.
-    bool nfv = TextLength(accountInfo.GetNotes()) <= 0 || namePrefix.h() != 0;
+    bool nfv = TextLength(accountInfo.GetNotes()) <= 0 || namePrefix.Length() != 0;
     if (!nfv) {
-      namePrefix.M(accountInfo.GetNotes());
+      namePrefix.Assign(accountInfo.GetNotes());
     }
 
     SetExtraField("bucketId", bucketId);
     // Unfinished-large-file listing takes the prefix under a different parameter name.
-    SetExtraFieldIfSet(listType == 1 ? "namePrefix" : "prefix", namePrefix.a());
+    SetExtraFieldIfSet(listType == 1 ? "namePrefix" : "prefix", namePrefix.GetString());
 
     switch (listType) {
       case 2:
         
         BuildApiUrl("b2_list_file_versions", nx);
 
-        SetExtraFieldIfSet("delimiter", delimiter.a());
+        SetExtraFieldIfSet("delimiter", delimiter.GetString());
 
         SetExtraFieldIf(maxResults != -1, "maxFileCount", maxResults);
 
         nfv = !more;
         if (!nfv) {
           eeg = new StringList();
-          SplitList(fileVersionCursor.a(), "<#[|]#>", eeg);
+          SplitList(fileVersionCursor.GetString(), "<#[|]#>", eeg);
 
           // startFileId is sent only when the cursor held both parts.
           SetExtraField("startFileName", eeg.ItemAt(0));
@@ -1398,7 +1398,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         nfv = !more;
         if (!nfv) {
           // For unfinished large files the cursor is a file id, kept in startFileName.
-          SetExtraField("startFileId", startFileName.a());
+          SetExtraField("startFileId", startFileName.GetString());
         }
 
         break;
@@ -1406,19 +1406,19 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
         BuildApiUrl("b2_list_file_names", nx);
 
-        SetExtraFieldIfSet("delimiter", delimiter.a());
+        SetExtraFieldIfSet("delimiter", delimiter.GetString());
 
         SetExtraFieldIf(maxResults != -1, "maxFileCount", maxResults);
 
         nfv = !more;
         if (!nfv) {
-          SetExtraField("startFileName", startFileName.a());
+          SetExtraField("startFileName", startFileName.GetString());
         }
 
         break;
     }
 
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     // Results are appended only when continuing the same listing; otherwise earlier entries are
     // dropped.
@@ -1433,13 +1433,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       case 0:
         nfv = TryGetValueAt("/json/nextFileName", true, startFileName);
         if (!nfv) {
-          startFileName.x();
+          startFileName.Clear();
         }
         break;
       case 1:
         nfv = TryGetValueAt("/json/nextFileId", true, startFileName);
         if (!nfv) {
-          startFileName.x();
+          startFileName.Clear();
         }
         break;
       case 2:
@@ -1450,12 +1450,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           nfv = !base.IsDefined("/json/nextFileId") || IsNullLiteral();
 
           if (!nfv) {
-            fileVersionCursor.g("<#[|]#>");
-            fileVersionCursor.g(base.GetText());
+            fileVersionCursor.Append("<#[|]#>");
+            fileVersionCursor.Append(base.GetText());
           }
         }
         else {
-          fileVersionCursor.x();
+          fileVersionCursor.Clear();
         }
 
         break;
@@ -1479,10 +1479,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // 10000 per page. The loop ends when the server returns no next name and no next id.
       SetExtraField("maxFileCount", 10000);
       SetExtraField("prefix", prefix);
-      SetExtraFieldIfSet("startFileName", eeg.a()); // could be the empty string
-      SetExtraFieldIfSet("startFileId", mgb.a()); // could be the empty string
+      SetExtraFieldIfSet("startFileName", eeg.GetString()); // could be the empty string
+      SetExtraFieldIfSet("startFileId", mgb.GetString()); // could be the empty string
 
-      SendText(nx.a(), 1, "");
+      SendText(nx.GetString(), 1, "");
 
       SetPath("/json/files");
 
@@ -1502,14 +1502,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       nfv = TryGetValueAt("/json/nextFileName", true, eeg);
       if (!nfv) {
-        eeg.x();
+        eeg.Clear();
       }
 
       nfv = TryGetValueAt("/json/nextFileId", true, mgb);
       if (!nfv) {
-        mgb.x();
+        mgb.Clear();
       }
-    } while (eeg.h() > 0 || mgb.h() > 0); // loop while there are more file names and/or files ids
+    } while (eeg.Length() > 0 || mgb.Length() > 0); // loop while there are more file names and/or files ids
   }
 
   private void ListPartsPage(String multipartFileId, int maxPartCount, bool resultsToList, EntryList partsList, TextBuilder startPartNumber) {
@@ -1518,15 +1518,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     SetExtraField("fileId", multipartFileId);
 
-    SetExtraFieldIf(startPartNumber.h() > 0, "startPartNumber", startPartNumber.d());
+    SetExtraFieldIf(startPartNumber.Length() > 0, "startPartNumber", startPartNumber.ParseInt());
 
     SetExtraFieldIf(maxPartCount != -1, "maxPartCount", maxPartCount);
     
-    SendText(nx.a(), 1, "");
+    SendText(nx.GetString(), 1, "");
 
     // The caller's list is cleared unless this page continues a cursor. Public listing also needs
     // the base flag U to keep earlier pages.
-    bool nfv = (!resultsToList || base.AccumulatePages) && startPartNumber.h() != 0;
+    bool nfv = (!resultsToList || base.AccumulatePages) && startPartNumber.Length() != 0;
 		if (!nfv) {
 			partsList.Clear();
 		}
@@ -1536,7 +1536,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // An absent or null nextPartNumber empties the cursor. Callers looping on it then stop.
     nfv = TryGetValueAt("/json/nextPartNumber", true, startPartNumber);
     if (!nfv) {
-      startPartNumber.x();
+      startPartNumber.Clear();
     }
   }
   
@@ -1567,7 +1567,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     nfv = !base.IsDefined("/json/authorizationToken");
     if (!nfv) {
       accountInfo.SetSummary(base.GetText());
-      authToken.M(base.GetText());
+      authToken.Assign(base.GetText());
     }
 
     nfv = !base.IsDefined("/json/allowed/capabilities");
@@ -1577,7 +1577,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       CopyItemsTo(eeg);
       JoinList(eeg, ",", ScratchBuffer);
 
-      accountInfo.SetRemarks(ScratchBuffer.a());
+      accountInfo.SetRemarks(ScratchBuffer.GetString());
     }
 
     nfv = !base.IsDefined("/json/absoluteMinimumPartSize");
@@ -1612,38 +1612,38 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     int saib = GetChildCount(), count = 1;
     while (count <= saib) {
       WriteIndexed("/json/keys", count);
-      nx.M(GetPath());
+      nx.Assign(GetPath());
 
       RecordInfo vx = new RecordInfo();
 
-      bool nfv = !IsDefinedPair(nx.a(), "/bucketId");
+      bool nfv = !IsDefinedPair(nx.GetString(), "/bucketId");
       if (!nfv) {
         vx.SetTitle(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/namePrefix");
+      nfv = !IsDefinedPair(nx.GetString(), "/namePrefix");
       if (!nfv) {
         vx.SetAuthor(base.GetText());
       }
       
-      nfv = !IsDefinedPair(nx.a(), "/capabilities");
+      nfv = !IsDefinedPair(nx.GetString(), "/capabilities");
       if (!nfv) {
         CopyItemsTo(jeo);
         JoinList(jeo, ",", ScratchBuffer);
-        vx.SetCategory(ScratchBuffer.a());
+        vx.SetCategory(ScratchBuffer.GetString());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/expirationTimestamp");
+      nfv = !IsDefinedPair(nx.GetString(), "/expirationTimestamp");
       if (!nfv) {
         vx.SetId(GetLongValue());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/applicationKeyId");
+      nfv = !IsDefinedPair(nx.GetString(), "/applicationKeyId");
       if (!nfv) {
         vx.SetTags(base.GetText());
       }
       
-      nfv = !IsDefinedPair(nx.a(), "/keyName");
+      nfv = !IsDefinedPair(nx.GetString(), "/keyName");
       if (!nfv) {
         vx.SetDescription(base.GetText());
       }
@@ -1663,26 +1663,26 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     int saib = GetChildCount(), count = 1;
     while (count <= saib) {
       WriteIndexed("/json/buckets", count);
-      nx.M(GetPath());
+      nx.Assign(GetPath());
 
       ItemInfo xa = new ItemInfo();
 
-      bool nfv = !IsDefinedPair(nx.a(), "/bucketId");
+      bool nfv = !IsDefinedPair(nx.GetString(), "/bucketId");
       if (!nfv) {
         xa.SetCaption(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/bucketType");
+      nfv = !IsDefinedPair(nx.GetString(), "/bucketType");
       if (!nfv) {
         xa.SetComment(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/bucketName");
+      nfv = !IsDefinedPair(nx.GetString(), "/bucketName");
       if (!nfv) {
         xa.SetCode(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/revision");
+      nfv = !IsDefinedPair(nx.GetString(), "/revision");
       if (!nfv) {
         xa.SetIndex(GetLongValue());
       }
@@ -1693,10 +1693,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       // Bucket metadata is read only when asked for and non-empty. With getBucketInfo it is also
       // collected into fileMetadata, which ListBucketById clears beforehand.
-      nfv = !(listWithMetadata && IsDefinedPair(nx.a(), "/bucketInfo")) || !(GetChildCount() > 0);
+      nfv = !(listWithMetadata && IsDefinedPair(nx.GetString(), "/bucketInfo")) || !(GetChildCount() > 0);
       if (!nfv) {
-        nx.M(GetPath());
-        ParseMetadata(nx.a(), xa.GetCaption(), "", getBucketInfo ? fileMetadata : null);
+        nx.Assign(GetPath());
+        ParseMetadata(nx.GetString(), xa.GetCaption(), "", getBucketInfo ? fileMetadata : null);
       }
 
       count++;
@@ -1710,18 +1710,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     int saib = GetChildCount(), count = 1;
     while (count <= saib) {
       WriteIndexed("/json/files", count);
-      nx.M(GetPath());
+      nx.Assign(GetPath());
       TableInfo fdc = new TableInfo();
-      ParseFileInfo(nx.a(), fdc);
+      ParseFileInfo(nx.GetString(), fdc);
       files.Add(fdc);
 
       FireFileList(fdc.GetAuthor(), fdc.GetIsbn(), fdc.GetTitle(), fdc.GetWeight(), fdc.GetSubtitle(), fdc.GetYear(), fdc.GetPages(), fdc.GetPublisher(), fdc.GetGenre());
 
-      bool nfv = !(listWithMetadata && IsDefinedPair(nx.a(), "/fileInfo")) || !(GetChildCount() > 0);
+      bool nfv = !(listWithMetadata && IsDefinedPair(nx.GetString(), "/fileInfo")) || !(GetChildCount() > 0);
       if (!nfv) {
-        nx.M(GetPath());
+        nx.Assign(GetPath());
 
-        ParseMetadata(nx.a(), fdc.GetTitle(), fdc.GetAuthor(), null);
+        ParseMetadata(nx.GetString(), fdc.GetTitle(), fdc.GetAuthor(), null);
       }
       
       count++;
@@ -1814,31 +1814,31 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     int saib = GetChildCount(), count = 1;
     while (count <= saib) {
       WriteIndexed("/json/parts", count);
-      nx.M(GetPath());
+      nx.Assign(GetPath());
 
       ElementState mgb = new ElementState();
 
-      bool nfv = !IsDefinedPair(nx.a(), "/uploadTimestamp");
+      bool nfv = !IsDefinedPair(nx.GetString(), "/uploadTimestamp");
       if (!nfv) {
         mgb.SetLength(GetLongValue());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/contentMd5") || IsNullLiteral();
+      nfv = !IsDefinedPair(nx.GetString(), "/contentMd5") || IsNullLiteral();
       if (!nfv) {
         mgb.SetName(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/partNumber");
+      nfv = !IsDefinedPair(nx.GetString(), "/partNumber");
       if (!nfv) {
         mgb.SetLevel(GetIntValue());
       }
 
-      nfv = !IsDefinedPair(nx.a(), "/contentSha1");
+      nfv = !IsDefinedPair(nx.GetString(), "/contentSha1");
       if (!nfv) {
         mgb.SetDescription(base.GetText());
       }
       
-      nfv = !IsDefinedPair(nx.a(), "/contentLength");
+      nfv = !IsDefinedPair(nx.GetString(), "/contentLength");
       if (!nfv) {
         mgb.SetOffset(GetLongValue());
       }
@@ -1859,15 +1859,15 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraField(url ? "fileId" : "bucketId", key);
 
-    SendText(uploadUrl.a(), 1, "");
+    SendText(uploadUrl.GetString(), 1, "");
 
     SetPath("/json/uploadUrl");
 
-    uploadUrl.M(base.GetText());
+    uploadUrl.Assign(base.GetText());
 
     SetPath("/json/authorizationToken");
 
-    authToken.M(base.GetText());
+    authToken.Assign(base.GetText());
   }
   
   private String UploadLargeFile(String bucketId, String fileName, long fileSize) {
@@ -1881,9 +1881,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       
       // An id already present, set by ApplyResumableUploadState or left by a failed upload,
       // resumes that file instead of starting a new one.
-      bool saib = largeFileId.h() > 0;
+      bool saib = largeFileId.Length() > 0;
       if (!saib) {
-        largeFileId.M(StartLargeFile(bucketId, fileName));
+        largeFileId.Assign(StartLargeFile(bucketId, fileName));
         nextPartNumber = 1;
       }
       
@@ -1895,39 +1895,39 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         nfv = nfv && HasEncryptionInput();
         if (nfv) {
           LoadTempFileText(vy);
-          ProcessEncryption(vy.a(), true, fileData, UploadStream);
+          ProcessEncryption(vy.GetString(), true, fileData, UploadStream);
           localCache = true;
-          fileSize = GetRemoteFileSize(vy.a());
+          fileSize = GetRemoteFileSize(vy.GetString());
         }
 
         // Part URL and token restored from resumable state are reused; otherwise they are
         // requested.
-        nfv = uploadPartUrl.h() != 0 && uploadPartAuthToken.h() != 0;
+        nfv = uploadPartUrl.Length() != 0 && uploadPartAuthToken.Length() != 0;
         if (!nfv) {
-          GetUploadUrl(largeFileId.a(), true, uploadPartUrl, uploadPartAuthToken);
+          GetUploadUrl(largeFileId.GetString(), true, uploadPartUrl, uploadPartAuthToken);
         }
         
-        UploadFragments(fileSize, fileData, vy.a());
+        UploadFragments(fileSize, fileData, vy.GetString());
       }
       
-      FinishLargeFile(largeFileId.a());
+      FinishLargeFile(largeFileId.GetString());
 
-      ScratchBuffer.M(largeFileId.a());
+      ScratchBuffer.Assign(largeFileId.GetString());
 
       // Resets only after FinishLargeFile succeeds. On failure the state stays, so a later call
       // can resume.
       StartByte = 0;
       nextPartNumber = 0;
-      uploadPartUrl.x();
-      uploadPartAuthToken.x();
-      largeFileId.x();
+      uploadPartUrl.Clear();
+      uploadPartAuthToken.Clear();
+      largeFileId.Clear();
 
-      return ScratchBuffer.a();
+      return ScratchBuffer.GetString();
     }
     finally {
       beq = false;
 
-      if (localCache) DeleteLocalFile(vy.a());
+      if (localCache) DeleteLocalFile(vy.GetString());
 
       ClearRequestState();
     }
@@ -1945,21 +1945,21 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // Only single-request uploads go through the local copy. Parts come with their own buffer.
     if (isSimpleUpload && (fileSize > 0 || UploadStream != null) && HasEncryptionInput()) {
       LoadTempFileText(vy);
-      ProcessEncryption(vy.a(), true, fileData, UploadStream);
+      ProcessEncryption(vy.GetString(), true, fileData, UploadStream);
       localCache = true;
-      fileSize = GetRemoteFileSize(vy.a());
+      fileSize = GetRemoteFileSize(vy.GetString());
     }
 
     try {
       BeginProgress(fileSize);
 
-      ComputeSha1(vy.a(), null, ScratchBuffer);
-      AddFormField("X-Bz-Content-Sha1", ScratchBuffer.a());
+      ComputeSha1(vy.GetString(), null, ScratchBuffer);
+      AddFormField("X-Bz-Content-Sha1", ScratchBuffer.GetString());
 
       SetAuthorization(withAuthToken);
 
       // Sends from memory when there is no local file to stream from.
-      bool nfjr = TryReadLocalFile(vy.a());
+      bool nfjr = TryReadLocalFile(vy.GetString());
       if (nfjr) {
         SendUploadPart(url, 2, fileData.ToArray(), fileData.GetLength(), true);
       }
@@ -1970,7 +1970,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     finally {
       EndProgressScope();
 
-      if (localCache) DeleteLocalFile(vy.a());
+      if (localCache) DeleteLocalFile(vy.GetString());
     }
   }
 
@@ -1979,7 +1979,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     try {
       ComputeSha1("", sourceStream, nx);
-      SendPart(sourceStream, nx.a());
+      SendPart(sourceStream, nx.GetString());
     }
     catch (ProviderException e) {
         // Only 702 gets a retry, and only once. The part URL and token are fetched again and the
@@ -1992,9 +1992,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           // ClearRequestState clear only the header lists.
           ClearRequestState();
 
-          GetUploadUrl(largeFileId.a(), true, uploadPartUrl, uploadPartAuthToken);
+          GetUploadUrl(largeFileId.GetString(), true, uploadPartUrl, uploadPartAuthToken);
 
-          SendPart(sourceStream, nx.a());
+          SendPart(sourceStream, nx.GetString());
         }
         else throw;
     }
@@ -2006,12 +2006,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void SendPart(ByteBuffer sourceStream, String sha) {
     requestKind = 3;
-    SetAuthorization(uploadPartAuthToken.a());
+    SetAuthorization(uploadPartAuthToken.GetString());
 
     // Part numbers start at 1, set when the large file starts, and go up by one per part sent.
     AddFormField("X-Bz-Part-Number", nextPartNumber);
     AddFormField("X-Bz-Content-Sha1", sha);
-    SendUploadPart(uploadPartUrl.a(), 2, sourceStream.ToArray(), sourceStream.GetLength(), true);
+    SendUploadPart(uploadPartUrl.GetString(), 2, sourceStream.ToArray(), sourceStream.GetLength(), true);
 
     // Byte count and part number advance only after SendUploadPart returns. A part that throws is
     // neither counted nor skipped.
@@ -2021,8 +2021,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void BuildRequestUrl(String result, TextBuilder cvar) {
-    cvar.M(result);
-    cvar.I();
+    cvar.Assign(result);
+    cvar.Trim();
 
     int jep;
     HeaderEntry dgj;
@@ -2031,32 +2031,32 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       SetExtraField(dgj.GetName(), dgj.GetValue());
     }
 
-    int eq = cvar.JK('?');
+    int eq = cvar.IndexOf('?');
     if (eq > -1) {
       StringList eeg = new StringList();
-      SplitList(cvar.JE(eq + 1), "&", eeg);
-      cvar.h(0, eq);
+      SplitList(cvar.SubstringFrom(eq + 1), "&", eeg);
+      cvar.KeepRange(0, eq);
       TextBuilder nx = new TextBuilder();
       TextBuilder vy = new TextBuilder();
 
       for (jep = 0; jep < eeg.Size(); jep++) {  
-        nx.M(eeg.ItemAt(jep));
+        nx.Assign(eeg.ItemAt(jep));
 
-        eq = nx.JK('=');
+        eq = nx.IndexOf('=');
 
         // A pair with no '=' or a trailing '=' gets an empty value, and a pair starting with '='
         // is dropped. Example: "a=1&b&=x" gives a=1 and b="".
-        if (!(eq >= 0 && eq < nx.h() - 1)) {
-          vy.x();
+        if (!(eq >= 0 && eq < nx.Length() - 1)) {
+          vy.Clear();
         }
         else {
           if (eq > 0) {
-            vy.M(nx.JE(eq + 1));
-            nx.h(0, eq);
+            vy.Assign(nx.SubstringFrom(eq + 1));
+            nx.KeepRange(0, eq);
           }
           else continue;
         }
-        SetExtraField(nx.a(), vy.a());
+        SetExtraField(nx.GetString(), vy.GetString());
       }
     }
 
@@ -2064,10 +2064,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       dgj = (HeaderEntry) ExtraFields.ItemAt(jep);
 
       // The first parameter starts with '?', the rest with '&'.
-      cvar.N(jep > 0 ? '&' : '?');
-      cvar.JN(dgj.GetName());
-      cvar.N('=');
-      cvar.JN(dgj.GetValue());
+      cvar.AppendChar(jep > 0 ? '&' : '?');
+      cvar.AppendEncoded(dgj.GetName());
+      cvar.AppendChar('=');
+      cvar.AppendEncoded(dgj.GetValue());
     }
   }
 
@@ -2076,28 +2076,28 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     LineReader wpo = new LineReader();
     HeaderEntry dgj = null;
 
-    wpo.Load(rawResponseHeaders.a(), "\r\n");
+    wpo.Load(rawResponseHeaders.GetString(), "\r\n");
     wpo.SetSkipEmpty(true);
 
     while (wpo.MoveNext()) {
-      cvar.M(wpo.Current());
+      cvar.Assign(wpo.Current());
 
       // A line without a colon continues the previous header and is joined with a space. Such a
       // line before any header is ignored.
-      int wz = cvar.JK(':');
+      int wz = cvar.IndexOf(':');
       if (wz >= 0) {
         dgj = new HeaderEntry();
-        dgj.SetNameFromPrefix(cvar.a(), wz);
-        cvar.JA(wz + 1);
-        cvar.C();
-        dgj.SetValue(cvar.a());
+        dgj.SetNameFromPrefix(cvar.GetString(), wz);
+        cvar.RemoveStart(wz + 1);
+        cvar.Trim();
+        dgj.SetValue(cvar.GetString());
         FormFields.Add(dgj);
       }
       else {
         if (dgj != null) {
-          cvar.C();
+          cvar.Trim();
           dgj.AppendValue(" ");
-          dgj.AppendValue(cvar.a());
+          dgj.AppendValue(cvar.GetString());
         }
       }
     }
@@ -2110,13 +2110,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     for (int i = 0; i < FormFields.Size(); i++) {
       dgj = (HeaderEntry) FormFields.ItemAt(i);
-      cvar.g(dgj.GetName());
-      cvar.g(": ");
-      cvar.g(dgj.GetValue());
-      cvar.g("\r\n");
+      cvar.Append(dgj.GetName());
+      cvar.Append(": ");
+      cvar.Append(dgj.GetValue());
+      cvar.Append("\r\n");
     }
 
-    SetOtherHeaders(cvar.a());
+    SetOtherHeaders(cvar.GetString());
   }
 
   protected internal override void SendData(string url, int method, byte[] postData, int count, bool closeAfter) {
@@ -2131,13 +2131,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // token earlier.
       nfv = !(requestKind == 0);
       if (!nfv) {
-        SetAuthorization(authToken.a());
+        SetAuthorization(authToken.GetString());
       }
 
       BuildRequestUrl(url, vy);
       ParseResponseHeaders();
       WriteHeaders();
-      SetUrl(vy.a());
+      SetUrl(vy.GetString());
       SetRequestBody(postData, 0, count);
       SendRequest(method, closeAfter);
     }
@@ -2173,32 +2173,32 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetupJsonWriter();
 
     try {
-      jsonWriter.d(result.a());
+      jsonWriter.d(result.GetString());
       jsonWriter.En();
       jsonWriter.q("/json/code");
-      cvar.C("Server Error [%s]", new object[] { base.GetText() });
+      cvar.SetFormat("Server Error [%s]", new object[] { base.GetText() });
 
       bool nfv = !base.IsDefined("/json/message") || IsNullLiteral();
       if (!nfv) {
-        cvar.M(": %s", new object[] { base.GetText() });
+        cvar.AppendFormat(": %s", new object[] { base.GetText() });
       }
     }
     catch (System.Exception) {
-      cvar.d(result.V());
+      cvar.SetBytes(result.ToBytes());
     }
 
     // The flag is true when neither token error text appears, so this branch handles expired or
     // bad tokens. The error code depends on requestKind. For kind 0 the account token is cleared,
     // so the next EnsureAuthorized signs in again. For kind 3 the part URL and token are cleared
     // so they are fetched afresh. Code 702 is the one UploadStream catches to retry a part.
-    bool isAuthError = !cvar.Jq("bad_auth_token") && !cvar.Jq("expired_auth_token");
+    bool isAuthError = !cvar.Contains("bad_auth_token") && !cvar.Contains("expired_auth_token");
     if (!isAuthError) {
       int iq = 700;
       // Kind -1 (set during Authorize2) matches no case here. A token error while signing in
       // therefore keeps code 700 and clears nothing.
       switch (requestKind) {
         case 0:
-          authToken.x();
+          authToken.Clear();
           break;
         case 1:
           iq = 701;
@@ -2207,27 +2207,27 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           iq = 702;
           break;
         case 3:
-          uploadPartAuthToken.x();
-          uploadPartUrl.x();
+          uploadPartAuthToken.Clear();
+          uploadPartUrl.Clear();
 
           iq = 702;
           break;
       }
 
-      throw new ProviderException(iq, cvar.a());
+      throw new ProviderException(iq, cvar.GetString());
     }
 
-    isAuthError = !cvar.Jq("service_unavailable") && !cvar.Jq("busy");
+    isAuthError = !cvar.Contains("service_unavailable") && !cvar.Contains("busy");
     if (!isAuthError) {
-      throw new ProviderException(702, cvar.a());
+      throw new ProviderException(702, cvar.GetString());
     }
 
-    isAuthError = !cvar.Jq("unauthorized") && !cvar.Jq("unsupported");
+    isAuthError = !cvar.Contains("unauthorized") && !cvar.Contains("unsupported");
     if (!isAuthError) {
-      throw new ProviderException(603, cvar.a());
+      throw new ProviderException(603, cvar.GetString());
     }
 
-    throw new ProviderException(600, cvar.a());
+    throw new ProviderException(600, cvar.GetString());
   }
 
 

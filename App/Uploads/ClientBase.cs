@@ -21,7 +21,7 @@ namespace App.Uploads {
 	{
 		InitializeDocument();
 		ConfigureOptions();
-		textBuffer.x();
+		textBuffer.Clear();
 	}
 	public EntryList GetNodeSet()
 	{
@@ -168,8 +168,8 @@ namespace App.Uploads {
 	protected internal bool IsXmlContent()
 	{
 		// Return true if the content is application/xml data
-		textBuffer.M(GetResponseContentType());
-		return textBuffer.Jq("application/xml");
+		textBuffer.Assign(GetResponseContentType());
+		return textBuffer.Contains("application/xml");
 	}
 
 	/// <summary>
@@ -181,10 +181,10 @@ namespace App.Uploads {
 		// Ensure config has been restored since Reset may have cleared it 
 		ConfigureOptions();
 
-		if (response.h() == 0) return;
+		if (response.Length() == 0) return;
 		
 		// Set the data for the component
-		Navigator.V(response.a());
+		Navigator.V(response.GetString());
 		Navigator.d();
 	}
 
@@ -223,14 +223,14 @@ namespace App.Uploads {
 
 	internal int CountNodes()
 	{
-		textBuffer.M(GetText());
-		return textBuffer.d();
+		textBuffer.Assign(GetText());
+		return textBuffer.ParseInt();
 	}
 
 	internal long GetLongSize()
 	{
-		textBuffer.M(GetText());
-		return textBuffer.Y();
+		textBuffer.Assign(GetText());
+		return textBuffer.ParseLong();
 	}
 
 	internal void SetIndexed(string path, int index)
@@ -267,10 +267,10 @@ namespace App.Uploads {
 		{
 			return false;
 		}
-		result.M(Navigator.t(attribute));
+		result.Assign(Navigator.t(attribute));
 		Navigator.C(savedPath);
 
-		return result.h() > 0;
+		return result.Length() > 0;
 	}
 
 	/// <summary>
@@ -284,7 +284,7 @@ namespace App.Uploads {
 		{
 			return false;
 		}
-		result.M(Navigator.j());
+		result.Assign(Navigator.j());
 		Navigator.C(savedPath);
 
 		return true;

@@ -73,10 +73,10 @@ namespace App.Uploads
         public void C(string path, string newName)
         {
             TextBuilder target = new TextBuilder();
-            target.M(path);
-            target.h(0, target.JU('/') + 1);
-            target.g(newName);
-            MoveResource(path, target.a());
+            target.Assign(path);
+            target.KeepRange(0, target.LastIndexOf('/') + 1);
+            target.Append(newName);
+            MoveResource(path, target.GetString());
         }
 
         /// <summary>

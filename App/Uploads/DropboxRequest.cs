@@ -11,7 +11,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetNodes() {
-           return folderCursor.a();
+           return folderCursor.GetString();
        }
 
        public void SetFolderCursor(string s) {
@@ -21,7 +21,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if ((TextLength(s) > 0) && (TextLength(GetChangeMarker()) > 0)) {
                SetChangeMarker("");
            }
-           folderCursor.M(s);
+           folderCursor.Assign(s);
        }
 
        public int GetCreateLinkVisibility() {
@@ -43,14 +43,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetRevisionId() {
-           return revisionId.a();
+           return revisionId.GetString();
        }
 
        public void SetRevisionId(string s) {
            // An empty value is allowed and clears the revision. Any other value must be longer
            // than "rev:" and start with it, so "rev:" on its own is rejected.
            if ((TextLength(s) > 0) && !IsRevision(s)) throw new ProviderException(202, "Invalid revision Id, must start with \"rev:\".");
-           revisionId.M(s);
+           revisionId.Assign(s);
        }
 
        public int GetListRevisionsMode() {
@@ -97,7 +97,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetChangeMarker() {
-           return changeMarker.a();
+           return changeMarker.GetString();
        }
 
        public void SetChangeMarker(string s) {
@@ -106,7 +106,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if ((TextLength(s) > 0) && (TextLength(GetNodes()) > 0)) {
                SetFolderCursor("");
            }
-           changeMarker.M(s);
+           changeMarker.Assign(s);
        }
 
        public EntryList GetHeaders() {
@@ -130,11 +130,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetFolderPath() {
-           return folderPath.a();
+           return folderPath.GetString();
        }
 
        public void SetFolderPath(string s) {
-           folderPath.M(s);
+           folderPath.Assign(s);
        }
 
        public EntryList GetResourceResults() {
@@ -142,19 +142,19 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetFileCategories() {
-           return fileCategories.a();
+           return fileCategories.GetString();
        }
 
        public void SetFileCategories(string s) {
-           fileCategories.M(s);
+           fileCategories.Assign(s);
        }
 
        public string GetFileExtensions() {
-           return fileExtensions.a();
+           return fileExtensions.GetString();
        }
 
        public void SetFileExtensions(string s) {
-           fileExtensions.M(s);
+           fileExtensions.Assign(s);
        }
 
        public int GetSearchMode() {
@@ -167,11 +167,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetSearchCursor() {
-           return searchCursor.a();
+           return searchCursor.GetString();
        }
 
        public void SetSearchCursor(string s) {
-           searchCursor.M(s);
+           searchCursor.Assign(s);
        }
 
        public bool IsSearchFilenameOnly() {
@@ -183,11 +183,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetSharedLinkCursor() {
-           return sharedLinkCursor.a();
+           return sharedLinkCursor.GetString();
        }
 
        public void SetSharedLinkCursor(string s) {
-           sharedLinkCursor.M(s);
+           sharedLinkCursor.Assign(s);
        }
 
        public EntryList GetSharedLinkResults() {
@@ -222,11 +222,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string GetUploadSessionId() {
-           return uploadSessionId.a();
+           return uploadSessionId.GetString();
        }
 
        public void SetUploadSessionId(string s) {
-           uploadSessionId.M(s);
+           uploadSessionId.Assign(s);
        }
 
        public override void ResetTransfer() {
@@ -262,24 +262,24 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                 this.allowOwnershipTransfers = ln.GetBoolValue();
             }
             else if (ln.IsNamed("ClientModifiedTime")) {
-                if (ln.IsQuery()) return clientModifiedTime.a();
-                clientModifiedTime.M(ln.GetValue());
+                if (ln.IsQuery()) return clientModifiedTime.GetString();
+                clientModifiedTime.Assign(ln.GetValue());
             }
             else if (ln.IsNamed("CreateLinkExpiration")) {
-                if (ln.IsQuery()) return this.createLinkExpiration.a();
-                this.createLinkExpiration.M(ln.GetValue());
+                if (ln.IsQuery()) return this.createLinkExpiration.GetString();
+                this.createLinkExpiration.Assign(ln.GetValue());
             }
             else if (ln.IsNamed("CreateLinkPassword")) {
-                if (ln.IsQuery()) return this.createLinkPassword.a();
-                this.createLinkPassword.M(ln.GetValue());
+                if (ln.IsQuery()) return this.createLinkPassword.GetString();
+                this.createLinkPassword.Assign(ln.GetValue());
             }
             else if (ln.IsNamed("CreateLinkVisibility")) {
                 if (ln.IsQuery()) return GetCreateLinkVisibility().ToString();
                 SetCreateLinkVisibility(ln.GetIntValue());
             }
             else if (ln.IsNamed("Endpoint")) {
-                if (ln.IsQuery()) return endpoint.a();
-                endpoint.M(ln.GetValue());
+                if (ln.IsQuery()) return endpoint.GetString();
+                endpoint.Assign(ln.GetValue());
             }
             else if (ln.IsNamed("IfRevision")) {
                 if (ln.IsQuery()) return GetRevisionId();
@@ -352,7 +352,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
      ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
 
 
-     CopyOrMove(ft.a(), tt.a(), true);
+     CopyOrMove(ft.GetString(), tt.GetString(), true);
      SetPath("/json/metadata/id");
 
      return GetText();
@@ -372,7 +372,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("path", ur.a());
+           WriteAttribute("path", ur.GetString());
            WriteBool("autorename", renameIfExists);
            this.resultWriter.EJ();
 
@@ -389,20 +389,20 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // A password is required only for visibility 2. For other visibilities, an empty value
            // is sent in its place, and any stored password is not included.
-           if ((createLinkVisibility == 2) && (createLinkPassword.h() == 0)) throw new ProviderException(202, "Must set CreateLinkPassword before calling this method when CreateLinkVisibility is set to 2.");
+           if ((createLinkVisibility == 2) && (createLinkPassword.Length() == 0)) throw new ProviderException(202, "Must set CreateLinkPassword before calling this method when CreateLinkVisibility is set to 2.");
 
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("path", ur.a());
+           WriteAttribute("path", ur.GetString());
            this.resultWriter.l("settings");
            this.resultWriter.EV();
            FormatVisibility(createLinkVisibility, ur);
-           WriteAttribute("requested_visibility", ur.a());
+           WriteAttribute("requested_visibility", ur.GetString());
            // The same builder ur is reused here. It first held the path and then the visibility
            // text, and from this line on it holds the password.
-           ur.M((createLinkVisibility == 2) ? createLinkPassword.a() : "");
-           WriteValue("link_password", ur.a(), 2);
-           WriteValue("expires", createLinkExpiration.a(), 2);
+           ur.Assign((createLinkVisibility == 2) ? createLinkPassword.GetString() : "");
+           WriteValue("link_password", ur.GetString(), 2);
+           WriteValue("expires", createLinkExpiration.GetString(), 2);
            this.resultWriter.EJ();
            this.resultWriter.EJ();
 
@@ -419,8 +419,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("path", ur.a());
-           WriteValue("parent_rev", revisionId.a(), 2);
+           WriteAttribute("path", ur.GetString());
+           WriteValue("parent_rev", revisionId.GetString(), 2);
            this.resultWriter.EJ();
 
            SendText(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.V());
@@ -431,7 +431,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
            MetadataEntry metaData = new MetadataEntry();
-           LoadMetadata(ur.a(), metaData);
+           LoadMetadata(ur.GetString(), metaData);
 
            // A folder can only be downloaded as a zip archive. Downloading one throws unless
            // AllowFolderDownloads is on, and thumbnail settings never apply to it.
@@ -444,17 +444,17 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("path", ur.a());
+           WriteAttribute("path", ur.GetString());
 
            // Thumbnail format, mode and size are written only for file thumbnails. Previews and
            // plain downloads send only the path.
            if (!isFolder && (downloadType == 1)) {
                FormatThumbnailFormat(thumbnailFormat, ur);
-               WriteAttribute("format", ur.a());
+               WriteAttribute("format", ur.GetString());
                FormatThumbnailMode(thumbnailMode, ur);
-               WriteAttribute("mode", ur.a());
+               WriteAttribute("mode", ur.GetString());
                FormatThumbnailSize(thumbnailSize, ur);
-               WriteAttribute("size", ur.a());
+               WriteAttribute("size", ur.GetString());
            }
 
            this.resultWriter.EJ();
@@ -469,14 +469,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // current name fails.
                if (isExport && (this.Headers.GetLength() > 0) && (DownloadStream == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
-                   tmp.M(".");
-                   tmp.g(metaData.GetExportAs());
-                   tmp.s();
+                   tmp.Assign(".");
+                   tmp.Append(metaData.GetExportAs());
+                   tmp.ToLower();
 
-                   inp.M(this.Headers.GetPath());
-                   inp.s();
+                   inp.Assign(this.Headers.GetPath());
+                   inp.ToLower();
 
-                   if (!inp.Jp(tmp.a())) {
+                   if (!inp.EndsWith(tmp.GetString())) {
                        this.Headers.AddExtension(".");
                        this.Headers.AddExtension(metaData.GetExportAs());
 
@@ -527,12 +527,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            
            ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
            
-           rs.M("https://api.dropboxapi.com/2/files/list_folder");
-           rs.g("/get_latest_cursor");
+           rs.Assign("https://api.dropboxapi.com/2/files/list_folder");
+           rs.Append("/get_latest_cursor");
            
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("path", ur.a());
+           WriteAttribute("path", ur.GetString());
            WriteBool("recursive", recurseSubfolders);
            WriteBool("include_deleted", includeDeleted);
            WriteBool("include_mounted_folders", includeMounted);
@@ -541,7 +541,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
            this.resultWriter.EJ();
 
-           SendText(rs.a(), 2, this.resultWriter.V());
+           SendText(rs.GetString(), 2, this.resultWriter.V());
 
            SetChangeMarker(IsDefined("/json/cursor") ? GetText() : "");
        }
@@ -552,7 +552,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
 
            MetadataEntry metaData = new MetadataEntry();
-           FetchMetadata(ur.a(), metaData);
+           FetchMetadata(ur.GetString(), metaData);
            
            // GetMetadata replaces the whole result list with this one entry.
            resources.Clear();
@@ -563,19 +563,19 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        public void ListFolderAll(string s) {
            TextBuilder ur=new TextBuilder();
            ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
-           ExecuteListRequest(0, ur.a(), "");
+           ExecuteListRequest(0, ur.GetString(), "");
        }
 
        public void ListFolderPage(string s) {
            TextBuilder ur=new TextBuilder();
            ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
-           ExecuteListRequest(1, ur.a(), "");
+           ExecuteListRequest(1, ur.GetString(), "");
        }
 
        public void ListFileRevisions(string s) {
            TextBuilder ur=new TextBuilder();
            ValidateResourcePath("FileResource", s, true, true, true, false, false, ur);
-           ExecuteListRequest(2, ur.a(), "");
+           ExecuteListRequest(2, ur.GetString(), "");
        }
 
        public void ListSharedLinks(string s) {
@@ -585,15 +585,15 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            SetupWriter();
            // A stored cursor takes precedence over the path. With neither, the body is empty and
            // no content type is sent.
-           if (this.sharedLinkCursor.h() > 0) {
+           if (this.sharedLinkCursor.Length() > 0) {
                this.resultWriter.EV();
-               WriteAttribute("cursor", this.sharedLinkCursor.a());
+               WriteAttribute("cursor", this.sharedLinkCursor.GetString());
                this.resultWriter.EJ();
            }
-           else if (ur.h() > 0)
+           else if (ur.Length() > 0)
            {
                this.resultWriter.EV();
-               WriteAttribute("path", ur.a());
+               WriteAttribute("path", ur.GetString());
                this.resultWriter.EJ();
            }
            else {
@@ -604,7 +604,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            // Earlier links are kept only when the previous call left a cursor and base.U holds.
            // The cursor check comes before the cursor is replaced below.
-           if (!base.AccumulatePages || (this.sharedLinkCursor.h() == 0)) {
+           if (!base.AccumulatePages || (this.sharedLinkCursor.Length() == 0)) {
                sharedLinks.Clear();
            }
            ParseSharedLinks();
@@ -621,7 +621,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
      ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
 
 
-     CopyOrMove(ft.a(), tt.a(), false);
+     CopyOrMove(ft.GetString(), tt.GetString(), false);
    }
 
    public String RestoreRevision(String r, String t) {
@@ -629,12 +629,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
      ValidateResourcePath("Revision", r, false, false, false, true, false, ur);
      ValidateResourcePath("ToResourcePath", t, true, false, false, false, false, tt);
 
-     ur.H(4);
+     ur.RemoveStart(4);
 
      SetupWriter();
      this.resultWriter.EV();
-     WriteAttribute("rev", ur.a());
-     WriteAttribute("path", tt.a());
+     WriteAttribute("rev", ur.GetString());
+     WriteAttribute("path", tt.GetString());
      this.resultWriter.EJ();
 
      SendText("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.V());
@@ -657,7 +657,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
    public void SearchFolder(String folderPath, String query) {
      TextBuilder ur=new TextBuilder();
      ValidateResourcePath("FolderResource", folderPath, true, true, true, false, true, ur);
-     ExecuteListRequest(3, ur.a(), query);
+     ExecuteListRequest(3, ur.GetString(), query);
    }
 
        public void SendRequest(string m, string p, string r) {
@@ -669,13 +669,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (TextLength(p) == 0) throw new ProviderException(202, "RequestPath must not be empty.");
 
            TextBuilder url = new TextBuilder();
-           url.M("https://api.dropboxapi.com/2");
+           url.Assign("https://api.dropboxapi.com/2");
 
            if (p[0] != '/') {
-               url.N('/');
+               url.AppendChar('/');
            }
 
-           url.g(p);
+           url.Append(p);
 
            // An empty body is sent without a content type.
            if (TextLength(r) == 0) {
@@ -683,7 +683,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
 
            StartDownload(false, -1, false);
-           SendText(url.a(), iMethod, r, false);
+           SendText(url.GetString(), iMethod, r, false);
            CompleteDownload(content, false);
 
            if (IsJson()) {
@@ -699,22 +699,22 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // An existing revision turns the upload into an update against that revision.
            // Otherwise, the upload overwrites only when renaming is off and bee holds; in every
            // other case it adds.
-           if (revisionId.h() > 0) {
-               md.M("update");
+           if (revisionId.Length() > 0) {
+               md.Assign("update");
            }
            else if (!renameIfExists && Overwrite) {
-               md.M("overwrite");
+               md.Assign("overwrite");
            }
            else {
-               md.M("add");
+               md.Assign("add");
            }
 
            TextBuilder url = new TextBuilder();
            // A bare id target is allowed only when the upload replaces an existing file (update or
            // overwrite), never when it adds a new one.
-           ValidateResourcePath("NewFileResource", s, true, true, !md.W("add"), false, false, url);
+           ValidateResourcePath("NewFileResource", s, true, true, !md.EqualsText("add"), false, false, url);
 
-           HandleUpload(url.a(), md.a());
+           HandleUpload(url.GetString(), md.GetString());
            SetPath("/json/id");
            return GetText();
        }
@@ -724,11 +724,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // is required.
            if (iTimeout < 30 || iTimeout > 480) throw new ProviderException(202, "Timeout must be a value in the range 30-480 (inclusive).");
 
-           if (changeMarker.h() == 0) throw new ProviderException(202, "NextChangeMarker must be populated before calling this method.");
+           if (changeMarker.Length() == 0) throw new ProviderException(202, "NextChangeMarker must be populated before calling this method.");
 
            SetupWriter();
            this.resultWriter.EV();
-           WriteAttribute("cursor", changeMarker.a());
+           WriteAttribute("cursor", changeMarker.GetString());
            WriteInt("timeout", iTimeout);
            this.resultWriter.EJ();
 
@@ -771,11 +771,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // next to a "cursor" object that holds the session id and the offset. The matching
            // extra close is at the end of this method.
            if ((commitLength > 0) && bel) {
-               if (uploadSessionId.h() == 0) throw new ProviderException(508, "UploadSessionId must be set before attempting to commit a resumable upload.");
+               if (uploadSessionId.Length() == 0) throw new ProviderException(508, "UploadSessionId must be set before attempting to commit a resumable upload.");
 
                this.resultWriter.l("cursor");
                this.resultWriter.EV();
-               WriteAttribute("session_id", uploadSessionId.a());
+               WriteAttribute("session_id", uploadSessionId.GetString());
                WriteLong("offset", commitLength);
                this.resultWriter.EJ();
 
@@ -791,7 +791,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                this.resultWriter.l("mode");
                this.resultWriter.EV();
                WriteAttribute(".tag", upMode);
-               WriteAttribute("update", revisionId.a());
+               WriteAttribute("update", revisionId.GetString());
                this.resultWriter.EJ();
            }
            else {
@@ -799,7 +799,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
 
            WriteBool("autorename", renameIfExists);
-           WriteValue("client_modified", clientModifiedTime.a(), 2);
+           WriteValue("client_modified", clientModifiedTime.GetString(), 2);
            WriteBool("mute", muteFileUploads);
            this.resultWriter.EJ();
 
@@ -807,7 +807,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                this.resultWriter.EJ();
            }
 
-           jsonObj.M(this.resultWriter.V());
+           jsonObj.Assign(this.resultWriter.V());
        }
 
 //***************************************************************************
@@ -818,40 +818,40 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void ValidateResourcePath(string sPathType, string s, bool bAllowPath, bool bAllowIdPath, bool bAllowId, bool bAllowRevision, bool bAllowEmpty, TextBuilder ur) {
            TextBuilder ftemp=new TextBuilder();
            
-           ftemp.M(s);
+           ftemp.Assign(s);
            // A single trailing '/' is dropped first. That makes "/" empty, which is valid only
            // where bAllowEmpty is set, and it turns "docs/" into "docs", which the steps below
            // turn into "/docs".
-           if ((ftemp.h() > 0) && (ftemp.JM(ftemp.h() - 1) == '/')) {
-               ftemp.h(0, ftemp.h() - 1);
+           if ((ftemp.Length() > 0) && (ftemp.CharAt(ftemp.Length() - 1) == '/')) {
+               ftemp.KeepRange(0, ftemp.Length() - 1);
            }
 
            // The accepted shapes are tried in this order: empty (only where allowed), an id
            // followed by a path, a bare id, and a revision. Any of these is copied through
            // unchanged. Only plain paths get a leading '/' added.
-           if ((bAllowEmpty && ftemp.h() == 0) || (bAllowIdPath && IsIdPath(ftemp.a())) || (bAllowId && IsId(ftemp.a())) || (bAllowRevision && IsRevision(ftemp.a()))) {
-               ur.M(ftemp.a());
+           if ((bAllowEmpty && ftemp.Length() == 0) || (bAllowIdPath && IsIdPath(ftemp.GetString())) || (bAllowId && IsId(ftemp.GetString())) || (bAllowRevision && IsRevision(ftemp.GetString()))) {
+               ur.Assign(ftemp.GetString());
                return;
            }
-           else if (bAllowPath && (ftemp.h() > 0)) {
-               if (ftemp.JM(0) != '/') {
-                   ur.M("/");
+           else if (bAllowPath && (ftemp.Length() > 0)) {
+               if (ftemp.CharAt(0) != '/') {
+                   ur.Assign("/");
                }
 
-               ur.g(ftemp.a());
+               ur.Append(ftemp.GetString());
 
                // If the prefixed text is still not a valid path (for example, it contains "id:"),
                // ur is emptied and the error below names the original input s.
-               if (IsPath(ur.a())) {
+               if (IsPath(ur.GetString())) {
                    return;
                }
                else {
-                   ur.x();
+                   ur.Clear();
                }
            }
 
-           ftemp.C("Invalid value \"%s\" provided for the '%s' parameter.", new object[] { s, sPathType });
-           throw new ProviderException(604, ftemp.a());
+           ftemp.SetFormat("Invalid value \"%s\" provided for the '%s' parameter.", new object[] { s, sPathType });
+           throw new ProviderException(604, ftemp.GetString());
        }
 
 //***************************************************************************
@@ -889,22 +889,22 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // Example: with bej = 1024 the line "Range: bytes=1024-" asks for the rest of the
                // file.
                if (StartByte > 0) {
-                   tmpDwnld.M(GetOtherHeaders());
+                   tmpDwnld.Assign(GetOtherHeaders());
                    // A copy taken before the Range line is added is put back in the finally block,
                    // so the Range header does not carry over to later requests.
-                   tmpUpld.M(GetOtherHeaders());
+                   tmpUpld.Assign(GetOtherHeaders());
 
                    // If the existing header text does not end with CRLF, one is added so the Range
                    // line starts on its own line.
-                   if (tmpDwnld.h() > 0 && !tmpDwnld.Jp("\r\n")) {
-                       tmpDwnld.g("\r\n");
+                   if (tmpDwnld.Length() > 0 && !tmpDwnld.EndsWith("\r\n")) {
+                       tmpDwnld.Append("\r\n");
                    }
 
-                   tmpDwnld.g("Range: bytes=");
-                   tmpDwnld.Y(StartByte);
-                   tmpDwnld.g("-\r\n");
+                   tmpDwnld.Append("Range: bytes=");
+                   tmpDwnld.AppendLong(StartByte);
+                   tmpDwnld.Append("-\r\n");
 
-                   SetOtherHeaders(tmpDwnld.a());
+                   SetOtherHeaders(tmpDwnld.GetString());
                }
 
                // Every request starts from a cleared flag set, so callers must set
@@ -916,7 +916,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SendText(m, 2, "", false);
            }
            finally {
-               SetOtherHeaders(tmpUpld.a());
+               SetOtherHeaders(tmpUpld.GetString());
                ResetForNewTransfer();
            }
 
@@ -1007,19 +1007,19 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // calls. Any unmatched value is sent as public.
            switch (visibility) {
                case 1:
-                   sVisibility.M("team_only");
+                   sVisibility.Assign("team_only");
                    break;
                case 2:
-                   sVisibility.M("password");
+                   sVisibility.Assign("password");
                    break;
                case 3:
-                   sVisibility.M("team_and_password");
+                   sVisibility.Assign("team_and_password");
                    break;
                case 4:
-                   sVisibility.M("shared_folder_only");
+                   sVisibility.Assign("shared_folder_only");
                    break;
                default:
-                   sVisibility.M("public");
+                   sVisibility.Assign("public");
                    break;
            }
        }
@@ -1032,10 +1032,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private void FormatListRevisionsMode(int mode, TextBuilder sListrevisionsmode) {
            if (mode == 1) {
-               sListrevisionsmode.M("path");
+               sListrevisionsmode.Assign("path");
            }
            else if (mode == 2) {
-               sListrevisionsmode.M("id");
+               sListrevisionsmode.Assign("id");
            }
            else throw new ProviderException(508, "Invalid list revisions mode.");
        }
@@ -1047,8 +1047,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param status integer value
 //***************************************************************************
        private void FormatFileStatus(int status, TextBuilder sFilestatus) {
-           if (status == 1) sFilestatus.M("deleted");
-           else sFilestatus.M("active");
+           if (status == 1) sFilestatus.Assign("deleted");
+           else sFilestatus.Assign("active");
        }
 
 //***************************************************************************
@@ -1075,8 +1075,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param format integer value
 //***************************************************************************
        private void FormatThumbnailFormat(int format, TextBuilder sFormat) {
-           if (format == 1) sFormat.M("png");
-           else sFormat.M("jpeg");
+           if (format == 1) sFormat.Assign("png");
+           else sFormat.Assign("jpeg");
        }
 
 //***************************************************************************
@@ -1088,13 +1088,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void FormatThumbnailMode(int mode, TextBuilder sMode) {
            switch (mode) {
                case 1:
-                   sMode.M("bestfit");
+                   sMode.Assign("bestfit");
                    break;
                case 2:
-                   sMode.M("fitone_bestfit");
+                   sMode.Assign("fitone_bestfit");
                    break;
                default:
-                   sMode.M("strict");
+                   sMode.Assign("strict");
                    break;
            }
        }
@@ -1110,31 +1110,31 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // ResetState.
            switch (size) {
                case 0:
-                   sSize.M("w32h32");
+                   sSize.Assign("w32h32");
                    break;
                case 2:
-                   sSize.M("w128h128");
+                   sSize.Assign("w128h128");
                    break;
                case 3:
-                   sSize.M("w256h256");
+                   sSize.Assign("w256h256");
                    break;
                case 4:
-                   sSize.M("w480h320");
+                   sSize.Assign("w480h320");
                    break;
                case 5:
-                   sSize.M("w640h480");
+                   sSize.Assign("w640h480");
                    break;
                case 6:
-                   sSize.M("w960h640");
+                   sSize.Assign("w960h640");
                    break;
                case 7:
-                   sSize.M("w1024h768");
+                   sSize.Assign("w1024h768");
                    break;
                case 8:
-                   sSize.M("w2048h1536");
+                   sSize.Assign("w2048h1536");
                    break;
                default:
-                   sSize.M("w64h64");
+                   sSize.Assign("w64h64");
                    break;
            }
        }
@@ -1218,22 +1218,22 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    // page cursor and otherwise falls back to the change marker, which asks only
                    // for changes made since that marker.
                    if (requestType == 1) {
-                       isCursoredRequest = folderPath.h() > 0;
-                       cursorId.JR(folderPath);
+                       isCursoredRequest = folderPath.Length() > 0;
+                       cursorId.CopyFrom(folderPath);
                    }
                    else {
-                       isCursoredRequest = folderCursor.h() > 0;
-                       cursorId.JR(isCursoredRequest ? folderCursor : changeMarker);
+                       isCursoredRequest = folderCursor.Length() > 0;
+                       cursorId.CopyFrom(isCursoredRequest ? folderCursor : changeMarker);
                    }
                    
-                   url.M("https://api.dropboxapi.com/2/files/list_folder");
+                   url.Assign("https://api.dropboxapi.com/2/files/list_folder");
                    
                    // A cursor takes the place of all listing options: the continue endpoint
                    // receives only the cursor, so path, recursion and limit settings have no
                    // effect on that request.
-                   if (cursorId.h() > 0) {
-                       url.g("/continue");
-                       WriteAttribute("cursor", cursorId.a());
+                   if (cursorId.Length() > 0) {
+                       url.Append("/continue");
+                       WriteAttribute("cursor", cursorId.GetString());
                    }
                    else {
                        WriteAttribute("path", path);
@@ -1255,10 +1255,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                        useMode = listRevisionsMode;
                    else useMode = IsId(path) ? 2 : 1;
                    
-                   url.M("https://api.dropboxapi.com/2/files/list_revisions");
+                   url.Assign("https://api.dropboxapi.com/2/files/list_revisions");
                    FormatListRevisionsMode(useMode, tmp);
                    WriteAttribute("path", path);
-                   WriteAttribute("mode", tmp.a());
+                   WriteAttribute("mode", tmp.GetString());
                    if (maxRevisionResults > 0) {
                        WriteInt("limit", maxRevisionResults);
                    }
@@ -1267,25 +1267,25 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                case 3:
                    // A stored search cursor wins over the query and the folder, so a new search
                    // needs the cursor cleared first.
-                   if (searchCursor.h() > 0) {
+                   if (searchCursor.Length() > 0) {
                        isCursoredRequest = true;
-                       url.M("https://api.dropboxapi.com/2/files/search/continue_v2");
-                       WriteAttribute("cursor", searchCursor.a());
+                       url.Assign("https://api.dropboxapi.com/2/files/search/continue_v2");
+                       WriteAttribute("cursor", searchCursor.GetString());
                    }
                    else {
                        StringList tmpList=new StringList();
                        
-                       url.M("https://api.dropboxapi.com/2/files/search_v2");
+                       url.Assign("https://api.dropboxapi.com/2/files/search_v2");
                        WriteAttribute("query", id);
                        this.resultWriter.l("options");
                        this.resultWriter.EV();
                        WriteValue("path", path, 2);
                        FormatFileStatus(searchMode, tmp);
-                       WriteAttribute("file_status", tmp.a());
+                       WriteAttribute("file_status", tmp.GetString());
                        WriteBool("filename_only", searchFilenameOnly);
-                       SplitList(fileCategories.a(), ",", tmpList);
+                       SplitList(fileCategories.GetString(), ",", tmpList);
                        WriteNamedArray("file_categories", tmpList, 2);
-                       SplitList(fileExtensions.a(), ",", tmpList);
+                       SplitList(fileExtensions.GetString(), ",", tmpList);
                        WriteNamedArray("file_extensions", tmpList, 2);
                        // A value of -1 leaves out max_results, so the service applies its own
                        // default.
@@ -1298,7 +1298,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
            this.resultWriter.EJ();
 
-           SendText(url.a(), 2, this.resultWriter.V());
+           SendText(url.GetString(), 2, this.resultWriter.V());
 
            // Earlier results are kept only when the same list type is continued through a cursor
            // and base.U holds. lastRequestType starts at -1, so the first list call after a reset
@@ -1452,8 +1452,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            while (offset <= rev) {
                MetadataEntry metaDataEntry = new MetadataEntry();
 
-               url.C(isSearchResultSet ? "/json/matches/[%d]/metadata/metadata" : "/json/entries/[%d]", new object[] { offset });
-               ParseMetadata(url.a(), metaDataEntry);
+               url.SetFormat(isSearchResultSet ? "/json/matches/[%d]/metadata/metadata" : "/json/entries/[%d]", new object[] { offset });
+               ParseMetadata(url.GetString(), metaDataEntry);
 
                if (isDeleted) {
                    metaDataEntry.SetDeleted(true);
@@ -1479,10 +1479,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            bool isFile = true;
 
            if (IsDefinedPair(path, "/.tag")) {
-               tmp.M(GetText());
+               tmp.Assign(GetText());
 
-               metaData.SetDeleted(tmp.W("deleted"));
-               isFile = !tmp.W("folder");
+               metaData.SetDeleted(tmp.EqualsText("deleted"));
+               isFile = !tmp.EqualsText("folder");
            }
 
            metaData.SetResourceType(isFile ? 0 : 1);
@@ -1543,11 +1543,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    // The "rev:" prefix is added so the stored value can be passed back to
                    // SetRevisionId. An empty rev gives only the 4 prefix characters and is not
                    // stored.
-                   tmp.M("rev:");
-                   tmp.g(GetText());
+                   tmp.Assign("rev:");
+                   tmp.Append(GetText());
                    
-                   if (tmp.h() > 4) {
-                       metaData.SetRev(tmp.a());
+                   if (tmp.Length() > 4) {
+                       metaData.SetRev(tmp.GetString());
                    }
                }
                if (IsDefinedPair(path, "/size")) {
@@ -1570,8 +1570,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            {
                SharedLinkEntry linkEntry = new SharedLinkEntry();
 
-               url.C("/json/links/[%d]", new object[] { offset });
-               ParseSharedLink(url.a(), linkEntry);
+               url.SetFormat("/json/links/[%d]", new object[] { offset });
+               ParseSharedLink(url.GetString(), linkEntry);
 
                sharedLinks.Add(linkEntry);
                FireSharedLinkList(linkEntry.GetType(), linkEntry.GetId(), linkEntry.GetName(), linkEntry.GetPath(), linkEntry.GetVisibility(), linkEntry.GetExpiresFlag(), linkEntry.GetUrl());
@@ -1626,20 +1626,20 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param ResourcePath to resolve if neccessary
 //***************************************************************************
        private void ResolveParentPath(TextBuilder ResourcePath) {
-           if (!IsIdPath(ResourcePath.a())) {
+           if (!IsIdPath(ResourcePath.GetString())) {
                return;
            }
 
            TextBuilder tmpUrl=new TextBuilder();
            MetadataEntry tmpMData=new MetadataEntry();
 
-           tmpUrl.M(ResourcePath.a());
+           tmpUrl.Assign(ResourcePath.GetString());
            // Example: "id:abc/sub/new" is cut at its first '/' to give "id:abc". The metadata for
            // that id is fetched, and its path from r() replaces the id part of the full text.
-           tmpUrl.h(0, tmpUrl.JK('/'));
+           tmpUrl.KeepRange(0, tmpUrl.IndexOf('/'));
 
-           FetchMetadata(tmpUrl.a(), tmpMData);
-           ResourcePath.j(tmpUrl.a(), tmpMData.GetId());
+           FetchMetadata(tmpUrl.GetString(), tmpMData);
+           ResourcePath.Replace(tmpUrl.GetString(), tmpMData.GetId());
        }
 
        
@@ -1654,7 +1654,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void HandleUpload(string resource, string mode) {
            // To resume a chunked upload, the caller must supply the session id that the earlier
            // chunks were sent under.
-           if (bel && StartByte > 0 && uploadSessionId.h() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
+           if (bel && StartByte > 0 && uploadSessionId.Length() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
 
            CheckLocalFileReadable();
 
@@ -1667,10 +1667,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // removes the file only if it was created.
            if ((commitLength > 0 || UploadStream != null) && HasEncryptionInput()) {
                LoadTempFileText(tmpFile);
-               ProcessEncryption(tmpFile.a(), true, content, UploadStream);
+               ProcessEncryption(tmpFile.GetString(), true, content, UploadStream);
 
                inited = true;
-               commitLength = GetRemoteFileSize(tmpFile.a());
+               commitLength = GetRemoteFileSize(tmpFile.GetString());
            }
 
            TextBuilder tmpContentType=new TextBuilder(), fStream=new TextBuilder();
@@ -1679,8 +1679,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // The content type, the extra header text and the timeout are saved before the upload
            // changes them. All three are restored in the finally block, even when the upload
            // fails.
-           tmpContentType.M(GetContentType());
-           fStream.M(GetOtherHeaders());
+           tmpContentType.Assign(GetContentType());
+           fStream.Assign(GetOtherHeaders());
 
            origTimeout = GetFollowRedirects();
            try {
@@ -1695,28 +1695,28 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // commit offset.
                if (commitLength > 0 && bel) {
                    SetFollowRedirects(0);
-                   UploadFragments(commitLength, content, tmpFile.a());
+                   UploadFragments(commitLength, content, tmpFile.GetString());
 
                    BuildUploadArgs(resource, mode, commitLength, jsonObj);
-                   SetExtraField("arg", jsonObj.a());
+                   SetExtraField("arg", jsonObj.GetString());
 
                    SendText("https://content.dropboxapi.com/2/files/upload_session/finish", 2, "");
                    // Once the finish call succeeds, the session is closed, so the stored id is
                    // cleared to stop it from being reused.
-                   uploadSessionId.x();
+                   uploadSessionId.Clear();
                }
                else {
                    BuildUploadArgs(resource, mode, commitLength, jsonObj);
 
-                   SetExtraField("arg", jsonObj.a());
-                   SendUploadData(commitLength, tmpFile.a());
+                   SetExtraField("arg", jsonObj.GetString());
+                   SendUploadData(commitLength, tmpFile.GetString());
                }
            }
            finally {
-               if (inited) DeleteLocalFile(tmpFile.a());
+               if (inited) DeleteLocalFile(tmpFile.GetString());
 
-               Tz(tmpContentType.a());
-               SetOtherHeaders(fStream.a());
+               Tz(tmpContentType.GetString());
+               SetOtherHeaders(fStream.GetString());
                SetFollowRedirects(origTimeout);
 
                beq = false;
@@ -1757,21 +1757,21 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        protected internal override void OnFragmentWritten(ByteBuffer b, long totalLength) {
            // The first chunk opens a session and carries no arg header. Every later chunk is
            // appended under the stored session id at offset bej.
-           if (uploadSessionId.h() != 0) {
+           if (uploadSessionId.Length() != 0) {
                TextBuilder tmpArg = new TextBuilder();
-               tmpArg.C("{\"cursor\":{\"session_id\":\"%s\",\"offset\":%lld}}", new object[] { uploadSessionId.a(), StartByte });
+               tmpArg.SetFormat("{\"cursor\":{\"session_id\":\"%s\",\"offset\":%lld}}", new object[] { uploadSessionId.GetString(), StartByte });
                
-               SetExtraField("arg", tmpArg.a());
+               SetExtraField("arg", tmpArg.GetString());
            }
 
-           SendRequestBody(uploadSessionId.h() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.ToArray(), b.GetLength(), uploadSessionId.h() == 0);
+           SendRequestBody(uploadSessionId.Length() == 0 ? "https://content.dropboxapi.com/2/files/upload_session/start" : "https://content.dropboxapi.com/2/files/upload_session/append_v2", 2, b.ToArray(), b.GetLength(), uploadSessionId.Length() == 0);
 
-           if (uploadSessionId.h() == 0) {
+           if (uploadSessionId.Length() == 0) {
                // A start call that returns no session id would leave later chunks with nowhere to
                // go, so the upload stops here.
                if (!IsDefined("/json/session_id")) throw new ProviderException(600, "Failed to create upload session.");
 
-               uploadSessionId.M(GetText());
+               uploadSessionId.Assign(GetText());
            }
 
            // The offset grows by each chunk's length. Example: with 4 MB chunks, the appends go
@@ -1785,12 +1785,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @param GET params
 //***************************************************************************
        private void BuildRequestUrl(string APIRequest, TextBuilder APIHeaders) {
-           APIHeaders.M(APIRequest);
-           APIHeaders.I();
+           APIHeaders.Assign(APIRequest);
+           APIHeaders.Trim();
 
            // With an Endpoint set (e.g. a local stand-in), it takes the place of the Dropbox host.
-           if (endpoint.h() > 0 && APIHeaders.Jq(".dropboxapi.com/")) {
-               APIHeaders.M(endpoint.a() + APIHeaders.a().Substring(APIHeaders.a().IndexOf('/', 8)));
+           if (endpoint.Length() > 0 && APIHeaders.Contains(".dropboxapi.com/")) {
+               APIHeaders.Assign(endpoint.GetString() + APIHeaders.GetString().Substring(APIHeaders.GetString().IndexOf('/', 8)));
            }
 
            // With skipHeaders set, only the bare request text is copied, and neither custom
@@ -1802,7 +1802,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SetExtraField(temp.GetName(), temp.GetValue());
            }
 
-           int qIndex = APIHeaders.JK('?');
+           int qIndex = APIHeaders.IndexOf('?');
 
            //Unify APIRequest
            if (qIndex > -1) {
@@ -1810,27 +1810,27 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                TextBuilder nvPair = new TextBuilder();
                TextBuilder nvValue = new TextBuilder();
 
-               SplitList(APIHeaders.JE(qIndex + 1), "&", strList);
-               APIHeaders.h(0, qIndex);
+               SplitList(APIHeaders.SubstringFrom(qIndex + 1), "&", strList);
+               APIHeaders.KeepRange(0, qIndex);
 
                for (int i = 0; i < strList.Size(); ++i) {
-                   nvPair.M(strList.ItemAt(i));
+                   nvPair.Assign(strList.ItemAt(i));
 
-                   int eqIndex = nvPair.JK('=');
+                   int eqIndex = nvPair.IndexOf('=');
 
                    // A pair without '=' or ending in '=' is passed on with an empty value. A pair
                    // that starts with '=' has no name and is skipped. Example: "a=1&b&=x" gives
                    // a=1 and b with an empty value.
-                   if (eqIndex < 0 || eqIndex >= nvPair.h() - 1) {
-                       nvValue.x();
+                   if (eqIndex < 0 || eqIndex >= nvPair.Length() - 1) {
+                       nvValue.Clear();
                    }
                    else if(eqIndex > 0) {
-                       nvValue.M(nvPair.JE(eqIndex + 1));
-                       nvPair.h(0, eqIndex);
+                       nvValue.Assign(nvPair.SubstringFrom(eqIndex + 1));
+                       nvPair.KeepRange(0, eqIndex);
                    }
                    else continue;
 
-                   SetExtraField(nvPair.a(), nvValue.a());
+                   SetExtraField(nvPair.GetString(), nvValue.GetString());
                }
            }
 
@@ -1838,10 +1838,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            for (int i = 0; i < base.ExtraFields.Size(); ++i) {
                HeaderEntry tmpQP = (HeaderEntry)base.ExtraFields.ItemAt(i);
 
-               APIHeaders.N(i > 0 ? '&' : '?');
-               APIHeaders.JN(tmpQP.GetName());
-               APIHeaders.N('=');
-               APIHeaders.JN(tmpQP.GetValue());
+               APIHeaders.AppendChar(i > 0 ? '&' : '?');
+               APIHeaders.AppendEncoded(tmpQP.GetName());
+               APIHeaders.AppendChar('=');
+               APIHeaders.AppendEncoded(tmpQP.GetValue());
            }
        }
 
@@ -1865,28 +1865,28 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // Each is put back in the finally block, but only when the saved copy was
                // non-empty.
                if (noAuthorization) {
-                   temp2.M(GetAuthorization());
+                   temp2.Assign(GetAuthorization());
                    SetAuthorization("");
                }
 
                if (noContentType) {
-                   tempType.M(GetContentType());
+                   tempType.Assign(GetContentType());
                    Tz("");
                }
 
                BuildRequestUrl(m, temp);
-               SetUrl(temp.a());
+               SetUrl(temp.GetString());
 
                SetRequestBody(s, 0, bLength);
                SendRequest(rType, WebRequest);
            }
            finally {
-               if (temp2.h() > 0) {
-                   SetAuthorization(temp2.a());
+               if (temp2.Length() > 0) {
+                   SetAuthorization(temp2.GetString());
                }
 
-               if (tempType.h() > 0) {
-                   Tz(tempType.a());
+               if (tempType.Length() > 0) {
+                   Tz(tempType.GetString());
                }
 
                // While beq is set, wt() is not called here. Multi-step operations set beq around
@@ -1916,28 +1916,28 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupJsonWriter();
            try {
-               jsonWriter.d(resBody.a());
+               jsonWriter.d(resBody.GetString());
                jsonWriter.En();
                jsonWriter.q("/json/error/.tag");
-               errorMessage.C("Server Error [%s]", new object[] { GetText() });
+               errorMessage.SetFormat("Server Error [%s]", new object[] { GetText() });
                if (IsDefined("/json/user_message")) {
-                   errorMessage.M(": %s", new object[] { GetText() });
+                   errorMessage.AppendFormat(": %s", new object[] { GetText() });
                }
                else if (IsDefined("/json/error_summary")) {
-                   errorMessage.M(": %s", new object[] { GetText() });
-                   errorMessage.JL('.');
+                   errorMessage.AppendFormat(": %s", new object[] { GetText() });
+                   errorMessage.TrimChar('.');
                }
            }
            catch (System.Exception)
            {
-               errorMessage.d(resBody.V());
+               errorMessage.SetBytes(resBody.ToBytes());
            }
 
            // An invalid or expired token gives code 603 so callers can tell it apart from other
            // server errors, which give 600.
-           if (errorMessage.Jq("invalid_access_token") || errorMessage.Jq("expired_access_token"))
-               throw new ProviderException(603, errorMessage.a());
-           else throw new ProviderException(600, errorMessage.a());
+           if (errorMessage.Contains("invalid_access_token") || errorMessage.Contains("expired_access_token"))
+               throw new ProviderException(603, errorMessage.GetString());
+           else throw new ProviderException(600, errorMessage.GetString());
        }
 
        
@@ -2047,22 +2047,22 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
       Tz("application/json");
 
       accountInfo.Clear();
-      folderCursor.x();
-      createLinkExpiration.x();
-      createLinkPassword.x();
-      revisionId.x();
-      changeMarker.x();
+      folderCursor.Clear();
+      createLinkExpiration.Clear();
+      createLinkPassword.Clear();
+      revisionId.Clear();
+      changeMarker.Clear();
       headers.Clear();
       resources.Clear();
       content.Clear();
-      folderPath.x();
-      fileCategories.x();
-      fileExtensions.x();
-      searchCursor.x();
+      folderPath.Clear();
+      fileCategories.Clear();
+      fileExtensions.Clear();
+      searchCursor.Clear();
       sharedLinks.Clear();
-      sharedLinkCursor.x();
-      clientModifiedTime.x();
-      uploadSessionId.x();
+      sharedLinkCursor.Clear();
+      clientModifiedTime.Clear();
+      uploadSessionId.Clear();
 
     }
     

@@ -85,23 +85,23 @@ namespace App.Uploads
 
 		public string AccountId()
 		{
-			return accountId.a();
+			return accountId.GetString();
 		}
 
 		public void SetAccountId(string value)
 		{
-			accountId.M(value);
-			accountId.C();
+			accountId.Assign(value);
+			accountId.Trim();
 		}
 
 		public string GetRawResponseHeaders()
 		{
-			return rawHeaders.a();
+			return rawHeaders.GetString();
 		}
 
 		public void SetRawResponseHeaders(string value)
 		{
-			rawHeaders.M(value);
+			rawHeaders.Assign(value);
 		}
 
 		public byte[] ReadPayload()
@@ -116,7 +116,7 @@ namespace App.Uploads
 
 		public string GetBaseUrl()
 		{
-			return baseUrl.a();
+			return baseUrl.GetString();
 		}
 
 		/// <summary>
@@ -125,52 +125,52 @@ namespace App.Uploads
 		/// </summary>
 		public void SetBaseUrl(string value)
 		{
-			baseUrl.M(value);
-			baseUrl.I();
-			if (baseUrl.Jp("/"))
+			baseUrl.Assign(value);
+			baseUrl.Trim();
+			if (baseUrl.EndsWith("/"))
 			{
-				baseUrl.h(0, baseUrl.h() - 1);
+				baseUrl.KeepRange(0, baseUrl.Length() - 1);
 			}
 		}
 
 		public byte[] GetResponseBytes()
 		{
-			return Codec.cZ(responseText.a());
+			return Codec.cZ(responseText.GetString());
 		}
 
 		public string GetJobMarker()
 		{
-			return jobMarker.a();
+			return jobMarker.GetString();
 		}
 
 		public void SetJobMarker(string value)
 		{
-			jobMarker.M(value);
+			jobMarker.Assign(value);
 		}
 
 		public string GetUploadMarker()
 		{
-			return uploadMarker.a();
+			return uploadMarker.GetString();
 		}
 
 		public void SetUploadMarker(string value)
 		{
-			uploadMarker.M(value);
+			uploadMarker.Assign(value);
 		}
 
 		public string GetPartMarker()
 		{
-			return partMarker.a();
+			return partMarker.GetString();
 		}
 
 		public void SetPartMarker(string value)
 		{
-			partMarker.M(value);
+			partMarker.Assign(value);
 		}
 
 		public string GetRegion()
 		{
-			return region.a();
+			return region.GetString();
 		}
 
 		/// <summary>
@@ -179,30 +179,30 @@ namespace App.Uploads
 		/// </summary>
 		public void SetRegion(string value)
 		{
-			region.M(value);
-			region.F();
-			bool matches = region.h() == 0;
+			region.Assign(value);
+			region.ToLower();
+			bool matches = region.Length() == 0;
 			if (matches)
 			{
-				region.M("us-east-1");
+				region.Assign("us-east-1");
 			}
-			matches = region.W("eu");
+			matches = region.EqualsText("eu");
 			if (matches)
 			{
-				region.M("eu-west-1");
+				region.Assign("eu-west-1");
 			}
 			UpdateBaseUrl();
 		}
 
 		public string GetAccessKey()
 		{
-			return accessKey.a();
+			return accessKey.GetString();
 		}
 
 		public void SetAccessKey(string value)
 		{
-			accessKey.M(value);
-			accessKey.C();
+			accessKey.Assign(value);
+			accessKey.Trim();
 		}
 
 		public bool GetUseSsl()
@@ -223,12 +223,12 @@ namespace App.Uploads
 
 		public string GetVaultMarker()
 		{
-			return vaultMarker.a();
+			return vaultMarker.GetString();
 		}
 
 		public void SetVaultMarker(string value)
 		{
-			vaultMarker.M(value);
+			vaultMarker.Assign(value);
 		}
 
 		//Constructors/Finalizers
@@ -274,27 +274,27 @@ namespace App.Uploads
 			parts.Clear();
 			vaults.Clear();
 			notificationConfig.Clear();
-			requestId.x();
+			requestId.Clear();
 			payload.Clear();
-			responseText.x();
-			vaultMarker.x();
-			jobMarker.x();
-			partMarker.x();
-			uploadMarker.x();
-			archiveId.x();
-			snsTopic.x();
-			vaultName.x();
-			archiveDescription.x();
-			treeHash.x();
-			uploadId.x();
-			jobId.x();
-			retrievalByteRange.x();
-			outputByteRange.x();
-			jobDescription.x();
-			location.x();
-			rawHeaders.x();
-			accountId.x();
-			accessKey.x();
+			responseText.Clear();
+			vaultMarker.Clear();
+			jobMarker.Clear();
+			partMarker.Clear();
+			uploadMarker.Clear();
+			archiveId.Clear();
+			snsTopic.Clear();
+			vaultName.Clear();
+			archiveDescription.Clear();
+			treeHash.Clear();
+			uploadId.Clear();
+			jobId.Clear();
+			retrievalByteRange.Clear();
+			outputByteRange.Clear();
+			jobDescription.Clear();
+			location.Clear();
+			rawHeaders.Clear();
+			accountId.Clear();
+			accessKey.Clear();
 			SetRegion("us-east-1");
 			SetBufferSize(64000);
 			SetFollowRedirects(1);
@@ -309,11 +309,11 @@ namespace App.Uploads
 		{
 			if(property.IsNamed("RequestId") && property.IsQuery())
 			{
-				return requestId.a();
+				return requestId.GetString();
 			}
 			if(property.IsNamed("LocationURI") && property.IsQuery())
 			{
-				return location.a();
+				return location.GetString();
 			}
 			if(property.IsNamed("IsVaultPaged") && property.IsQuery())
 			{
@@ -357,20 +357,20 @@ namespace App.Uploads
 			}
 			if(property.IsNamed("JobRetrievalByteRange"))
 			{
-				if(property.IsQuery()) return retrievalByteRange.a();
-				retrievalByteRange.M(property.GetValue());
+				if(property.IsQuery()) return retrievalByteRange.GetString();
+				retrievalByteRange.Assign(property.GetValue());
 				return "";
 			}
 			if(property.IsNamed("JobOutputByteRange"))
 			{
-				if(property.IsQuery()) return outputByteRange.a();
-				outputByteRange.M(property.GetValue());
+				if(property.IsQuery()) return outputByteRange.GetString();
+				outputByteRange.Assign(property.GetValue());
 				return "";
 			}
 			if(property.IsNamed("JobDescription"))
 			{
-				if(property.IsQuery()) return jobDescription.a();
-				jobDescription.M(property.GetValue());
+				if(property.IsQuery()) return jobDescription.GetString();
+				jobDescription.Assign(property.GetValue());
 				return "";
 			}
 			if(property.IsNamed("JobInventoryFormat"))
@@ -431,8 +431,8 @@ namespace App.Uploads
 		public void AbortMultipartUpload(string vault, string multipartUploadId)
 		{
 			operation = 16;
-			vaultName.M(vault);
-			uploadId.M(multipartUploadId);
+			vaultName.Assign(vault);
+			uploadId.Assign(multipartUploadId);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -441,12 +441,12 @@ namespace App.Uploads
 		{
 			string result = "";
 			operation = 15;
-			vaultName.M(vault);
-			uploadId.M(multipartUploadId);
+			vaultName.Assign(vault);
+			uploadId.Assign(multipartUploadId);
 			ValidateVaultName(vault);
 			CollectPartHashes();
 			SendRequest();
-			result = archiveId.a();
+			result = archiveId.GetString();
 			return result;
 		}
 
@@ -455,19 +455,19 @@ namespace App.Uploads
 			string result = "";
 			operation = 10;
 			jobType = type;
-			vaultName.M(vault);
-			archiveId.M(archive);
-			snsTopic.M(topic);
+			vaultName.Assign(vault);
+			archiveId.Assign(archive);
+			snsTopic.Assign(topic);
 			ValidateVaultName(vault);
 			SendRequest();
-			result = jobId.a();
+			result = jobId.GetString();
 			return result;
 		}
 
 		public void CreateVault(string vault)
 		{
 			operation = 1;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -475,8 +475,8 @@ namespace App.Uploads
 		public void DeleteArchive(string vault, string archive)
 		{
 			operation = 9;
-			vaultName.M(vault);
-			archiveId.M(archive);
+			vaultName.Assign(vault);
+			archiveId.Assign(archive);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -484,7 +484,7 @@ namespace App.Uploads
 		public void DeleteVaultNotifications(string vault)
 		{
 			operation = 7;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -492,7 +492,7 @@ namespace App.Uploads
 		public void DeleteVault(string vault)
 		{
 			operation = 2;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -500,8 +500,8 @@ namespace App.Uploads
 		public void DescribeJob(string vault, string job)
 		{
 			operation = 11;
-			vaultName.M(vault);
-			jobId.M(job);
+			vaultName.Assign(vault);
+			jobId.Assign(job);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -514,8 +514,8 @@ namespace App.Uploads
 		public void GetJobOutput(string vault, string job)
 		{
 			operation = 12;
-			vaultName.M(vault);
-			jobId.M(job);
+			vaultName.Assign(vault);
+			jobId.Assign(job);
 			ValidateVaultName(vault);
 			StartDownload(true);
 			payload.Clear();
@@ -528,20 +528,20 @@ namespace App.Uploads
 				ResetForNewTransfer();
 			}
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(FindHeaderValue("Content-Type"));
-			bool isBinary = contentType.Jq("application/octet-stream");
+			contentType.Assign(FindHeaderValue("Content-Type"));
+			bool isBinary = contentType.Contains("application/octet-stream");
 			if(isBinary)
 			{
-				treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
+				treeHash.Assign(FindHeaderValue("x-amz-sha256-tree-hash"));
 			}
-			if(false == (DownloadTempFile.h() > 0 || DownloadStream != null))
+			if(false == (DownloadTempFile.Length() > 0 || DownloadStream != null))
 			{
 				if(base.Headers.GetLength() > 0)
 				{
 					EnsureLocalFileExists();
 					if(isBinary)
 					{
-						responseText.x();
+						responseText.Clear();
 					}
 					else
 					{
@@ -551,20 +551,20 @@ namespace App.Uploads
 			}
 			// When bdy is set, the result goes to that target rather than staying in memory. It is
 			// then cleared so the next call does not reuse it.
-			if(DownloadTempFile.h() > 0)
+			if(DownloadTempFile.Length() > 0)
 			{
 				payload.Clear();
-				responseText.x();
-				ProcessEncryption(DownloadTempFile.a(), false, payload, null);
-				DeleteLocalFile(DownloadTempFile.a());
-				DownloadTempFile.x();
+				responseText.Clear();
+				ProcessEncryption(DownloadTempFile.GetString(), false, payload, null);
+				DeleteLocalFile(DownloadTempFile.GetString());
+				DownloadTempFile.Clear();
 			}
 		}
 
 		public void GetVaultNotifications(string vault)
 		{
 			operation = 6;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -572,14 +572,14 @@ namespace App.Uploads
 		public void DescribeVault(string vault)
 		{
 			operation = 3;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			SendRequest();
 		}
 
 		public void ListJobs(string vault)
 		{
 			operation = 13;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -587,7 +587,7 @@ namespace App.Uploads
 		public void ListMultipartUploads(string vault)
 		{
 			operation = 18;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -595,8 +595,8 @@ namespace App.Uploads
 		public void ListParts(string vault, string multipartUploadId)
 		{
 			operation = 17;
-			vaultName.M(vault);
-			uploadId.M(multipartUploadId);
+			vaultName.Assign(vault);
+			uploadId.Assign(multipartUploadId);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
@@ -610,7 +610,7 @@ namespace App.Uploads
 		public void SetVaultNotifications(string vault)
 		{
 			operation = 5;
-			vaultName.M(vault);
+			vaultName.Assign(vault);
 			ValidateVaultName(vault);
 			ValidateSnsTopic();
 			SendRequest();
@@ -626,11 +626,11 @@ namespace App.Uploads
 			operation = 14;
 			archiveSize = 0;
 			partHashes.RemoveAll();
-			vaultName.M(vault);
-			archiveDescription.M(description);
+			vaultName.Assign(vault);
+			archiveDescription.Assign(description);
 			ValidateVaultName(vault);
 			SendRequest();
-			result = uploadId.a();
+			result = uploadId.GetString();
 			return result;
 		}
 
@@ -638,11 +638,11 @@ namespace App.Uploads
 		{
 			string result = "";
 			operation = 8;
-			vaultName.M(vault);
-			archiveDescription.M(description);
+			vaultName.Assign(vault);
+			archiveDescription.Assign(description);
 			ValidateVaultName(vault);
 			SendRequest();
-			result = archiveId.a();
+			result = archiveId.GetString();
 			return result;
 		}
 
@@ -658,17 +658,17 @@ namespace App.Uploads
 			}
 			operation = 19;
 			partNumber = part;
-			vaultName.M(vault);
-			uploadId.M(multipartUploadId);
+			vaultName.Assign(vault);
+			uploadId.Assign(multipartUploadId);
 			ValidateVaultName(vault);
 			SendRequest();
 		}
 
 		private string UrlEncode(string value)
 		{
-			ScratchBuffer.x();
+			ScratchBuffer.Clear();
 			SignatureBuilder.UriEncodeInto(value, ScratchBuffer);
-			return ScratchBuffer.a();
+			return ScratchBuffer.GetString();
 		}
 
 		private void ComputeTreeHashFromParts(TextBuilder output)
@@ -676,7 +676,7 @@ namespace App.Uploads
 			TextBuilder hashes = new TextBuilder();
 			for(int i = 0; i < partHashes.Size(); i++)
 			{
-				hashes.v(partHashes.ItemAt(i), partHashes.LengthAt(i));
+				hashes.AppendPart(partHashes.ItemAt(i), partHashes.LengthAt(i));
 			}
 			this.CombineHashes(hashes, output, true);
 		}
@@ -694,20 +694,20 @@ namespace App.Uploads
 			TextBuilder chunk = new TextBuilder();
 
 			int chunkSize = 1048576;
-			remaining.y(data.a(), data.h());
-			while(remaining.h() > 0)
+			remaining.AssignPart(data.GetString(), data.Length());
+			while(remaining.Length() > 0)
 			{
-				int length = remaining.h() > chunkSize ? chunkSize : remaining.h();
-				chunk.y(remaining.a(), length);
+				int length = remaining.Length() > chunkSize ? chunkSize : remaining.Length();
+				chunk.AssignPart(remaining.GetString(), length);
 				SignatureBuilder.HashSha256(chunk, output);
-				chunkHashes.v(output.a(), output.h());
-				if(length == remaining.h())
+				chunkHashes.AppendPart(output.GetString(), output.Length());
+				if(length == remaining.Length())
 				{
-					remaining.x();
+					remaining.Clear();
 				}
 				else
 				{
-					remaining.H(length);
+					remaining.RemoveStart(length);
 				}
 			}
 			this.CombineHashes(chunkHashes, output, encode);
@@ -727,27 +727,27 @@ namespace App.Uploads
 			TextBuilder current = new TextBuilder();
 			TextBuilder pair = new TextBuilder();
 
-			output.x();
-			current.y(hashes.a(), hashes.h());
-			while(current.h() > 32)
+			output.Clear();
+			current.AssignPart(hashes.GetString(), hashes.Length());
+			while(current.Length() > 32)
 			{
-				level.y(current.a(), current.h());
-				current.x();
-				while(level.h() >= 64)
+				level.AssignPart(current.GetString(), current.Length());
+				current.Clear();
+				while(level.Length() >= 64)
 				{
-					pair.y(level.a(), 64);
+					pair.AssignPart(level.GetString(), 64);
 					SignatureBuilder.HashSha256(pair, output);
-					current.v(output.a(), output.h());
-					if(64 == level.h())
+					current.AppendPart(output.GetString(), output.Length());
+					if(64 == level.Length())
 					{
-						level.x();
+						level.Clear();
 					}
 					else
 					{
-						level.H(64);
+						level.RemoveStart(64);
 					}
 				}
-				current.v(level.a(), level.h());
+				current.AppendPart(level.GetString(), level.Length());
 			}
 			// When encode is false the raw 32-byte root is kept. That is the form stored in
 			// partHashes, so the part roots can later be combined into the whole-archive hash.
@@ -757,7 +757,7 @@ namespace App.Uploads
 			}
 			else
 			{
-				output.y(current.a(), current.h());
+				output.AssignPart(current.GetString(), current.Length());
 			}
 		}
 
@@ -781,9 +781,9 @@ namespace App.Uploads
 				TextBuilder hash = new TextBuilder();
 				TextBuilder hexHash = new TextBuilder();
 				archiveSize += part.GetLength();
-				hexHash.M(part.GetTreeHash());
+				hexHash.Assign(part.GetTreeHash());
 				SignatureBuilder.Sha256Latin1(hexHash, hash);
-				partHashes.AppendPart(hash.a(), hash.h());
+				partHashes.AppendPart(hash.GetString(), hash.Length());
 			}
 		}
 
@@ -794,9 +794,9 @@ namespace App.Uploads
 		private void ValidateSnsTopic()
 		{
             TextBuilder topic = new TextBuilder();
-            topic.M(notificationConfig.GetSnsTopic());
-            topic.F();
-            if (!topic.JJ("arn:aws:sns"))
+            topic.Assign(notificationConfig.GetSnsTopic());
+            topic.ToLower();
+            if (!topic.StartsWith("arn:aws:sns"))
             {
                 throw new ProviderException(202, "A valid SNS Topic must be set before attempting this operation.");
             }
@@ -814,19 +814,19 @@ namespace App.Uploads
 				throw new ProviderException(202, "Vault name is too long (must be <= 255).");
 
 			TextBuilder name = new TextBuilder();
-			name.M(vault);
-			for(int index = 0; index < name.h(); index++)
+			name.Assign(vault);
+			for(int index = 0; index < name.Length(); index++)
 			{
-				char c = name.JM(index);
+				char c = name.CharAt(index);
 				bool isNum = '0' <= c && c <= '9';
 				bool isAlpha = ('a' <= c && c <= 'z') || ('A' <= c && c <= 'Z');
 				if(!(c == '.' || c == '-' || c == '_' || isNum || isAlpha))
 				{
 					TextBuilder message = new TextBuilder();
-					message.g("Invalid character '");
-					message.N(c);
-					message.g("' present in vault name.");
-					throw new ProviderException(202, message.a());
+					message.Append("Invalid character '");
+					message.AppendChar(c);
+					message.Append("' present in vault name.");
+					throw new ProviderException(202, message.GetString());
 				}
 			}
 		}
@@ -834,13 +834,13 @@ namespace App.Uploads
 		private void UpdateBaseUrl()
 		{
 			TextBuilder url = new TextBuilder();
-			url.M("http");
-			if (useSsl) url.N('s');
-			url.g("://glacier.");
-			if (region.h() == 0) region.M("us-east-1");
-			url.g(region.a());
-			url.g(".amazonaws.com");
-			SetBaseUrl(url.a());
+			url.Assign("http");
+			if (useSsl) url.AppendChar('s');
+			url.Append("://glacier.");
+			if (region.Length() == 0) region.Assign("us-east-1");
+			url.Append(region.GetString());
+			url.Append(".amazonaws.com");
+			SetBaseUrl(url.GetString());
 		}
 
 		private string GetCompletionFilterValue()
@@ -893,11 +893,11 @@ namespace App.Uploads
 		private int ParseEvents(string events)
 		{
 			TextBuilder text = new TextBuilder();
-			text.M(events);
-			text.F();
+			text.Assign(events);
+			text.ToLower();
 
-			bool hasArc = text.Jq("archiveretrievalcompleted");
-			bool hasInv = text.Jq("inventoryretrievalcompleted");
+			bool hasArc = text.Contains("archiveretrievalcompleted");
+			bool hasInv = text.Contains("inventoryretrievalcompleted");
 
 			if(hasArc && !hasInv) return 1;
 			if(!hasArc && hasInv) return 2;
@@ -923,10 +923,10 @@ namespace App.Uploads
 		private long GetRangeLength(string range)
 		{
 			TextBuilder text = new TextBuilder();
-			text.M(range);
-			int dash = text.JI("-");
-			if(dash > 0) text.H(dash + 1);
-			long end = text.Y();
+			text.Assign(range);
+			int dash = text.IndexOf("-");
+			if(dash > 0) text.RemoveStart(dash + 1);
+			long end = text.ParseLong();
 			long start = GetRangeStart(range);
 
 			return end - start + 1;
@@ -935,10 +935,10 @@ namespace App.Uploads
 		private long GetRangeStart(string range)
 		{
 			TextBuilder text = new TextBuilder();
-			text.M(range);
-			int dash = text.JI("-");
-			if(dash > 0) text.h(0, dash);
-			return text.Y();
+			text.Assign(range);
+			int dash = text.IndexOf("-");
+			if(dash > 0) text.KeepRange(0, dash);
+			return text.ParseLong();
 		}
 
 		private void ResetSigner()
@@ -949,19 +949,19 @@ namespace App.Uploads
 
 		public bool HasJobs()
 		{
-			return jobMarker.h() > 0;
+			return jobMarker.Length() > 0;
 		}
 		public bool HasMultipartUploads()
 		{
-			return uploadMarker.h() > 0;
+			return uploadMarker.Length() > 0;
 		}
 		public bool HasParts()
 		{
-			return partMarker.h() > 0;
+			return partMarker.Length() > 0;
 		}
 		public bool HasVaults()
 		{
-			return vaultMarker.h() > 0;
+			return vaultMarker.Length() > 0;
 		}
 
 		private void ParseJobList()
@@ -974,11 +974,11 @@ namespace App.Uploads
 			int count = CountItems("/json/JobList");
 			for(int i = 0; i < count; i++)
 			{
-				path.M("/json/JobList/");
-				path.g("[");
-				path.O(i + 1);
-				path.g("]/");
-				ParseJob(path.a(), false, true);
+				path.Assign("/json/JobList/");
+				path.Append("[");
+				path.AppendInt(i + 1);
+				path.Append("]/");
+				ParseJob(path.GetString(), false, true);
 			}
 		}
 
@@ -1021,21 +1021,21 @@ namespace App.Uploads
 			ReadField(path, "StatusMessage", statusMessage);
 			ReadField(path, "VaultARN", vaultArn);
 
-			job.SetAction(ParseJobAction(action.a()));
-			job.SetArchiveId(archive.a());
-			job.SetArchiveSize(archiveSizeText.Y());
-			job.SetArchiveTreeHash(archiveTreeHash.a());
-			job.SetCompleted(completed.z("true"));
-			job.SetCompletionDate(completionDate.a());
-			job.SetCreationDate(creationDate.a());
-			job.SetInventorySize(inventorySize.Y());
-			job.SetDescription(description.a());
-			job.SetJobId(id.a());
-			job.SetTreeHash(sha256TreeHash.a());
-			job.SetSnsTopic(topic.a());
-			job.SetStatusCode(ParseStatusCode(statusCode.a()));
-			job.SetStatusMessage(statusMessage.a());
-			job.SetVaultArn(vaultArn.a());
+			job.SetAction(ParseJobAction(action.GetString()));
+			job.SetArchiveId(archive.GetString());
+			job.SetArchiveSize(archiveSizeText.ParseLong());
+			job.SetArchiveTreeHash(archiveTreeHash.GetString());
+			job.SetCompleted(completed.EqualsIgnoreCase("true"));
+			job.SetCompletionDate(completionDate.GetString());
+			job.SetCreationDate(creationDate.GetString());
+			job.SetInventorySize(inventorySize.ParseLong());
+			job.SetDescription(description.GetString());
+			job.SetJobId(id.GetString());
+			job.SetTreeHash(sha256TreeHash.GetString());
+			job.SetSnsTopic(topic.GetString());
+			job.SetStatusCode(ParseStatusCode(statusCode.GetString()));
+			job.SetStatusMessage(statusMessage.GetString());
+			job.SetVaultArn(vaultArn.GetString());
 			jobs.Add(job);
 
 			if(raiseEvent)
@@ -1070,19 +1070,19 @@ namespace App.Uploads
 			// comma-separated list, so output only holds that joined list at the end.
 			for(int i = 1; i <= count; i++)
 			{
-				itemPath.M(path);
-				itemPath.N('[');
-				itemPath.O(i);
-				itemPath.N(']');
-				itemPath.N('/');
-				ReadValue(itemPath.a(), output);
-				items.Append(output.a());
+				itemPath.Assign(path);
+				itemPath.AppendChar('[');
+				itemPath.AppendInt(i);
+				itemPath.AppendChar(']');
+				itemPath.AppendChar('/');
+				ReadValue(itemPath.GetString(), output);
+				items.Append(output.GetString());
 			}
 			TextBuilder joined = new TextBuilder();
 			JoinList(items, ",", joined);
-			output.M("[");
-			output.g(joined.a());
-			output.g("]");
+			output.Assign("[");
+			output.Append(joined.GetString());
+			output.Append("]");
 		}
 
 		private void ParseUploadList()
@@ -1100,21 +1100,21 @@ namespace App.Uploads
 			for(int i = 0; i < count; i++)
 			{
 				UploadInfo upload = new UploadInfo();
-				path.M("/json/UploadsList/");
-				path.g("[");
-				path.O(i + 1);
-				path.g("]/");
-				ReadField(path.a(), "ArchiveDescription", description);
-				ReadField(path.a(), "CreationDate", creationDate);
-				ReadField(path.a(), "MultipartUploadId", id);
-				ReadField(path.a(), "PartSizeInBytes", partSize);
-				ReadField(path.a(), "VaultARN", vaultArn);
-				upload.SetDescription(description.a());
-				upload.SetCreationDate(creationDate.a());
-				upload.SetUploadId(id.a());
-				upload.SetVaultArn(vaultArn.a());
+				path.Assign("/json/UploadsList/");
+				path.Append("[");
+				path.AppendInt(i + 1);
+				path.Append("]/");
+				ReadField(path.GetString(), "ArchiveDescription", description);
+				ReadField(path.GetString(), "CreationDate", creationDate);
+				ReadField(path.GetString(), "MultipartUploadId", id);
+				ReadField(path.GetString(), "PartSizeInBytes", partSize);
+				ReadField(path.GetString(), "VaultARN", vaultArn);
+				upload.SetDescription(description.GetString());
+				upload.SetCreationDate(creationDate.GetString());
+				upload.SetUploadId(id.GetString());
+				upload.SetVaultArn(vaultArn.GetString());
 				// Bytes become whole megabytes, rounded down. For example, 8388608 gives 8.
-				upload.SetPartSizeMb((int)(partSize.Y() / 1024 / 1024));
+				upload.SetPartSizeMb((int)(partSize.ParseLong() / 1024 / 1024));
 				uploads.Add(upload);
 
 				RaiseMultipartUploadListed(upload.GetDescription(), upload.GetUploadId(), upload.GetVaultArn(), upload.GetCreationDate(), upload.GetPartSizeMb());
@@ -1128,8 +1128,8 @@ namespace App.Uploads
 
 			ReadValue("/json/SNSTopic", topic);
 			ReadArray("/json/Events", events);
-			notificationConfig.SetSnsTopic(topic.a());
-			notificationConfig.SetEvents(ParseEvents(events.a()));
+			notificationConfig.SetSnsTopic(topic.GetString());
+			notificationConfig.SetEvents(ParseEvents(events.GetString()));
 		}
 
 		private void ParsePartList()
@@ -1151,25 +1151,25 @@ namespace App.Uploads
 			ReadValue("/json/VaultARN", vaultArn);
 			// The part size in bytes becomes whole megabytes with integer division. For example,
 			// 4194304 gives 4. Sizes that are not a multiple of 1 MiB are rounded down.
-			partSizeMb = partSize.d() / 1024 / 1024;
+			partSizeMb = partSize.ParseInt() / 1024 / 1024;
 
 			int count = CountItems("/json/Parts");
 			for(int i = 0; i < count; i++)
 			{
 				PartInfo part = new PartInfo();
-				path.M("/json/Parts/");
-				path.g("[");
-				path.O(i + 1);
-				path.g("]/");
-				ReadField(path.a(), "RangeInBytes", range);
-				ReadField(path.a(), "SHA256TreeHash", hash);
-				part.SetDescription(description.a());
-				part.SetCreationDate(creationDate.a());
-				part.SetUploadId(id.a());
-				part.SetLength(GetRangeLength(range.a()));
-				part.SetStart(GetRangeStart(range.a()));
-				part.SetVaultArn(vaultArn.a());
-				part.SetTreeHash(hash.a());
+				path.Assign("/json/Parts/");
+				path.Append("[");
+				path.AppendInt(i + 1);
+				path.Append("]/");
+				ReadField(path.GetString(), "RangeInBytes", range);
+				ReadField(path.GetString(), "SHA256TreeHash", hash);
+				part.SetDescription(description.GetString());
+				part.SetCreationDate(creationDate.GetString());
+				part.SetUploadId(id.GetString());
+				part.SetLength(GetRangeLength(range.GetString()));
+				part.SetStart(GetRangeStart(range.GetString()));
+				part.SetVaultArn(vaultArn.GetString());
+				part.SetTreeHash(hash.GetString());
 				parts.Add(part);
 
 				RaisePartListed(
@@ -1192,11 +1192,11 @@ namespace App.Uploads
 			int count = CountItems("/json/VaultList");
 			for(int i = 0; i < count; i++)
 			{
-				path.M("/json/VaultList/");
-				path.g("[");
-				path.O(i + 1);
-				path.g("]/");
-				ParseVault(path.a(), false, true);
+				path.Assign("/json/VaultList/");
+				path.Append("[");
+				path.AppendInt(i + 1);
+				path.Append("]/");
+				ParseVault(path.GetString(), false, true);
 			}
 		}
 
@@ -1218,12 +1218,12 @@ namespace App.Uploads
 			ReadField(path, "VaultARN", vaultArn);
 			ReadField(path, "VaultName", name);
 
-			vault.SetCreationDate(creationDate.a());
-			vault.SetLastInventoryDate(lastInventoryDate.a());
-			vault.SetArchiveCount(archiveCount.d());
-			vault.SetSize(size.Y());
-			vault.SetVaultArn(vaultArn.a());
-			vault.SetVaultName(name.a());
+			vault.SetCreationDate(creationDate.GetString());
+			vault.SetLastInventoryDate(lastInventoryDate.GetString());
+			vault.SetArchiveCount(archiveCount.ParseInt());
+			vault.SetSize(size.ParseLong());
+			vault.SetVaultArn(vaultArn.GetString());
+			vault.SetVaultName(name.GetString());
 			vaults.Add(vault);
 
 			if(raiseEvent)
@@ -1264,7 +1264,7 @@ namespace App.Uploads
 				int count;
 				while((count = stream.cJ(buffer)) > 0)
 				{
-					output.E(buffer, count);
+					output.AppendBytes(buffer, count);
 				}
 			}
 			catch(Exception)
@@ -1297,24 +1297,24 @@ namespace App.Uploads
 
 			if(operation == 8)
 			{
-				AddFormField("x-amz-archive-description", archiveDescription.a());
+				AddFormField("x-amz-archive-description", archiveDescription.GetString());
 			}
 			else if(operation == 12)
 			{
-				if(outputByteRange.h() > 0)
+				if(outputByteRange.Length() > 0)
 				{
-					value.M("bytes=");
-					value.g(outputByteRange.a());
-					AddFormField("Range", value.a());
+					value.Assign("bytes=");
+					value.Append(outputByteRange.GetString());
+					AddFormField("Range", value.GetString());
 				}
 			}
 			else if(operation == 14)
 			{
 				// The part size in MB becomes bytes for the header. For example, 1 gives
 				// "1048576", and 4 gives "4194304".
-				value.O(partSizeMb * 1024 * 1024);
-				AddFormField("x-amz-archive-description", archiveDescription.a());
-				AddFormField("x-amz-part-size", value.a());
+				value.AppendInt(partSizeMb * 1024 * 1024);
+				AddFormField("x-amz-archive-description", archiveDescription.GetString());
+				AddFormField("x-amz-part-size", value.GetString());
 			}
 			else if(operation == 19)
 			{
@@ -1323,36 +1323,36 @@ namespace App.Uploads
 			else if(operation == 15)
 			{
 				TextBuilder hash = new TextBuilder();
-				value.Y(archiveSize);
+				value.AppendLong(archiveSize);
 				ComputeTreeHashFromParts(hash);
-				AddFormField("x-amz-sha256-tree-hash", hash.a());
-				AddFormField("x-amz-archive-size", value.a());
+				AddFormField("x-amz-sha256-tree-hash", hash.GetString());
+				AddFormField("x-amz-archive-size", value.GetString());
 			}
 
 			LineReader lines = new LineReader();
 			HeaderEntry header = null;
 			// A line without a colon is a continuation line. It is added to the previous header
 			// after a space. A continuation line before any header is ignored.
-			lines.Load(rawHeaders.a(), "\r\n");
+			lines.Load(rawHeaders.GetString(), "\r\n");
 			lines.SetSkipEmpty(true);
 			while(lines.MoveNext())
 			{
-				value.M(lines.Current());
-				int colon = value.JK(':');
+				value.Assign(lines.Current());
+				int colon = value.IndexOf(':');
 				if(colon >= 0)
 				{
 					header = new HeaderEntry();
-					header.SetNameFromPrefix(value.a(), colon);
-					value.JA(colon + 1);
-					value.C();
-					header.SetValue(value.a());
+					header.SetNameFromPrefix(value.GetString(), colon);
+					value.RemoveStart(colon + 1);
+					value.Trim();
+					header.SetValue(value.GetString());
 					FormFields.Add(header);
 				}
 				else if(header != null)
 				{
-					value.C();
+					value.Trim();
 					header.AppendValue(" ");
-					header.AppendValue(value.a());
+					header.AppendValue(value.GetString());
 				}
 			}
 		}
@@ -1362,64 +1362,64 @@ namespace App.Uploads
 			switch(operation)
 			{
 				case 1:
-					method.M("PUT");
+					method.Assign("PUT");
 					break;
 				case 2:
-					method.M("DELETE");
+					method.Assign("DELETE");
 					break;
 				case 3:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 4:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 5:
-					method.M("PUT");
+					method.Assign("PUT");
 					break;
 				case 6:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 7:
-					method.M("DELETE");
+					method.Assign("DELETE");
 					break;
 				case 8:
-					method.M("POST");
+					method.Assign("POST");
 					break;
 				case 9:
-					method.M("DELETE");
+					method.Assign("DELETE");
 					break;
 				case 10:
-					method.M("POST");
+					method.Assign("POST");
 					break;
 				case 11:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 12:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 13:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 14:
-					method.M("POST");
+					method.Assign("POST");
 					break;
 				case 15:
-					method.M("POST");
+					method.Assign("POST");
 					break;
 				case 16:
-					method.M("DELETE");
+					method.Assign("DELETE");
 					break;
 				case 17:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 18:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 				case 19:
-					method.M("PUT");
+					method.Assign("PUT");
 					break;
 				default:
-					method.M("GET");
+					method.Assign("GET");
 					break;
 			}
 		}
@@ -1432,12 +1432,12 @@ namespace App.Uploads
 			for(int i = 0; i < FormFields.Size(); i++)
 			{
 				header = (HeaderEntry)FormFields.ItemAt(i);
-				headers.g(header.GetName());
-				headers.g(": ");
-				headers.g(header.GetValue());
-				headers.g("\r\n");
+				headers.Append(header.GetName());
+				headers.Append(": ");
+				headers.Append(header.GetValue());
+				headers.Append("\r\n");
 			}
-			SetOtherHeaders(headers.a());
+			SetOtherHeaders(headers.GetString());
 		}
 
 		private void BuildBody()
@@ -1449,49 +1449,49 @@ namespace App.Uploads
 			switch(operation)
 			{
 				case 5:
-					body.g("{\r\n");
-					body.g("\"SNSTopic\":\"");
-					body.g(notificationConfig.GetSnsTopic());
-					body.g("\",\r\n\"Events\":");
-					body.g(FormatEvents(notificationConfig.GetEvents()));
-					body.g("\r\n}");
+					body.Append("{\r\n");
+					body.Append("\"SNSTopic\":\"");
+					body.Append(notificationConfig.GetSnsTopic());
+					body.Append("\",\r\n\"Events\":");
+					body.Append(FormatEvents(notificationConfig.GetEvents()));
+					body.Append("\r\n}");
 					break;
 				case 8:
 					ReadRequestData(body);
 					ComputeTreeHash(body, hash, true);
-					AddFormField("x-amz-sha256-tree-hash", hash.a());
+					AddFormField("x-amz-sha256-tree-hash", hash.GetString());
 					break;
 				case 10:
 					if(jobType == 0)
 					{
-						body.g("{\r\n");
-						body.g("\"Type\":\"archive-retrieval\",\r\n");
-						body.g("\"ArchiveId\":\"");
-						body.g(archiveId.a());
-						body.g("\",\r\n\"Description\":\"");
-						body.g(jobDescription.a());
-						body.g("\",\r\n");
-						if(retrievalByteRange.h() > 0)
+						body.Append("{\r\n");
+						body.Append("\"Type\":\"archive-retrieval\",\r\n");
+						body.Append("\"ArchiveId\":\"");
+						body.Append(archiveId.GetString());
+						body.Append("\",\r\n\"Description\":\"");
+						body.Append(jobDescription.GetString());
+						body.Append("\",\r\n");
+						if(retrievalByteRange.Length() > 0)
 						{
-							body.g("\"RetrievalByteRange\":\"");
-							body.g(retrievalByteRange.a());
-							body.g("\",\r\n");
+							body.Append("\"RetrievalByteRange\":\"");
+							body.Append(retrievalByteRange.GetString());
+							body.Append("\",\r\n");
 						}
-						body.g("\"SNSTopic\":\"");
-						body.g(snsTopic.a());
-						body.g("\"\r\n}");
+						body.Append("\"SNSTopic\":\"");
+						body.Append(snsTopic.GetString());
+						body.Append("\"\r\n}");
 					}
 					else if(jobType == 1)
 					{
-						body.g("{\r\n");
-						body.g("\"Type\":\"inventory-retrieval\",\r\n");
-						body.g("\"Description\":\"");
-						body.g(jobDescription.a());
-						body.g("\",\r\n\"Format\":\"");
-						body.g(GetInventoryFormatName());
-						body.g("\",\r\n\"SNSTopic\":\"");
-						body.g(snsTopic.a());
-						body.g("\"\r\n}");
+						body.Append("{\r\n");
+						body.Append("\"Type\":\"inventory-retrieval\",\r\n");
+						body.Append("\"Description\":\"");
+						body.Append(jobDescription.GetString());
+						body.Append("\",\r\n\"Format\":\"");
+						body.Append(GetInventoryFormatName());
+						body.Append("\",\r\n\"SNSTopic\":\"");
+						body.Append(snsTopic.GetString());
+						body.Append("\"\r\n}");
 					}
 					break;
 				case 19:
@@ -1500,70 +1500,70 @@ namespace App.Uploads
 
 					long partSize = partSizeMb * 1024 * 1024;
 					long rangeStart = partNumber * partSize;
-					long rangeEnd = body.h() + rangeStart - 1;
+					long rangeEnd = body.Length() + rangeStart - 1;
 
 					// The running size and the part hashes are kept in upload order. Without a
 					// part list, CompleteMultipartUpload sends exactly these values, so parts must
 					// be uploaded in sequence from the time InitiateMultipartUpload is called.
-					archiveSize += body.h();
+					archiveSize += body.Length();
 					ComputeTreeHash(body, partHash, false);
-					partHashes.AppendPart(partHash.a(), partHash.h());
+					partHashes.AppendPart(partHash.GetString(), partHash.Length());
 					SignatureBuilder.Sha256HexString(partHash, hash);
-					AddFormField("x-amz-sha256-tree-hash", hash.a());
+					AddFormField("x-amz-sha256-tree-hash", hash.GetString());
 
-					partHash.M("bytes ");
-					partHash.Y(rangeStart);
-					partHash.g("-");
-					partHash.Y(rangeEnd);
-					partHash.g("/*");
-					AddFormField("Content-Range", partHash.a());
+					partHash.Assign("bytes ");
+					partHash.AppendLong(rangeStart);
+					partHash.Append("-");
+					partHash.AppendLong(rangeEnd);
+					partHash.Append("/*");
+					AddFormField("Content-Range", partHash.GetString());
 					break;
 				case 9:
 				default:
 					break;
 			}
-			SetBody(Codec.cZ(body.a()));
+			SetBody(Codec.cZ(body.GetString()));
 			SignatureBuilder.HashSha256Hex(body, contentHash);
 			// Only the two upload operations send the body hash as its own header. The hash is
 			// still computed for every request because signing uses it.
 			if(operation == 8 || operation == 19)
 			{
-				AddFormField("x-amz-content-sha256", contentHash.a());
+				AddFormField("x-amz-content-sha256", contentHash.GetString());
 			}
 		}
 
 		private void BuildUrl(TextBuilder url)
 		{
 			base.ExtraFields.Clear();
-			url.M(GetBaseUrl());
+			url.Assign(GetBaseUrl());
 
 			// A query string in the base URL is split into parameters here, before the operation's
 			// own parameters are added. This way all of them are signed and written back in one
 			// place. A pair with no value, or one ending in "=", gets an empty value.
-			int queryStart = url.JK('?');
+			int queryStart = url.IndexOf('?');
 			if(queryStart > -1)
 			{
 				StringList pairs = new StringList();
-				SplitList(url.JE(queryStart + 1), "&", pairs);
-				url.h(0, queryStart);
+				SplitList(url.SubstringFrom(queryStart + 1), "&", pairs);
+				url.KeepRange(0, queryStart);
 
 				TextBuilder name = new TextBuilder();
 				TextBuilder value = new TextBuilder();
 
 				for(int index = 0; index < pairs.Size(); index++)
 				{
-					name.M(pairs.ItemAt(index));
-					int equals = name.JK('=');
-					if(equals > 0 && equals < name.h() - 1)
+					name.Assign(pairs.ItemAt(index));
+					int equals = name.IndexOf('=');
+					if(equals > 0 && equals < name.Length() - 1)
 					{
-						value.M(name.JE(equals + 1));
+						value.Assign(name.SubstringFrom(equals + 1));
 					}
 					else
 					{
-						value.x();
+						value.Clear();
 					}
-					name.h(0, equals);
-					SetExtraField(name.a(), value.a());
+					name.KeepRange(0, equals);
+					SetExtraField(name.GetString(), value.GetString());
 				}
 			}
 
@@ -1572,11 +1572,11 @@ namespace App.Uploads
 				case 1:
 				case 2:
 				case 3:
-					url.g("/-/vaults/[VAULTNAME]");
+					url.Append("/-/vaults/[VAULTNAME]");
 					break;
 				case 4:
-					url.g("/-/vaults");
-					SetExtraFieldIfSet("marker", vaultMarker.a());
+					url.Append("/-/vaults");
+					SetExtraFieldIfSet("marker", vaultMarker.GetString());
 					// Only limits from 1 to 999 are sent. Any other value, including the default
 					// of 1000, leaves the limit to the service.
 					if(maxVaultResults > 0 && maxVaultResults < 1000)
@@ -1587,21 +1587,21 @@ namespace App.Uploads
 				case 5:
 				case 6:
 				case 7:
-					url.g("/-/vaults/[VAULTNAME]/notification-configuration");
+					url.Append("/-/vaults/[VAULTNAME]/notification-configuration");
 					break;
 				case 8:
-					url.g("/-/vaults/[VAULTNAME]/archives");
+					url.Append("/-/vaults/[VAULTNAME]/archives");
 					break;
 				case 9:
-					url.g("/-/vaults/[VAULTNAME]/archives/[ARCHIVEID]");
+					url.Append("/-/vaults/[VAULTNAME]/archives/[ARCHIVEID]");
 					break;
 				case 10:
-					url.g("/-/vaults/[VAULTNAME]/jobs");
+					url.Append("/-/vaults/[VAULTNAME]/jobs");
 					break;
 				case 13:
-					url.g("/-/vaults/[VAULTNAME]/jobs");
+					url.Append("/-/vaults/[VAULTNAME]/jobs");
 					SetExtraFieldIfSet("completed", GetCompletionFilterValue());
-					SetExtraFieldIfSet("marker", jobMarker.a());
+					SetExtraFieldIfSet("marker", jobMarker.GetString());
 					SetExtraFieldIfSet("statuscode", GetStatusFilterValue());
 					if(maxJobResults > 0 && maxJobResults < 1000)
 					{
@@ -1609,17 +1609,17 @@ namespace App.Uploads
 					}
 					break;
 				case 11:
-					url.g("/-/vaults/[VAULTNAME]/jobs/[JOBID]");
+					url.Append("/-/vaults/[VAULTNAME]/jobs/[JOBID]");
 					break;
 				case 12:
-					url.g("/-/vaults/[VAULTNAME]/jobs/[JOBID]/output");
+					url.Append("/-/vaults/[VAULTNAME]/jobs/[JOBID]/output");
 					break;
 				case 14:
-					url.g("/-/vaults/[VAULTNAME]/multipart-uploads");
+					url.Append("/-/vaults/[VAULTNAME]/multipart-uploads");
 					break;
 				case 18:
-					url.g("/-/vaults/[VAULTNAME]/multipart-uploads");
-					SetExtraFieldIfSet("marker", uploadMarker.a());
+					url.Append("/-/vaults/[VAULTNAME]/multipart-uploads");
+					SetExtraFieldIfSet("marker", uploadMarker.GetString());
 					if(maxUploadResults > 0 && maxUploadResults < 1000)
 					{
 						SetExtraField("limit", maxUploadResults);
@@ -1628,11 +1628,11 @@ namespace App.Uploads
 				case 15:
 				case 16:
 				case 19:
-					url.g("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
+					url.Append("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
 					break;
 				case 17:
-					url.g("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
-					SetExtraFieldIfSet("marker", partMarker.a());
+					url.Append("/-/vaults/[VAULTNAME]/multipart-uploads/[MULUPLOADID]");
+					SetExtraFieldIfSet("marker", partMarker.GetString());
 					if(maxPartResults > 0 && maxPartResults < 1000)
 					{
 						SetExtraField("limit", maxPartResults);
@@ -1642,18 +1642,18 @@ namespace App.Uploads
 			// Placeholders are replaced only after the path is chosen. Each identifier is encoded
 			// first, so reserved characters in a vault, archive, job or upload id cannot change
 			// the path.
-			url.j("[VAULTNAME]", UrlEncode(vaultName.a()));
-			url.j("[ARCHIVEID]", UrlEncode(archiveId.a()));
-			url.j("[JOBID]", UrlEncode(jobId.a()));
-			url.j("[MULUPLOADID]", UrlEncode(uploadId.a()));
+			url.Replace("[VAULTNAME]", UrlEncode(vaultName.GetString()));
+			url.Replace("[ARCHIVEID]", UrlEncode(archiveId.GetString()));
+			url.Replace("[JOBID]", UrlEncode(jobId.GetString()));
+			url.Replace("[MULUPLOADID]", UrlEncode(uploadId.GetString()));
 
 			for(int i = 0; i < base.ExtraFields.Size(); i++)
 			{
 				HeaderEntry parameter = (HeaderEntry)base.ExtraFields.ItemAt(i);
-				url.N(i > 0 ? '&' : '?');
-				url.JN(parameter.GetName());
-				url.N('=');
-				url.JN(parameter.GetValue());
+				url.AppendChar(i > 0 ? '&' : '?');
+				url.AppendEncoded(parameter.GetName());
+				url.AppendChar('=');
+				url.AppendEncoded(parameter.GetValue());
 			}
 		}
 
@@ -1663,9 +1663,9 @@ namespace App.Uploads
 			if(HasEncryptionInput())
 			{
 				LoadTempFileText(tempFile);
-				ProcessEncryption(tempFile.a(), true, payload, UploadStream);
-				ReadEncryptedData(data, tempFile.a());
-				DeleteLocalFile(tempFile.a());
+				ProcessEncryption(tempFile.GetString(), true, payload, UploadStream);
+				ReadEncryptedData(data, tempFile.GetString());
+				DeleteLocalFile(tempFile.GetString());
 			}
 			else if(UploadStream != null)
 			{
@@ -1681,9 +1681,9 @@ namespace App.Uploads
 				}
 				ReadEncryptedData(data, "");
 			}
-			else data.d(payload.ToArray());
+			else data.SetBytes(payload.ToArray());
 
-			BeginProgress(data.h());
+			BeginProgress(data.Length());
 		}
 
 		/// <summary>
@@ -1695,13 +1695,13 @@ namespace App.Uploads
 			switch(operation)
 			{
 				case 1: // Create vault
-					location.x();
+					location.Clear();
 					break;
 				case 4: // List vaults
 					// Pages are added to the list only when base.U is set and a marker from the
 					// previous page is present. Otherwise each list call starts with an empty
 					// list.
-					if(!base.AccumulatePages || vaultMarker.h() == 0)
+					if(!base.AccumulatePages || vaultMarker.Length() == 0)
 					{
 						vaults.Clear();
 					}
@@ -1714,50 +1714,50 @@ namespace App.Uploads
 					notificationConfig.Clear();
 					break;
 				case 8: // Upload archive
-					location.x();
-					archiveId.x();
+					location.Clear();
+					archiveId.Clear();
 					break;
 				case 10: // Initiate job
-					location.x();
-					jobId.x();
+					location.Clear();
+					jobId.Clear();
 					break;
 				case 11: // Describe job
 					jobs.Clear();
 					break;
 				case 13: // List jobs
-					if(!base.AccumulatePages || jobMarker.h() == 0)
+					if(!base.AccumulatePages || jobMarker.Length() == 0)
 					{
 						jobs.Clear();
 					}
 					break;
 				case 14: // Initiate multipart upload
-					location.x();
-					uploadId.x();
+					location.Clear();
+					uploadId.Clear();
 					parts.Clear();
 					break;
 				case 17: // List parts
-					if(!base.AccumulatePages || partMarker.h() == 0)
+					if(!base.AccumulatePages || partMarker.Length() == 0)
 					{
 						parts.Clear();
 					}
 					break;
 				case 18: // List multipart uploads
-					if(!base.AccumulatePages || uploadMarker.h() == 0)
+					if(!base.AccumulatePages || uploadMarker.Length() == 0)
 					{
 						uploads.Clear();
 					}
 					break;
 				case 15: // Complete multipart upload
-					location.x();
-					archiveId.x();
+					location.Clear();
+					archiveId.Clear();
 					break;
 			}
-			requestId.x();
+			requestId.Clear();
 		}
 
 		private void ReadResponseText(TextBuilder output)
 		{
-			output.d(GetResponseBody());
+			output.SetBytes(GetResponseBody());
 		}
 
 		/// <summary>
@@ -1769,13 +1769,13 @@ namespace App.Uploads
 		{
 			try
 			{
-				output.M(url);
-				output.F();
-				output.h(output.JI("glacier.") + 8, output.JI(".amazonaws.com"));
+				output.Assign(url);
+				output.ToLower();
+				output.KeepRange(output.IndexOf("glacier.") + 8, output.IndexOf(".amazonaws.com"));
 			}
 			catch(Exception)
 			{
-				output.M(region.h() > 0 ? region.a() : "us-east-1");
+				output.Assign(region.Length() > 0 ? region.GetString() : "us-east-1");
 			}
 		}
 
@@ -1785,8 +1785,8 @@ namespace App.Uploads
 			TextBuilder authorization = new TextBuilder();
 			GetRegionFromUrl(url, urlRegion);
 			ResetSigner();
-			signer.Sign(false, method, urlRegion.a(), url, base.ExtraFields, FormFields, contentHash.a(), authorization);
-			SetAuthorization(authorization.a());
+			signer.Sign(false, method, urlRegion.GetString(), url, base.ExtraFields, FormFields, contentHash.GetString(), authorization);
+			SetAuthorization(authorization.GetString());
 		}
 
 		private void SendRequest()
@@ -1808,21 +1808,21 @@ namespace App.Uploads
 			try
 			{
 				GetHttpMethod(method);
-				SignRequest(method.a(), url.a());
+				SignRequest(method.GetString(), url.GetString());
 				WriteHeaders();
-				Execute(method, url.a());
+				Execute(method, url.GetString());
 			}
 			finally
 			{
 				EndProgressScope();
 			}
 
-			requestId.M(FindHeaderValue("x-amzn-RequestId"));
+			requestId.Assign(FindHeaderValue("x-amzn-RequestId"));
 
 			switch(operation)
 			{
 				case 1:
-					location.M(FindHeaderValue("Location"));
+					location.Assign(FindHeaderValue("Location"));
 					break;
 				case 2:
 					break;
@@ -1840,28 +1840,28 @@ namespace App.Uploads
 				case 7:
 					break;
 				case 8:
-					location.M(FindHeaderValue("Location"));
-					archiveId.M(FindHeaderValue("x-amz-archive-id"));
+					location.Assign(FindHeaderValue("Location"));
+					archiveId.Assign(FindHeaderValue("x-amz-archive-id"));
 					break;
 				case 9:
 					break;
 				case 10:
-					location.M(FindHeaderValue("Location"));
-					jobId.M(FindHeaderValue("x-amz-job-id"));
+					location.Assign(FindHeaderValue("Location"));
+					jobId.Assign(FindHeaderValue("x-amz-job-id"));
 					break;
 				case 11:
 					ParseJob("/json/", true, false);
 					break;
 				case 12:
-					contentType.M(FindHeaderValue("Content-Type"));
+					contentType.Assign(FindHeaderValue("Content-Type"));
 					// When wy() holds, neither the payload nor the tree hash is stored here.
-					if(contentType.Jq("application/octet-stream"))
+					if(contentType.Contains("application/octet-stream"))
 					{
 						if(false == HasEncryptionInput())
 						{
 							WriteTransferData(payload);
-							responseText.x();
-							treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
+							responseText.Clear();
+							treeHash.Assign(FindHeaderValue("x-amz-sha256-tree-hash"));
 						}
 					}
 					else
@@ -1874,12 +1874,12 @@ namespace App.Uploads
 					ParseJobList();
 					break;
 				case 14:
-					location.M(FindHeaderValue("Location"));
-					uploadId.M(FindHeaderValue("x-amz-multipart-upload-id"));
+					location.Assign(FindHeaderValue("Location"));
+					uploadId.Assign(FindHeaderValue("x-amz-multipart-upload-id"));
 					break;
 				case 15:
-					location.M(FindHeaderValue("Location"));
-					archiveId.M(FindHeaderValue("x-amz-archive-id"));
+					location.Assign(FindHeaderValue("Location"));
+					archiveId.Assign(FindHeaderValue("x-amz-archive-id"));
 					break;
 				case 16:
 					break;
@@ -1891,7 +1891,7 @@ namespace App.Uploads
 					break;
 				case 19:
 					// Uploading multipart part
-					treeHash.M(FindHeaderValue("x-amz-sha256-tree-hash"));
+					treeHash.Assign(FindHeaderValue("x-amz-sha256-tree-hash"));
 					break;
 			}
 		}
@@ -1908,11 +1908,11 @@ namespace App.Uploads
 			{
 				// The verb decides the call, and HEAD is handled even though no operation code
 				// maps to it.
-				if(method.W("GET")) ((IGlacierOperations)this).Get(url);
-				else if(method.W("POST")) ((IGlacierOperations)this).Post(url);
-				else if(method.W("PUT")) Put(url);
-				else if(method.W("DELETE")) ((IGlacierOperations)this).Delete(url);
-				else if(method.W("HEAD")) Head(url);
+				if(method.EqualsText("GET")) ((IGlacierOperations)this).Get(url);
+				else if(method.EqualsText("POST")) ((IGlacierOperations)this).Post(url);
+				else if(method.EqualsText("PUT")) Put(url);
+				else if(method.EqualsText("DELETE")) ((IGlacierOperations)this).Delete(url);
+				else if(method.EqualsText("HEAD")) Head(url);
 			}
 			catch(ProviderException error)
 			{
@@ -1921,45 +1921,45 @@ namespace App.Uploads
 				// unchanged. Otherwise a new exception with code 600 carries the message.
 				TextBuilder response = new TextBuilder();
 				TextBuilder message = new TextBuilder();
-				response.d(GetResponseBody());
-				if(response.h() > 0)
+				response.SetBytes(GetResponseBody());
+				if(response.Length() > 0)
 				{
 					isJson = IsJsonResponse();
 					if(isJson)
 					{
-						jsonReader.JR(response.a());
+						jsonReader.JR(response.GetString());
 						TextBuilder field = new TextBuilder();
 						ReadValue("/json/code", field);
-						if(field.h() > 0)
+						if(field.Length() > 0)
 						{
-							message.M(field.a());
-							message.N(':');
+							message.Assign(field.GetString());
+							message.AppendChar(':');
 						}
-						field.x();
+						field.Clear();
 						ReadValue("/json/message", field);
-						message.g(field.a());
+						message.Append(field.GetString());
 					}
 					else if(IsXmlResponse())
 					{
-						xmlReader.X(response.a());
+						xmlReader.X(response.GetString());
 						if(xmlReader.AW("/Code"))
 						{
 							xmlReader.Ar("/Code");
-							message.M(xmlReader.OA());
-							message.N(':');
+							message.Assign(xmlReader.OA());
+							message.AppendChar(':');
 						}
 						if(xmlReader.AW("/Message"))
 						{
 							xmlReader.Ar("/Message");
-							message.g(xmlReader.OA());
+							message.Append(xmlReader.OA());
 						}
 					}
 				}
-				if(message.h() == 0)
+				if(message.Length() == 0)
 				{
 					throw error;
 				}
-				throw new ProviderException(600, message.a());
+				throw new ProviderException(600, message.GetString());
 			}
 
 			isJson = IsJsonResponse();
@@ -1976,41 +1976,41 @@ namespace App.Uploads
 		private bool IsJsonResponse()
 		{
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(FindHeaderValue("Content-Type"));
-			return contentType.Jq("/json");
+			contentType.Assign(FindHeaderValue("Content-Type"));
+			return contentType.Contains("/json");
 		}
 
 		private bool IsXmlResponse()
 		{
 			TextBuilder contentType = new TextBuilder();
-			contentType.M(FindHeaderValue("Content-Type"));
-			return contentType.Jq("/xml");
+			contentType.Assign(FindHeaderValue("Content-Type"));
+			return contentType.Contains("/xml");
 		}
 
 		private void ReadField(string path, string name, TextBuilder output)
 		{
 			TextBuilder fullPath = new TextBuilder();
-			fullPath.g(path);
-			fullPath.g(name);
-			ReadValue(fullPath.a(), output);
+			fullPath.Append(path);
+			fullPath.Append(name);
+			ReadValue(fullPath.GetString(), output);
 		}
 
 		private void ReadValue(string path, TextBuilder output)
 		{
-			output.x();
+			output.Clear();
 			if(isJson)
 			{
 				if(jsonReader.Jq(path))
 				{
 					jsonReader.JH(path);
-					output.M(jsonReader.Ja());
+					output.Assign(jsonReader.Ja());
 					// A JSON literal null is returned as an empty string, so callers never see the
 					// text "null".
-					if(output.W("null"))
+					if(output.EqualsText("null"))
 					{
-						output.x();
+						output.Clear();
 					}
-					output.JL('"');
+					output.TrimChar('"');
 				}
 			}
 			else
@@ -2018,7 +2018,7 @@ namespace App.Uploads
 				if(xmlReader.AW(path))
 				{
 					xmlReader.Ar(path);
-					output.M(xmlReader.OA());
+					output.Assign(xmlReader.OA());
 				}
 			}
 		}

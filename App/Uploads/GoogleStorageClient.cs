@@ -27,8 +27,8 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 	void SelectBucket(TextBuilder bucket)
 	{
 		// Any operation that needs a bucket fails with 604 when the path names none.
-		if (bucket.h() == 0) throw new ProviderException(604, "RemotePath must be specified.");
-		this.SetBucketName(bucket.a());
+		if (bucket.Length() == 0) throw new ProviderException(604, "RemotePath must be specified.");
+		this.SetBucketName(bucket.GetString());
 	}
 
 	public
@@ -38,7 +38,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		TextBuilder objectName = new TextBuilder();
 		PathParser.SplitPath(remotePath, bucket, objectName, true);
 		SelectBucket(bucket);
-		DeleteObject(objectName.a());
+		DeleteObject(objectName.GetString());
 	}
 
 	public
@@ -48,7 +48,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		TextBuilder objectName = new TextBuilder();
 		PathParser.SplitPath(remotePath, bucket, objectName, true);
 		SelectBucket(bucket);
-		GetObject(objectName.a());
+		GetObject(objectName.GetString());
 	}
 
 	public
@@ -58,26 +58,26 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		TextBuilder prefix = new TextBuilder();
 		PathParser.SplitPath(remotePath, bucket, prefix, true);
 		// Without a bucket, the call configures the service provider instead of listing.
-		if (bucket.h() == 0)
+		if (bucket.Length() == 0)
 		{
 			ConfigureServiceProvider();
 		}
 		else 
 		{
-			this.SetBucketName(bucket.a());
+			this.SetBucketName(bucket.GetString());
 			if (!recursive)
 			{
 				// A non-recursive listing sets "/" here, and the prefix gets a trailing slash; for
 				// example "docs" becomes "docs/".
 				SetIfMatch("/");
 			}
-			if (prefix.h() > 0)
+			if (prefix.Length() > 0)
 			{
-				if (!prefix.Jp("/"))
+				if (!prefix.EndsWith("/"))
 				{
-					prefix.g("/");
+					prefix.Append("/");
 				}
-				SetMaxObjects(prefix.a());
+				SetMaxObjects(prefix.GetString());
 				SetStorePrefixList(true);
 			}
 			try
@@ -106,17 +106,17 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		SelectBucket(bucket);
 		// An empty folder part creates the bucket itself; otherwise a placeholder object ending in
 		// "/" is written.
-		if (folder.h() == 0)
+		if (folder.Length() == 0)
 		{
 			CreateBucket();
 		}
 		else 
 		{
-			if (!folder.Jp("/"))
+			if (!folder.EndsWith("/"))
 			{
-				folder.g("/");
+				folder.Append("/");
 			}
-			PutObject(folder.a());
+			PutObject(folder.GetString());
 		}
 	}
 
@@ -127,7 +127,7 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		TextBuilder folder = new TextBuilder();
 		PathParser.SplitPath(remotePath, bucket, folder, true);
 		SelectBucket(bucket);
-		if (folder.h() == 0)
+		if (folder.Length() == 0)
 		{
 			// With no folder part, the objects of every listed page are deleted first and then the bucket.
 			do
@@ -143,11 +143,11 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		}
 		else 
 		{
-			if (!folder.Jp("/"))
+			if (!folder.EndsWith("/"))
 			{
-				folder.g("/");
+				folder.Append("/");
 			}
-			DeleteObject(folder.a());
+			DeleteObject(folder.GetString());
 		}
 	}
 
@@ -166,9 +166,9 @@ internal sealed class GoogleStorageClient : GoogleStorageProvider
 		SelectBucket(bucket);
 		// Without overwrite, an existing object raises 608; the existence check treats any
 		// provider error as "absent".
-		if (overwrite ? true : !this.ObjectExists(objectName.a()))
+		if (overwrite ? true : !this.ObjectExists(objectName.GetString()))
 		{
-			PutObject(objectName.a());
+			PutObject(objectName.GetString());
 		}
 		else 
 		{

@@ -70,10 +70,10 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 	{
 		// Unrecognised or empty classes read as 1, matching the default branch of SetStorageClass,
 		// which clears the value.
-		if (storageClassBuffer.W("MULTI_REGIONAL")) return 2;
-		if (storageClassBuffer.W("REGIONAL")) return 3;
-		if (storageClassBuffer.W("NEARLINE")) return 4;
-		if (storageClassBuffer.W("COLDLINE")) return 5;
+		if (storageClassBuffer.EqualsText("MULTI_REGIONAL")) return 2;
+		if (storageClassBuffer.EqualsText("REGIONAL")) return 3;
+		if (storageClassBuffer.EqualsText("NEARLINE")) return 4;
+		if (storageClassBuffer.EqualsText("COLDLINE")) return 5;
 		return 1;
 	}
 	private
@@ -82,19 +82,19 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 		switch (storageClass)
 		{
 			case 2:
-				storageClassBuffer.M("MULTI_REGIONAL");
+				storageClassBuffer.Assign("MULTI_REGIONAL");
 				break;
 			case 3:
-				storageClassBuffer.M("REGIONAL");
+				storageClassBuffer.Assign("REGIONAL");
 				break;
 			case 4:
-				storageClassBuffer.M("NEARLINE");
+				storageClassBuffer.Assign("NEARLINE");
 				break;
 			case 5:
-				storageClassBuffer.M("COLDLINE");
+				storageClassBuffer.Assign("COLDLINE");
 				break;
 			default :
-				storageClassBuffer.x();
+				storageClassBuffer.Clear();
 				break;
 		}
 	}

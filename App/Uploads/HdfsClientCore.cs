@@ -50,12 +50,12 @@ namespace App.Uploads
 			this.readLength = -1;
 			this.recursiveDelete = true;
 			base.SetAuthScheme(3);
-			this.createPermission.x();
+			this.createPermission.Clear();
 			this.contentSummary.Clear();
-			this.authToken.x();
-			this.authPassword.x();
-			this.basePath.x();
-			this.authUser.x();
+			this.authToken.Clear();
+			this.authPassword.Clear();
+			this.basePath.Clear();
+			this.authUser.Clear();
 			this.dataBuffer.Clear();
 			this.customParams.Clear();
 			this.fileStatuses.Clear();
@@ -63,14 +63,14 @@ namespace App.Uploads
 
 		public string GetNodes()
 		{
-			return this.authToken.a();
+			return this.authToken.GetString();
 		}
 
 		public void ContainsName(string value)
 		{
-			if (!this.authToken.W(value))
+			if (!this.authToken.EqualsText(value))
 			{
-				this.authToken.M(value);
+				this.authToken.Assign(value);
 				this.ApplyAuthMechanism();
 			}
 		}
@@ -100,14 +100,14 @@ namespace App.Uploads
 
 		public string GetParent()
 		{
-			return this.authPassword.a();
+			return this.authPassword.GetString();
 		}
 
 		public void SetGroup(string value)
 		{
-			if (!this.authPassword.W(value))
+			if (!this.authPassword.EqualsText(value))
 			{
-				this.authPassword.M(value);
+				this.authPassword.Assign(value);
 				this.ApplyAuthMechanism();
 			}
 		}
@@ -144,38 +144,38 @@ namespace App.Uploads
 
 		public string SetupWriter()
 		{
-			return this.basePath.a();
+			return this.basePath.GetString();
 		}
 
 		public void SetBasePath(string value)
 		{
-			this.basePath.M(value);
-			bool isEmpty = this.basePath.h() <= 0;
+			this.basePath.Assign(value);
+			bool isEmpty = this.basePath.Length() <= 0;
 			if (!isEmpty)
 			{
-				bool check = !this.basePath.Jp("/");
+				bool check = !this.basePath.EndsWith("/");
 				if (!check)
 				{
-					this.basePath.h(0, this.basePath.h() - 1);
+					this.basePath.KeepRange(0, this.basePath.Length() - 1);
 				}
-				check = this.basePath.Jq("/webhdfs/v1");
+				check = this.basePath.Contains("/webhdfs/v1");
 				if (!check)
 				{
-					this.basePath.g("/webhdfs/v1");
+					this.basePath.Append("/webhdfs/v1");
 				}
 			}
 		}
 
 		public string SetupJsonWriter()
 		{
-			return this.authUser.a();
+			return this.authUser.GetString();
 		}
 
 		public void SetAuthUser(string value)
 		{
-			if (!this.authUser.W(value))
+			if (!this.authUser.EqualsText(value))
 			{
-				this.authUser.M(value);
+				this.authUser.Assign(value);
 				this.ApplyAuthMechanism();
 			}
 		}
@@ -194,9 +194,9 @@ namespace App.Uploads
 				skip = !property.IsQuery();
 				if (!skip)
 				{
-					return this.createPermission.a();
+					return this.createPermission.GetString();
 				}
-				this.createPermission.M(property.GetValue());
+				this.createPermission.Assign(property.GetValue());
 			}
 			else
 			{
@@ -204,7 +204,7 @@ namespace App.Uploads
 				if (!skip)
 				{
 					this.ReadHomeDirectory(this.ScratchBuffer);
-					return this.ScratchBuffer.a();
+					return this.ScratchBuffer.GetString();
 				}
 				skip = !property.IsNamed("RecursiveDelete");
 				if (!skip)
@@ -241,7 +241,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("DELETE", path, url);
 			this.SetExtraField("recursive", this.recursiveDelete ? "true" : "false");
-			base.SendText(url.a(), 6, "");
+			base.SendText(url.GetString(), 6, "");
 		}
 
 		public void DownloadFile(string filePath)
@@ -279,7 +279,7 @@ namespace App.Uploads
 			}
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath(operation, path, url);
-			base.SendText(url.a(), method, "");
+			base.SendText(url.GetString(), method, "");
 			if (base.IsJson())
 			{
 				TextBuilder response = new TextBuilder();
@@ -292,7 +292,7 @@ namespace App.Uploads
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("GETCONTENTSUMMARY", path, url);
-			base.SendText(url.a(), 1, "");
+			base.SendText(url.GetString(), 1, "");
 			this.contentSummary.Clear();
 			this.ParseContentSummary(this.contentSummary);
 		}
@@ -314,9 +314,9 @@ namespace App.Uploads
 			StringList sources = new StringList();
 			if (this.ComparePrefix("/", targetFilePath, 1) != 0)
 			{
-				target.N('/');
+				target.AppendChar('/');
 			}
-			target.g(targetFilePath);
+			target.Append(targetFilePath);
 			this.SplitList(sourceFilePaths, ",", sources, true, false, true);
 			if (sources.Size() == 0)
 			{
@@ -326,23 +326,23 @@ namespace App.Uploads
 			{
 				if (this.ComparePrefix("/", sources.ItemAt(i), 1) != 0)
 				{
-					this.ScratchBuffer.M("/");
-					this.ScratchBuffer.g(sources.ItemAt(i));
-					sources.SetAt(i, this.ScratchBuffer.a());
+					this.ScratchBuffer.Assign("/");
+					this.ScratchBuffer.Append(sources.ItemAt(i));
+					sources.SetAt(i, this.ScratchBuffer.GetString());
 				}
 			}
 			this.JoinList(sources, ",", this.ScratchBuffer);
 			TextBuilder url = new TextBuilder();
-			this.BuildOperationPath("CONCAT", target.a(), url);
-			this.SetExtraField("sources", this.ScratchBuffer.a());
-			base.SendText(url.a(), 2, "");
+			this.BuildOperationPath("CONCAT", target.GetString(), url);
+			this.SetExtraField("sources", this.ScratchBuffer.GetString());
+			base.SendText(url.GetString(), 2, "");
 		}
 
 		public void ListDirectory(string path)
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("LISTSTATUS", path, url);
-			base.SendText(url.a(), 1, "");
+			base.SendText(url.GetString(), 1, "");
 			this.fileStatuses.Clear();
 			this.ParseDirectoryListing(path);
 		}
@@ -352,11 +352,11 @@ namespace App.Uploads
 			this.RequireNonEmpty(newDirPath, "NewDirPath must be specified when calling this method.", true);
 			this.NormalizePath(newDirPath, this.ScratchBuffer);
 			TextBuilder url = new TextBuilder();
-			this.BuildOperationPath("MKDIRS", this.ScratchBuffer.a(), url);
-			this.SetExtraFieldIfSet("permission", this.createPermission.a());
-			base.SendText(url.a(), 5, "");
+			this.BuildOperationPath("MKDIRS", this.ScratchBuffer.GetString(), url);
+			this.SetExtraFieldIfSet("permission", this.createPermission.GetString());
+			base.SendText(url.GetString(), 5, "");
 			this.EnsureSuccess();
-			return this.ScratchBuffer.a();
+			return this.ScratchBuffer.GetString();
 		}
 
 		public void RenameFile(string fromPath, string toPath)
@@ -366,7 +366,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("RENAME", fromPath, url);
 			this.SetExtraField("destination", toPath);
-			base.SendText(url.a(), 5, "");
+			base.SendText(url.GetString(), 5, "");
 			this.EnsureSuccess();
 		}
 
@@ -383,7 +383,7 @@ namespace App.Uploads
 			{
 				this.SetExtraField("replication", replication);
 			}
-			base.SendText(url.a(), 5, "");
+			base.SendText(url.GetString(), 5, "");
 			this.EnsureSuccess();
 		}
 
@@ -398,7 +398,7 @@ namespace App.Uploads
 			this.BuildOperationPath("SETOWNER", path, url);
 			this.SetExtraFieldIfSet("owner", owner);
 			this.SetExtraFieldIfSet("group", group);
-			base.SendText(url.a(), 5, "");
+			base.SendText(url.GetString(), 5, "");
 		}
 
 		public void SetPermission(string path, string permission)
@@ -407,7 +407,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("SETPERMISSION", path, url);
 			this.SetExtraFieldIfSet("permission", permission);
-			base.SendText(url.a(), 5, "");
+			base.SendText(url.GetString(), 5, "");
 		}
 
 		public void SetTimes(string path, long modificationTime, long accessTime)
@@ -427,7 +427,7 @@ namespace App.Uploads
 			{
 				this.SetExtraField("accesstime", accessTime);
 			}
-			base.SendText(url.a(), 5, "");
+			base.SendText(url.GetString(), 5, "");
 		}
 
 		public bool Truncate(string filePath, long newSize)
@@ -440,7 +440,7 @@ namespace App.Uploads
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("TRUNCATE", filePath, url);
 			this.SetExtraField("newlength", newSize);
-			base.SendText(url.a(), 2, "");
+			base.SendText(url.GetString(), 2, "");
 			base.SetPath("/json/boolean");
 			return base.IsTrueLiteral();
 		}
@@ -449,35 +449,35 @@ namespace App.Uploads
 		{
 			this.RequireNonEmpty(newFilePath, "NewFilePath must be specified when calling this method.", true);
 			this.NormalizePath(newFilePath, this.ScratchBuffer);
-			this.UploadContent(this.ScratchBuffer.a(), false, true);
-			return this.ScratchBuffer.a();
+			this.UploadContent(this.ScratchBuffer.GetString(), false, true);
+			return this.ScratchBuffer.GetString();
 		}
 
 		private void BuildOperationPath(string operation, string path, TextBuilder url)
 		{
 			TextBuilder encodedPath = new TextBuilder();
-			encodedPath.M(path);
-			url.M(this.basePath.a());
+			encodedPath.Assign(path);
+			url.Assign(this.basePath.GetString());
 			if (this.ComparePrefix("/", path, 1) != 0)
 			{
-				url.N('/');
+				url.AppendChar('/');
 			}
-			url.JN(encodedPath.a());
-			url.j("%2F", "/");
+			url.AppendEncoded(encodedPath.GetString());
+			url.Replace("%2F", "/");
 			this.SetExtraField("op", operation);
 		}
 
 		private void NormalizePath(string path, TextBuilder result)
 		{
-			result.x();
+			result.Clear();
 			if (this.ComparePrefix("/", path, 1) != 0)
 			{
-				result.N('/');
+				result.AppendChar('/');
 			}
-			result.g(path);
-			if (result.h() > 1 && result.Jp("/"))
+			result.Append(path);
+			if (result.Length() > 1 && result.EndsWith("/"))
 			{
-				result.h(0, result.h() - 1);
+				result.KeepRange(0, result.Length() - 1);
 			}
 		}
 
@@ -498,7 +498,7 @@ namespace App.Uploads
 				}
 				this.StartDownload(true);
 				this.SetFollowRedirects(1);
-				this.SendText(url.a(), 1, "", false);
+				this.SendText(url.GetString(), 1, "", false);
 			}
 			finally
 			{
@@ -537,9 +537,9 @@ namespace App.Uploads
 		{
 			TextBuilder url = new TextBuilder();
 			this.BuildOperationPath("GETHOMEDIRECTORY", "", url);
-			base.SendText(url.a(), 1, "");
+			base.SendText(url.GetString(), 1, "");
 			base.SetPath("/json/Path");
-			result.M(base.GetText());
+			result.Assign(base.GetText());
 		}
 
 		protected internal void FetchFileStatus(string path, FileStatusInfo status)
@@ -547,15 +547,15 @@ namespace App.Uploads
 			TextBuilder normalized = new TextBuilder();
 			TextBuilder url = new TextBuilder();
 			this.NormalizePath(path, normalized);
-			this.BuildOperationPath("GETFILESTATUS", normalized.a(), url);
-			base.SendText(url.a(), 1, "");
+			this.BuildOperationPath("GETFILESTATUS", normalized.GetString(), url);
+			base.SendText(url.GetString(), 1, "");
 			this.ParseFileStatus("/json/FileStatus", status);
-			status.SetPath(normalized.a());
+			status.SetPath(normalized.GetString());
 			int separatorIndex = 0;
-			if (normalized.h() > 1 && (separatorIndex = normalized.JU('/')) > -1)
+			if (normalized.Length() > 1 && (separatorIndex = normalized.LastIndexOf('/')) > -1)
 			{
-				normalized.H(separatorIndex + 1);
-				status.SetName(normalized.a());
+				normalized.RemoveStart(separatorIndex + 1);
+				status.SetName(normalized.GetString());
 			}
 		}
 
@@ -592,12 +592,12 @@ namespace App.Uploads
 				{
 					TextBuilder storageType = new TextBuilder();
 					this.WriteIndexed("/json/ContentSummary/typeQuota", i);
-					storageType.M(base.GetText());
+					storageType.Assign(base.GetText());
 					this.WriteIndexedPath("/json/ContentSummary/typeQuota", i, "/quota");
 					long quota = this.GetLongValue();
 					this.WriteIndexedPath("/json/ContentSummary/typeQuota", i, "/consumed");
 					long consumed = this.GetLongValue();
-					summary.i(quota, storageType.a(), consumed);
+					summary.i(quota, storageType.GetString(), consumed);
 				}
 			}
 		}
@@ -607,12 +607,12 @@ namespace App.Uploads
 			TextBuilder directory = new TextBuilder();
 			if (this.ComparePrefix("/", path, 1) != 0)
 			{
-				directory.N('/');
+				directory.AppendChar('/');
 			}
-			directory.g(path);
-			if (!directory.Jp("/"))
+			directory.Append(path);
+			if (!directory.EndsWith("/"))
 			{
-				directory.N('/');
+				directory.AppendChar('/');
 			}
 			TextBuilder itemPath = new TextBuilder();
 			base.SetPath("/json/FileStatuses/FileStatus");
@@ -620,12 +620,12 @@ namespace App.Uploads
 			for (int i = 1; i <= count; i++)
 			{
 				FileStatusInfo status = new FileStatusInfo();
-				itemPath.C("/json/FileStatuses/FileStatus/[%d]", new object[]
+				itemPath.SetFormat("/json/FileStatuses/FileStatus/[%d]", new object[]
 				{
 					i
 				});
-				this.ParseFileStatus(itemPath.a(), status);
-				status.SetParentDirectory(directory.a());
+				this.ParseFileStatus(itemPath.GetString(), status);
+				status.SetParentDirectory(directory.GetString());
 				this.fileStatuses.Add(status);
 				this.FireResourceList(status.GetName(), status.GetPath(), status.GetType(), status.GetLength(), status.GetModificationTime(), status.GetAccessTime(), status.GetOwner(), status.GetGroup(), status.GetPermission(), status.GetReplication());
 			}
@@ -656,8 +656,8 @@ namespace App.Uploads
 			if (this.IsDefinedPair(jsonPath, "/pathSuffix"))
 			{
 				TextBuilder suffix = new TextBuilder();
-				suffix.M(base.GetText());
-				status.SetName(suffix.a());
+				suffix.Assign(base.GetText());
+				status.SetName(suffix.GetString());
 			}
 			if (this.IsDefinedPair(jsonPath, "/owner"))
 			{
@@ -711,11 +711,11 @@ namespace App.Uploads
 			if (this.CompareStrings(operation, "CREATE") == 0)
 			{
 				this.SetExtraField("overwrite", this.Overwrite ? "true" : "false");
-				this.SetExtraFieldIfSet("permission", this.createPermission.a());
+				this.SetExtraFieldIfSet("permission", this.createPermission.GetString());
 			}
 			this.SetExtraField("noredirect", "true");
-			base.SendText(location.a(), method, "");
-			if (!base.TryGetValue("/json/Location", location) || location.h() == 0)
+			base.SendText(location.GetString(), method, "");
+			if (!base.TryGetValue("/json/Location", location) || location.Length() == 0)
 			{
 				throw new ProviderException(600, "Server didn't redirect to a data node.");
 			}
@@ -730,9 +730,9 @@ namespace App.Uploads
 			if (isCreate && (length > 0 || this.UploadStream != null) && this.HasEncryptionInput())
 			{
 				this.LoadTempFileText(tempFile);
-				this.ProcessEncryption(tempFile.a(), true, this.dataBuffer, this.UploadStream);
+				this.ProcessEncryption(tempFile.GetString(), true, this.dataBuffer, this.UploadStream);
 				usesTempFile = true;
-				length = this.GetRemoteFileSize(tempFile.a());
+				length = this.GetRemoteFileSize(tempFile.GetString());
 			}
 			try
 			{
@@ -740,17 +740,17 @@ namespace App.Uploads
 				TextBuilder location = new TextBuilder();
 				this.ResetForNewTransfer();
 				this.GetWriteLocation(path, append ? "APPEND" : "CREATE", location);
-				bool sendBuffer = this.TryReadLocalFile(tempFile.a());
+				bool sendBuffer = this.TryReadLocalFile(tempFile.GetString());
 				int method = append ? 2 : 5;
 				this.usingDataNodeUrl = true;
 				this.BeginProgress(length);
 				if (sendBuffer)
 				{
-					this.SendPayload(location.a(), method, this.dataBuffer.ToArray(), this.dataBuffer.GetLength(), true);
+					this.SendPayload(location.GetString(), method, this.dataBuffer.ToArray(), this.dataBuffer.GetLength(), true);
 				}
 				else
 				{
-					base.SendText(location.a(), method, "");
+					base.SendText(location.GetString(), method, "");
 				}
 			}
 			finally
@@ -759,7 +759,7 @@ namespace App.Uploads
 				this.EndProgressScope();
 				if (usesTempFile)
 				{
-					this.DeleteLocalFile(tempFile.a());
+					this.DeleteLocalFile(tempFile.GetString());
 				}
 				this.ResetWriteState();
 			}
@@ -785,7 +785,7 @@ namespace App.Uploads
 				if (this.authMechanism == 5)
 				{
 					base.SetAuthScheme(6);
-					base.SetAuthorization(this.authToken.a());
+					base.SetAuthorization(this.authToken.GetString());
 				}
 				else
 				{
@@ -811,8 +811,8 @@ namespace App.Uploads
 							}
 						}
 					}
-					base.SetUser(this.authUser.a());
-					base.SetPassword(this.authPassword.a());
+					base.SetUser(this.authUser.GetString());
+					base.SetPassword(this.authPassword.GetString());
 				}
 			}
 		}
@@ -832,52 +832,52 @@ namespace App.Uploads
 
 		private void BuildRequestUrl(string url, TextBuilder result)
 		{
-			result.M(url);
-			result.I();
+			result.Assign(url);
+			result.Trim();
 			if (this.usingDataNodeUrl)
 			{
 				return;
 			}
-			if (this.authMechanism == 1 && this.authUser.h() > 0)
+			if (this.authMechanism == 1 && this.authUser.Length() > 0)
 			{
-				this.SetExtraField("user.name", this.authUser.a());
+				this.SetExtraField("user.name", this.authUser.GetString());
 			}
 			this.AddCustomParams(false);
-			int queryIndex = result.JK('?');
+			int queryIndex = result.IndexOf('?');
 			if (queryIndex > -1)
 			{
 				StringList pairs = new StringList();
-				this.SplitList(result.JE(queryIndex + 1), "&", pairs);
-				result.h(0, queryIndex);
+				this.SplitList(result.SubstringFrom(queryIndex + 1), "&", pairs);
+				result.KeepRange(0, queryIndex);
 				TextBuilder name = new TextBuilder();
 				TextBuilder value = new TextBuilder();
 				for (int i = 0; i < pairs.Size(); i++)
 				{
-					name.M(pairs.ItemAt(i));
-					int separator = name.JK('=');
-					if (separator >= 0 && separator < name.h() - 1)
+					name.Assign(pairs.ItemAt(i));
+					int separator = name.IndexOf('=');
+					if (separator >= 0 && separator < name.Length() - 1)
 					{
 						if (separator <= 0)
 						{
 							continue;
 						}
-						value.M(name.JE(separator + 1));
-						name.h(0, separator);
+						value.Assign(name.SubstringFrom(separator + 1));
+						name.KeepRange(0, separator);
 					}
 					else
 					{
-						value.x();
+						value.Clear();
 					}
-					this.SetExtraField(name.a(), value.a());
+					this.SetExtraField(name.GetString(), value.GetString());
 				}
 			}
 			for (int i = 0; i < this.ExtraFields.Size(); i++)
 			{
 				HeaderEntry param = (HeaderEntry)this.ExtraFields.ItemAt(i);
-				result.N(i > 0 ? '&' : '?');
-				result.JN(param.GetName());
-				result.N('=');
-				result.JN(param.GetValue());
+				result.AppendChar(i > 0 ? '&' : '?');
+				result.AppendEncoded(param.GetName());
+				result.AppendChar('=');
+				result.AppendEncoded(param.GetValue());
 			}
 		}
 
@@ -891,8 +891,8 @@ namespace App.Uploads
 			try
 			{
 				this.BuildRequestUrl(url, requestUrl);
-				((StorageParser)this).i(Codec.QL(requestUrl.a()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
-				base.SetUrl(requestUrl.a());
+				((StorageParser)this).i(Codec.QL(requestUrl.GetString()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
+				base.SetUrl(requestUrl.GetString());
 				this.SetRequestBody(data, 0, length);
 				this.SendRequest(method, flag);
 			}
@@ -920,28 +920,28 @@ namespace App.Uploads
 			base.SetupJsonWriter();
 			try
 			{
-				this.jsonWriter.d(response.a());
+				this.jsonWriter.d(response.GetString());
 				this.jsonWriter.En();
 				this.jsonWriter.q("/json/RemoteException/exception");
-				message.C("Server Error [%s]", new object[]
+				message.SetFormat("Server Error [%s]", new object[]
 				{
 					base.GetText()
 				});
 				if (this.IsDefined("/json/RemoteException/message"))
 				{
-					message.g(": ");
-					message.g(base.GetText());
+					message.Append(": ");
+					message.Append(base.GetText());
 				}
 			}
 			catch (System.Exception)
 			{
-				message.d(response.V());
+				message.SetBytes(response.ToBytes());
 			}
-			if (message.Jq("SecurityException") || message.Jq("AccessControlException"))
+			if (message.Contains("SecurityException") || message.Contains("AccessControlException"))
 			{
-				throw new ProviderException(603, message.a());
+				throw new ProviderException(603, message.GetString());
 			}
-			throw new ProviderException(600, message.a());
+			throw new ProviderException(600, message.GetString());
 		}
 
 		public void FireResourceList(string name, string path, int resourceType, long size, long modifiedTime, long accessTime, string owner, string group, string permission, int replication)

@@ -15,7 +15,7 @@ namespace App.Uploads
 
 		public string FormatTimestamp(long value)
 		{
-			this.timestamp.x();
+			this.timestamp.Clear();
 			try
 			{
 				this.dateConverter.l(value);
@@ -23,9 +23,9 @@ namespace App.Uploads
 			}
 			catch (System.Exception)
 			{
-				this.timestamp.V(value);
+				this.timestamp.SetLong(value);
 			}
-			return this.timestamp.a();
+			return this.timestamp.GetString();
 		}
 
 		public void AppendFile(string path)
@@ -76,10 +76,10 @@ namespace App.Uploads
 		public void RenameFile(string path, string newName)
 		{
 			TextBuilder target = new TextBuilder();
-			target.M(path);
-			target.h(0, target.JU('/') + 1);
-			target.g(newName);
-			base.RenameFile(path, target.a());
+			target.Assign(path);
+			target.KeepRange(0, target.LastIndexOf('/') + 1);
+			target.Append(newName);
+			base.RenameFile(path, target.GetString());
 		}
 
 		public void CreateFileFromPath(string path)

@@ -28,11 +28,11 @@ namespace App.Uploads
 
 		private void SelectBucket(TextBuilder bucket)
 		{
-			if (bucket.h() == 0)
+			if (bucket.Length() == 0)
 			{
 				throw new ProviderException(604, "RemotePath must be specified.");
 			}
-			this.SetBucketName(bucket.a());
+			this.SetBucketName(bucket.GetString());
 		}
 
 		public void RemoveItem(string remotePath)
@@ -41,7 +41,7 @@ namespace App.Uploads
 			TextBuilder objectName = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
-			this.DeleteObject(objectName.a());
+			this.DeleteObject(objectName.GetString());
 		}
 
 		public void SetContentDisposition(string remotePath)
@@ -50,7 +50,7 @@ namespace App.Uploads
 			TextBuilder objectName = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
-			this.GetObject(objectName.a());
+			this.GetObject(objectName.GetString());
 		}
 
 		public void MakeDirectories(string remotePath, bool recursive)
@@ -58,24 +58,24 @@ namespace App.Uploads
 			TextBuilder bucket = new TextBuilder();
 			TextBuilder prefix = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, prefix, true);
-			if (bucket.h() == 0)
+			if (bucket.Length() == 0)
 			{
 				this.ConfigureServiceProvider();
 			}
 			else
 			{
-				this.SetBucketName(bucket.a());
+				this.SetBucketName(bucket.GetString());
 				if (!recursive)
 				{
 					this.SetIfMatch("/");
 				}
-				if (prefix.h() > 0)
+				if (prefix.Length() > 0)
 				{
-					if (!prefix.Jp("/"))
+					if (!prefix.EndsWith("/"))
 					{
-						prefix.g("/");
+						prefix.Append("/");
 					}
-					this.SetMaxObjects(prefix.a());
+					this.SetMaxObjects(prefix.GetString());
 					this.SetStorePrefixList(true);
 				}
 				try
@@ -104,17 +104,17 @@ namespace App.Uploads
 			TextBuilder objectName = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
-			if (objectName.h() == 0)
+			if (objectName.Length() == 0)
 			{
 				this.CreateBucket();
 			}
 			else
 			{
-				if (!objectName.Jp("/"))
+				if (!objectName.EndsWith("/"))
 				{
-					objectName.g("/");
+					objectName.Append("/");
 				}
-				this.PutObject(objectName.a());
+				this.PutObject(objectName.GetString());
 			}
 		}
 
@@ -124,7 +124,7 @@ namespace App.Uploads
 			TextBuilder objectName = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
-			if (objectName.h() == 0)
+			if (objectName.Length() == 0)
 			{
 				do
 				{
@@ -140,11 +140,11 @@ namespace App.Uploads
 			}
 			else
 			{
-				if (!objectName.Jp("/"))
+				if (!objectName.EndsWith("/"))
 				{
-					objectName.g("/");
+					objectName.Append("/");
 				}
-				this.DeleteObject(objectName.a());
+				this.DeleteObject(objectName.GetString());
 			}
 		}
 
@@ -159,11 +159,11 @@ namespace App.Uploads
 			TextBuilder objectName = new TextBuilder();
 			PathParser.SplitPath(remotePath, bucket, objectName, true);
 			this.SelectBucket(bucket);
-			if (!overwrite && this.ObjectExists(objectName.a()))
+			if (!overwrite && this.ObjectExists(objectName.GetString()))
 			{
 				throw new ProviderException(608, "Item with the same name already exists.");
 			}
-			this.PutObject(objectName.a());
+			this.PutObject(objectName.GetString());
 		}
 	}
 }

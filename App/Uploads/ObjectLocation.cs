@@ -25,42 +25,42 @@ namespace App.Uploads {
 		}
 
 		public void ResetAll() {
-			this.bucketName.x();
-			objectKey.x();
-			uploadId.x();
-			this.versionId.x();
+			this.bucketName.Clear();
+			objectKey.Clear();
+			uploadId.Clear();
+			this.versionId.Clear();
 		}
 
 		public string GetBucketName() {
-			return this.bucketName.a();
+			return this.bucketName.GetString();
 		}
 
 		public void SetBucketName(string value) {
-			this.bucketName.M(value);
+			this.bucketName.Assign(value);
 		}
 
 		public string GetObjectKey() {
-			return objectKey.a();
+			return objectKey.GetString();
 		}
 
 		public void SetObjectKey(string value) {
-			objectKey.M(value);
+			objectKey.Assign(value);
 		}
 
 		public string GetUploadId() {
-			return uploadId.a();
+			return uploadId.GetString();
 		}
 
 		public void SetUploadId(string value) {
-			uploadId.M(value);
+			uploadId.Assign(value);
 		}
 
 		public string GetVersionId() {
-			return this.versionId.a();		
+			return this.versionId.GetString();		
 		}
 
 		public void SetVersionId(string value) {
-			this.versionId.M(value);
+			this.versionId.Assign(value);
 		}
 	
 		/// <summary>

@@ -59,22 +59,22 @@ namespace App.Uploads {
 		/// set, reads back as 1.
 		/// </summary>
 		private int GetStorageClassIndex() {
-			if (storageClassBuffer.W("REDUCED_REDUNDANCY")) {
+			if (storageClassBuffer.EqualsText("REDUCED_REDUNDANCY")) {
 				return 2;
 			}
-			if (storageClassBuffer.W("STANDARD_IA")) {
+			if (storageClassBuffer.EqualsText("STANDARD_IA")) {
 				return 3;
 			}
-			if (storageClassBuffer.W("ONEZONE_IA")) {
+			if (storageClassBuffer.EqualsText("ONEZONE_IA")) {
 				return 4;
 			}
-			if (storageClassBuffer.W("INTELLIGENT_TIERING")) {
+			if (storageClassBuffer.EqualsText("INTELLIGENT_TIERING")) {
 				return 5;
 			}
-			if (storageClassBuffer.W("GLACIER")) {
+			if (storageClassBuffer.EqualsText("GLACIER")) {
 				return 6;
 			}
-			if (storageClassBuffer.W("DEEP_ARCHIVE")) {
+			if (storageClassBuffer.EqualsText("DEEP_ARCHIVE")) {
 				return 7;
 			}
 			return 1;
@@ -87,25 +87,25 @@ namespace App.Uploads {
 		private void SetStorageClassIndex(int storageClass) {
 			switch(storageClass) {
 			case 2:
-				storageClassBuffer.M("REDUCED_REDUNDANCY");
+				storageClassBuffer.Assign("REDUCED_REDUNDANCY");
 				break;
 			case 3:
-				storageClassBuffer.M("STANDARD_IA");
+				storageClassBuffer.Assign("STANDARD_IA");
 				break;
 			case 4:
-				storageClassBuffer.M("ONEZONE_IA");
+				storageClassBuffer.Assign("ONEZONE_IA");
 				break;
 			case 5:
-				storageClassBuffer.M("INTELLIGENT_TIERING");
+				storageClassBuffer.Assign("INTELLIGENT_TIERING");
 				break;
 			case 6:
-				storageClassBuffer.M("GLACIER");
+				storageClassBuffer.Assign("GLACIER");
 				break;
 			case 7:
-				storageClassBuffer.M("DEEP_ARCHIVE");
+				storageClassBuffer.Assign("DEEP_ARCHIVE");
 				break;
 			default:
-				storageClassBuffer.x();
+				storageClassBuffer.Clear();
 				break;
 			}
 		}

@@ -79,16 +79,16 @@ namespace App.Uploads
       EndProgressScope();
       ClearExchangeLogs();
       SetBufferSize(1048576);
-      DownloadTempFile.x();
-      EncryptionIV.x();
-      EncryptionKey.x();
-      LocalFile.x();
+      DownloadTempFile.Clear();
+      EncryptionIV.Clear();
+      EncryptionKey.Clear();
+      LocalFile.Clear();
       Headers.Clear();
       FormFields.Clear();
       ExtraFields.Clear();
-      Range.x();
-      ScratchBuffer.x();
-      TempPath.x();
+      Range.Clear();
+      ScratchBuffer.Clear();
+      TempPath.Clear();
       ((TransferOptions)this).i("AlwaysFireStartTransfer=True");
       allowTransferEventOnly = false;
       un.V("utf-8");
@@ -107,32 +107,32 @@ namespace App.Uploads
 
     public String IsXmlContent()
     {
-      return EncryptionIV.a();
+      return EncryptionIV.GetString();
     }
 
     public void SetEncryptionIV(String value)
     {
-      EncryptionIV.M(value);
+      EncryptionIV.Assign(value);
     }
 
     public String GetEncryptionKey()
     {
-      return EncryptionKey.a();
+      return EncryptionKey.GetString();
     }
 
     public void SetEncryptionKey(String value)
     {
-      EncryptionKey.M(value);
+      EncryptionKey.Assign(value);
     }
 
     public String GetParentPath()
     {
-      return LocalFile.a();
+      return LocalFile.GetString();
     }
 
     public void SetLocalFile(String value)
     {
-      LocalFile.M(value);
+      LocalFile.Assign(value);
     }
 
     public int GetFragmentSize()
@@ -258,8 +258,8 @@ namespace App.Uploads
       }
       else if (property.IsNamed("DownloadTempFile"))
       {
-        if (property.IsQuery()) return DownloadTempFile.a();
-        DownloadTempFile.M(property.GetValue());
+        if (property.IsQuery()) return DownloadTempFile.GetString();
+        DownloadTempFile.Assign(property.GetValue());
       }
       else if (property.IsNamed("EncryptionIV"))
       {
@@ -295,17 +295,17 @@ namespace App.Uploads
         // The raw exchange text is kept only while the transfer log switch is on, so reading it
         // earlier is an error.
         if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-        if (property.IsQuery()) return Request.a();
+        if (property.IsQuery()) return Request.GetString();
       }
       else if (property.IsNamed("RawResponse") || property.IsNamed("FullResponse"))
       {
         if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-        if (property.IsQuery()) return Response.a();
+        if (property.IsQuery()) return Response.GetString();
       }
       else if (property.IsNamed("TempPath"))
       {
-        if (property.IsQuery()) return TempPath.a();
-        TempPath.M(property.GetValue());
+        if (property.IsQuery()) return TempPath.GetString();
+        TempPath.Assign(property.GetValue());
       }
       else if (property.IsNamed("TransferredDataLimit"))
       {
@@ -375,25 +375,25 @@ namespace App.Uploads
       switch (action)
       {
         case 1:
-          name.M("GET");
+          name.Assign("GET");
           break;
         case 2:
-          name.M("POST");
+          name.Assign("POST");
           break;
         case 3:
-          name.M("HEAD");
+          name.Assign("HEAD");
           break;
         case 5:
-          name.M("PUT");
+          name.Assign("PUT");
           break;
         case 6:
-          name.M("DELETE");
+          name.Assign("DELETE");
           break;
         case 7:
-          name.M("PATCH");
+          name.Assign("PATCH");
           break;
         case 8:
-          name.M("MOVE");
+          name.Assign("MOVE");
           break;
         default:
           throw new ProviderException(202, "Invalid HTTP action.");
@@ -432,7 +432,7 @@ namespace App.Uploads
 
     protected internal bool HasEncryptionInput()
     {
-      return LocalFile.h() > 0 || EncryptionIV.h() > 0 || EncryptionKey.h() > 0;
+      return LocalFile.Length() > 0 || EncryptionIV.Length() > 0 || EncryptionKey.Length() > 0;
     }
 
     /// <summary>
@@ -474,18 +474,18 @@ namespace App.Uploads
       }
       context.N(EncryptionAlgorithm);
       // When LocalFile is set it is used in place of the hex EncryptionKey and EncryptionIV.
-      if (LocalFile.h() > 0)
+      if (LocalFile.Length() > 0)
       {
-        context.r(LocalFile.a());
+        context.r(LocalFile.GetString());
       }
       else
       {
         TextBuilder iv = new TextBuilder();
         TextBuilder key = new TextBuilder();
-        DecodeHex(EncryptionIV.V(), iv);
-        DecodeHex(EncryptionKey.V(), key);
-        context.H(iv.V());
-        context.S(key.V());
+        DecodeHex(EncryptionIV.ToBytes(), iv);
+        DecodeHex(EncryptionKey.ToBytes(), key);
+        context.H(iv.ToBytes());
+        context.S(key.ToBytes());
       }
       if (encrypt)
       {
@@ -538,7 +538,7 @@ namespace App.Uploads
             CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
             CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
             algorithm.FeedbackSize = 128;
-            return algorithm.CreateDecryptor(key.V(), iv.V());
+            return algorithm.CreateDecryptor(key.ToBytes(), iv.ToBytes());
           }
           else if (EncryptionAlgorithm == 8)
           {
@@ -546,7 +546,7 @@ namespace App.Uploads
             CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
             CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
             algorithm.FeedbackSize = 64;
-            return algorithm.CreateDecryptor(key.V(), iv.V());
+            return algorithm.CreateDecryptor(key.ToBytes(), iv.ToBytes());
           }
           else throw new ProviderException("FIPS does not support this algorithm.");
         }
@@ -558,34 +558,34 @@ namespace App.Uploads
       // Every cipher below runs in CBC mode with PKCS7 padding. The last argument is the feedback
       // size used by that cipher type.
       if (EncryptionAlgorithm == 0)
-        return new Decryptor(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
+        return new Decryptor(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
       else if (EncryptionAlgorithm == 1)
-        return new TripleDesCipher192(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new TripleDesCipher192(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 2)
-        return new TripleDesCipher128(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new TripleDesCipher128(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 3)
-        return new DesCipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new DesCipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 4)
-        return new Rc2Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new Rc2Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 5)
-        return new RijndaelCipher192(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new RijndaelCipher192(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 6)
-        return new RijndaelCipher256Legacy(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7);
+        return new RijndaelCipher256Legacy(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7);
       else if (EncryptionAlgorithm == 7)
-        return new Camellia128Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new Camellia128Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 8)
-        return new Camellia256Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
+        return new Camellia256Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 64);
       else if (EncryptionAlgorithm == 9)
-        return new Aes256Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
+        return new Aes256Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 128);
       else if (EncryptionAlgorithm == 10)
-        return new SeedCipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 16, 128);
+        return new SeedCipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 16, 128);
       else if (EncryptionAlgorithm == 11)
-        return new ChaCha20Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0);
+        return new ChaCha20Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0);
       else if (EncryptionAlgorithm == 12)
       {
         try
         {
-          return new Salsa20Cipher(key.V(), iv.V(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0, 20, 1);
+          return new Salsa20Cipher(key.ToBytes(), iv.ToBytes(), System.Security.Cryptography.CipherMode.CBC, System.Security.Cryptography.PaddingMode.PKCS7, 0, 20, 1);
         }
         catch (CryptographicException e)
         {
@@ -605,10 +605,10 @@ namespace App.Uploads
       KeyDerivation derivation = new KeyDerivation();
       byte[] keyBytes = null;
       byte[] ivBytes = null;
-      if (EncryptionKey.h() > 0 && EncryptionIV.h() > 0)
+      if (EncryptionKey.Length() > 0 && EncryptionIV.Length() > 0)
       {
-        DecodeHex(EncryptionKey.V(), key);
-        DecodeHex(EncryptionIV.V(), iv);
+        DecodeHex(EncryptionKey.ToBytes(), key);
+        DecodeHex(EncryptionIV.ToBytes(), iv);
       }
       else
       {
@@ -616,12 +616,12 @@ namespace App.Uploads
         context.N(EncryptionAlgorithm);
         keyBytes = new byte[((CryptoSettings)context).j() / 8];
         ivBytes = new byte[context.Sd(context.a())];
-        derivation.b(LocalFile.a());
+        derivation.b(LocalFile.GetString());
         try
         {
           derivation.L(10, keyBytes, ivBytes, false);
-          key.d(keyBytes);
-          iv.d(ivBytes);
+          key.SetBytes(keyBytes);
+          iv.SetBytes(ivBytes);
         }catch (System.Exception)
         {
           throw new ProviderException(2801, "Error when generating Key and IV.");
@@ -639,9 +639,9 @@ namespace App.Uploads
         decoder.y();
       }catch (ProviderException)
       {
-        output.d(TransferOptions.G);
+        output.SetBytes(TransferOptions.G);
       }
-      output.d(decoder.b());
+      output.SetBytes(decoder.b());
     }
 
     protected internal void EnsureLocalFileExists()
@@ -671,9 +671,9 @@ namespace App.Uploads
 
     protected internal void LoadTempFileText(TextBuilder path)
     {
-      LocalFileHandle file = LocalFileHandle.l(TempPath.a());
+      LocalFileHandle file = LocalFileHandle.l(TempPath.GetString());
       string name = file.W();
-      path.M(name);
+      path.Assign(name);
     }
 
     protected internal long GetRemoteFileSize(string path)
@@ -710,7 +710,7 @@ namespace App.Uploads
       bool exists = new LocalFileHandle(GetHeaderText()).C();
       // An existing file blocks the download only when it would be written from the start. A
       // resumed or partial-range download may write into the existing file.
-      if ((!Overwrite && exists) && ((StartByte == 0) && (rangeApplied || Range.h() == 0 || Range.JJ("0-"))))
+      if ((!Overwrite && exists) && ((StartByte == 0) && (rangeApplied || Range.Length() == 0 || Range.StartsWith("0-"))))
       {
         throw new ProviderException(608, "LocalFile exists and Overwrite is set to False.");
       }
@@ -724,39 +724,39 @@ namespace App.Uploads
     /// </summary>
     protected internal void BuildRangeHeader(TextBuilder header)
     {
-      header.x();
-      if (StartByte <= 0 && Range.h() > 0)
+      header.Clear();
+      if (StartByte <= 0 && Range.Length() > 0)
       {
-        header.M("bytes=" + Range.a());
+        header.Assign("bytes=" + Range.GetString());
       }
       else if (StartByte > 0)
       {
         long first = StartByte;
         long last = -1;
-        if (Range.h() > 0)
+        if (Range.Length() > 0)
         {
-          int dash = Range.JK('-');
+          int dash = Range.IndexOf('-');
           // With StartByte set, Range must have a start before the dash, since StartByte is added
           // to it.
           if (dash <= 0) throw new ProviderException(202, "The Range property's value is not formatted correctly.");
-          header.JR(Range);
-          header.h(0, dash);
-          first = first + header.Y();
-          if (Range.h() > dash + 1)
+          header.CopyFrom(Range);
+          header.KeepRange(0, dash);
+          first = first + header.ParseLong();
+          if (Range.Length() > dash + 1)
           {
-            header.M(Range.JE(dash + 1));
-            last = header.Y();
+            header.Assign(Range.SubstringFrom(dash + 1));
+            last = header.ParseLong();
             // The offset start must stay below the range end. For example, StartByte 400 with
             // Range "200-500" gives 600, which is rejected.
             if (first >= last) throw new ProviderException(202, "The StartByte property must be less than the size of the byte range specified by the Range property.");
           }
         }
-        header.M("bytes=");
-        header.Y(first);
-        header.N('-');
+        header.Assign("bytes=");
+        header.AppendLong(first);
+        header.AppendChar('-');
         if (last > -1)
         {
-          header.Y(last);
+          header.AppendLong(last);
         }
       }
     }
@@ -765,7 +765,7 @@ namespace App.Uploads
     {
       // A download counts as resumed when StartByte is set, or when a Range other than "0-" has
       // not yet been applied.
-      if (StartByte > 0 || (!rangeApplied && Range.h() > 0) && !Range.JJ("0-"))
+      if (StartByte > 0 || (!rangeApplied && Range.Length() > 0) && !Range.StartsWith("0-"))
       {
         // A plain resume appends to the local file. An encrypted resume appends to
         // DownloadTempFile instead, because decryption runs only over the complete ciphertext.
@@ -778,7 +778,7 @@ namespace App.Uploads
         }
         else if (DownloadStream != null)
           throw new ProviderException(609, "Resuming a download of an encrypted file to a stream is not supported.");
-        else if (DownloadTempFile.h() > 0)
+        else if (DownloadTempFile.Length() > 0)
         {
           SetAppendDownload(true);
         }
@@ -814,13 +814,13 @@ namespace App.Uploads
         {
           // Without a resume, a temp file name is generated so the ciphertext can be gathered and
           // decrypted once it is complete.
-          if (DownloadTempFile.h() == 0)
+          if (DownloadTempFile.Length() == 0)
           {
-            if (StartByte > 0 || (!rangeApplied && Range.h() > 0) && !Range.JJ("0-"))
+            if (StartByte > 0 || (!rangeApplied && Range.Length() > 0) && !Range.StartsWith("0-"))
               throw new ProviderException(610, "DownloadTempFile must be specified when resuming download of an encrypted file.");
             LoadTempFileText(DownloadTempFile);
           }
-          base.SetDownloadFile(DownloadTempFile.a());
+          base.SetDownloadFile(DownloadTempFile.GetString());
         }
       }
       else
@@ -851,7 +851,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void CompleteDownload(ByteBuffer data, bool completed)
     {
-      if ((!completed || DownloadTempFile.h() == 0) && DownloadStream == null)
+      if ((!completed || DownloadTempFile.Length() == 0) && DownloadStream == null)
       {
         // With no local file and no stream, the response body is copied into data.
         if (Headers.GetLength() == 0)
@@ -863,11 +863,11 @@ namespace App.Uploads
           EnsureLocalFileExists();
         }
       }
-      if (completed && DownloadTempFile.h() > 0)
+      if (completed && DownloadTempFile.Length() > 0)
       {
-        ProcessEncryption(DownloadTempFile.a(), false, data, null);
-        DeleteLocalFile(DownloadTempFile.a());
-        DownloadTempFile.x();
+        ProcessEncryption(DownloadTempFile.GetString(), false, data, null);
+        DeleteLocalFile(DownloadTempFile.GetString());
+        DownloadTempFile.Clear();
       }
     }
 
@@ -1297,9 +1297,9 @@ namespace App.Uploads
     {
       byte[] data = GetResponseBody();
       if (ByteUtil.i(data, Utf8Bom))
-        text.M(un.p(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
+        text.Assign(un.p(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
       else
-        text.M(un.P(data));
+        text.Assign(un.P(data));
     }
     protected internal virtual void OnErrorResponse() { }
     protected internal void WriteTransferData(ByteBuffer data)
@@ -1344,7 +1344,7 @@ namespace App.Uploads
         // An error with a response body, other than 301 (interrupted) or 201, is written to the
         // request log and not thrown. Errors without a body are rethrown. Because PATCH and MOVE
         // were remapped to 5, only a real HEAD (3) calls OnErrorResponse.
-        if (text.h() > 0 && error.j() != 301 && error.j() != 201)
+        if (text.Length() > 0 && error.j() != 301 && error.j() != 201)
         {
           WriteRequestLog(text);
         }
@@ -1366,13 +1366,13 @@ namespace App.Uploads
     void AppendRequestLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.g((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.ToArray()));
+      text.Append((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.ToArray()));
     }
 
     void AppendResponseLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.g(GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cF(GetResponseBody()));
+      text.Append(GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cF(GetResponseBody()));
     }
 
     protected internal String FindHeaderValue(String name)
@@ -1399,24 +1399,24 @@ namespace App.Uploads
         try
         {
           if (LogRequests)
-            Request.g("*********BEGIN REQUEST*********\r\n");
+            Request.Append("*********BEGIN REQUEST*********\r\n");
           AppendRequestLog(Request);
           if (LogRequests)
           {
-            Request.g("\r\n*********END REQUEST*********\r\n");
-            Response.g("*********BEGIN RESPONSE*********\r\n");
+            Request.Append("\r\n*********END REQUEST*********\r\n");
+            Response.Append("*********BEGIN RESPONSE*********\r\n");
           }
           AppendResponseLog(Response);
           if (LogRequests)
-            Response.g("\r\n*********END RESPONSE*********\r\n");
+            Response.Append("\r\n*********END RESPONSE*********\r\n");
         }
         catch (Exception) { }
       }
     }
     protected internal void ClearExchangeLogs()
     {
-      Request.x();
-      Response.x();
+      Request.Clear();
+      Response.Clear();
     }
 
     protected internal void AddFormField(String name, String value)
@@ -1528,19 +1528,19 @@ namespace App.Uploads
 
     protected internal void SetDefaultHeader(TextBuilder header)
     {
-      header.M(Codec.V());
+      header.Assign(Codec.V());
     }
 
     protected internal void JoinList(StringList list, String separator, TextBuilder output)
     {
-      output.x();
+      output.Clear();
       if (list.Size() == 0)
         return;
       for (int i = 0; i < list.Size(); i++)
       {
         if (i > 0)
-          output.g(separator);
-        output.g(list.ItemAt(i));
+          output.Append(separator);
+        output.Append(list.ItemAt(i));
       }
     }
 
@@ -1563,16 +1563,16 @@ namespace App.Uploads
       TextBuilder item = new TextBuilder();
       while (reader.MoveNext())
       {
-        item.M(reader.Current());
+        item.Assign(reader.Current());
         if (trim)
         {
-          item.I();
-          if (!keepEmpty && item.h() == 0)
+          item.Trim();
+          if (!keepEmpty && item.Length() == 0)
             continue;
         }
-        if (allowDuplicates || list.IndexOf(item.a()) < 0)
+        if (allowDuplicates || list.IndexOf(item.GetString()) < 0)
         {
-          list.Append(item.a());
+          list.Append(item.GetString());
         }
       }
     }
@@ -1594,24 +1594,24 @@ namespace App.Uploads
     /// </summary>
     public static void SplitPath(String path, TextBuilder head, TextBuilder tail, bool fromStart)
     {
-      head.M(path);
-      if (fromStart && head.JJ("/"))
+      head.Assign(path);
+      if (fromStart && head.StartsWith("/"))
       {
-        head.H(1);
+        head.RemoveStart(1);
       }
-      int index = fromStart ? head.JI("/") : head.JT("/");
+      int index = fromStart ? head.IndexOf("/") : head.LastIndexOf("/");
       if (index > -1)
       {
-        if (index < head.h() - 1)
+        if (index < head.Length() - 1)
         {
-          tail.M(head.JE(index + 1));
+          tail.Assign(head.SubstringFrom(index + 1));
         }
-        head.h(0, index);
+        head.KeepRange(0, index);
       }
       else if (!fromStart)
       {
-        tail.M(head.a());
-        head.M("");
+        tail.Assign(head.GetString());
+        head.Assign("");
       }
     }
 

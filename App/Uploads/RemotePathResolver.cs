@@ -52,10 +52,10 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			TextBuilder cachedPath = new TextBuilder();
 			for (int index = 0; index < pathCache.Size(); index++)
 			{
-				cachedPath.M(pathCache.ItemAt(index));
+				cachedPath.Assign(pathCache.ItemAt(index));
 				// The index is stepped back after a removal because the following entry moves into
 				// this slot; without it, adjacent matches would be skipped.
-				if (cachedPath.JJ(path))
+				if (cachedPath.StartsWith(path))
 				{
 					pathCache.RemoveAt(index);
 					idCache.RemoveAt(index);
@@ -82,7 +82,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		int position = pathCache.IndexOf(path);
 		if (position > -1)
 		{
-			id.M(idCache.ItemAt(position));
+			id.Assign(idCache.ItemAt(position));
 		}
 	}
 
@@ -102,7 +102,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			}
 		}
 		this.LookupCachedId(path, id);
-		if (id.h() == 0)
+		if (id.Length() == 0)
 		{
 			TextBuilder parentPath = new TextBuilder();
 			TextBuilder fileName = new TextBuilder();
@@ -110,15 +110,15 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			PathParser.SplitPath(path, parentPath, fileName, false);
 			// Resolves the parent recursively, down to the root, before listing its children;
 			// every level reached is cached on the way.
-			ResolvePath(parentPath.a(), id, false);
-			if (id.h() > 0)
+			ResolvePath(parentPath.GetString(), id, false);
+			if (id.Length() > 0)
 			{
 				TextBuilder query = new TextBuilder();
 				this.GetQueryParameters().Clear();
-				query.N('\'');
-				query.g(id.a());
-				query.g("' in parents");
-				base.SetQueryParameter("q", query.a());
+				query.AppendChar('\'');
+				query.Append(id.GetString());
+				query.Append("' in parents");
+				base.SetQueryParameter("q", query.GetString());
 				bool found = false;
 				do
 				{
@@ -132,15 +132,15 @@ internal sealed class RemotePathResolver : DriveResourceClient
 					for (int index = 0; index < GetResourceItems().Size(); index++)
 					{
 						RemoteItem item = (RemoteItem)GetResourceItems().ItemAt(index);
-						childPath.M(parentPath.a());
-						childPath.N('/');
-						childPath.g(item.GetName());
+						childPath.Assign(parentPath.GetString());
+						childPath.AppendChar('/');
+						childPath.Append(item.GetName());
 						// Each listed child is cached, not just the match, so later lookups of
 						// siblings need no request.
-						CachePath(childPath.a(), item.GetId());
-						if (childPath.W(path))
+						CachePath(childPath.GetString(), item.GetId());
+						if (childPath.EqualsText(path))
 						{
-							id.M(item.GetId());
+							id.Assign(item.GetId());
 							found = true;
 							break;
 						}
@@ -150,11 +150,11 @@ internal sealed class RemotePathResolver : DriveResourceClient
 				{
 					// The id is cleared before throwing so the caller's builder does not hold a
 					// stale parent id.
-					id.x();
+					id.Clear();
 					TextBuilder message = new TextBuilder();
-					message.M("File not found: ");
-					message.g(path);
-					throw new ProviderException(604, message.a());
+					message.Assign("File not found: ");
+					message.Append(path);
+					throw new ProviderException(604, message.GetString());
 				}
 			}
 		}
@@ -165,9 +165,9 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
-			DeleteFile(id.a());
+			DeleteFile(id.GetString());
 			this.RemoveCachedPath(path, false);
 		}
 	}
@@ -177,9 +177,9 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
-			WriteRaw(id.a(), "");
+			WriteRaw(id.GetString(), "");
 		}
 	}
 
@@ -195,7 +195,7 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		catch (ProviderException)
 		{
 		}
-		return id.h() > 0;
+		return id.Length() > 0;
 	}
 
 	public
@@ -212,14 +212,14 @@ internal sealed class RemotePathResolver : DriveResourceClient
 		{
 			Resolving = false;
 		}
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
 			TextBuilder query = new TextBuilder();
 			this.GetQueryParameters().Clear();
-			query.N('\'');
-			query.g(id.a());
-			query.g("' in parents");
-			base.SetQueryParameter("q", query.a());
+			query.AppendChar('\'');
+			query.Append(id.GetString());
+			query.Append("' in parents");
+			base.SetQueryParameter("q", query.GetString());
 			do
 			{
 				this.ListNextResources();
@@ -232,19 +232,19 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
 			RemoteItem folder = new RemoteItem();
 			TextBuilder folderPath = new TextBuilder();
 			string folderId;
 			// The new folder is created under the resolved item, and its path is cached as the
 			// given path plus the name the service reports.
-			folderId = CreateFolder(folderName, id.a());
+			folderId = CreateFolder(folderName, id.GetString());
 			this.LoadResourceMetadata(folderId, "*", folder);
-			folderPath.M(path);
-			folderPath.N('/');
-			folderPath.g(folder.GetName());
-			CachePath(folderPath.a(), folder.GetId());
+			folderPath.Assign(path);
+			folderPath.AppendChar('/');
+			folderPath.Append(folder.GetName());
+			CachePath(folderPath.GetString(), folder.GetId());
 		}
 	}
 
@@ -253,9 +253,9 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
-			DeleteFile(id.a());
+			DeleteFile(id.GetString());
 			this.RemoveCachedPath(path, true);
 		}
 	}
@@ -265,12 +265,12 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
 			RemoteItem item = new RemoteItem();
 			TextBuilder parentPath = new TextBuilder();
 			TextBuilder fileName = new TextBuilder();
-			this.LoadResourceMetadata(id.a(), "*", item);
+			this.LoadResourceMetadata(id.GetString(), "*", item);
 			item.SetName(newName);
 			GetResourceItems().Clear();
 			GetResourceItems().Add(item);
@@ -279,9 +279,9 @@ internal sealed class RemotePathResolver : DriveResourceClient
 			// would still resolve to the same id.
 			this.RemoveCachedPath(path, false);
 			PathParser.SplitPath(path, parentPath, fileName, false);
-			parentPath.N('/');
-			parentPath.g(item.GetName());
-			CachePath(parentPath.a(), item.GetId());
+			parentPath.AppendChar('/');
+			parentPath.Append(item.GetName());
+			CachePath(parentPath.GetString(), item.GetId());
 		}
 	}
 
@@ -290,22 +290,22 @@ internal sealed class RemotePathResolver : DriveResourceClient
 	{
 		TextBuilder id = new TextBuilder();
 		ResolvePath(path, id, false);
-		if (id.h() > 0)
+		if (id.Length() > 0)
 		{
 			RemoteItem source = new RemoteItem();
 			RemoteItem created = new RemoteItem();
 			TextBuilder createdPath = new TextBuilder();
 			GetResourceItems().Clear();
-			source.SetParents(id.a());
+			source.SetParents(id.GetString());
 			GetResourceItems().Add(source);
 			string createdId;
 			createdId = CreateResource(target, "");
 			GetResourceItems().Clear();
 			this.LoadResourceMetadata(createdId, "*", created);
-			createdPath.M(path);
-			createdPath.N('/');
-			createdPath.g(created.GetName());
-			CachePath(createdPath.a(), created.GetId());
+			createdPath.Assign(path);
+			createdPath.AppendChar('/');
+			createdPath.Append(created.GetName());
+			CachePath(createdPath.GetString(), created.GetId());
 		}
 	}
 

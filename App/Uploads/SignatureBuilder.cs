@@ -44,38 +44,38 @@ namespace App.Uploads
 			expires = 0;
 			strictEncoding = true;
 			keepPathSlashes = false;
-			accessKey.x();
-			canonicalRequest.x();
-			secretKey.x();
-			service.x();
-			stringToSign.x();
-			work.x();
+			accessKey.Clear();
+			canonicalRequest.Clear();
+			secretKey.Clear();
+			service.Clear();
+			stringToSign.Clear();
+			work.Clear();
 		}
 
 		public void SetCredentials(string key, string secret, string serviceName)
 		{
-		  accessKey.M(key);
-		  accessKey.C();
-		  secretKey.M(secret);
-		  secretKey.C();
-		  service.M(serviceName);
-		  service.C();
+		  accessKey.Assign(key);
+		  accessKey.Trim();
+		  secretKey.Assign(secret);
+		  secretKey.Trim();
+		  service.Assign(serviceName);
+		  service.Trim();
 		}
 
 		public void ClearProfileValues()
 		{
-		  profileAccessKey.x();
-		  profileRegion.x();
-		  profileSecretKey.x();
-		  profileSessionToken.x();
+		  profileAccessKey.Clear();
+		  profileRegion.Clear();
+		  profileSecretKey.Clear();
+		  profileSessionToken.Clear();
 		}
 		public string GetCanonicalRequest()
 		{
-			return canonicalRequest.a();
+			return canonicalRequest.GetString();
 		}
 		public string GetStringToSign()
 		{
-			return stringToSign.a();
+			return stringToSign.GetString();
 		}
 		public void SetFixedTime(long value)
 		{
@@ -96,27 +96,27 @@ namespace App.Uploads
     // profile getters
     public string GetProfileAccessKey()
     {
-      return profileAccessKey.a();
+      return profileAccessKey.GetString();
     }
     public string GetRegion()
     {
-      return profileRegion.a();
+      return profileRegion.GetString();
     }
     public string GetProfileSecretKey()
     {
-      return profileSecretKey.a();
+      return profileSecretKey.GetString();
     }
     public string GetSessionToken()
     {
-      return profileSessionToken.a();
+      return profileSessionToken.GetString();
     }
 
     public void Sign(bool presigned, string method, string region, string url, EntryList queryParams, EntryList headers, string payloadHash, TextBuilder result)
     {
 	    // Access key and secret missing raise 603; a missing service name raises 508.
-	    if (!(accessKey.h() != 0)) throw new ProviderException(603, "AccessKey must be specified.");
-	    if (!(secretKey.h() != 0)) throw new ProviderException(603, "SecretKey must be specified.");
-	    if (!(service.h() != 0)) throw new ProviderException(508, "Service name must be populated.");
+	    if (!(accessKey.Length() != 0)) throw new ProviderException(603, "AccessKey must be specified.");
+	    if (!(secretKey.Length() != 0)) throw new ProviderException(603, "SecretKey must be specified.");
+	    if (!(service.Length() != 0)) throw new ProviderException(508, "Service name must be populated.");
 	    // Expires applies only to presigned links and is bounded to 1..604800 seconds, which is
 	    // seven days.
 	    if (!(!presigned || expires >= 1 && expires <= 604800)) throw new ProviderException(202, "Expires must be a value between 1 and 604800 (inclusive).");
@@ -129,34 +129,34 @@ namespace App.Uploads
 
 	    this.SplitUrl(url, host, path);
 	    this.GetTimestamps(date, amzDate);
-	    credential.M(accessKey.a());
-	    credential.N('/');
-	    credential.v(amzDate.a(), 8);
-	    credential.N('/');
-	    credential.g(region);
-	    credential.N('/');
-	    credential.g(service.a());
+	    credential.Assign(accessKey.GetString());
+	    credential.AppendChar('/');
+	    credential.AppendPart(amzDate.GetString(), 8);
+	    credential.AppendChar('/');
+	    credential.Append(region);
+	    credential.AppendChar('/');
+	    credential.Append(service.GetString());
 	    // The credential reads key/date/region/service/aws4_request, where the date is the first 8
 	    // characters (yyyyMMdd) of the 16-character amzDate.
-	    credential.g("/aws4_request");
+	    credential.Append("/aws4_request");
 
 	    if (presigned)
 	    {
 		    // work is shared scratch space and is overwritten several times below; it holds the
 		    // hex signature only after Sha256HexString.
-		    work.x();
-		    work.O(expires);
+		    work.Clear();
+		    work.AppendInt(expires);
 		    AddEntry(queryParams, "X-Amz-Algorithm", "AWS4-HMAC-SHA256");
-		    AddEntry(queryParams, "X-Amz-Credential", credential.a());
-		    AddEntry(queryParams, "X-Amz-Date", amzDate.a());
-		    AddEntry(queryParams, "X-Amz-Expires", work.a());
+		    AddEntry(queryParams, "X-Amz-Credential", credential.GetString());
+		    AddEntry(queryParams, "X-Amz-Date", amzDate.GetString());
+		    AddEntry(queryParams, "X-Amz-Expires", work.GetString());
 		    AddEntry(queryParams, "X-Amz-SignedHeaders", "host");
 	    }
 	    else
 	    {
-		    AddEntry(headers, "Date", date.a());
-		    AddEntry(headers, "x-amz-date", amzDate.a());
-		    AddEntry(headers, "host", host.a());
+		    AddEntry(headers, "Date", date.GetString());
+		    AddEntry(headers, "x-amz-date", amzDate.GetString());
+		    AddEntry(headers, "host", host.GetString());
 
 		    // Headers and query parameters must be sorted before the canonical request is built,
 		    // or the signature will not match the one the server computes.
@@ -165,28 +165,28 @@ namespace App.Uploads
 
 	    SortEntries(queryParams, false);
 
-	    canonicalRequest.x();
+	    canonicalRequest.Clear();
 
-	    stringToSign.x();
+	    stringToSign.Clear();
 
 	    TextBuilder signedHeaders = new TextBuilder();
 
-	    canonicalRequest.M(method);
+	    canonicalRequest.Assign(method);
 	    // SplitUrl strips the leading '/', so it is put back here.
-	    canonicalRequest.g("\n/");
-	    canonicalRequest.g(path.a());
-	    canonicalRequest.N('\n');
+	    canonicalRequest.Append("\n/");
+	    canonicalRequest.Append(path.GetString());
+	    canonicalRequest.AppendChar('\n');
 	    AppendCanonicalQuery(queryParams, canonicalRequest);
-	    canonicalRequest.N('\n');
+	    canonicalRequest.AppendChar('\n');
 	    if (presigned)
 	    {
-		    canonicalRequest.g("host:");
-		    canonicalRequest.g(host.a());
+		    canonicalRequest.Append("host:");
+		    canonicalRequest.Append(host.GetString());
 		    // A presigned request signs only the host header: one header line, a blank line, then
 		    // the signed-header list.
-		    canonicalRequest.g("\n\nhost");
+		    canonicalRequest.Append("\n\nhost");
 
-		    signedHeaders.g("host");
+		    signedHeaders.Append("host");
 	    }
 	    else
 	    {
@@ -203,52 +203,52 @@ namespace App.Uploads
 			    }
 		    }
 	    }
-	    canonicalRequest.N('\n');
-	    canonicalRequest.g(payloadHash);
+	    canonicalRequest.AppendChar('\n');
+	    canonicalRequest.Append(payloadHash);
 
-	    stringToSign.M("AWS4-HMAC-SHA256\n");
-	    stringToSign.g(amzDate.a());
-	    stringToSign.N('\n');
+	    stringToSign.Assign("AWS4-HMAC-SHA256\n");
+	    stringToSign.Append(amzDate.GetString());
+	    stringToSign.AppendChar('\n');
 	    // Only the credential scope after the access key and its '/' belongs in the string to
 	    // sign, not the access key itself.
-	    stringToSign.g(credential.JE(accessKey.h() + 1));
-	    stringToSign.N('\n');
+	    stringToSign.Append(credential.SubstringFrom(accessKey.Length() + 1));
+	    stringToSign.AppendChar('\n');
 	    HashSha256Hex(canonicalRequest, work);
-	    stringToSign.g(work.a());
+	    stringToSign.Append(work.GetString());
 
 	    TextBuilder digest = new TextBuilder();
 
 	    // Signature Version 4 key derivation: an HMAC keyed with "AWS4" plus the secret runs over
 	    // the date, then region, service and "aws4_request", and the last HMAC runs over the
 	    // string to sign.
-	    work.M("AWS4");
-	    work.g(secretKey.a());
-	    amzDate.h(0, 8);
-	    HmacSha256(work, amzDate.a(), digest);
-	    work.X(digest.V(), digest.h());
+	    work.Assign("AWS4");
+	    work.Append(secretKey.GetString());
+	    amzDate.KeepRange(0, 8);
+	    HmacSha256(work, amzDate.GetString(), digest);
+	    work.SetBytes(digest.ToBytes(), digest.Length());
 	    HmacSha256(work, region, digest);
-	    work.X(digest.V(), digest.h());
-	    HmacSha256(work, service.a(), digest);
-	    work.X(digest.V(), digest.h());
+	    work.SetBytes(digest.ToBytes(), digest.Length());
+	    HmacSha256(work, service.GetString(), digest);
+	    work.SetBytes(digest.ToBytes(), digest.Length());
 	    HmacSha256(work, "aws4_request", digest);
-	    work.X(digest.V(), digest.h());
-	    HmacSha256(work, stringToSign.a(), digest);
+	    work.SetBytes(digest.ToBytes(), digest.Length());
+	    HmacSha256(work, stringToSign.GetString(), digest);
 
 	    Sha256HexString(digest, work);
 
 	    if (presigned)
 	    {
-		    AddEntry(queryParams, "X-Amz-Signature", work.a());
-		    result.M(work.a());
+		    AddEntry(queryParams, "X-Amz-Signature", work.GetString());
+		    result.Assign(work.GetString());
 	    }
 	    else
 	    {
-		    result.M("AWS4-HMAC-SHA256 Credential=");
-		    result.g(credential.a());
-		    result.g(",SignedHeaders=");
-		    result.g(signedHeaders.a());
-		    result.g(",Signature=");
-		    result.g(work.a());
+		    result.Assign("AWS4-HMAC-SHA256 Credential=");
+		    result.Append(credential.GetString());
+		    result.Append(",SignedHeaders=");
+		    result.Append(signedHeaders.GetString());
+		    result.Append(",Signature=");
+		    result.Append(work.GetString());
 	    }
   }
 
@@ -261,19 +261,19 @@ namespace App.Uploads
 		    entry = (HeaderEntry)list.ItemAt(index);
 		    if (index > 0)
 		    {
-			    names.N(';');
+			    names.AppendChar(';');
 		    }
-		    work.M(entry.GetName());
-		    work.F();
-		    names.g(work.a());
-		    target.g(work.a());
-		    target.N(':');
-		    target.g(entry.GetValue());
-		    target.N('\n');
+		    work.Assign(entry.GetName());
+		    work.ToLower();
+		    names.Append(work.GetString());
+		    target.Append(work.GetString());
+		    target.AppendChar(':');
+		    target.Append(entry.GetValue());
+		    target.AppendChar('\n');
 	    }
 
-	    target.N('\n');
-	    target.g(names.a());
+	    target.AppendChar('\n');
+	    target.Append(names.GetString());
     }
     private void AppendCanonicalQuery(EntryList list, TextBuilder target)
     {
@@ -284,10 +284,10 @@ namespace App.Uploads
 		    entry = (HeaderEntry)list.ItemAt(index);
 		    if (index > 0)
 		    {
-			    target.N('&');
+			    target.AppendChar('&');
 		    }
 		    UriEncodeInto(entry.GetName(), target);
-		    target.N('=');
+		    target.AppendChar('=');
 		    UriEncodeInto(entry.GetValue(), target);
 	    }
     }
@@ -305,47 +305,47 @@ namespace App.Uploads
 	    {
 		    now = System.DateTime.UtcNow;
 	    }
-	    amzDate.M(now.ToString("yyyyMMddTHHmmssZ", System.Globalization.CultureInfo.InvariantCulture));
+	    amzDate.Assign(now.ToString("yyyyMMddTHHmmssZ", System.Globalization.CultureInfo.InvariantCulture));
 	    // "R" gives the RFC 1123 form used by the Date header.
-	    date.M(now.ToString("R"));
+	    date.Assign(now.ToString("R"));
     }
     private void SplitUrl(string url, TextBuilder host, TextBuilder path)
     {
-	    host.M(url);
-	    path.x();
-	    int pos = host.JK('?');
+	    host.Assign(url);
+	    path.Clear();
+	    int pos = host.IndexOf('?');
 	    // The query string is dropped before the host and path are split.
 	    if (pos >= 0)
 	    {
-		    host.h(0, pos);
+		    host.KeepRange(0, pos);
 	    }
-	    pos = host.JI("://");
+	    pos = host.IndexOf("://");
 	    if (pos >= 0)
 	    {
-		    host.H(pos + 3);
+		    host.RemoveStart(pos + 3);
 	    }
-	    pos = host.JK('/');
+	    pos = host.IndexOf('/');
 	    // A '/' at position 0 or at the end leaves the path empty.
 	    if (pos > 0)
 	    {
 
-		    if (pos < host.h() - 1)
+		    if (pos < host.Length() - 1)
 		    {
-			    path.M(host.JE(pos + 1));
+			    path.Assign(host.SubstringFrom(pos + 1));
 			    if (!keepPathSlashes)
 			    {
 				    // Unless keepPathSlashes is set, encoded slashes are turned back into path
 				    // separators.
-				    path.j("%2F", "/");
+				    path.Replace("%2F", "/");
 			    }
 			    if (strictEncoding)
 			    {
 				    // In strict mode '*' is percent-encoded as well.
-				    path.j("*", "%2A");
+				    path.Replace("*", "%2A");
 			    }
 		    }
 
-		    host.h(0, pos);
+		    host.KeepRange(0, pos);
 	    }
     }
 
@@ -359,53 +359,53 @@ namespace App.Uploads
 			TextBuilder folder = new TextBuilder();
 			if (this.TextLength(directory) > 0)
 			{
-				folder.M(directory);
-				folder.j("\\", "/");
-				if (!folder.Jp("/"))
+				folder.Assign(directory);
+				folder.Replace("\\", "/");
+				if (!folder.EndsWith("/"))
 				{
-					folder.N('/');
+					folder.AppendChar('/');
 				}
 			}
 			else
 			{
 				// With no directory given, the files are looked for under USERPROFILE/.aws/.
-				folder.M(System.Environment.GetEnvironmentVariable("USERPROFILE"));
-				folder.j("\\", "/");
-				if (!folder.Jp("/"))
+				folder.Assign(System.Environment.GetEnvironmentVariable("USERPROFILE"));
+				folder.Replace("\\", "/");
+				if (!folder.EndsWith("/"))
 				{
-					folder.N('/');
+					folder.AppendChar('/');
 				}
-				folder.g(".aws/");
+				folder.Append(".aws/");
 			}
 
-			bool found = this.ReadProfileFile(folder.a(), "config", profile);
+			bool found = this.ReadProfileFile(folder.GetString(), "config", profile);
 			// The credentials file is read after config so its values replace those from config,
 			// and the || order ensures it is read even when config already matched.
-			found = this.ReadProfileFile(folder.a(), "credentials", profile) || found;
+			found = this.ReadProfileFile(folder.GetString(), "credentials", profile) || found;
 			if (!found)
 			{
-				work.C("Could not find information about the profile '%s' in the directory \"%s\".",
-						profile, folder.a());
-				throw new ProviderException(202, work.a());
+				work.SetFormat("Could not find information about the profile '%s' in the directory \"%s\".",
+						profile, folder.GetString());
+				throw new ProviderException(202, work.GetString());
 			}
 
 			found = false;
 			// A profile section that was found but holds none of the four keys is rejected.
-			found = profileAccessKey.h() > 0 || profileRegion.h() > 0 || profileSecretKey.h() > 0 || profileSessionToken.h() > 0;
+			found = profileAccessKey.Length() > 0 || profileRegion.Length() > 0 || profileSecretKey.Length() > 0 || profileSessionToken.Length() > 0;
 			if (!found)
 				throw new ProviderException(202, "The specified profile does not contain any supported elements.");
 
 			// Keys must come in pairs: a secret or session token needs an access key, and an
 			// access key needs a secret.
-			if (0 == profileAccessKey.h())
+			if (0 == profileAccessKey.Length())
 			{
-				if (profileSecretKey.h() > 0)
+				if (profileSecretKey.Length() > 0)
 					throw new ProviderException(603, "The specified profile contains a secret key, but is missing an access key.");
 
-				if (profileSessionToken.h() > 0)
+				if (profileSessionToken.Length() > 0)
 					throw new ProviderException(603, "The specified profile contains a session token, but is missing an access key and secret key.");
 			}
-			else if (profileSecretKey.h() == 0 && profileAccessKey.h() > 0)
+			else if (profileSecretKey.Length() == 0 && profileAccessKey.Length() > 0)
 			{
 				throw new ProviderException(603, "The specified profile contains an access key, but is missing a secret key.");
 			}
@@ -421,18 +421,18 @@ namespace App.Uploads
 
 		try
 		{
-			filePath.M(directory);
-			filePath.g(fileName);
+			filePath.Assign(directory);
+			filePath.Append(fileName);
 
-			ReadFile(filePath.a(), line);
+			ReadFile(filePath.GetString(), line);
 
-			this.SplitLines(line.a(), (line.Jq("\r\n") ? "\r\n" : "\n"), lines, true, false, true);
+			this.SplitLines(line.GetString(), (line.Contains("\r\n") ? "\r\n" : "\n"), lines, true, false, true);
 
 			// The config file names sections "[profile name]", except "[default]"; the credentials
 			// file always uses "[name]".
-			line.C("[%s%s]", (isConfig && 0 != CompareStrings("default", profile) ? "profile " : ""), profile);
+			line.SetFormat("[%s%s]", (isConfig && 0 != CompareStrings("default", profile) ? "profile " : ""), profile);
 
-			int start = lines.IndexOf(line.a());
+			int start = lines.IndexOf(line.GetString());
 			// A missing header, or a header on the last line with nothing under it, counts as not
 			// found.
 			if (start < 0 || start == lines.Size() - 1)
@@ -440,40 +440,40 @@ namespace App.Uploads
 			start++;
 			for (int index = start; index < lines.Size(); index++)
 			{
-				line.M(lines.ItemAt(index));
-				if (line.JJ("aws_access_key_id"))
+				line.Assign(lines.ItemAt(index));
+				if (line.StartsWith("aws_access_key_id"))
 				{
 					TrimToValue(line);
-					if (line.h() > 0)
+					if (line.Length() > 0)
 					{
-						profileAccessKey.M(line.a());
+						profileAccessKey.Assign(line.GetString());
 					}
 				}
-				else if (line.JJ("aws_secret_access_key"))
+				else if (line.StartsWith("aws_secret_access_key"))
 				{
 					TrimToValue(line);
-					if (line.h() > 0)
+					if (line.Length() > 0)
 					{
-						profileSecretKey.M(line.a());
+						profileSecretKey.Assign(line.GetString());
 					}
 				}
-				else if (line.JJ("aws_session_token"))
+				else if (line.StartsWith("aws_session_token"))
 				{
 					TrimToValue(line);
-					if (line.h() > 0)
+					if (line.Length() > 0)
 					{
-						profileSessionToken.M(line.a());
+						profileSessionToken.Assign(line.GetString());
 					}
 				}
-				else if (isConfig && line.JJ("region"))
+				else if (isConfig && line.StartsWith("region"))
 				{
 					TrimToValue(line);
-					if (line.h() > 0)
+					if (line.Length() > 0)
 					{
-						profileRegion.M(line.a());
+						profileRegion.Assign(line.GetString());
 					}
 				}
-				else if (line.JJ("["))
+				else if (line.StartsWith("["))
 				{
 					// Reading stops at the next section header.
 					break;
@@ -490,7 +490,7 @@ namespace App.Uploads
 
 	protected internal static void UriEncodeInto(string value, TextBuilder target)
     {
-      target.v(value, unreservedChars, "");
+      target.AppendEncoded(value, unreservedChars, "");
     }
 
 	private static void AddEntry(EntryList list, string name, string value)
@@ -503,16 +503,16 @@ namespace App.Uploads
 
 	public static void Sha256Latin1(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.a());
+		byte[] data = Codec.cZ(text.GetString());
 		byte[] decoded = ResponseDecoder.MR(data);
-		result.M(Codec.l(decoded, "ISO-8859-1"));
+		result.Assign(Codec.l(decoded, "ISO-8859-1"));
 	}
 
 	public static void Sha256HexString(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.a());
+		byte[] data = Codec.cZ(text.GetString());
 		byte[] encoded = ResponseDecoder.k(data, false);
-		result.M(Codec.l(encoded, "US-ASCII"));
+		result.Assign(Codec.l(encoded, "US-ASCII"));
 	}
 
 	public static void HashSha256Hex(TextBuilder text, TextBuilder result)
@@ -536,37 +536,37 @@ namespace App.Uploads
 		TextBuilder line = new TextBuilder();
 		while (reader.MoveNext())
 		{
-			line.M(reader.Current());
+			line.Assign(reader.Current());
 			if (trim)
 			{
-				line.I();
-				if (!(keepEmpty || line.h() != 0))
+				line.Trim();
+				if (!(keepEmpty || line.Length() != 0))
 				{
 					continue;
 				}
 			}
-			if (allowDuplicates || lines.IndexOf(line.a()) < 0)
+			if (allowDuplicates || lines.IndexOf(line.GetString()) < 0)
 			{
-				lines.Append(line.a());
+				lines.Append(line.GetString());
 			}
 		}
 	}
 
 	private static void TrimToValue(TextBuilder line)
 	{
-		line.C();
-		int pos = line.JK('=');
+		line.Trim();
+		int pos = line.IndexOf('=');
 		// A line with no '=' or nothing after it yields an empty value, and that key is then
 		// ignored.
-		if (pos < 0 || pos == line.h() - 1)
+		if (pos < 0 || pos == line.Length() - 1)
 		{
-			line.x();
+			line.Clear();
 		}
 		else
 		{
 			pos++;
-			line.H(pos);
-			line.C();
+			line.RemoveStart(pos);
+			line.Trim();
 		}
 	}
 
@@ -582,7 +582,7 @@ namespace App.Uploads
 			int read = 0;
 			while ((read = stream.cJ(buffer)) > 0)
 			{
-				content.E(buffer, read);
+				content.AppendBytes(buffer, read);
 			}
 		}
 		catch (System.IO.IOException ex)
@@ -610,7 +610,7 @@ namespace App.Uploads
 	/// </summary>
 	public static void HashSha256(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.a());
+		byte[] data = Codec.cZ(text.GetString());
 		byte[] hash = TransferOptions.G;
 
 		try
@@ -621,25 +621,25 @@ namespace App.Uploads
 		{
 			throw new ProviderException(508, "Error when hashing data with hash method 'sha-256'.");
 		}
-		result.d(hash);
+		result.SetBytes(hash);
 	}
 
 	private static void HmacSha256(TextBuilder key, string data, TextBuilder result)
 	{
 		TextBuilder message = new TextBuilder();
-		message.M(data);
+		message.Assign(data);
 
 		TextBuilder mac = new TextBuilder();
 		try
 		{
-			mac.M(Codec.cF(CryptoProviderFactory.m("HMACSHA256", key.V(), message.V())));
+			mac.Assign(Codec.cF(CryptoProviderFactory.m("HMACSHA256", key.ToBytes(), message.ToBytes())));
 		}
 		catch (System.Exception)
 		{
 			throw new ProviderException(508, "Cryptographic packages not available, unable to compute HMAC");
 		}
 
-		result.y(mac.a(), mac.h());
+		result.AssignPart(mac.GetString(), mac.Length());
 	}
 
 	private static void SortEntries(EntryList list, bool headerMode)

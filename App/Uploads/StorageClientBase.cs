@@ -156,54 +156,54 @@ namespace App.Uploads {
     // The region is set before the signer is configured so that the endpoint and signing both use
     // the provider default.
     SetRegion(GetDefaultRegion()); 
-    accessKeyBuffer.x(); 
-    resumeUploadIdBuffer.x(); 
-    profileBuffer.x(); 
-    profileDirBuffer.x();
+    accessKeyBuffer.Clear(); 
+    resumeUploadIdBuffer.Clear(); 
+    profileBuffer.Clear(); 
+    profileDirBuffer.Clear();
     signer.ClearProfileValues(); 
-    payloadHashBuffer.x(); 
-    bucketBuffer.x(); 
-    contentDispositionBuffer.x(); 
-    contentRangeBuffer.x(); 
-    contentTypeBuffer.x();
-    copyPartRangeBuffer.x(); 
-    customHttpMethodBuffer.x(); 
-    etagBuffer.x(); 
-    secretKeyBuffer.x(); 
+    payloadHashBuffer.Clear(); 
+    bucketBuffer.Clear(); 
+    contentDispositionBuffer.Clear(); 
+    contentRangeBuffer.Clear(); 
+    contentTypeBuffer.Clear();
+    copyPartRangeBuffer.Clear(); 
+    customHttpMethodBuffer.Clear(); 
+    etagBuffer.Clear(); 
+    secretKeyBuffer.Clear(); 
     digestContext.j();
-    ifMatchBuffer.x(); 
+    ifMatchBuffer.Clear(); 
     contentBuffer.Clear(); 
-    prefixBuffer.x(); 
-    markerBuffer.x(); 
-    listPrefixBuffer.x(); 
-    oracleNamespaceBuffer.x(); 
-    partNumberMarkerBuffer.x();
-    partObjectNameBuffer.x(); 
-    productTokenBuffer.x(); 
-    projectIdBuffer.x(); 
-    Range.x(); 
-    responseCacheControlBuffer.x(); 
-    responseContentDispositionBuffer.x(); 
-    responseContentEncodingBuffer.x();
-    responseContentLanguageBuffer.x(); 
-    responseContentTypeBuffer.x(); 
-    responseExpiresBuffer.x(); 
-    signingKeyBuffer.x(); 
-    sessionTokenBuffer.x(); 
-    storageClassBuffer.x(); 
-    uploadIdBuffer.x();
-    userTokenBuffer.x(); 
-    versionIdBuffer.x(); 
-    versionMarkerBuffer.x(); 
+    prefixBuffer.Clear(); 
+    markerBuffer.Clear(); 
+    listPrefixBuffer.Clear(); 
+    oracleNamespaceBuffer.Clear(); 
+    partNumberMarkerBuffer.Clear();
+    partObjectNameBuffer.Clear(); 
+    productTokenBuffer.Clear(); 
+    projectIdBuffer.Clear(); 
+    Range.Clear(); 
+    responseCacheControlBuffer.Clear(); 
+    responseContentDispositionBuffer.Clear(); 
+    responseContentEncodingBuffer.Clear();
+    responseContentLanguageBuffer.Clear(); 
+    responseContentTypeBuffer.Clear(); 
+    responseExpiresBuffer.Clear(); 
+    signingKeyBuffer.Clear(); 
+    sessionTokenBuffer.Clear(); 
+    storageClassBuffer.Clear(); 
+    uploadIdBuffer.Clear();
+    userTokenBuffer.Clear(); 
+    versionIdBuffer.Clear(); 
+    versionMarkerBuffer.Clear(); 
     this.InitSubresources(); 
     ConfigureSigner();
    }
     public string GetAccessKey() {
-    return accessKeyBuffer.a();
+    return accessKeyBuffer.GetString();
    }
     public void SetAccessKey (string a) {
-     accessKeyBuffer.M(a);
-     accessKeyBuffer.C();
+     accessKeyBuffer.Assign(a);
+     accessKeyBuffer.Trim();
    }
     public int GetAclLevel() {
     return aclLevel;
@@ -212,96 +212,96 @@ namespace App.Uploads {
      aclLevel = a;
    }
     public string GetSecretKeyBuffer() {
-    return secretKeyBuffer.a();
+    return secretKeyBuffer.GetString();
    }
     public void SetSecretKeyBuffer (string a) {
-    secretKeyBuffer.M(a);
+    secretKeyBuffer.Assign(a);
    }
     public string GetUploadIdBuffer() {
-    return profileBuffer.a();
+    return profileBuffer.GetString();
    }
     public void SetProfile (string a) {
      LoadProfile(a);
-     profileBuffer.M(a);
+     profileBuffer.Assign(a);
    }
     public string GetBucketName() {
-    return bucketBuffer.a();
+    return bucketBuffer.GetString();
    }
     public void SetBucketName(string a) {
      if (a == null || TextLength(a) == 0) {
-      bucketBuffer.M("");
+      bucketBuffer.Assign("");
      }
      else {
       if (enforceBucketNameRestrictions) {
        var vb = new TextBuilder();
-       vb.M(a);
-       if (vb.JI(".-")>=0||vb.JI("-.")>=0)
+       vb.Assign(a);
+       if (vb.IndexOf(".-")>=0||vb.IndexOf("-.")>=0)
         throw new ProviderException(604, "Bucket names cannot contain dashes next to periods.");
-       if (vb.Jp("-"))
+       if (vb.EndsWith("-"))
         throw new ProviderException(604, "Bucket names should not end with a dash.");
-       if (vb.h()>63||vb.h()<3)
+       if (vb.Length()>63||vb.Length()<3)
         throw new ProviderException(604, "Bucket names should be between 3 and 63 characters long.");
        // An underscore raises an error event instead of throwing, so the name is still accepted.
-       if (vb.JK('_')>=0)
+       if (vb.IndexOf('_')>=0)
         FireError(604, "Bucket names should not contain underscores.");
-       if (vb.JI("..")>=0)
+       if (vb.IndexOf("..")>=0)
         throw new ProviderException(604, "Bucket names should not contain two adjacent periods.");
-       if (vb.JK(' ')>=0)
+       if (vb.IndexOf(' ')>=0)
         throw new ProviderException(604, "Bucket names should not contain spaces.");
-       for(int i=0;i<vb.h();i++) {
-        char c=vb.JM(i);
+       for(int i=0;i<vb.Length();i++) {
+        char c=vb.CharAt(i);
         if (c>='A'&&c<='Z') throw new ProviderException(604, "Bucket names should not contain upper-case characters.");
         // Allows '-' '.' '/' and digits, '_' and lower-case letters; '/' lies in that range and
         // '`' is excluded on its own.
         if (!(((c>='-' && c<='9') || (c>='_' && c<='z')) && c!='`'))
          throw new ProviderException(604, "Bucket names may contain only lower-case characters, numbers, periods, underscores, and dashes.");
        }
-       switch (vb.JM(0)) {
+       switch (vb.CharAt(0)) {
        case '_':
        case '-':
        case '.':
        throw new ProviderException(604, "Bucket names must start with a letter or number.");
        }
-       if (IsIpAddress(vb.a()))
+       if (IsIpAddress(vb.GetString()))
         throw new ProviderException(604, "Bucket names must not be formatted as an IP address (eg: 192.168.5.4).");
        if (provider==2) {
-        if (vb.JJ("goog"))
+        if (vb.StartsWith("goog"))
          throw new ProviderException(604, "Bucket names must not begin with the \"goog\" prefix.");
-        if (vb.Jq("google"))
+        if (vb.Contains("google"))
          throw new ProviderException(604, "Bucket names must not contain \"google\" or close misspellings (eg: \"g00gle\").");
        }
       }
      }
-     bucketBuffer.M(a);
+     bucketBuffer.Assign(a);
    }
    public EntryList GetObjectListing() {
     return this.ObjectListing();
    }
    public string GetContentDisposition() {
-    return contentDispositionBuffer.a();
+    return contentDispositionBuffer.GetString();
    }
     public void SetContentDisposition (string a)  {
-     contentDispositionBuffer.M(a);
+     contentDispositionBuffer.Assign(a);
    }
    public string GetContentType() {
-    return contentTypeBuffer.a();
+    return contentTypeBuffer.GetString();
    }
     public void SetContentType (string a)  {
-     contentTypeBuffer.M(a);
+     contentTypeBuffer.Assign(a);
    }
    public string GetUrl() {
-    return useCustomUrlTemplate && provider==255 ? serviceUrlBuffer.a() : this.GetServiceUrl();
+    return useCustomUrlTemplate && provider==255 ? serviceUrlBuffer.GetString() : this.GetServiceUrl();
    }
     public void SetUrl (string a)  {
-     serviceUrlBuffer.M(a);
-     serviceUrlBuffer.I();
-     serviceUrlBuffer.JO('/');
+     serviceUrlBuffer.Assign(a);
+     serviceUrlBuffer.Trim();
+     serviceUrlBuffer.TrimEnd('/');
      // The placeholder is written back in lower case whatever case the user typed, so the later
      // replace of "%region%" still matches.
-     int idx=serviceUrlBuffer.Jg("%region%");
+     int idx=serviceUrlBuffer.IndexOfIgnoreCase("%region%");
      if (idx>=0) {
       for(int i=0;i<this.TextLength("%region%");i++) {
-       serviceUrlBuffer.I(i+idx, "%region%"[i]);
+       serviceUrlBuffer.SetCharAt(i+idx, "%region%"[i]);
       }
      }
      UpdateServiceUrl();
@@ -311,9 +311,9 @@ namespace App.Uploads {
     var vB=new TextBuilder(); 
     useTransferAcceleration = false; 
     RequireBucket();
-    BuildUrl(bucketBuffer.a(), "", false, vB);
+    BuildUrl(bucketBuffer.GetString(), "", false, vB);
     SetExtraField("accelerate", "");
-    SendText(vB.a(), 1, "");
+    SendText(vB.GetString(), 1, "");
     // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
     // only works with the bucket in the host.
     if (TryMoveTo("/AccelerateConfiguration/Status") && CompareStrings("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
@@ -324,10 +324,10 @@ namespace App.Uploads {
     RequireBucket();
     var vB=new TextBuilder();
     var vC=new TextBuilder();
-    BuildUrl(bucketBuffer.a(), "", false, vB);
+    BuildUrl(bucketBuffer.GetString(), "", false, vB);
     SetExtraField("accelerate", "");
-    vC.C("<AccelerateConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></AccelerateConfiguration>", a?"Enabled":"Suspended");
-    SendText(vB.a(), 5, vC.a());
+    vC.SetFormat("<AccelerateConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></AccelerateConfiguration>", a?"Enabled":"Suspended");
+    SendText(vB.GetString(), 5, vC.GetString());
     useTransferAcceleration = a; 
     if(useTransferAcceleration) useVirtualHosting = true;
    }
@@ -353,25 +353,25 @@ namespace App.Uploads {
     contentBuffer.Set(a);
    }
    public string GetIfMatch() {
-    return prefixBuffer.a();
+    return prefixBuffer.GetString();
    }
     public void SetIfMatch (string a)  {
-     prefixBuffer.M(a);
+     prefixBuffer.Assign(a);
    }
    public string GetIncludeContentMd5() {
-    return markerBuffer.a();
+    return markerBuffer.GetString();
    }
     public void SetIncludeContentMd5(string a) {
-     markerBuffer.M(a);
+     markerBuffer.Assign(a);
    }
    public string GetMaxObjects() {
-    return listPrefixBuffer.a();
+    return listPrefixBuffer.GetString();
    }
     public void SetMaxObjects (string a)  {
-     listPrefixBuffer.M(a);
+     listPrefixBuffer.Assign(a);
    }
    public string GetOracleNamespace() {
-    return oracleNamespaceBuffer.a();
+    return oracleNamespaceBuffer.GetString();
    }
     ///<summary>
     ///<para>
@@ -380,58 +380,58 @@ namespace App.Uploads {
     ///</para>
     ///</summary>
     public void SetOracleNamespace (string a)  {
-     oracleNamespaceBuffer.M(a);
-     oracleNamespaceBuffer.I();
+     oracleNamespaceBuffer.Assign(a);
+     oracleNamespaceBuffer.Trim();
      UpdateServiceUrl();
    }
    public string GetPrefixCountBuffer() {
-    return extraHeadersBuffer.a();
+    return extraHeadersBuffer.GetString();
    }
     public void SetPrefixCountBuffer (string a)  {
-     extraHeadersBuffer.M(a);
+     extraHeadersBuffer.Assign(a);
    }
    public EntryList GetPartList() {
     return DefaultObjectList();
    }
    public string GetProductTokenBuffer() {
-    return partNumberMarkerBuffer.a();
+    return partNumberMarkerBuffer.GetString();
    }
     public void SetProductTokenBuffer (string a)  {
-     partNumberMarkerBuffer.M(a);
+     partNumberMarkerBuffer.Assign(a);
    }
    public string GetResponseCacheControl() {
-    return projectIdBuffer.a();
+    return projectIdBuffer.GetString();
    }
     ///<summary>
     ///The ID of the current project.  Required when using the default Google Cloud Storage provider.
     ///</summary>
     public void SetResponseCacheControl (string a)  {
-     projectIdBuffer.M(a);
+     projectIdBuffer.Assign(a);
    }
    public EntryList GetPendingObjectList() {
     return queryParams;
    }
    public string GetSessionName() {
-    return Range.a();
+    return Range.GetString();
    }
     public void SetSessionName (string a) {
-     Range.M(a);
+     Range.Assign(a);
    }
    public string GetRegion() {
-    return regionBuffer.a();
+    return regionBuffer.GetString();
    }
     ///<summary>
     ///Specifies the region to use for constructing a known endpoint url, and for signature calculations.
     ///</summary>
     public virtual void SetRegion (string a)  {
-     regionBuffer.M(a);
-     regionBuffer.F();
+     regionBuffer.Assign(a);
+     regionBuffer.ToLower();
      // An empty or blank region returns to the provider default; for Amazon, "eu" becomes
      // "eu-west-1".
-     if (regionBuffer.h()==0) {
-      regionBuffer.M(GetDefaultRegion());
-     } else if (provider==0 && regionBuffer.W("eu")) {
-      regionBuffer.M("eu-west-1");
+     if (regionBuffer.Length()==0) {
+      regionBuffer.Assign(GetDefaultRegion());
+     } else if (provider==0 && regionBuffer.EqualsText("eu")) {
+      regionBuffer.Assign("eu-west-1");
      }
      // Changing the region rebuilds the endpoint, so it must run after the region buffer holds its
      // final value.
@@ -440,11 +440,11 @@ namespace App.Uploads {
    public string GetResumableUploadState() {
     // Returns empty unless an upload is in progress, which keeps a finished or unstarted upload
     // from being resumed.
-    if (resumePartNumber<=0 || resumeUploadIdBuffer.h()==0) return "";
-    ScratchBuffer.JR(resumeUploadIdBuffer);
-    ScratchBuffer.g("<#[|]#>");
-    ScratchBuffer.O(resumePartNumber);
-    return ScratchBuffer.a();
+    if (resumePartNumber<=0 || resumeUploadIdBuffer.Length()==0) return "";
+    ScratchBuffer.CopyFrom(resumeUploadIdBuffer);
+    ScratchBuffer.Append("<#[|]#>");
+    ScratchBuffer.AppendInt(resumePartNumber);
+    return ScratchBuffer.GetString();
    }
     public void SetResumableUploadState (string a)  {
      var l=new StringList();
@@ -453,31 +453,31 @@ namespace App.Uploads {
      // GetResumableUploadState writes them, e.g. "abc<#[|]#>4".
      if (l.Size()!=2)
       throw new ProviderException(202, "Invalid ResumableUploadState value.");
-     resumeUploadIdBuffer.M(l.ItemAt(0));
+     resumeUploadIdBuffer.Assign(l.ItemAt(0));
      resumePartNumber = l.IntAt(1);
      if (resumePartNumber<=0)
       throw new ProviderException(202, "Invalid ResumableUploadState value.");
    }
    public string GetServiceUrl() {
-    return resumableUrlBuffer.a();
+    return resumableUrlBuffer.GetString();
    }
     ///<summary>
     ///The service endpoint URL.
     ///</summary>
     public void SetServiceUrl (string a)  {
-     resumableUrlBuffer.M(a);
-     resumableUrlBuffer.I();
+     resumableUrlBuffer.Assign(a);
+     resumableUrlBuffer.Trim();
      // A single trailing slash is removed so that BuildUrl can add exactly one slash itself.
-     if (resumableUrlBuffer.Jp("/")) {
-      resumableUrlBuffer.h(0, resumableUrlBuffer.h()-1);
+     if (resumableUrlBuffer.EndsWith("/")) {
+      resumableUrlBuffer.KeepRange(0, resumableUrlBuffer.Length()-1);
      }
    }
    public string GetSessionToken() {
-    return signingKeyBuffer.a();
+    return signingKeyBuffer.GetString();
    }
     public void SetSessionToken (string a) {
-     signingKeyBuffer.M(a);
-     signingKeyBuffer.C();
+     signingKeyBuffer.Assign(a);
+     signingKeyBuffer.Trim();
    }
    public long GetSimpleUploadLimit() {
     return simpleUploadLimit;
@@ -526,25 +526,25 @@ namespace App.Uploads {
     if (useTransferAcceleration) useVirtualHosting = true;
    }
    public string GetUserToken() {
-    return versionIdBuffer.a();
+    return versionIdBuffer.GetString();
    }
     public void SetUserToken (string a)  {
-     versionIdBuffer.M(a);
+     versionIdBuffer.Assign(a);
    }
    public string GetVersionBuffer() {
-    return versionMarkerBuffer.a();
+    return versionMarkerBuffer.GetString();
    }
     public void SetVersionBuffer (string a)  {
-     versionMarkerBuffer.M(a);
+     versionMarkerBuffer.Assign(a);
    }
    public bool CheckVersioningEnabled() {
-    if (bucketBuffer.h()==0) return false;
+    if (bucketBuffer.Length()==0) return false;
     if (provider==4) return true;
     try {
      var vB=new TextBuilder();
-     BuildUrl(bucketBuffer.a(), "", false, vB);
+     BuildUrl(bucketBuffer.GetString(), "", false, vB);
      SetExtraField("versioning", "");
-     SendText(vB.a(), 1, "");
+     SendText(vB.GetString(), 1, "");
      return TryMoveTo("/VersioningConfiguration/Status") && CompareStrings("Enabled", GetText())== 0;
     }
     catch (System.Exception) { return false; }
@@ -556,17 +556,17 @@ namespace App.Uploads {
     RequireBucket();
     var uc=new TextBuilder();
     var ud=new TextBuilder();
-    BuildUrl(bucketBuffer.a(),"",false,uc);
+    BuildUrl(bucketBuffer.GetString(),"",false,uc);
     SetExtraField("versioning", "");
-    ud.C("<VersioningConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></VersioningConfiguration>", a?"Enabled":"Suspended");
-    SendText(uc.a(), 5, ud.a());
+    ud.SetFormat("<VersioningConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></VersioningConfiguration>", a?"Enabled":"Suspended");
+    SendText(uc.GetString(), 5, ud.GetString());
    }
    public override void ResetTransfer() { base.ResetTransfer(); this.ResetFields(); }
    public void ClearState() {
     base.Headers.Clear(); 
     metadataItems.Clear();
     queryParams.Clear(); 
-    extraHeadersBuffer.x();
+    extraHeadersBuffer.Clear();
     this.ClearHttpState();
    }
    protected internal override string GetAttributeValue(ConfigProperty a) {
@@ -580,9 +580,9 @@ namespace App.Uploads {
     }
     else if (a.IsNamed("AWSProfileDir")) {
      if (!a.IsQuery()) {
-      profileDirBuffer.M(a.GetValue());
+      profileDirBuffer.Assign(a.GetValue());
      } else {
-      return profileDirBuffer.a(); 
+      return profileDirBuffer.GetString(); 
      }
     }
     else if (a.IsNamed("AutoDetectSigningRegion")) {
@@ -600,7 +600,7 @@ namespace App.Uploads {
      }
     }
     else if (a.IsNamed("ContentRange") && a.IsQuery()) {
-     return contentRangeBuffer.a();
+     return contentRangeBuffer.GetString();
    }
    else if (a.IsNamed("ContentType")) {
     if (!a.IsQuery()) {
@@ -611,16 +611,16 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("CopyPartRange")) {
     if (!a.IsQuery()) {
-     copyPartRangeBuffer.M(a.GetValue());
+     copyPartRangeBuffer.Assign(a.GetValue());
     } else {
-     return copyPartRangeBuffer.a()!=null ? copyPartRangeBuffer.a() : ""; 
+     return copyPartRangeBuffer.GetString()!=null ? copyPartRangeBuffer.GetString() : ""; 
     }
    }
    else if (a.IsNamed("CustomHTTPMethod")) {
     if (!a.IsQuery()) {
-     customHttpMethodBuffer.M(a.GetValue());
+     customHttpMethodBuffer.Assign(a.GetValue());
     } else {
-     return customHttpMethodBuffer.a(); 
+     return customHttpMethodBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("EnableTransferAcceleration")) {
@@ -638,7 +638,7 @@ namespace App.Uploads {
     }
    }
    else if (a.IsNamed("ETag") && a.IsQuery()) {
-     return etagBuffer.a();
+     return etagBuffer.GetString();
    }
    else if (a.IsNamed("ForceDeleteNonEmptyBuckets")) {
     if (!a.IsQuery()) {
@@ -656,9 +656,9 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("IfMatch")) {
     if (!a.IsQuery()) {
-     ifMatchBuffer.M(a.GetValue());
+     ifMatchBuffer.Assign(a.GetValue());
     } else {
-     return ifMatchBuffer.a(); 
+     return ifMatchBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("IncludeContentMD5")) {
@@ -718,9 +718,9 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("ProductToken")) {
     if (!a.IsQuery()) {
-     productTokenBuffer.M(a.GetValue());
+     productTokenBuffer.Assign(a.GetValue());
     } else {
-     return productTokenBuffer.a(); 
+     return productTokenBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("Region")) {
@@ -732,44 +732,44 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("ResponseCacheControl")) {
     if (!a.IsQuery()) {
-     responseCacheControlBuffer.M(a.GetValue());
+     responseCacheControlBuffer.Assign(a.GetValue());
     } else {
-     return responseCacheControlBuffer.a(); 
+     return responseCacheControlBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResponseContentDisposition")) {
     if (!a.IsQuery()) {
-     responseContentDispositionBuffer.M(a.GetValue());
+     responseContentDispositionBuffer.Assign(a.GetValue());
     } else {
-     return responseContentDispositionBuffer.a(); 
+     return responseContentDispositionBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResponseContentEncoding")) {
     if (!a.IsQuery()) {
-     responseContentEncodingBuffer.M(a.GetValue());
+     responseContentEncodingBuffer.Assign(a.GetValue());
     } else {
-     return responseContentEncodingBuffer.a(); 
+     return responseContentEncodingBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResponseContentLanguage")) {
     if (!a.IsQuery()) {
-     responseContentLanguageBuffer.M(a.GetValue());
+     responseContentLanguageBuffer.Assign(a.GetValue());
     } else {
-     return responseContentLanguageBuffer.a(); 
+     return responseContentLanguageBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResponseContentType")) {
     if (!a.IsQuery()) {
-     responseContentTypeBuffer.M(a.GetValue());
+     responseContentTypeBuffer.Assign(a.GetValue());
     } else {
-     return responseContentTypeBuffer.a(); 
+     return responseContentTypeBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResponseExpires")) {
     if (!a.IsQuery()) {
-     responseExpiresBuffer.M(a.GetValue());
+     responseExpiresBuffer.Assign(a.GetValue());
     } else {
-     return responseExpiresBuffer.a(); 
+     return responseExpiresBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("ResumableUploadState")) {
@@ -788,9 +788,9 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("SessionToken")) {
     if (!a.IsQuery()) {
-     sessionTokenBuffer.M(a.GetValue());
+     sessionTokenBuffer.Assign(a.GetValue());
     } else {
-     return sessionTokenBuffer.a(); 
+     return sessionTokenBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("SignCustomRequest")) {
@@ -816,9 +816,9 @@ namespace App.Uploads {
    }
    else if (a.IsNamed("StorageClass")) {
     if (!a.IsQuery()) {
-     storageClassBuffer.M(a.GetValue());
+     storageClassBuffer.Assign(a.GetValue());
     } else {
-     return storageClassBuffer.a(); 
+     return storageClassBuffer.GetString(); 
     }
    }
    else if (a.IsNamed("StorePrefixList")) {
@@ -866,9 +866,9 @@ namespace App.Uploads {
     }
     else if (a.IsNamed("UserToken")) {
      if (!a.IsQuery()) {
-      userTokenBuffer.M(a.GetValue());
+      userTokenBuffer.Assign(a.GetValue());
      } else {
-      return userTokenBuffer.a(); 
+      return userTokenBuffer.GetString(); 
      }
     }
     else if (a.IsNamed("UseTransferAcceleration")) {
@@ -902,9 +902,9 @@ namespace App.Uploads {
      RequireBucket();
      RequireNonEmpty(b, "UploadId must be specified when calling this method.");
      var url = new TextBuilder();
-     BuildObjectUrl(bucketBuffer.a(), a, url);
+     BuildObjectUrl(bucketBuffer.GetString(), a, url);
      SetExtraField("uploadId", b);
-     SendText(url.a(), 6, "");
+     SendText(url.GetString(), 6, "");
    }
 
     public void AddMetadata (string a, string b) {
@@ -922,9 +922,9 @@ namespace App.Uploads {
     public bool CheckBucketExists () {
     RequireBucket();
     var url = new TextBuilder();
-    BuildUrl(bucketBuffer.a(), "", false, url);
+    BuildUrl(bucketBuffer.GetString(), "", false, url);
     try {
-     SendText(url.a(), 3, "");
+     SendText(url.GetString(), 3, "");
     }
     catch (ProviderException e) {
      // A HEAD error with a status code is read as a status instead of being thrown again, so a 404
@@ -943,28 +943,28 @@ namespace App.Uploads {
      beq = true;
      base.ResetForNewTransfer();
      var ctx = new EntryList();
-     ScratchBuffer.x();
+     ScratchBuffer.Clear();
      // All pages of parts are collected first, because the completion document has to name every
      // uploaded part with its ETag.
      do {
       ListPartsPage(a,b,-1,false,ctx,ScratchBuffer);
-     } while (ScratchBuffer.h()>0);
+     } while (ScratchBuffer.Length()>0);
      var url = new TextBuilder();
      var doc = new TextBuilder();
-     BuildObjectUrl(bucketBuffer.a(), a, url);
+     BuildObjectUrl(bucketBuffer.GetString(), a, url);
      SetExtraField("uploadId", b);
-     doc.M("<CompleteMultipartUpload>");
+     doc.Assign("<CompleteMultipartUpload>");
      for(int i=0;i<ctx.Size();i++) {
       var item=(TPart) ctx.ItemAt(i);
-      doc.M("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.GetPartNumber(), item.GetETag());
+      doc.AppendFormat("<Part><PartNumber>%d</PartNumber><ETag>%s</ETag></Part>", item.GetPartNumber(), item.GetETag());
      }
-     doc.g("</CompleteMultipartUpload>");
-     SendText(url.a(), 2, doc.a());
+     doc.Append("</CompleteMultipartUpload>");
+     SendText(url.GetString(), 2, doc.GetString());
      // A completion request can fail and still return 200, so the XML body is checked for an Error
      // element before the ETag is read.
      CheckErrorResponse();
      base.Navigator.C("/CompleteMultipartUploadResult/ETag");
-     etagBuffer.M(base.Navigator.j());
+     etagBuffer.Assign(base.Navigator.j());
     }
     finally {
      beq = false;
@@ -981,7 +981,7 @@ namespace App.Uploads {
      throw new ProviderException(700, "You must supply the names of the Objects to compose together when calling this method.");
     var url = new TextBuilder();
     var doc = new ek();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("compose", "");
     if (provider==2) {
      if (metadataItems.Size()>0) {
@@ -1003,34 +1003,34 @@ namespace App.Uploads {
      }
     }
     doc.g("</ComposeRequest>");
-    SendText(url.a(), 5, doc.a());
+    SendText(url.GetString(), 5, doc.a());
    }
     public void CopyObject (string a, string b, string c) {
     RequireBucket();
     RequireNonEmpty(c, "DestObjectName must be specified when calling this method.", true);
-    if (TextLength(b)==0) b = bucketBuffer.a();
+    if (TextLength(b)==0) b = bucketBuffer.GetString();
     var src = new TextBuilder();
     var dest = new TextBuilder();
     BuildObjectUrl(b, c, src);
-    dest.M("/");
-    dest.JN(bucketBuffer.a());
-    dest.N('/');
-    dest.JN(a);
-    if (versionIdBuffer.h()>0) {
+    dest.Assign("/");
+    dest.AppendEncoded(bucketBuffer.GetString());
+    dest.AppendChar('/');
+    dest.AppendEncoded(a);
+    if (versionIdBuffer.Length()>0) {
      if (provider!=2) {
-      dest.g("?versionId=");
-      dest.JN(versionIdBuffer.a());
+      dest.Append("?versionId=");
+      dest.AppendEncoded(versionIdBuffer.GetString());
      }
      else {
-      AddFormField("x-goog-copy-source-generation", versionIdBuffer.a());
+      AddFormField("x-goog-copy-source-generation", versionIdBuffer.GetString());
      }
     }
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
     }
-    AddFormField("x-amz-copy-source", dest.a());
-    if (storageClassBuffer.h()>0 && provider!=7) {
-     AddFormField("x-amz-storage-class", storageClassBuffer.a());
+    AddFormField("x-amz-copy-source", dest.GetString());
+    if (storageClassBuffer.Length()>0 && provider!=7) {
+     AddFormField("x-amz-storage-class", storageClassBuffer.GetString());
     }
     if (metadataItems.Size()>0) {
      AddFormField("x-amz-metadata-directive", "REPLACE");
@@ -1039,7 +1039,7 @@ namespace App.Uploads {
     if (useServerSideEncryption && provider==0) {
      AddFormField("x-amz-server-side-encryption", "AES256");
     }
-    SendText(src.a(), 5, "");
+    SendText(src.GetString(), 5, "");
     CheckErrorResponse();
    }
     public void CopyPart (string a, string b, string c, int d, string e) {
@@ -1054,45 +1054,45 @@ namespace App.Uploads {
     BuildObjectUrl(b, c, url);
     SetExtraField("partNumber", d);
     SetExtraField("uploadId", e);
-    src.M("/");
-    src.JN(bucketBuffer.a());
-    src.N('/');
-    src.JN(a);
-    AddFormField("x-amz-copy-source", src.a());
-    if (copyPartRangeBuffer.h()>0) {
-     src.M("bytes=");
-     src.g(copyPartRangeBuffer.a());
-     AddFormField("x-amz-copy-source-range", src.a());
+    src.Assign("/");
+    src.AppendEncoded(bucketBuffer.GetString());
+    src.AppendChar('/');
+    src.AppendEncoded(a);
+    AddFormField("x-amz-copy-source", src.GetString());
+    if (copyPartRangeBuffer.Length()>0) {
+     src.Assign("bytes=");
+     src.Append(copyPartRangeBuffer.GetString());
+     AddFormField("x-amz-copy-source-range", src.GetString());
     }
     if (metadataItems.Size()>0) {
      AddFormField("x-amz-metadata-directive", "REPLACE");
     }
-    SendText(url.a(), 5, "");
+    SendText(url.GetString(), 5, "");
    }
     public void CreateBucket () {
     RequireBucket();
     var url = new TextBuilder();
     var doc = new TextBuilder();
-    BuildUrl(bucketBuffer.a(), "", false, url);
+    BuildUrl(bucketBuffer.GetString(), "", false, url);
     AddAclHeader();
     if (provider==7) {
      // IBM buckets take the location constraint from the region's last dotted label plus "-" and
      // the storage class, and only when a storage class is set.
-     if (storageClassBuffer.h()>0) {
-      ScratchBuffer.M(regionBuffer.a());
-      var d=ScratchBuffer.JU('.');
+     if (storageClassBuffer.Length()>0) {
+      ScratchBuffer.Assign(regionBuffer.GetString());
+      var d=ScratchBuffer.LastIndexOf('.');
       if (d>=0) { 
-       ScratchBuffer.H(d+1);
+       ScratchBuffer.RemoveStart(d+1);
       }
-      ScratchBuffer.N('-');
-      ScratchBuffer.g(storageClassBuffer.a());
-      doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", ScratchBuffer.a());
+      ScratchBuffer.AppendChar('-');
+      ScratchBuffer.Append(storageClassBuffer.GetString());
+      doc.SetFormat("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", ScratchBuffer.GetString());
      }
     }
-    else if ((provider!=1 && regionBuffer.h()>0) && !regionBuffer.W(GetDefaultRegion())) {
-     doc.C("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", regionBuffer.a());
+    else if ((provider!=1 && regionBuffer.Length()>0) && !regionBuffer.EqualsText(GetDefaultRegion())) {
+     doc.SetFormat("<CreateBucketConfiguration><LocationConstraint>%s</LocationConstraint></CreateBucketConfiguration>", regionBuffer.GetString());
     }
-    SendText(url.a(), 5, doc.a());
+    SendText(url.GetString(), 5, doc.GetString());
    }
     public void PutObject (string a) {
     RequireBucket();
@@ -1108,55 +1108,55 @@ namespace App.Uploads {
      }
     }
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
-    base.Tz(contentTypeBuffer.a());
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
+    base.Tz(contentTypeBuffer.GetString());
     AddObjectHeaders();
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
     }
-    if (storageClassBuffer.h()>0 && provider!=7) {
-     AddFormField("x-amz-storage-class", storageClassBuffer.a());
+    if (storageClassBuffer.Length()>0 && provider!=7) {
+     AddFormField("x-amz-storage-class", storageClassBuffer.GetString());
     }
-    SendPayload(url.a(), 5, includeObjectMd5);
-    etagBuffer.M(FindHeaderValue("ETag"));
+    SendPayload(url.GetString(), 5, includeObjectMd5);
+    etagBuffer.Assign(FindHeaderValue("ETag"));
    }
     public void DeleteBucket () {
     RequireBucket();
     var url = new TextBuilder();
-    BuildUrl(bucketBuffer.a(), "", false, url);
+    BuildUrl(bucketBuffer.GetString(), "", false, url);
     if (provider==3 && forceDeleteNonEmptyBuckets) {
      SetExtraField("force_delete", "true");
     }
-    SendText(url.a(), 6, "");
+    SendText(url.GetString(), 6, "");
    }
     public void DeleteObject(string a) {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
-    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
-    SendText(url.a(), 6, "");
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
+    SendText(url.GetString(), 6, "");
    }
     public string GetBucketLocation () {
     RequireBucket();
     if (provider!=7) {
      var url = new TextBuilder();
-     BuildObjectUrl(bucketBuffer.a(), "", url);
+     BuildObjectUrl(bucketBuffer.GetString(), "", url);
      SetExtraField("location", "");
-     SendText(url.a(), 1, "");
+     SendText(url.GetString(), 1, "");
      base.SetPath(provider!=5 ?
       "/LocationConstraint" : "/CreateBucketConfiguration/LocationConstraint"
      );
-     ScratchBuffer.M(GetText());
-     ScratchBuffer.F();
+     ScratchBuffer.Assign(GetText());
+     ScratchBuffer.ToLower();
      // For Linode an empty location means the bucket does not exist; otherwise the configured
      // region is returned instead of the one parsed.
      if (provider==9) {
-      if (ScratchBuffer.h()==0)
+      if (ScratchBuffer.Length()==0)
        throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
-      ScratchBuffer.M(regionBuffer.a());
+      ScratchBuffer.Assign(regionBuffer.GetString());
      }
-     return ScratchBuffer.a();
+     return ScratchBuffer.GetString();
     }
     else {
      SetExtraField("extended", "");
@@ -1165,13 +1165,13 @@ namespace App.Uploads {
      var owner=GetChildCount();
      for(int i=1;i<=owner;i++) {
       SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/Name");
-      if (bucketBuffer.W(GetText())) {
+      if (bucketBuffer.EqualsText(GetText())) {
        SetIndexedPath("/ListAllMyBucketsResult/Buckets", i, "/LocationConstraint");
-       ScratchBuffer.M(GetText());
+       ScratchBuffer.Assign(GetText());
        // IBM location constraints have the storage class added after a dash; cutting at the last
        // dash gives the region.
-       ScratchBuffer.h(0, ScratchBuffer.JU('-'));
-       return ScratchBuffer.a();
+       ScratchBuffer.KeepRange(0, ScratchBuffer.LastIndexOf('-'));
+       return ScratchBuffer.GetString();
       }
      }
      throw new ProviderException(600, "NoSuchBucket: The specified bucket does not exist.");
@@ -1182,56 +1182,56 @@ namespace App.Uploads {
     CheckProviderSupported(8);
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
-    ScratchBuffer.x();
+    ScratchBuffer.Clear();
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     try {
      var da = new TextBuilder();
-     SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
-     SetExtraFieldIfSet("response-cache-control", responseCacheControlBuffer.a());
-     SetExtraFieldIfSet("response-content-disposition", responseContentDispositionBuffer.a());
-     SetExtraFieldIfSet("response-content-encoding", responseContentEncodingBuffer.a());
-     SetExtraFieldIfSet("response-content-language", responseContentLanguageBuffer.a());
-     SetExtraFieldIfSet("response-content-type", responseContentTypeBuffer.a());
-     SetExtraFieldIfSet("response-expires", responseExpiresBuffer.a());
+     SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
+     SetExtraFieldIfSet("response-cache-control", responseCacheControlBuffer.GetString());
+     SetExtraFieldIfSet("response-content-disposition", responseContentDispositionBuffer.GetString());
+     SetExtraFieldIfSet("response-content-encoding", responseContentEncodingBuffer.GetString());
+     SetExtraFieldIfSet("response-content-language", responseContentLanguageBuffer.GetString());
+     SetExtraFieldIfSet("response-content-type", responseContentTypeBuffer.GetString());
+     SetExtraFieldIfSet("response-expires", responseExpiresBuffer.GetString());
      AddQueryParams(true);
-     DetectSigningRegion(url.a(), da);
+     DetectSigningRegion(url.GetString(), da);
      ConfigureSigner();
      signer.SetExpires(b);
-     signer.Sign(true, "GET", da.a(), url.a(), base.ExtraFields, FormFields, "UNSIGNED-PAYLOAD", ScratchBuffer);
-     BuildRequestUrl(url.a(), ScratchBuffer);
+     signer.Sign(true, "GET", da.GetString(), url.GetString(), base.ExtraFields, FormFields, "UNSIGNED-PAYLOAD", ScratchBuffer);
+     BuildRequestUrl(url.GetString(), ScratchBuffer);
     }
     finally {
      this.FinishTransfer();
     }
-    return ScratchBuffer.a();
+    return ScratchBuffer.GetString();
    }
     public void GetObject (string a) {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
     var range = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
-    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
-    AddFormFieldIfSet("If-Match", ifMatchBuffer.a());
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
+    AddFormFieldIfSet("If-Match", ifMatchBuffer.GetString());
     BuildRangeHeader(range);
-    AddFormFieldIfSet("Range", range.a());
+    AddFormFieldIfSet("Range", range.GetString());
     try {
      CheckResumeDownload(true);
      StartDownload(true);
-     this.SendText(url.a(), 1, "", false);
+     this.SendText(url.GetString(), 1, "", false);
     }
     finally {
      base.ResetForNewTransfer();
     }
     this.CompleteDownload(contentBuffer, true);
-    etagBuffer.M(FindHeaderValue("ETag"));
-    contentRangeBuffer.M(FindHeaderValue("Content-Range"));
-    if (contentRangeBuffer.h()>0) {
+    etagBuffer.Assign(FindHeaderValue("ETag"));
+    contentRangeBuffer.Assign(FindHeaderValue("Content-Range"));
+    if (contentRangeBuffer.Length()>0) {
      // Keeps only the range part of the header, e.g. "bytes 0-99/200" becomes "0-99/200".
-     var idx=contentRangeBuffer.JI("bytes ");
+     var idx=contentRangeBuffer.IndexOf("bytes ");
      if (idx>=0) {
-      contentRangeBuffer.H(idx+6);
+      contentRangeBuffer.RemoveStart(idx+6);
      }
     }
    }
@@ -1239,12 +1239,12 @@ namespace App.Uploads {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var tx=this.CreateObjectInfoFromListing();
-    this.FetchObjectHead(a, versionIdBuffer.a(), tx);
+    this.FetchObjectHead(a, versionIdBuffer.GetString(), tx);
     this.ComposeObjects().Clear();
     this.ComposeObjects().Add(tx);
     metadataItems.Clear();
     this.ReadMetadataHeaders();
-    FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
+    FireObjectListEntry(bucketBuffer.GetString(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
     for (int i=0;i<metadataItems.Size();i++) {
      var meta=(GG)metadataItems.ItemAt(i);
      this.FireMetadataList(meta.GetName(), meta.GetValue());
@@ -1254,11 +1254,11 @@ namespace App.Uploads {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     try {
      SetExtraField("torrent", "");
      StartDownload(false);
-     SendText(url.a(), 1, "");
+     SendText(url.GetString(), 1, "");
     }
     finally {
      base.ResetForNewTransfer();
@@ -1268,20 +1268,20 @@ namespace App.Uploads {
      WriteTransferData(contentBuffer);
    }
     public void ConfigureServiceProvider () {
-    if (provider==255 && serviceUrlBuffer.h()==0) {
+    if (provider==255 && serviceUrlBuffer.Length()==0) {
      throw new ProviderException(202, "The URL config must be set when the custom service provider is selected.");
     }
-    if (provider==8 && oracleNamespaceBuffer.h()==0) {
+    if (provider==8 && oracleNamespaceBuffer.Length()==0) {
      throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
     }
     var tx=new TextBuilder();
     if (provider==10) {
-     tx.M("service.cos.myqcloud.com");
+     tx.Assign("service.cos.myqcloud.com");
     }
     else {
-     tx.M(this.GetServiceUrl());
+     tx.Assign(this.GetServiceUrl());
     }
-    SendText(tx.a(), 1, "");
+    SendText(tx.GetString(), 1, "");
     this.ObjectListing().Clear();
     this.ParseBucketList();
    }
@@ -1308,7 +1308,7 @@ namespace App.Uploads {
    }
     public void PutObjectRequest (string a, string b, string c) {
     int no;
-    if (bucketBuffer.h()==0 && TextLength(b)>0)
+    if (bucketBuffer.Length()==0 && TextLength(b)>0)
      throw new ProviderException(202, "The Bucket property must be set if ObjectName is non-empty.");
     no=base.ParseHttpMethod(a,1);
     switch (no) {
@@ -1317,36 +1317,36 @@ namespace App.Uploads {
     }
     var url = new TextBuilder();
     try {
-     if (bucketBuffer.h()==0) {
-      url.M(this.GetServiceUrl());
+     if (bucketBuffer.Length()==0) {
+      url.Assign(this.GetServiceUrl());
      }
      else {
-      BuildObjectUrl(bucketBuffer.a(), b, url);
+      BuildObjectUrl(bucketBuffer.GetString(), b, url);
      }
      if (TextLength(b)>0) {
-      SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+      SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
      }
-     AddFormFieldIfSet("Content-Disposition", contentDispositionBuffer.a());
-     base.Tz(contentTypeBuffer.a());
+     AddFormFieldIfSet("Content-Disposition", contentDispositionBuffer.GetString());
+     base.Tz(contentTypeBuffer.GetString());
      // An unsigned custom request sets skipSigning, and the finally block clears it so that later
      // requests are signed again.
      if (signCustomRequest) {
       if (includeContentMd5) includePayloadMd5 = true;
      } else skipSigning = true;
      StartDownload(true, -1, false);
-     SendText(url.a(), no, c);
+     SendText(url.GetString(), no, c);
     }
     finally {
      skipSigning = false;
      this.FinishTransfer();
     }
     this.CompleteDownload(contentBuffer, true);
-    etagBuffer.M(FindHeaderValue("ETag"));
-    contentRangeBuffer.M(FindHeaderValue("Content-Range"));
-    if (contentRangeBuffer.h()>0) {
-     var idx=contentRangeBuffer.JI("bytes ");
+    etagBuffer.Assign(FindHeaderValue("ETag"));
+    contentRangeBuffer.Assign(FindHeaderValue("Content-Range"));
+    if (contentRangeBuffer.Length()>0) {
+     var idx=contentRangeBuffer.IndexOf("bytes ");
      if (idx>=0) {
-      contentRangeBuffer.H(idx+6);
+      contentRangeBuffer.RemoveStart(idx+6);
      }
     }
     if (base.IsXmlContent()) {
@@ -1360,38 +1360,38 @@ namespace App.Uploads {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("uploads", "");
-    base.Tz(contentTypeBuffer.a());
+    base.Tz(contentTypeBuffer.GetString());
     AddObjectHeaders();
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
     }
-    if (storageClassBuffer.h()>0 && provider!=7) {
-     AddFormField ("x-amz-storage-class", storageClassBuffer.a());
+    if (storageClassBuffer.Length()>0 && provider!=7) {
+     AddFormField ("x-amz-storage-class", storageClassBuffer.GetString());
     }
-    SendText(url.a(), 2, "");
+    SendText(url.GetString(), 2, "");
     base.SetPath("/InitiateMultipartUploadResult/UploadId");
-    uploadIdBuffer.M(GetText());
-    return uploadIdBuffer.a();
+    uploadIdBuffer.Assign(GetText());
+    return uploadIdBuffer.GetString();
    }
     public void GetBucketAcl () {
     RequireBucket();
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), "", url);
+    BuildObjectUrl(bucketBuffer.GetString(), "", url);
     SetExtraField("acl", "");
     AddAclHeader();
-    SendText(url.a(), 5, "");
+    SendText(url.GetString(), 5, "");
    }
     public void SetObjectAcl (string a) {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
-    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.a());
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
+    SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
     SetExtraField("acl", "");
     AddAclHeader();
-    SendText(url.a(), 5, "");
+    SendText(url.GetString(), 5, "");
    }
     public void UploadPart (string a, int b, string c) {
     CheckProviderSupported(2);
@@ -1400,10 +1400,10 @@ namespace App.Uploads {
     RequireNonEmpty(c, "UploadId must be specified when calling this method");
     if (base.HasEncryptionInput()) throw new ProviderException(601, "Encryption is not supported for multipart uploads.");
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("partNumber", b);
     SetExtraField("uploadId", c);
-    SendPayload(url.a(), 5, includePartMd5);
+    SendPayload(url.GetString(), 5, includePartMd5);
    }
    private string GetDefaultRegion() {
     switch (provider) {
@@ -1474,8 +1474,8 @@ namespace App.Uploads {
    private void CheckProviderSupported(int a) {
     if (provider==a) {
      var vB=ScratchBuffer;
-     vB.C("This method is not supported by the %s provider.", GetProviderName(a));
-     throw new ProviderException(601, ScratchBuffer.a());
+     vB.SetFormat("This method is not supported by the %s provider.", GetProviderName(a));
+     throw new ProviderException(601, ScratchBuffer.GetString());
     }
    }
    private bool UseBucketInHost() {
@@ -1515,8 +1515,8 @@ namespace App.Uploads {
     }
    }
    private void AddObjectHeaders () {
-    if (contentDispositionBuffer.h()>0) {
-     AddFormField("Content-Disposition", contentDispositionBuffer.a());
+    if (contentDispositionBuffer.Length()>0) {
+     AddFormField("Content-Disposition", contentDispositionBuffer.GetString());
     }
     AddMetadataHeaders();
     if (useServerSideEncryption && provider==0) {
@@ -1527,103 +1527,103 @@ namespace App.Uploads {
     var tx=new TextBuilder();
     for(int i=0;i<metadataItems.Size();i++) {
      var item=(GG) metadataItems.ItemAt(i);
-     tx.M("x-amz-meta-");
-     tx.g(item.GetName());
-     AddFormField(tx.a(), item.GetValue());
+     tx.Assign("x-amz-meta-");
+     tx.Append(item.GetName());
+     AddFormField(tx.GetString(), item.GetValue());
     }
    }
    protected internal void BuildObjectUrl(string a, string b, TextBuilder c){
     BuildUrl(a, b, useTransferAcceleration, c);
    }
    private void BuildUrl(string a, string b, bool c, TextBuilder d){
-    if (provider==255 && serviceUrlBuffer.h()==0) {
+    if (provider==255 && serviceUrlBuffer.Length()==0) {
      throw new ProviderException(202, "The URL config must be set when the custom service provider is selected.");
     }
-    if (provider==8 && oracleNamespaceBuffer.h()==0) {
+    if (provider==8 && oracleNamespaceBuffer.Length()==0) {
      throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
     }
     if (TextLength(a)==0) {
      throw new ProviderException(508, "Virtual hosting is enabled, but no bucket name provided!");
     }
     var tx = new TextBuilder();
-    tx.M(this.GetServiceUrl());
+    tx.Assign(this.GetServiceUrl());
     if (UseBucketInHost()) {
      var bucket=new TextBuilder();
-     int pos=tx.JI("://")+3;
-     bucket.g(a);
-     bucket.N('.');
+     int pos=tx.IndexOf("://")+3;
+     bucket.Append(a);
+     bucket.AppendChar('.');
      // The accelerate host is used only for Amazon and only when the URL is for the configured
      // bucket; any other bucket keeps the normal endpoint.
-     if (provider==0 && c && bucketBuffer.h()>0 && bucketBuffer.W(a)) {
-      bucket.F();
-      bucket.g("s3-accelerate.amazonaws.com");
+     if (provider==0 && c && bucketBuffer.Length()>0 && bucketBuffer.EqualsText(a)) {
+      bucket.ToLower();
+      bucket.Append("s3-accelerate.amazonaws.com");
      }
      else {
-      bucket.g(tx.JE(pos));
+      bucket.Append(tx.SubstringFrom(pos));
      }
-     tx.h(0, pos);
-     tx.g(bucket.a());
+     tx.KeepRange(0, pos);
+     tx.Append(bucket.GetString());
     }
     else {
      // In path-style URLs the bucket becomes the first path segment, with exactly one slash before
      // it.
-     if (!tx.Jp("/")) {
-      tx.N('/');
+     if (!tx.EndsWith("/")) {
+      tx.AppendChar('/');
      }
-     tx.JN(a);
+     tx.AppendEncoded(a);
     }
-    if (!tx.Jp("/")) {
-     tx.N('/');
+    if (!tx.EndsWith("/")) {
+     tx.AppendChar('/');
     }
-    d.M(tx.a());
+    d.Assign(tx.GetString());
     if (TextLength(b)>0) {
      // For these providers, or when slash encoding is off, "%2F" is turned back into "/" after
      // encoding so that object names keep their path separators.
      if (provider==5 || provider==10 || provider==1 || !encodeSlashInObjectName) {
       var url=new TextBuilder();
-      url.JN(b);
-      url.j("%2F","/");
-      d.q(url.V());
+      url.AppendEncoded(b);
+      url.Replace("%2F","/");
+      d.AppendBytes(url.ToBytes());
      }
      else {
-      d.JN(b);
+      d.AppendEncoded(b);
      }
     }
    }
    private void UpdateServiceUrl () {
     var url=new TextBuilder();
-    if (serviceUrlBuffer.h()>0) {
+    if (serviceUrlBuffer.Length()>0) {
      int pos=0;
      // With a custom template the scheme is replaced to follow useHttps; "%region%" is then
      // swapped for the current region.
      if (useCustomUrlTemplate) {
-      pos=serviceUrlBuffer.JI("://");
+      pos=serviceUrlBuffer.IndexOf("://");
       if (pos>=0) pos+=3;
-      url.M(useHttps ? "https://" : "http://");
+      url.Assign(useHttps ? "https://" : "http://");
      }
-     url.g(serviceUrlBuffer.JE(pos));
-     url.j("%region%", regionBuffer.a());
-     SetServiceUrl(url.a());
+     url.Append(serviceUrlBuffer.SubstringFrom(pos));
+     url.Replace("%region%", regionBuffer.GetString());
+     SetServiceUrl(url.GetString());
     }
     else {
-     url.C("http%s://%s%s%s%s",
+     url.SetFormat("http%s://%s%s%s%s",
       useHttps ? "s" : "",
-      provider==8 ? oracleNamespaceBuffer.a() : "",
+      provider==8 ? oracleNamespaceBuffer.GetString() : "",
       GetServicePrefix(),
-      provider!=2 ? (regionBuffer.h()>0 ? regionBuffer.a() : GetDefaultRegion()) : "",
+      provider!=2 ? (regionBuffer.Length()>0 ? regionBuffer.GetString() : GetDefaultRegion()) : "",
       GetProviderHostSuffix(provider)
      );
      // Amazon China regions use a ".cn" domain, e.g. "s3.cn-north-1.amazonaws.com.cn".
-     if (provider==0 && regionBuffer.JJ("cn-"))
-      url.g(".cn");
-     SetServiceUrl(url.a());
+     if (provider==0 && regionBuffer.StartsWith("cn-"))
+      url.Append(".cn");
+     SetServiceUrl(url.GetString());
     }
    }
    private void FetchObjectHead (string a, string b, TEntry c) {
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraFieldIfSet(this.GetVersionParam(), b);
-    SendText(url.a(), 3, "");
+    SendText(url.GetString(), 3, "");
     this.FillEntryFromHeaders(a, b, c);
    }
    private void ComputeDigest(int a, string b, ByteBuffer c, bool d, TextBuilder e) {
@@ -1659,9 +1659,9 @@ namespace App.Uploads {
     SeekUploadStream(len);
     // d selects a base64-encoded digest, as Content-MD5 needs; otherwise a lower-case hex string,
     // as x-amz-content-sha256 needs.
-    if (d) e.M(Codec.cF(Codec.j(digestContext.y(), false))); else {
-     e.d(digestContext.y());
-     e.F();
+    if (d) e.Assign(Codec.cF(Codec.j(digestContext.y(), false))); else {
+     e.SetBytes(digestContext.y());
+     e.ToLower();
     }
     digestContext.j();
    }
@@ -1715,12 +1715,12 @@ namespace App.Uploads {
      }
     }
     if (d) {
-     e.M(Codec.cF(Codec.j(digest, false)));
+     e.Assign(Codec.cF(Codec.j(digest, false)));
     }
     else {
-     e.x();
-     e.JH(digest);
-     e.F();
+     e.Clear();
+     e.SetHex(digest);
+     e.ToLower();
     }
    }
    private string GetAlgorithmName(int a) {
@@ -1817,17 +1817,17 @@ namespace App.Uploads {
     // The stored marker is sent only when the same kind of listing is repeated; switching list
     // type starts again from the first page.
     bool doSimple = lastListType==a && (
-     (a==2 && versionMarkerBuffer.h()>0) ||
-     markerBuffer.h()>0 );
-    BuildObjectUrl(bucketBuffer.a(), "", url);
-    SetExtraFieldIfSet("delimiter", prefixBuffer.a());
-    SetExtraFieldIfSet("prefix", listPrefixBuffer.a());
+     (a==2 && versionMarkerBuffer.Length()>0) ||
+     markerBuffer.Length()>0 );
+    BuildObjectUrl(bucketBuffer.GetString(), "", url);
+    SetExtraFieldIfSet("delimiter", prefixBuffer.GetString());
+    SetExtraFieldIfSet("prefix", listPrefixBuffer.GetString());
     StringList temp;
     TEntry item;
     switch (a) {
      case 0:
      if (doSimple) {
-      SetExtraField(useLegacyListObjectsApi ? "marker" : "continuation-token", markerBuffer.a());
+      SetExtraField(useLegacyListObjectsApi ? "marker" : "continuation-token", markerBuffer.GetString());
      }
      if (!useLegacyListObjectsApi) {
       SetExtraField("fetch-owner", "true");
@@ -1839,13 +1839,13 @@ namespace App.Uploads {
      if (doSimple) {
       temp=new StringList();
       // If the marker holds no separator, the whole value is sent as the key marker alone.
-      SplitList(markerBuffer.a(), "<#[|]#>", temp);
+      SplitList(markerBuffer.GetString(), "<#[|]#>", temp);
       if (temp.Size()>1) {
        SetExtraField("key-marker", temp.ItemAt(0));
        SetExtraField("upload-id-marker", temp.ItemAt(1));
       }
       else {
-       SetExtraField("key-marker", markerBuffer.a());
+       SetExtraField("key-marker", markerBuffer.GetString());
       }
      }
      SetExtraFieldIf(maxObjects>0, "max-uploads", maxObjects);
@@ -1854,7 +1854,7 @@ namespace App.Uploads {
     case 2:
      if (doSimple) {
       temp=new StringList();
-      SplitList(versionMarkerBuffer.a(), "<#[|]#>", temp);
+      SplitList(versionMarkerBuffer.GetString(), "<#[|]#>", temp);
       if (temp.Size()>1) {
        // Google Storage uses marker and generation-marker for version paging, where the other
        // providers use key-marker and version-id-marker.
@@ -1862,14 +1862,14 @@ namespace App.Uploads {
        SetExtraField(provider!=2 ? "version-id-marker" : "generation-marker", temp.ItemAt(1));
       }
       else {
-       SetExtraField(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.a());
+       SetExtraField(provider!=2 ? "key-marker" : "marker", versionMarkerBuffer.GetString());
       }
      }
      SetExtraFieldIf(maxObjects>0, "max-keys", maxObjects);
      SetExtraField("versions", "");
      break;
     }
-    SendText(url.a(), 1, "");
+    SendText(url.GetString(), 1, "");
     // Entries from the previous page are kept only for a continued listing of the same type, so
     // repeated calls add up the results instead of replacing them.
     if (!(base.AccumulatePages && lastListType==a && doSimple)) {
@@ -1884,63 +1884,63 @@ namespace App.Uploads {
       // the marker for the next page.
       if (useLegacyListObjectsApi) {
        if (TryMoveTo("/ListBucketResult/NextMarker")) {
-        markerBuffer.M(GetText());
+        markerBuffer.Assign(GetText());
        }
        else {
         if (this.ComposeObjects().Size()>0) {
          item=(TEntry) this.ComposeObjects().ItemAt(this.ComposeObjects().Size()-1);
-         markerBuffer.M(item.GetKey());
+         markerBuffer.Assign(item.GetKey());
         }
         else
-         markerBuffer.x();
+         markerBuffer.Clear();
        }
       }
       else {
        base.SetPath("/ListBucketResult/NextContinuationToken");
-       markerBuffer.M(GetText());
+       markerBuffer.Assign(GetText());
       }
      }
      else
-      markerBuffer.x();
+      markerBuffer.Clear();
      break;
     case 1:
      ParseListResult("/ListMultipartUploadsResult", false);
      if (TryMoveTo("/ListMultipartUploadsResult/IsTruncated") && IsTrueValue()) {
       base.SetPath("/ListMultipartUploadsResult/NextKeyMarker");
-      markerBuffer.M(GetText());
+      markerBuffer.Assign(GetText());
       // Key marker and upload id marker are kept in one string, split by the "<#[|]#>" separator;
       // the next call splits them back apart.
-      markerBuffer.g("<#[|]#>");
+      markerBuffer.Append("<#[|]#>");
       base.SetPath("/ListMultipartUploadsResult/NextUploadIdMarker");
-      markerBuffer.g(GetText());
+      markerBuffer.Append(GetText());
      }
      else
-      markerBuffer.x();
+      markerBuffer.Clear();
      break;
     case 2:
      ParseListResult(provider!=2 ? "/ListVersionsResult" : "/ListBucketResult", true);
      if (TryMoveTo(provider!=2 ? "/ListVersionsResult/IsTruncated" : "/ListBucketResult/IsTruncated")
       && IsTrueValue()) {
       base.SetPath(provider!=2 ? "/ListVersionsResult/NextKeyMarker" : "/ListBucketResult/NextMarker");
-      versionMarkerBuffer.M(GetText());
-      versionMarkerBuffer.g("<#[|]#>");
+      versionMarkerBuffer.Assign(GetText());
+      versionMarkerBuffer.Append("<#[|]#>");
       base.SetPath(provider!=2 ? "/ListVersionsResult/NextVersionIdMarker" : "/ListBucketResult/NextGenerationMarker");
-      versionMarkerBuffer.g(GetText());
+      versionMarkerBuffer.Append(GetText());
      }
      else
-      versionMarkerBuffer.x();
+      versionMarkerBuffer.Clear();
      break;
     }
     lastListType = a;
    }
    private void ListPartsPage (string a, string b, int c, bool d, EntryList e, TextBuilder f) {
     var url = new TextBuilder();
-    BuildObjectUrl(bucketBuffer.a(), a, url);
+    BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("uploadId", b);
     SetExtraFieldIf(c>0, "max-parts", c);
-    SetExtraFieldIfSet("part-number-marker", f.a());
-    SendText(url.a(), 1, "");
-    if (f.h()==0) {
+    SetExtraFieldIfSet("part-number-marker", f.GetString());
+    SendText(url.GetString(), 1, "");
+    if (f.Length()==0) {
      e.Clear();
     }
     // ParseParts is run on every page, and the list is cleared only when the marker is empty, so
@@ -1951,11 +1951,11 @@ namespace App.Uploads {
     if (!TryMoveTo("/ListPartsResult/IsTruncated") || !IsTrueValue() ||
      !TryReadValue("/ListPartsResult/NextPartNumberMarker", f)
     ) {
-     f.x();
+     f.Clear();
     }
    }
    private void LoadProfile(string a) {
-    signer.LoadProfile(a, profileDirBuffer.a());
+    signer.LoadProfile(a, profileDirBuffer.GetString());
     // Profile credentials count as loaded only when the profile gives an access key; this decides
     // whether EC2 instance credentials are used instead.
     profileCredentialsLoaded = TextLength(signer.GetProfileAccessKey())>0;
@@ -1963,7 +1963,7 @@ namespace App.Uploads {
      SetAccessKey(signer.GetProfileAccessKey());
      SetSessionToken(signer.GetProfileSecretKey());
      if (TextLength(signer.GetSessionToken())>0) {
-      sessionTokenBuffer.M(signer.GetSessionToken());
+      sessionTokenBuffer.Assign(signer.GetSessionToken());
      }
     }
     if (TextLength(signer.GetRegion())>0) {
@@ -1981,18 +1981,18 @@ namespace App.Uploads {
     try {
      json.H(true);
      json.a(3);
-     url.M("http://169.254.169.254/latest/meta-data/iam/security-credentials/");
-     http.Get(url.a());
-     url.q(http.GetResponseBody());
-     http.Get(url.a());
-     url.d(http.GetResponseBody());
-     json.JR(url.a());
+     url.Assign("http://169.254.169.254/latest/meta-data/iam/security-credentials/");
+     http.Get(url.GetString());
+     url.AppendBytes(http.GetResponseBody());
+     http.Get(url.GetString());
+     url.SetBytes(http.GetResponseBody());
+     json.JR(url.GetString());
      json.JH("/json/AccessKeyId");
      SetAccessKey(json.Ja());
      json.JH("/json/SecretAccessKey");
      SetSessionToken(json.Ja());
      json.JH("/json/Token");
-     sessionTokenBuffer.M(json.Ja());
+     sessionTokenBuffer.Assign(json.Ja());
     }
     catch (System.Exception) {
      throw new ProviderException(202, "Failed to retrieve temporary security credentials from EC2 instance.");
@@ -2005,8 +2005,8 @@ namespace App.Uploads {
     base.SetPath("/ListAllMyBucketsResult/Buckets");
     for(int i=1, l=GetChildCount();i<=l;i++) {
      TBucket item=CreateObjectInfo();
-     ctx.C("/ListAllMyBucketsResult/Buckets/[%d]", i);
-     FillBucket(ctx.a(), owner, dispName, item);
+     ctx.SetFormat("/ListAllMyBucketsResult/Buckets/[%d]", i);
+     FillBucket(ctx.GetString(), owner, dispName, item);
      this.ObjectListing().Add(item);
      this.FireBucketList(item.GetName(), item.GetCreationDate(), item.GetOwnerName(), item.GetOwnerId());
      base.ThrowIfInterrupted();
@@ -2037,19 +2037,19 @@ namespace App.Uploads {
     var url=new TextBuilder();
     base.SetPath(a);
     for(int idx=1, l=GetChildCount();idx<=l;idx++) {
-     url.C("%s/[%d]", a, idx);
-     base.SetPath(url.a());
-     if (MoveToJoinedPath(url.a(), "/Key")) {
+     url.SetFormat("%s/[%d]", a, idx);
+     base.SetPath(url.GetString());
+     if (MoveToJoinedPath(url.GetString(), "/Key")) {
       TEntry tx=CreateObjectInfoFromListing();
-      FillListEntry(url.a(), tx);
+      FillListEntry(url.GetString(), tx);
       this.ComposeObjects().Add(tx);
-      FireObjectListEntry(bucketBuffer.a(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
+      FireObjectListEntry(bucketBuffer.GetString(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
       base.ThrowIfInterrupted();
      }
      else if (b && CompareStrings("CommonPrefixes", GetName())==0) {
       for(int kdx=GetChildCount(), pdx=1;pdx<=kdx;pdx++) {
-       this.SetIndexed(url.a(), pdx);
-       RenameFile(bucketBuffer.a(), GetText());
+       this.SetIndexed(url.GetString(), pdx);
+       RenameFile(bucketBuffer.GetString(), GetText());
        if (storePrefixList) prefixList.Append(GetText());
       }
      }
@@ -2138,13 +2138,13 @@ namespace App.Uploads {
     var ctx=new TextBuilder();
     base.SetPath("/ListPartsResult");
     for(int idx=1, l=GetChildCount();idx<=l;idx++) {
-     ctx.C("/ListPartsResult/[%d]", idx);
-     base.SetPath(ctx.a());
+     ctx.SetFormat("/ListPartsResult/[%d]", idx);
+     base.SetPath(ctx.GetString());
      if (CompareStrings("Part", GetName())!=0) {
       continue;
      }
      TPart p=CreatePartInfo();
-     FillPart(ctx.a(), owner, id, dispName, p);
+     FillPart(ctx.GetString(), owner, id, dispName, p);
      a.Add(p);
      if (b) FirePartList(p.GetPartNumber(), p.GetKey(), p.GetLastModified(), p.GetSize(), p.GetETag(), p.GetETag(), p.GetOwnerName());
     }
@@ -2174,8 +2174,8 @@ namespace App.Uploads {
      base.ResetForNewTransfer();
      // An empty resume id starts a new multipart upload at part 1; a non-empty one, from
      // SetResumableUploadState, carries on the existing upload from resumePartNumber.
-     if (resumeUploadIdBuffer.h()==0) {
-      resumeUploadIdBuffer.M(InitiateMultipartUpload(a));
+     if (resumeUploadIdBuffer.Length()==0) {
+      resumeUploadIdBuffer.Assign(InitiateMultipartUpload(a));
       resumePartNumber = 1;
      }
      // bej counts the bytes already sent in earlier parts, so a resumed upload only sends the
@@ -2183,24 +2183,24 @@ namespace App.Uploads {
      if (StartByte<b) {
       if ((b>0 || UploadStream!=null) && base.HasEncryptionInput()) {
        LoadTempFileText(id);
-       ProcessEncryption(id.a(), true, contentBuffer, UploadStream);
+       ProcessEncryption(id.GetString(), true, contentBuffer, UploadStream);
        mustAbort = true;
-       b=GetRemoteFileSize(id.a());
+       b=GetRemoteFileSize(id.GetString());
       }
-      partObjectNameBuffer.M(a);
-      UploadFragments(b, contentBuffer, id.a());
+      partObjectNameBuffer.Assign(a);
+      UploadFragments(b, contentBuffer, id.GetString());
      }
      // The counters are cleared only after completion succeeds, so if an exception is thrown,
      // GetResumableUploadState still returns a state that can resume the upload.
-     CompleteUpload(a, resumeUploadIdBuffer.a());
+     CompleteUpload(a, resumeUploadIdBuffer.GetString());
      StartByte = 0;
      resumePartNumber = 0;
-     resumeUploadIdBuffer.x();
+     resumeUploadIdBuffer.Clear();
     }
     finally {
      beq = false;
-     partObjectNameBuffer.x();
-     if (mustAbort) DeleteLocalFile(id.a());
+     partObjectNameBuffer.Clear();
+     if (mustAbort) DeleteLocalFile(id.GetString());
      this.FinishTransfer();
     }
    }
@@ -2213,21 +2213,21 @@ namespace App.Uploads {
     // hashes match the bytes actually sent; the store is dropped in finally.
     if ((l>0 || UploadStream!=null) && base.HasEncryptionInput()) {
      LoadTempFileText(id);
-     ProcessEncryption (id.a(), true, contentBuffer, UploadStream);
+     ProcessEncryption (id.GetString(), true, contentBuffer, UploadStream);
      mustAbort = true;
-     l = GetRemoteFileSize(id.a());
+     l = GetRemoteFileSize(id.GetString());
     }
     try {
      BeginProgress(l);
      if (c) {
       var s = new TextBuilder();
-      ComputeDigest(7, id.a(), null, true, s);
-      AddFormField("Content-MD5", s.a());
+      ComputeDigest(7, id.GetString(), null, true, s);
+      AddFormField("Content-MD5", s.GetString());
      }
      // The SHA-256 payload hash is computed before sending because signing needs it;
      // AddContentHashHeaders computes it only when it is still empty.
-     ComputeDigest(2, id.a(), null, false, payloadHashBuffer);
-     var hasData = TryReadLocalFile(id.a());
+     ComputeDigest(2, id.GetString(), null, false, payloadHashBuffer);
+     var hasData = TryReadLocalFile(id.GetString());
      if (hasData) {
       SendData(a, b, contentBuffer.GetStorage(), contentBuffer.GetLength(), true);
      }
@@ -2237,13 +2237,13 @@ namespace App.Uploads {
     }
     finally {
      base.EndProgressScope();
-     if (mustAbort) DeleteLocalFile(id.a());
+     if (mustAbort) DeleteLocalFile(id.GetString());
      beq = false;
      this.FinishTransfer();
     }
    }
    protected internal void RequireBucket() {
-    if (bucketBuffer.h()==0)
+    if (bucketBuffer.Length()==0)
      throw new ProviderException(604, "Bucket must be set before attempting this action.");
    }
    /// <summary>
@@ -2254,16 +2254,16 @@ namespace App.Uploads {
    protected internal override void OnFragmentWritten(ByteBuffer a, long b) {
     try {
      var url = new TextBuilder();
-     BuildObjectUrl(bucketBuffer.a(), partObjectNameBuffer.a(), url);
+     BuildObjectUrl(bucketBuffer.GetString(), partObjectNameBuffer.GetString(), url);
      SetExtraField("partNumber", resumePartNumber);
-     SetExtraField("uploadId", resumeUploadIdBuffer.a());
+     SetExtraField("uploadId", resumeUploadIdBuffer.GetString());
      if (includeObjectMd5) {
       var s = new TextBuilder();
       ComputeDigest(7, "", a, true, s);
-      AddFormField("Content-MD5", s.a());
+      AddFormField("Content-MD5", s.GetString());
      }
      ComputeDigest(2, "", a, false, payloadHashBuffer);
-     SendData(url.a(), 5, a.ToArray(), a.GetLength(), true);
+     SendData(url.GetString(), 5, a.ToArray(), a.GetLength(), true);
      // Both counters advance only after the part request returns, so a failed part is not counted
      // and gets resent on resume.
      StartByte += a.GetLength();
@@ -2285,29 +2285,29 @@ namespace App.Uploads {
     }
    }
    private void BuildRequestUrl (string a, TextBuilder b) {
-    b.M(a);
-    b.I();
-    int pos=b.JK('?');
+    b.Assign(a);
+    b.Trim();
+    int pos=b.IndexOf('?');
     if (pos>-1) {
      var e1=new StringList();
-     SplitList(b.JE(pos+1), "&", e1);
-     b.h(0, pos);
+     SplitList(b.SubstringFrom(pos+1), "&", e1);
+     b.KeepRange(0, pos);
      var item=new TextBuilder();
      var data=new TextBuilder();
      for(int j=0;j<e1.Size();j++) {
-      item.M(e1.ItemAt(j));
-      int k=item.JK('=');
+      item.Assign(e1.ItemAt(j));
+      int k=item.IndexOf('=');
       // "key" and "key=" get an empty value; "=value" with no key is dropped.
-      if (k<0 || k>=(item.h()-1)) {
-       data.x();
+      if (k<0 || k>=(item.Length()-1)) {
+       data.Clear();
       }
       else if (k>0) {
-       data.M(item.JE(k+1));
-       item.h(0, k);
+       data.Assign(item.SubstringFrom(k+1));
+       item.KeepRange(0, k);
       }
       else
        continue;
-      SetExtraField(item.a(), data.a());
+      SetExtraField(item.GetString(), data.GetString());
      }
     }
 
@@ -2318,20 +2318,20 @@ namespace App.Uploads {
      if (i>-1) {
       var field=(HeaderEntry) base.ExtraFields.ItemAt(i);
       var n=new TextBuilder();
-      n.M(field.GetValue());
-      n.j("%7E","~");
-      field.SetValue(n.a());
+      n.Assign(field.GetValue());
+      n.Replace("%7E","~");
+      field.SetValue(n.GetString());
      }
     }
 
     for(int i=0;i<base.ExtraFields.Size();i++) {
      var field=(HeaderEntry) base.ExtraFields.ItemAt(i);
-     b.N ( i>0 ? '&' : '?' );
-     b.JN(field.GetName());
+     b.AppendChar ( i>0 ? '&' : '?' );
+     b.AppendEncoded(field.GetName());
      // Subresource names such as "acl" are written without "=value".
      if(subresourceNames.IndexOf(field.GetName())<0) {
-      b.N('=');
-      b.JN(field.GetValue());
+      b.AppendChar('=');
+      b.AppendEncoded(field.GetValue());
      }
     }
    }
@@ -2340,21 +2340,21 @@ namespace App.Uploads {
      var stream=new ByteBuffer();
      stream.Set(a, b);
      ComputeDigest(7, "", stream, true, ScratchBuffer);
-     AddFormField("Content-MD5", ScratchBuffer.a());
+     AddFormField("Content-MD5", ScratchBuffer.GetString());
     }
     // ww empties payloadHashBuffer after each request, so each request either reuses a hash
     // computed earlier or hashes its own body here.
-    if (payloadHashBuffer.h()==0) {
+    if (payloadHashBuffer.Length()==0) {
      var h = new TextBuilder();
-     h.X(a, b);
+     h.SetBytes(a, b);
      SignatureBuilder.HashSha256Hex(h, payloadHashBuffer);
     }
-    AddFormField("x-amz-content-sha256", payloadHashBuffer.a());
+    AddFormField("x-amz-content-sha256", payloadHashBuffer.GetString());
    }
    private void AddRequestHeaders () {
     var v = new TextBuilder();
-    if (this.profileBuffer.h()>0) {
-     LoadProfile(profileBuffer.a());
+    if (this.profileBuffer.Length()>0) {
+     LoadProfile(profileBuffer.GetString());
     }
     // EC2 instance credentials are used only for Amazon and only when no profile supplied
     // credentials.
@@ -2362,44 +2362,44 @@ namespace App.Uploads {
      LoadInstanceCredentials();
     }
     AddFormField("x-amz-s3-version", "2009-02-01");
-    if (userTokenBuffer.h()>0 && provider==0) {
-     v.C("{UserToken}%s", userTokenBuffer.a());
-     AddFormField("x-amz-security-token", v.a());
+    if (userTokenBuffer.Length()>0 && provider==0) {
+     v.SetFormat("{UserToken}%s", userTokenBuffer.GetString());
+     AddFormField("x-amz-security-token", v.GetString());
     }
-    if (productTokenBuffer.h()>0 && provider==0) {
-     v.C("{ProductToken}%s", productTokenBuffer.a());
-     AddFormField("x-amz-security-token", v.a());
+    if (productTokenBuffer.Length()>0 && provider==0) {
+     v.SetFormat("{ProductToken}%s", productTokenBuffer.GetString());
+     AddFormField("x-amz-security-token", v.GetString());
     }
     // A session token replaces any user or product token header set above, because t is called for
     // the same header name again.
-    if (sessionTokenBuffer.h()>0 && provider!=2) {
-     AddFormField("x-amz-security-token", sessionTokenBuffer.a());
+    if (sessionTokenBuffer.Length()>0 && provider!=2) {
+     AddFormField("x-amz-security-token", sessionTokenBuffer.GetString());
     }
     var h = new LineReader();
     HeaderEntry item = null;
-    h.Load(extraHeadersBuffer.a(), "\r\n");
+    h.Load(extraHeadersBuffer.GetString(), "\r\n");
     h.SetSkipEmpty(true);
     // A line without a colon is a folded continuation of the previous header and is joined with a
     // space.
     while (h.MoveNext()) {
-     v.M(h.Current());
-     int pos=v.JK(':');
+     v.Assign(h.Current());
+     int pos=v.IndexOf(':');
      if (pos>=0) {
       item=new HeaderEntry();
-      item.SetNameFromPrefix(v.a(), pos);
-      v.JA(pos+1);
-      v.C();
-      item.SetValue(v.a());
+      item.SetNameFromPrefix(v.GetString(), pos);
+      v.RemoveStart(pos+1);
+      v.Trim();
+      item.SetValue(v.GetString());
       this.FormFields.Add(item);
      }
      else if (item!=null) {
-      v.C();
+      v.Trim();
       item.AppendValue(" ");
-      item.AppendValue(v.a());
+      item.AppendValue(v.GetString());
      }
     }
     // For Google Storage with HMAC project credentials, x-amz- headers are renamed to x-goog-.
-    if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
+    if(provider==2 && secretKeyBuffer.Length()>0 && projectIdBuffer.Length()>0) {
      for(int i=0;i<this.FormFields.Size();i++) {
       item=(HeaderEntry) this.FormFields.ItemAt(i);
       item.ReplaceNamePrefix("x-amz-", "x-goog-");
@@ -2411,99 +2411,99 @@ namespace App.Uploads {
     int pos;
     // With auto-detection off, a configured region is used directly; an empty region still falls
     // through to detection.
-    if (!autoDetectSigningRegion && regionBuffer.h()>0) {
-     b.M(regionBuffer.a());
+    if (!autoDetectSigningRegion && regionBuffer.Length()>0) {
+     b.Assign(regionBuffer.GetString());
      return;
     }
     h=new TextBuilder();
     // When the region is set in the URL template, or the provider is Google Storage, the
     // configured region is signed as is instead of being parsed from the host.
-    if (provider==2 || (provider==255 && serviceUrlBuffer.Jq("%region%"))) {
-     b.M(regionBuffer.a());
+    if (provider==2 || (provider==255 && serviceUrlBuffer.Contains("%region%"))) {
+     b.Assign(regionBuffer.GetString());
      return;
     }
-    h.M(a);
-    h.F();
-    pos=h.JI("://");
+    h.Assign(a);
+    h.ToLower();
+    pos=h.IndexOf("://");
     if (pos>=0) {
-     h.H(pos+3);
+     h.RemoveStart(pos+3);
     }
-    b.x();
+    b.Clear();
     // Accelerate and global hosts carry no region, so the configured region or the provider
     // default is used.
-    if (h.Jq("s3-accelerate.amazonaws.com")) {
-     b.M(regionBuffer.h()>0 ? regionBuffer.a() : "us-east-1");
+    if (h.Contains("s3-accelerate.amazonaws.com")) {
+     b.Assign(regionBuffer.Length()>0 ? regionBuffer.GetString() : "us-east-1");
     }
-    else if (h.Jq("s3.amazonaws.com")||h.Jq("s3.wasabisys.com")) {
-     b.M(GetDefaultRegion());
+    else if (h.Contains("s3.amazonaws.com")||h.Contains("s3.wasabisys.com")) {
+     b.Assign(GetDefaultRegion());
     }
     else {
      // The bucket label is cut off the front only when it is followed by a dot, so a bucket name
      // that appears elsewhere in the host is left alone.
-     if (UseBucketInHost() && bucketBuffer.h()>0 && (pos=h.JI(bucketBuffer.a()))>=0 && h.JM(pos+bucketBuffer.h())=='.') {
-      h.H(pos+bucketBuffer.h()+1);
+     if (UseBucketInHost() && bucketBuffer.Length()>0 && (pos=h.IndexOf(bucketBuffer.GetString()))>=0 && h.CharAt(pos+bucketBuffer.Length())=='.') {
+      h.RemoveStart(pos+bucketBuffer.Length()+1);
      }
      // Amazon host forms are trimmed to begin at the region, e.g.
      // "bucket.s3-fips.us-west-2.amazonaws.com" becomes "us-west-2.amazonaws.com".
      if (provider==0) {
-      if ((pos=h.JI("s3.dualstack."))>=0) {
-       h.H(pos+13);
+      if ((pos=h.IndexOf("s3.dualstack."))>=0) {
+       h.RemoveStart(pos+13);
       }
-      else if ((pos=h.JI("s3-accesspoint."))>=0) {
-       h.H(pos+15);
+      else if ((pos=h.IndexOf("s3-accesspoint."))>=0) {
+       h.RemoveStart(pos+15);
       }
-      else if ((pos=h.JI("s3-website-"))>=0) {
-       h.H(pos+11);
+      else if ((pos=h.IndexOf("s3-website-"))>=0) {
+       h.RemoveStart(pos+11);
       }
-      else if ((pos=h.JI("s3-website."))>=0) {
-       h.H(pos+11);
+      else if ((pos=h.IndexOf("s3-website."))>=0) {
+       h.RemoveStart(pos+11);
       }
-      else if ((pos=h.JI("s3-fips-"))>=0) {
-       h.H(pos+8);
+      else if ((pos=h.IndexOf("s3-fips-"))>=0) {
+       h.RemoveStart(pos+8);
       }
-      else if ((pos=h.JI("s3-fips."))>=0) {
-       h.H(pos+8);
+      else if ((pos=h.IndexOf("s3-fips."))>=0) {
+       h.RemoveStart(pos+8);
       }
-      else if ((pos=h.JI("s3-"))>=0) {
-       h.H(pos+3);
+      else if ((pos=h.IndexOf("s3-"))>=0) {
+       h.RemoveStart(pos+3);
       }
      }
-     if (TextLength(GetServicePrefix())>0 && (pos=h.JI(GetServicePrefix()))>=0) {
-      h.H(pos+TextLength(GetServicePrefix()));
+     if (TextLength(GetServicePrefix())>0 && (pos=h.IndexOf(GetServicePrefix()))>=0) {
+      h.RemoveStart(pos+TextLength(GetServicePrefix()));
      }
      // The region is whatever lies before the provider suffix, e.g. "us-west-2.amazonaws.com"
      // gives "us-west-2"; "external-1" is mapped to us-east-1.
-     if(TextLength(GetProviderHostSuffix(provider))>0&&((pos=h.JI(GetProviderHostSuffix(provider)))>0)) {
-      h.h(0, pos);
-      b.M(h.a());
-      if (provider==0&&b.W("external-1")) {
-       b.M("us-east-1");
+     if(TextLength(GetProviderHostSuffix(provider))>0&&((pos=h.IndexOf(GetProviderHostSuffix(provider)))>0)) {
+      h.KeepRange(0, pos);
+      b.Assign(h.GetString());
+      if (provider==0&&b.EqualsText("external-1")) {
+       b.Assign("us-east-1");
       }
      }
      else {
-      if ((pos=h.JI("s3."))>=0) {
-       h.H(pos+3);
+      if ((pos=h.IndexOf("s3."))>=0) {
+       h.RemoveStart(pos+3);
       }
-      pos=h.JK('.');
+      pos=h.IndexOf('.');
       // For an unknown host the first label is used only when the host has more than one dot, so
       // "region.host.com" gives "region" but "host.com" gives nothing.
-      if ((pos>=0) && pos!=h.JU('.')) {
-       h.h(0, pos);
-       b.M(h.a());
+      if ((pos>=0) && pos!=h.LastIndexOf('.')) {
+       h.KeepRange(0, pos);
+       b.Assign(h.GetString());
       }
      }
      // Falls back to the configured region or the provider default, and throws only when both are
      // empty, as with the custom provider.
-     if (b.h()==0) b.M(regionBuffer.h()>0 ? regionBuffer.a() : GetDefaultRegion());
-     if (b.h()==0) throw new ProviderException(202, "Unable to detect region string to use for signature calculation; please set the Region property.");
+     if (b.Length()==0) b.Assign(regionBuffer.Length()>0 ? regionBuffer.GetString() : GetDefaultRegion());
+     if (b.Length()==0) throw new ProviderException(202, "Unable to detect region string to use for signature calculation; please set the Region property.");
     }
    }
    private void SignRequest (int a, string b) {
     // Google project credentials skip SigV4 and pass the secret directly; skipSigning only affects
     // the SigV4 path.
-    if(provider==2 && secretKeyBuffer.h()>0 && projectIdBuffer.h()>0) {
-     AddFormField("x-goog-project-id", projectIdBuffer.a());
-     SetAuthorization(secretKeyBuffer.a());
+    if(provider==2 && secretKeyBuffer.Length()>0 && projectIdBuffer.Length()>0) {
+     AddFormField("x-goog-project-id", projectIdBuffer.GetString());
+     SetAuthorization(secretKeyBuffer.GetString());
     }
     else {
      if (skipSigning) return;
@@ -2513,8 +2513,8 @@ namespace App.Uploads {
      GetHttpMethodName(a, doc);
      DetectSigningRegion(b, host);
      ConfigureSigner();
-     signer.Sign(false, doc.a(), host.a(), b, base.ExtraFields, FormFields, payloadHashBuffer.a(), signature);
-     SetAuthorization(signature.a());
+     signer.Sign(false, doc.GetString(), host.GetString(), b, base.ExtraFields, FormFields, payloadHashBuffer.GetString(), signature);
+     SetAuthorization(signature.GetString());
     }
    }
    private void ApplyHeaders () {
@@ -2522,12 +2522,12 @@ namespace App.Uploads {
     HeaderEntry item = null;
     for (int i=0;i<this.FormFields.Size();i++) {
      item=(HeaderEntry) this.FormFields.ItemAt(i);
-     doc.g(item.GetName());
-     doc.g(": ");
-     doc.g(item.GetValue());
-     doc.g("\r\n");
+     doc.Append(item.GetName());
+     doc.Append(": ");
+     doc.Append(item.GetValue());
+     doc.Append("\r\n");
     }
-    base.SetOtherHeaders(doc.a());
+    base.SetOtherHeaders(doc.GetString());
    }
    protected internal override void SendData(string a, int b, byte[] c, int d, bool g) {
     if (d<0) d=c.Length;
@@ -2539,9 +2539,9 @@ namespace App.Uploads {
      this.BuildRequestUrl(a, doc);
      this.AddContentHashHeaders(c, d);
      this.AddRequestHeaders();
-     this.SignRequest(b, doc.a());
+     this.SignRequest(b, doc.GetString());
      this.ApplyHeaders();
-     base.SetUrl(doc.a());
+     base.SetUrl(doc.GetString());
      if (d>0) {
       this.SetBody(new Lx(c,0,d));
      }
@@ -2560,7 +2560,7 @@ namespace App.Uploads {
    }
    protected internal override void FinishTransfer() {
     base.FinishTransfer();
-    payloadHashBuffer.x();
+    payloadHashBuffer.Clear();
     includePayloadMd5 = false;
     SetAuthorization("");
     base.Tz("");
@@ -2571,40 +2571,40 @@ namespace App.Uploads {
     var msg = new TextBuilder();
     this.ConfigureOptions();
     try {
-     base.Navigator.V(a.a());
+     base.Navigator.V(a.GetString());
      base.Navigator.d();
      base.SetPath("/Error/Code");
-     msg.M(this.GetText());
+     msg.Assign(this.GetText());
      if (base.TryMoveTo("/Error/Message")) {
-      msg.g(": ");
-      msg.g(this.GetText());
+      msg.Append(": ");
+      msg.Append(this.GetText());
      }
      if (base.TryMoveTo("/Error/Details")) {
-      msg.g(" (Details: ");
-      msg.g(this.GetText());
-      msg.N(')');
+      msg.Append(" (Details: ");
+      msg.Append(this.GetText());
+      msg.AppendChar(')');
      }
      if (base.TryMoveTo("/Error/Endpoint")) {
-      msg.M(" (Endpoint: %s)", this.GetText());
+      msg.AppendFormat(" (Endpoint: %s)", this.GetText());
      }
     }
     catch(System.Exception) {
-     msg.d(a.V());
+     msg.SetBytes(a.ToBytes());
     }
-    throw new ProviderException(600, msg.a());
+    throw new ProviderException(600, msg.GetString());
    }
    private void CheckErrorResponse () {
    // AWS can return a 200 status code, even if the request failed. It will send the
    // error in XML though.
     if (base.MoveToPath("/Error/Code")) {
-     ScratchBuffer.x();
+     ScratchBuffer.Clear();
      this.GetResponseText(ScratchBuffer);
-     ScratchBuffer.C();
+     ScratchBuffer.Trim();
      this.ThrowResponseError(ScratchBuffer);
     }
    }
     protected internal override string MaskAccessKey (string a) {
-     if (this.IsMaskingSecrets() && TextLength(this.accessKeyBuffer.a())>0) return a.Replace(this.accessKeyBuffer.a(), "******");
+     if (this.IsMaskingSecrets() && TextLength(this.accessKeyBuffer.GetString())>0) return a.Replace(this.accessKeyBuffer.GetString(), "******");
      else return a;
     }
    public virtual void FireBucketList (string a, string b, string c, string d) {

@@ -124,24 +124,24 @@ namespace App.Uploads {
       sessionClient=null;
       objectStorageClient=null;
       settings.H();
-      localPath.x();
+      localPath.Clear();
       // Default output pattern for listing times. An empty DateFormat makes FormatDate leave
       // provider times unchanged.
-      dateFormat.M("yyyy-MM-dd'T'HH:mm:ss");
+      dateFormat.Assign("yyyy-MM-dd'T'HH:mm:ss");
       dirList.Clear();
-      accessKey.x();
-      encryptionIv.x();
-      encryptionKey.x();
+      accessKey.Clear();
+      encryptionIv.Clear();
+      encryptionKey.Clear();
       localFile.Clear();
-      this.localHost.x();
-      remoteFile.x();
-      remoteDirectory.x();
+      this.localHost.Clear();
+      remoteFile.Clear();
+      remoteDirectory.Clear();
     }
     public string GetLocalPath(){
-      return localPath.a();
+      return localPath.GetString();
     }
     public void SetLocalPath(string value){
-      localPath.M(value);
+      localPath.Assign(value);
     }
     public int GetTimeout(){
       return timeout;
@@ -150,22 +150,22 @@ namespace App.Uploads {
       timeout=value;
     }
     public string GetEncryptionIv(){
-      return encryptionIv.a();
+      return encryptionIv.GetString();
     }
     public void SetEncryptionIv(string value){
-      encryptionIv.M(value);
+      encryptionIv.Assign(value);
     }
     public string GetEncryptionKey(){
-      return encryptionKey.a();
+      return encryptionKey.GetString();
     }
     public void SetEncryptionKey(string value){
-      encryptionKey.M(value);
+      encryptionKey.Assign(value);
     }
     public string GetAccessKey(){
-      return accessKey.a();
+      return accessKey.GetString();
     }
     public void SetAccessKey(string value){
-      accessKey.M(value);
+      accessKey.Assign(value);
     }
     public bool IsIdle(){
       return currentAction==0;
@@ -186,10 +186,10 @@ namespace App.Uploads {
       localFile.CopyFrom(value);
     }
     public string GetLocalHost(){
-      return this.localHost.a();
+      return this.localHost.GetString();
     }
     public void SetLocalHost(string value){
-      this.localHost.M(value);
+      this.localHost.Assign(value);
     }
     public bool GetOverwrite(){
       return overwrite;
@@ -198,14 +198,14 @@ namespace App.Uploads {
       overwrite=value;
     }
     public string GetRemoteFile(){
-      return remoteFile.a();
+      return remoteFile.GetString();
     }
     public void SetRemoteFile(string value){
-      remoteFile.M(value);
-      remoteFile.j("\\","/");
+      remoteFile.Assign(value);
+      remoteFile.Replace("\\","/");
     }
     public string GetRemoteDirectory(){
-      return remoteDirectory.a();
+      return remoteDirectory.GetString();
     }
     /// <summary>
     /// Refuses to run during an action (error 143). The result is kept in two forms: the segment
@@ -215,15 +215,15 @@ namespace App.Uploads {
     public void ChangeRemoteDirectory(string directory){
       TextBuilder path=new TextBuilder();
       this.EnsureIdle();
-      path.M(directory);
-      path.j("\\","/");
+      path.Assign(directory);
+      path.Replace("\\","/");
       // Any other input takes the else branch, which resets to the root: empty string and both
       // fields cleared.
-      if (path.h()>0 && !path.W("/")) {
+      if (path.Length()>0 && !path.EqualsText("/")) {
         StringList parts=new StringList();
-        bool isAbsolute=path.JJ("/");
+        bool isAbsolute=path.StartsWith("/");
         // SplitPath drops empty segments, so repeated separators add no empty parts.
-        this.SplitPath(path.a(),"/",parts);
+        this.SplitPath(path.GetString(),"/",parts);
         // An absolute path replaces the current segments completely. A relative path is applied on
         // top of them.
         if (isAbsolute) {
@@ -249,13 +249,13 @@ namespace App.Uploads {
         }
         // Rebuilt from the segment list, so each segment gets a leading "/". With no segments left
         // the directory is empty, meaning the root.
-        remoteDirectory.x();
+        remoteDirectory.Clear();
         for (int i=0; i<remotePathParts.Size(); i++) {
-          remoteDirectory.g("/");
-          remoteDirectory.g(remotePathParts.ItemAt(i));
+          remoteDirectory.Append("/");
+          remoteDirectory.Append(remotePathParts.ItemAt(i));
         }
       } else {
-        remoteDirectory.M("");
+        remoteDirectory.Assign("");
         remotePathParts.RemoveAll();
       }
     }
@@ -330,9 +330,9 @@ namespace App.Uploads {
       }
       if (property.IsNamed("DateFormat")) {
         if (property.IsQuery()) {
-          return dateFormat.a();
+          return dateFormat.GetString();
         }
-        dateFormat.M(property.GetValue());
+        dateFormat.Assign(property.GetValue());
         return "";
       }
       if (property.IsNamed("EncryptionIV")) {
@@ -507,9 +507,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           s3Client.SetAccessKey(settings.e());
           s3Client.SetSessionToken(settings.UG());
           s3Client.SetEncryptionAlgorithm(timeout);
-          s3Client.SetLocalFile(accessKey.a());
-          s3Client.SetEncryptionIV(encryptionIv.a());
-          s3Client.SetEncryptionKey(encryptionKey.a());
+          s3Client.SetLocalFile(accessKey.GetString());
+          s3Client.SetEncryptionIV(encryptionIv.GetString());
+          s3Client.SetEncryptionKey(encryptionKey.GetString());
           s3Client.SetOverwrite(overwrite);
           ApplyLocalHost(s3Client);
           s3Client.SetHeaders(localFile);
@@ -530,9 +530,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureBlobClient.SetAccessKey(settings.e());
           azureBlobClient.SetAccountName(settings.i());
           ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
-          ((PathParser)azureBlobClient).SetLocalFile(accessKey.a());
-          azureBlobClient.SetEncryptionIV(encryptionIv.a());
-          ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.a());
+          ((PathParser)azureBlobClient).SetLocalFile(accessKey.GetString());
+          azureBlobClient.SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.GetString());
           azureBlobClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureBlobClient);
           azureBlobClient.SetHeaders(localFile);
@@ -554,9 +554,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((FileStoreBase)azureFileClient).o(settings.e());
           azureFileClient.k(settings.i());
           azureFileClient.SetEncryptionAlgorithm(timeout);
-          azureFileClient.SetLocalFile(accessKey.a());
-          ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.a());
-          azureFileClient.SetEncryptionKey(encryptionKey.a());
+          azureFileClient.SetLocalFile(accessKey.GetString());
+          ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
+          azureFileClient.SetEncryptionKey(encryptionKey.GetString());
           azureFileClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureFileClient);
           azureFileClient.SetHeaders(localFile);
@@ -577,9 +577,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((B2Client)b2Client).SetApplicationKeyId(settings.m());
           b2Client.SetApplicationKey(settings.V());
           b2Client.SetEncryptionAlgorithm(timeout);
-          b2Client.SetLocalFile(accessKey.a());
-          b2Client.SetEncryptionIV(encryptionIv.a());
-          ((PathParser)b2Client).SetEncryptionKey(encryptionKey.a());
+          b2Client.SetLocalFile(accessKey.GetString());
+          b2Client.SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)b2Client).SetEncryptionKey(encryptionKey.GetString());
           ((PathParser)b2Client).SetOverwrite(overwrite);
           b2Client.SetHeaders(localFile);
           ApplyLocalHost(b2Client);
@@ -597,11 +597,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.SetSslProvider(sslProvider);
           cloudDriveClient.SetSslCert(sslSettings);
           remoteInfo=cloudDriveClient.GetServerCert();
-          cloudDriveClient.SetAuthorization(localPath.a());
+          cloudDriveClient.SetAuthorization(localPath.GetString());
           cloudDriveClient.SetEncryptionAlgorithm(timeout);
-          cloudDriveClient.SetLocalFile(accessKey.a());
-          cloudDriveClient.SetEncryptionIV(encryptionIv.a());
-          ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.a());
+          cloudDriveClient.SetLocalFile(accessKey.GetString());
+          cloudDriveClient.SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.GetString());
           cloudDriveClient.SetOverwrite(overwrite);
           cloudDriveClient.SetHeaders(localFile);
           ApplyLocalHost(cloudDriveClient);
@@ -622,9 +622,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           digitalOceanClient.SetAccessKey(settings.e());
           digitalOceanClient.SetSessionToken(settings.UG());
           digitalOceanClient.SetEncryptionAlgorithm(timeout);
-          digitalOceanClient.SetLocalFile(accessKey.a());
-          digitalOceanClient.SetEncryptionIV(encryptionIv.a());
-          digitalOceanClient.SetEncryptionKey(encryptionKey.a());
+          digitalOceanClient.SetLocalFile(accessKey.GetString());
+          digitalOceanClient.SetEncryptionIV(encryptionIv.GetString());
+          digitalOceanClient.SetEncryptionKey(encryptionKey.GetString());
           digitalOceanClient.SetOverwrite(overwrite);
           ApplyLocalHost(digitalOceanClient);
           digitalOceanClient.SetHeaders(localFile);
@@ -642,11 +642,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudSyncClient.SetSslProvider(sslProvider);
           cloudSyncClient.SetSslCert(sslSettings);
           remoteInfo=cloudSyncClient.GetServerCert();
-          cloudSyncClient.SetAuthorization(localPath.a());
+          cloudSyncClient.SetAuthorization(localPath.GetString());
           cloudSyncClient.SetEncryptionAlgorithm(timeout);
-          cloudSyncClient.SetLocalFile(accessKey.a());
-          cloudSyncClient.SetEncryptionIV(encryptionIv.a());
-          ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.a());
+          cloudSyncClient.SetLocalFile(accessKey.GetString());
+          cloudSyncClient.SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.GetString());
           cloudSyncClient.SetHeaders(localFile);
           ApplyLocalHost(cloudSyncClient);
           cloudSyncClient.SetOverwrite(overwrite);
@@ -664,11 +664,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.SetSslProvider(sslProvider);
           googleDriveClient.SetSslCert(sslSettings);
           remoteInfo=googleDriveClient.GetServerCert();
-          googleDriveClient.SetAuthorization(localPath.a());
+          googleDriveClient.SetAuthorization(localPath.GetString());
           googleDriveClient.SetEncryptionAlgorithm(timeout);
-          googleDriveClient.SetLocalFile(accessKey.a());
-          ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.a());
-          ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.a());
+          googleDriveClient.SetLocalFile(accessKey.GetString());
+          ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.GetString());
           googleDriveClient.SetHeaders(localFile);
           ApplyLocalHost(googleDriveClient);
           googleDriveClient.SetOverwrite(overwrite);
@@ -687,12 +687,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetSslCert(sslSettings);
           remoteInfo=googleStorageClient.GetServerCert();
           googleStorageClient.SetAccessKey(settings.e());
-          googleStorageClient.SetSecretKeyBuffer(localPath.a());
+          googleStorageClient.SetSecretKeyBuffer(localPath.GetString());
           googleStorageClient.SetSessionToken(settings.UG());
           googleStorageClient.SetEncryptionAlgorithm(timeout);
-          ((PathParser)googleStorageClient).SetLocalFile(accessKey.a());
-          googleStorageClient.SetEncryptionIV(encryptionIv.a());
-          googleStorageClient.SetEncryptionKey(encryptionKey.a());
+          ((PathParser)googleStorageClient).SetLocalFile(accessKey.GetString());
+          googleStorageClient.SetEncryptionIV(encryptionIv.GetString());
+          googleStorageClient.SetEncryptionKey(encryptionKey.GetString());
           googleStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(googleStorageClient);
           googleStorageClient.SetHeaders(localFile);
@@ -712,11 +712,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetSslCert(sslSettings);
           remoteInfo=hdfsClient.GetServerCert();
           hdfsClient.SetAuthMechanism(settings.b());
-          ((HdfsClientCore)hdfsClient).ContainsName(localPath.a());
+          ((HdfsClientCore)hdfsClient).ContainsName(localPath.GetString());
           hdfsClient.SetEncryptionAlgorithm(timeout);
-          hdfsClient.SetLocalFile(accessKey.a());
-          ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.a());
-          ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.a());
+          hdfsClient.SetLocalFile(accessKey.GetString());
+          ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.GetString());
           hdfsClient.SetOverwrite(overwrite);
           ApplyLocalHost(hdfsClient);
           hdfsClient.SetHeaders(localFile);
@@ -740,9 +740,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.e());
           ibmClient.SetSessionToken(settings.UG());
           ibmClient.SetEncryptionAlgorithm(timeout);
-          ibmClient.SetLocalFile(accessKey.a());
-          ibmClient.SetEncryptionIV(encryptionIv.a());
-          ibmClient.SetEncryptionKey(encryptionKey.a());
+          ibmClient.SetLocalFile(accessKey.GetString());
+          ibmClient.SetEncryptionIV(encryptionIv.GetString());
+          ibmClient.SetEncryptionKey(encryptionKey.GetString());
           ibmClient.SetOverwrite(overwrite);
           ApplyLocalHost(ibmClient);
           ibmClient.SetHeaders(localFile);
@@ -763,9 +763,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.SetAccessKey(settings.e());
           linodeClient.SetSessionToken(settings.UG());
           linodeClient.SetEncryptionAlgorithm(timeout);
-          linodeClient.SetLocalFile(accessKey.a());
-          linodeClient.SetEncryptionIV(encryptionIv.a());
-          linodeClient.SetEncryptionKey(encryptionKey.a());
+          linodeClient.SetLocalFile(accessKey.GetString());
+          linodeClient.SetEncryptionIV(encryptionIv.GetString());
+          linodeClient.SetEncryptionKey(encryptionKey.GetString());
           linodeClient.SetOverwrite(overwrite);
           ApplyLocalHost(linodeClient);
           linodeClient.SetHeaders(localFile);
@@ -783,11 +783,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SetSslProvider(sslProvider);
           sessionClient.SetSslCert(sslSettings);
           remoteInfo=sessionClient.GetServerCert();
-          sessionClient.SetAuthorization(localPath.a());
+          sessionClient.SetAuthorization(localPath.GetString());
           sessionClient.SetEncryptionAlgorithm(timeout);
-          sessionClient.SetLocalFile(accessKey.a());
-          sessionClient.SetEncryptionIV(encryptionIv.a());
-          ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.a());
+          sessionClient.SetLocalFile(accessKey.GetString());
+          sessionClient.SetEncryptionIV(encryptionIv.GetString());
+          ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.GetString());
           sessionClient.SetHeaders(localFile);
           ApplyLocalHost(sessionClient);
           ((PathParser)sessionClient).SetOverwrite(overwrite);
@@ -808,9 +808,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.e());
           objectStorageClient.SetSessionToken(settings.UG());
           objectStorageClient.SetEncryptionAlgorithm(timeout);
-          objectStorageClient.SetLocalFile(accessKey.a());
-          objectStorageClient.SetEncryptionIV(encryptionIv.a());
-          objectStorageClient.SetEncryptionKey(encryptionKey.a());
+          objectStorageClient.SetLocalFile(accessKey.GetString());
+          objectStorageClient.SetEncryptionIV(encryptionIv.GetString());
+          objectStorageClient.SetEncryptionKey(encryptionKey.GetString());
           objectStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(objectStorageClient);
           objectStorageClient.SetHeaders(localFile);
@@ -844,16 +844,16 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     private void ApplyLocalHost(IGlacierOperations client){
       // Reads the client's c field by casting to PR, so every client passed here must be a PR.
       // Nothing is applied when the value already matches.
-      if (!((PR)client).c.Equals(this.localHost.a())) {
+      if (!((PR)client).c.Equals(this.localHost.GetString())) {
         try {
-          client.SetLocalHost(this.localHost.a());
+          client.SetLocalHost(this.localHost.GetString());
         } catch (ProviderException ex) {
           // Same 211 handling as ApplyProxySettings: log, bT, then one retry. Other
           // ProviderException codes are caught and not rethrown.
           if (ex.j()==211) {
 		    FireLog(1,"LocalHost changed, disconnect the current connection","Info");
             client.Disconnect();
-            client.SetLocalHost(this.localHost.a());
+            client.SetLocalHost(this.localHost.GetString());
           }
         }
       }
@@ -864,64 +864,64 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void DeleteRemoteFile(string fileName){
       TextBuilder path=new TextBuilder();
-      ResolveRemotePath(fileName,remoteDirectory.a(),path);
+      ResolveRemotePath(fileName,remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
-          s3Client.SetBucketName(s3Bucket.a());
-          s3Client.DeleteObject(s3Key.a());
+          s3Client.SetBucketName(s3Bucket.GetString());
+          s3Client.DeleteObject(s3Key.GetString());
           break;
         case 6:
-          azureBlobClient.SetClientRequestId(path.a());
+          azureBlobClient.SetClientRequestId(path.GetString());
           break;
         case 11:
-          azureFileClient.DeleteFileObject(path.a());
+          azureFileClient.DeleteFileObject(path.GetString());
           break;
         case 12:
-          b2Client.IsDefined(path.a());
+          b2Client.IsDefined(path.GetString());
           break;
         case 1:
-          cloudDriveClient.i(path.a());
+          cloudDriveClient.i(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
-          digitalOceanClient.SetBucketName(oceanBucket.a());
-          digitalOceanClient.DeleteObject(oceanKey.a());
+          digitalOceanClient.SetBucketName(oceanBucket.GetString());
+          digitalOceanClient.DeleteObject(oceanKey.GetString());
           break;
         case 2:
-          cloudSyncClient.i(path.a());
+          cloudSyncClient.i(path.GetString());
           break;
         case 3:
-          googleDriveClient.Delete(path.a());
+          googleDriveClient.Delete(path.GetString());
           break;
         case 9:
-          googleStorageClient.DeleteFile(path.a());
+          googleStorageClient.DeleteFile(path.GetString());
           break;
         case 10:
-          hdfsClient.AppendFile(path.a());
+          hdfsClient.AppendFile(path.GetString());
           break;
         case 13:
-          ibmClient.SetIfMatch(path.a());
+          ibmClient.SetIfMatch(path.GetString());
           break;
         case 14:
-          linodeClient.RemoveItem(path.a());
+          linodeClient.RemoveItem(path.GetString());
           break;
         case 4:
-          sessionClient.WriteEmptyValue(path.a());
+          sessionClient.WriteEmptyValue(path.GetString());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
-          objectStorageClient.DeleteObject(storeKey.a());
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.DeleteObject(storeKey.GetString());
           break;
       }
     }
@@ -931,7 +931,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void DownloadRemoteFile(){
       TextBuilder path=new TextBuilder();
-      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for download.");
+      if (remoteFile.Length()==0) throw new ProviderException(604,"Please specify a remote file for download.");
       // A target is required unless AllowTransferEventOnly is set or a download stream is given.
       if ((!this.allowTransferEventOnly && localFile.GetLength()==0) && downloadStream==null) throw new ProviderException(611,"Please specify a local file for download");
       // An existing local file blocks only a download from byte 0 with Overwrite false. With
@@ -939,8 +939,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       if ((startByte==0 && localFile.GetLength()>0 && LocalFileExists(localFile)) && !overwrite) throw new ProviderException(608,"LocalFile already exists and Overwrite is False.");
       // Resuming requires the local file to exist, unless any of AccessKey, EncryptionKey or
       // EncryptionIV is set. In that case this check is skipped.
-      if ((startByte>0 && ((accessKey.h()==0 && encryptionKey.h()==0) && encryptionIv.h()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
-      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      if ((startByte>0 && ((accessKey.Length()==0 && encryptionKey.Length()==0) && encryptionIv.Length()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
+      ResolveRemotePath(remoteFile.GetString(),remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
@@ -948,72 +948,72 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           // The stream is passed even when null, so a client reused from an earlier stream
           // download gets the current value.
           s3Client.SetDownloadStream(downloadStream);
-          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
-          s3Client.SetBucketName(s3Bucket.a());
-          s3Client.GetObject(s3Key.a());
+          s3Client.SetBucketName(s3Bucket.GetString());
+          s3Client.GetObject(s3Key.GetString());
           break;
         case 6:
           azureBlobClient.SetDownloadStream(downloadStream);
-          azureBlobClient.SetMarker(path.a());
+          azureBlobClient.SetMarker(path.GetString());
           break;
         case 11:
           azureFileClient.SetDownloadStream(downloadStream);
-          azureFileClient.RemoveFileObject(path.a());
+          azureFileClient.RemoveFileObject(path.GetString());
           break;
         case 12:
           b2Client.SetDownloadStream(downloadStream);
-          b2Client.DeleteObject(path.a());
+          b2Client.DeleteObject(path.GetString());
           break;
         case 1:
           cloudDriveClient.SetDownloadStream(downloadStream);
-          cloudDriveClient.e(path.a());
+          cloudDriveClient.e(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
           digitalOceanClient.SetDownloadStream(downloadStream);
-          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
-          digitalOceanClient.SetBucketName(oceanBucket.a());
-          digitalOceanClient.GetObject(oceanKey.a());
+          digitalOceanClient.SetBucketName(oceanBucket.GetString());
+          digitalOceanClient.GetObject(oceanKey.GetString());
           break;
         case 2:
           cloudSyncClient.SetDownloadStream(downloadStream);
-          cloudSyncClient.b(path.a());
+          cloudSyncClient.b(path.GetString());
           break;
         case 3:
           googleDriveClient.SetDownloadStream(downloadStream);
-          googleDriveClient.SetParentIds(path.a());
+          googleDriveClient.SetParentIds(path.GetString());
           break;
         case 9:
           googleStorageClient.SetDownloadStream(downloadStream);
-          googleStorageClient.DeleteFolder(path.a());
+          googleStorageClient.DeleteFolder(path.GetString());
           break;
         case 10:
           hdfsClient.SetDownloadStream(downloadStream);
-          hdfsClient.ContainsName(path.a());
+          hdfsClient.ContainsName(path.GetString());
           break;
         case 13:
           ibmClient.SetDownloadStream(downloadStream);
-          ibmClient.SetAccessKey(path.a());
+          ibmClient.SetAccessKey(path.GetString());
           break;
         case 14:
           linodeClient.SetDownloadStream(downloadStream);
-          linodeClient.SetContentDisposition(path.a());
+          linodeClient.SetContentDisposition(path.GetString());
           break;
         case 4:
           sessionClient.SetDownloadStream(downloadStream);
-          sessionClient.ReplaceHistory(path.a());
+          sessionClient.ReplaceHistory(path.GetString());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           objectStorageClient.SetDownloadStream(downloadStream);
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
-          objectStorageClient.GetObject(storeKey.a());
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.GetObject(storeKey.GetString());
           break;
       }
     }
@@ -1022,28 +1022,28 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       // Results are rebuilt from scratch. Entries arrive through AddDirListItem while
       // currentAction is 7.
       dirList.Clear();
-      path.g(remoteDirectory.a());
+      path.Append(remoteDirectory.GetString());
       switch (serviceProvider) {
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Prefix=new TextBuilder();
-          PathParser.SplitPath(path.a(),s3Bucket,s3Prefix,true);
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Prefix,true);
           // An empty bucket part lists at account level through ConfigureServiceProvider, with no
           // prefix handling.
-          if (s3Bucket.h()==0) {
+          if (s3Bucket.Length()==0) {
             s3Client.ConfigureServiceProvider();
           } else {
-            s3Client.SetBucketName(s3Bucket.a());
+            s3Client.SetBucketName(s3Bucket.GetString());
             if (!recursiveDirList) {
               s3Client.SetIfMatch("/");
             }
             // A non-empty prefix gets a trailing "/" when Jp("/") is false. The prefix is passed
             // through SetMaxObjects, with SetStorePrefixList(true).
-            if (s3Prefix.h()>0) {
-              if (!s3Prefix.Jp("/")) {
-                s3Prefix.g("/");
+            if (s3Prefix.Length()>0) {
+              if (!s3Prefix.EndsWith("/")) {
+                s3Prefix.Append("/");
               }
-              s3Client.SetMaxObjects(s3Prefix.a());
+              s3Client.SetMaxObjects(s3Prefix.GetString());
               s3Client.SetStorePrefixList(true);
             }
             try {
@@ -1061,33 +1061,33 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
-          azureBlobClient.PurgeDirectory(path.a(),recursiveDirList);
+          azureBlobClient.PurgeDirectory(path.GetString(),recursiveDirList);
           break;
         case 11:
-          azureFileClient.PurgeShareDirectory(path.a());
+          azureFileClient.PurgeShareDirectory(path.GetString());
           break;
         case 12:
-          b2Client.PurgeContainer(path.a(),recursiveDirList);
+          b2Client.PurgeContainer(path.GetString(),recursiveDirList);
           break;
         case 1:
-          cloudDriveClient.q(path.a());
+          cloudDriveClient.q(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanPrefix=new TextBuilder();
-          PathParser.SplitPath(path.a(),oceanBucket,oceanPrefix,true);
-          if (oceanBucket.h()==0) {
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanPrefix,true);
+          if (oceanBucket.Length()==0) {
             digitalOceanClient.ConfigureServiceProvider();
           } else {
-            digitalOceanClient.SetBucketName(oceanBucket.a());
+            digitalOceanClient.SetBucketName(oceanBucket.GetString());
             if (!recursiveDirList) {
               digitalOceanClient.SetIfMatch("/");
             }
-            if (oceanPrefix.h()>0) {
-              if (!oceanPrefix.Jp("/")) {
-                oceanPrefix.g("/");
+            if (oceanPrefix.Length()>0) {
+              if (!oceanPrefix.EndsWith("/")) {
+                oceanPrefix.Append("/");
               }
-              digitalOceanClient.SetMaxObjects(oceanPrefix.a());
+              digitalOceanClient.SetMaxObjects(oceanPrefix.GetString());
               digitalOceanClient.SetStorePrefixList(true);
             }
             try {
@@ -1103,42 +1103,42 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 2:
-          cloudSyncClient.r(path.a());
+          cloudSyncClient.r(path.GetString());
           break;
         case 3:
-          googleDriveClient.VerifyParents(path.a());
+          googleDriveClient.VerifyParents(path.GetString());
           break;
         case 9:
-          googleStorageClient.UploadFolder(path.a(),recursiveDirList);
+          googleStorageClient.UploadFolder(path.GetString(),recursiveDirList);
           break;
         case 10:
-          hdfsClient.SetAuthUser(path.a());
+          hdfsClient.SetAuthUser(path.GetString());
           break;
         case 13:
-          ibmClient.MakeDirectories(path.a(),recursiveDirList);
+          ibmClient.MakeDirectories(path.GetString(),recursiveDirList);
           break;
         case 14:
-          linodeClient.MakeDirectories(path.a(),recursiveDirList);
+          linodeClient.MakeDirectories(path.GetString(),recursiveDirList);
           break;
         case 4:
-          sessionClient.PollUntilIdle(path.a());
+          sessionClient.PollUntilIdle(path.GetString());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storePrefix=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storePrefix,true);
-          if (storeBucket.h()==0) {
+          PathParser.SplitPath(path.GetString(),storeBucket,storePrefix,true);
+          if (storeBucket.Length()==0) {
             objectStorageClient.ConfigureServiceProvider();
           } else {
-            ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+            ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
             if (!recursiveDirList) {
               objectStorageClient.SetIfMatch("/");
             }
-            if (storePrefix.h()>0) {
-              if (!storePrefix.Jp("/")) {
-                storePrefix.g("/");
+            if (storePrefix.Length()>0) {
+              if (!storePrefix.EndsWith("/")) {
+                storePrefix.Append("/");
               }
-              objectStorageClient.SetMaxObjects(storePrefix.a());
+              objectStorageClient.SetMaxObjects(storePrefix.GetString());
               objectStorageClient.SetStorePrefixList(true);
             }
             try {
@@ -1163,114 +1163,114 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void CreateRemoteDirectory(string directory){
       TextBuilder path=new TextBuilder();
-      ResolveRemotePath(directory,remoteDirectory.a(),path);
+      ResolveRemotePath(directory,remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
           ((PathParser)s3Client).r().Clear(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
-          s3Client.SetBucketName(s3Bucket.a());
-          if (s3Key.h()==0) {
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
+          s3Client.SetBucketName(s3Bucket.GetString());
+          if (s3Key.Length()==0) {
             s3Client.CreateBucket();
           } else {
-            if (!s3Key.Jp("/")) {
-              s3Key.g("/");
+            if (!s3Key.EndsWith("/")) {
+              s3Key.Append("/");
             }
-            s3Client.PutObject(s3Key.a());
+            s3Client.PutObject(s3Key.GetString());
           }
           break;
         case 6:
           ((PathParser)azureBlobClient).r().Clear(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
-          azureBlobClient.ClearDirectory(path.a());
+          azureBlobClient.ClearDirectory(path.GetString());
           break;
         case 11:
-          azureFileClient.DeleteItem(path.a());
+          azureFileClient.DeleteItem(path.GetString());
           break;
         case 12:
           ((PathParser)b2Client).r().Clear(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
-          b2Client.SetRawResponseHeaders(path.a());
+          b2Client.SetRawResponseHeaders(path.GetString());
           break;
         case 1:
           TextBuilder cloudParent=new TextBuilder();
           TextBuilder cloudName=new TextBuilder();
-          PathParser.SplitPath(path.a(),cloudParent,cloudName,false);
-          cloudDriveClient.u(cloudParent.a(),cloudName.a());
+          PathParser.SplitPath(path.GetString(),cloudParent,cloudName,false);
+          cloudDriveClient.u(cloudParent.GetString(),cloudName.GetString());
           break;
         case 8:
           ((PathParser)digitalOceanClient).r().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
-          digitalOceanClient.SetBucketName(oceanBucket.a());
-          if (oceanKey.h()==0) {
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
+          digitalOceanClient.SetBucketName(oceanBucket.GetString());
+          if (oceanKey.Length()==0) {
             digitalOceanClient.CreateBucket();
           } else {
-            if (!oceanKey.Jp("/")) {
-              oceanKey.g("/");
+            if (!oceanKey.EndsWith("/")) {
+              oceanKey.Append("/");
             }
-            digitalOceanClient.PutObject(oceanKey.a());
+            digitalOceanClient.PutObject(oceanKey.GetString());
           }
           break;
         case 2:
-          cloudSyncClient.u(path.a());
+          cloudSyncClient.u(path.GetString());
           break;
         case 3:
           TextBuilder driveParent=new TextBuilder();
           TextBuilder driveName=new TextBuilder();
-          PathParser.SplitPath(path.a(),driveParent,driveName,false);
-          googleDriveClient.Rename(driveParent.a(),driveName.a());
+          PathParser.SplitPath(path.GetString(),driveParent,driveName,false);
+          googleDriveClient.Rename(driveParent.GetString(),driveName.GetString());
           break;
         case 9:
           ((PathParser)googleStorageClient).r().Clear(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
-          googleStorageClient.RemoveFolder(path.a());
+          googleStorageClient.RemoveFolder(path.GetString());
           break;
         case 10:
-          hdfsClient.IsDefined(path.a());
+          hdfsClient.IsDefined(path.GetString());
           break;
         case 13:
           ((PathParser)ibmClient).r().Clear(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
-          ibmClient.RemoveEmptyFolder(path.a());
+          ibmClient.RemoveEmptyFolder(path.GetString());
           break;
         case 14:
           ((PathParser)linodeClient).r().Clear(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
-          linodeClient.RemoveEmptyFolder(path.a());
+          linodeClient.RemoveEmptyFolder(path.GetString());
           break;
         case 4:
           TextBuilder sessionParent=new TextBuilder();
           TextBuilder sessionName=new TextBuilder();
-          PathParser.SplitPath(path.a(),sessionParent,sessionName,false);
-          sessionClient.SelectItem(sessionParent.a(),sessionName.a());
+          PathParser.SplitPath(path.GetString(),sessionParent,sessionName,false);
+          sessionClient.SelectItem(sessionParent.GetString(),sessionName.GetString());
           break;
         case 7:
           ((PathParser)objectStorageClient).r().Clear(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
-          if (storeKey.h()==0) {
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          if (storeKey.Length()==0) {
             objectStorageClient.CreateBucket();
           } else {
-            if (!storeKey.Jp("/")) {
-              storeKey.g("/");
+            if (!storeKey.EndsWith("/")) {
+              storeKey.Append("/");
             }
-            objectStorageClient.PutObject(storeKey.a());
+            objectStorageClient.PutObject(storeKey.GetString());
           }
           break;
       }
     }
     private void RemoveRemoteDirectory(string directory){
       TextBuilder path=new TextBuilder();
-      ResolveRemotePath(directory,remoteDirectory.a(),path);
+      ResolveRemotePath(directory,remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
-          s3Client.SetBucketName(s3Bucket.a());
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
+          s3Client.SetBucketName(s3Bucket.GetString());
           // An empty key part for provider 0 deletes the entries of every ListUploads page through
           // GetComposeObjects, then calls DeleteBucket.
-          if (s3Key.h()==0) {
+          if (s3Key.Length()==0) {
             do {
             s3Client.ListUploads();
             for (int i=0; i<s3Client.GetComposeObjects().Size(); i++) {
@@ -1279,30 +1279,30 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             } while (TextLength(s3Client.GetIncludeContentMd5())>0);
             s3Client.DeleteBucket();
           } else {
-            if (!s3Key.Jp("/")) {
-              s3Key.g("/");
+            if (!s3Key.EndsWith("/")) {
+              s3Key.Append("/");
             }
-            s3Client.DeleteObject(s3Key.a());
+            s3Client.DeleteObject(s3Key.GetString());
           }
           break;
         case 6:
-          azureBlobClient.DeleteDirectoryRecursive(path.a());
+          azureBlobClient.DeleteDirectoryRecursive(path.GetString());
           break;
         case 11:
-          azureFileClient.DeleteFolder(path.a());
+          azureFileClient.DeleteFolder(path.GetString());
           break;
         case 12:
-          b2Client.SetApplicationKeyId(path.a());
+          b2Client.SetApplicationKeyId(path.GetString());
           break;
         case 1:
-          cloudDriveClient.H(path.a());
+          cloudDriveClient.H(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
-          digitalOceanClient.SetBucketName(oceanBucket.a());
-          if (oceanKey.h()==0) {
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
+          digitalOceanClient.SetBucketName(oceanBucket.GetString());
+          if (oceanKey.Length()==0) {
             do {
             digitalOceanClient.ListUploads();
             for (int i=0; i<digitalOceanClient.GetComposeObjects().Size(); i++) {
@@ -1311,47 +1311,47 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             } while (TextLength(digitalOceanClient.GetIncludeContentMd5())>0);
             digitalOceanClient.DeleteBucket();
           } else {
-            if (!oceanKey.Jp("/")) {
-              oceanKey.g("/");
+            if (!oceanKey.EndsWith("/")) {
+              oceanKey.Append("/");
             }
-            digitalOceanClient.DeleteObject(oceanKey.a());
+            digitalOceanClient.DeleteObject(oceanKey.GetString());
           }
           break;
         case 2:
-          cloudSyncClient.d(path.a());
+          cloudSyncClient.d(path.GetString());
           break;
         case 3:
-          googleDriveClient.Trash(path.a());
+          googleDriveClient.Trash(path.GetString());
           break;
         case 9:
-          googleStorageClient.ListObjects(path.a());
+          googleStorageClient.ListObjects(path.GetString());
           break;
         case 10:
-          hdfsClient.AppendToFile(path.a());
+          hdfsClient.AppendToFile(path.GetString());
           break;
         case 13:
-          ibmClient.ClearFolder(path.a());
+          ibmClient.ClearFolder(path.GetString());
           break;
         case 14:
-          linodeClient.ClearFolder(path.a());
+          linodeClient.ClearFolder(path.GetString());
           break;
         case 4:
-          sessionClient.Reload(path.a());
+          sessionClient.Reload(path.GetString());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
           // Provider 7 calls DeleteBucket directly, without the per-entry deletes done for
           // providers 0 and 8.
-          if (storeKey.h()==0) {
+          if (storeKey.Length()==0) {
             objectStorageClient.DeleteBucket();
           } else {
-            if (!storeKey.Jp("/")) {
-              storeKey.g("/");
+            if (!storeKey.EndsWith("/")) {
+              storeKey.Append("/");
             }
-            objectStorageClient.DeleteObject(storeKey.a());
+            objectStorageClient.DeleteObject(storeKey.GetString());
           }
           break;
       }
@@ -1362,12 +1362,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void RenameRemoteFile(string newName){
       TextBuilder path=new TextBuilder();
-      path.M(newName);
-      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for rename.");
+      path.Assign(newName);
+      if (remoteFile.Length()==0) throw new ProviderException(604,"Please specify a remote file for rename.");
       // Checked before path is cleared and reused for the resolved source path.
-      if (path.Jq("/")) throw new ProviderException(601,"Renaming a file to a different path is not supported.");
-      path.x();
-      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      if (path.Contains("/")) throw new ProviderException(601,"Renaming a file to a different path is not supported.");
+      path.Clear();
+      ResolveRemotePath(remoteFile.GetString(),remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         // Providers 0, 6, 11, 12 and 8 always throw 601 here, after path resolution but before any
         // client call.
@@ -1381,42 +1381,42 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
         case 1:
           ((PathParser)cloudDriveClient).r().Clear();
-          cloudDriveClient.r(path.a(),newName);
+          cloudDriveClient.r(path.GetString(),newName);
           break;
         case 8:
           throw new ProviderException(601,"RenameFile is not supported for DigitalOcean.");
         case 2:
           cloudSyncClient.r().Clear();
-          cloudSyncClient.C(path.a(),newName);
+          cloudSyncClient.C(path.GetString(),newName);
           break;
         case 3:
           ((PathParser)googleDriveClient).r().Clear();
-          googleDriveClient.IsDefinedPair(path.a(),newName);
+          googleDriveClient.IsDefinedPair(path.GetString(),newName);
           break;
         case 9:
-          googleStorageClient.RenameFile(path.a(),newName);
+          googleStorageClient.RenameFile(path.GetString(),newName);
           break;
         case 10:
           hdfsClient.r().Clear();
-          hdfsClient.RenameFile(path.a(),newName);
+          hdfsClient.RenameFile(path.GetString(),newName);
           break;
         case 13:
-          ibmClient.InitiateUpload(path.a(),newName);
+          ibmClient.InitiateUpload(path.GetString(),newName);
           break;
         case 14:
-          linodeClient.ListParts(path.a(),newName);
+          linodeClient.ListParts(path.GetString(),newName);
           break;
         case 4:
           ((PathParser)sessionClient).r().Clear();
-          sessionClient.AppendWithValue(path.a(),newName);
+          sessionClient.AppendWithValue(path.GetString(),newName);
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
-          objectStorageClient.AddMetadata(storeKey.a(),newName);
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.AddMetadata(storeKey.GetString(),newName);
           break;
       }
     }
@@ -1425,46 +1425,46 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void UploadRemoteFile(){
       TextBuilder path=new TextBuilder();
-      if (remoteFile.h()==0) throw new ProviderException(604,"Please specify a remote file for upload.");
+      if (remoteFile.Length()==0) throw new ProviderException(604,"Please specify a remote file for upload.");
       if ((localFile.GetLength()==0) && uploadStream==null) throw new ProviderException(611,"Please specify a local file for upload.");
-      ResolveRemotePath(remoteFile.a(),remoteDirectory.a(),path);
+      ResolveRemotePath(remoteFile.GetString(),remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
-          PathParser.SplitPath(path.a(),s3Bucket,s3Key,true);
+          PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
           // Every provider gets V(0) before uploading, whatever StartByte holds.
           s3Client.SetStartByte(0);
-          s3Client.SetBucketName(s3Bucket.a());
+          s3Client.SetBucketName(s3Bucket.GetString());
           // Existence probe. Any ProviderException from GetObjectMetadata counts as "not found",
           // and success throws 608.
           if (!overwrite) {
             bool exists=false;
             try {
-              s3Client.GetObjectMetadata(s3Key.a());
+              s3Client.GetObjectMetadata(s3Key.GetString());
               exists=true;
             } catch (ProviderException) {
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
           s3Client.SetUploadStream(uploadStream);
-          s3Client.PutObject(s3Key.a());
+          s3Client.PutObject(s3Key.GetString());
           break;
         case 6:
           azureBlobClient.SetUploadStream(uploadStream);
           azureBlobClient.SetStartByte(0);
-          azureBlobClient.UploadFile(path.a());
+          azureBlobClient.UploadFile(path.GetString());
           break;
         case 11:
           azureFileClient.SetUploadStream(uploadStream);
           azureFileClient.SetStartByte(0);
-          azureFileClient.UploadFileObject(path.a());
+          azureFileClient.UploadFileObject(path.GetString());
           break;
         case 12:
           b2Client.SetUploadStream(uploadStream);
           b2Client.SetStartByte(0);
-          b2Client.MoveItem(path.a(),overwrite);
+          b2Client.MoveItem(path.GetString(),overwrite);
           break;
         case 1:
           TextBuilder cloudParent=new TextBuilder();
@@ -1473,112 +1473,112 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           // If the item exists, Overwrite false throws 608. With Overwrite and
           // NewVersionOnOverwrite, the upload goes through d on the existing path. With Overwrite
           // only, the item is removed with i and then uploaded as new through g.
-          if (cloudDriveClient.g(path.a())) {
+          if (cloudDriveClient.g(path.GetString())) {
             if (overwrite) {
               if (newVersionOnOverwrite) {
                 createNewVersion=true;
               } else {
-                cloudDriveClient.i(path.a());
+                cloudDriveClient.i(path.GetString());
               }
             } else throw new ProviderException(608,"Item with the same name already exists.");
           }
           cloudDriveClient.SetUploadStream(uploadStream);
           cloudDriveClient.SetStartByte(0);
           if (createNewVersion) {
-            cloudDriveClient.d(path.a());
+            cloudDriveClient.d(path.GetString());
           } else {
-            PathParser.SplitPath(path.a(),cloudParent,cloudName,false);
-            cloudDriveClient.g(cloudParent.a(),cloudName.a());
+            PathParser.SplitPath(path.GetString(),cloudParent,cloudName,false);
+            cloudDriveClient.g(cloudParent.GetString(),cloudName.GetString());
           }
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),oceanBucket,oceanKey,true);
+          PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
           RequireRemotePath(oceanBucket);
           digitalOceanClient.SetStartByte(0);
-          digitalOceanClient.SetBucketName(oceanBucket.a());
+          digitalOceanClient.SetBucketName(oceanBucket.GetString());
           if (!overwrite) {
             bool exists=false;
             try {
-              digitalOceanClient.GetObjectMetadata(oceanKey.a());
+              digitalOceanClient.GetObjectMetadata(oceanKey.GetString());
               exists=true;
             } catch (ProviderException) {
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
           digitalOceanClient.SetUploadStream(uploadStream);
-          digitalOceanClient.PutObject(oceanKey.a());
+          digitalOceanClient.PutObject(oceanKey.GetString());
           break;
         case 2:
-          if ((!overwrite && cloudSyncClient.q(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          if ((!overwrite && cloudSyncClient.q(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
           ((PathParser)cloudSyncClient).SetUploadStream(uploadStream);
           cloudSyncClient.SetStartByte(0);
-          cloudSyncClient.y(path.a());
+          cloudSyncClient.y(path.GetString());
           break;
         case 3:
           TextBuilder driveParent=new TextBuilder();
           TextBuilder driveName=new TextBuilder();
           // With Overwrite, the existing item is deleted before the new upload starts. If the
           // upload then fails, the earlier item is already gone.
-          if (googleDriveClient.SetResumeUrl(path.a())) {
+          if (googleDriveClient.SetResumeUrl(path.GetString())) {
             if (overwrite) {
-              googleDriveClient.Delete(path.a());
+              googleDriveClient.Delete(path.GetString());
             } else throw new ProviderException(608,"Item with the same name already exists.");
           }
           googleDriveClient.SetUploadStream(uploadStream);
           googleDriveClient.SetStartByte(0);
-          PathParser.SplitPath(path.a(),driveParent,driveName,false);
-          googleDriveClient.SetQueryParameter(driveParent.a(),driveName.a());
+          PathParser.SplitPath(path.GetString(),driveParent,driveName,false);
+          googleDriveClient.SetQueryParameter(driveParent.GetString(),driveName.GetString());
           break;
         case 9:
           googleStorageClient.SetUploadStream(uploadStream);
           googleStorageClient.SetStartByte(0);
-          googleStorageClient.CopyFile(path.a(),overwrite);
+          googleStorageClient.CopyFile(path.GetString(),overwrite);
           break;
         case 10:
-          if ((!overwrite && hdfsClient.CreateFile(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          if ((!overwrite && hdfsClient.CreateFile(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
           hdfsClient.SetUploadStream(uploadStream);
           hdfsClient.SetStartByte(0);
-          hdfsClient.CreateFileFromPath(path.a());
+          hdfsClient.CreateFileFromPath(path.GetString());
           break;
         case 13:
           ibmClient.SetUploadStream(uploadStream);
           ibmClient.SetStartByte(0);
-          ibmClient.CreateFileNoOverwrite(path.a(),overwrite);
+          ibmClient.CreateFileNoOverwrite(path.GetString(),overwrite);
           break;
         case 14:
           linodeClient.SetUploadStream(uploadStream);
           linodeClient.SetStartByte(0);
-          linodeClient.CreateFileNoOverwrite(path.a(),overwrite);
+          linodeClient.CreateFileNoOverwrite(path.GetString(),overwrite);
           break;
         case 4:
           TextBuilder sessionParent=new TextBuilder();
           TextBuilder sessionName=new TextBuilder();
-          if ((!overwrite && sessionClient.TryExecute(path.a()))) throw new ProviderException(608,"Item with the same name already exists.");
+          if ((!overwrite && sessionClient.TryExecute(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
           sessionClient.SetUploadStream(uploadStream);
           sessionClient.SetStartByte(0);
-          PathParser.SplitPath(path.a(),sessionParent,sessionName,false);
-          sessionClient.ActivateWith(sessionParent.a(),sessionName.a());
+          PathParser.SplitPath(path.GetString(),sessionParent,sessionName,false);
+          sessionClient.ActivateWith(sessionParent.GetString(),sessionName.GetString());
           break;
         case 7:
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
-          PathParser.SplitPath(path.a(),storeBucket,storeKey,true);
+          PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           objectStorageClient.SetStartByte(0);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.a());
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
           if (!overwrite) {
             bool exists=false;
             try {
-              objectStorageClient.GetObjectMetadata(storeKey.a());
+              objectStorageClient.GetObjectMetadata(storeKey.GetString());
               exists=true;
             } catch (ProviderException) {
             }
             if (exists) throw new ProviderException(608,"Item with the same name already exists.");
           }
           objectStorageClient.SetUploadStream(uploadStream);
-          objectStorageClient.PutObject(storeKey.a());
+          objectStorageClient.PutObject(storeKey.GetString());
           break;
       }
     }
@@ -1586,7 +1586,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       if (currentAction!=0) throw new ProviderException(143,"Busy performing current action");
     }
     private void RequireRemotePath(TextBuilder bucket){
-      if (bucket.h()==0) throw new ProviderException(604,"RemotePath must be specified.");
+      if (bucket.Length()==0) throw new ProviderException(604,"RemotePath must be specified.");
     }
     /// <summary>
     /// An empty name leaves result empty. A name for which result.JJ("/") is true is returned
@@ -1594,18 +1594,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// name with "/". An empty directory gives "/" plus the name.
     /// </summary>
     private void ResolveRemotePath(string name,string directory,TextBuilder result){
-      result.M(name);
-      if (result.h()>0) {
-        if (result.JJ("/")) {
+      result.Assign(name);
+      if (result.Length()>0) {
+        if (result.StartsWith("/")) {
           return;
         }
-        result.M(directory);
-        if (result.h()>0 && !result.JJ("/")) {
-          result.M("/");
-          result.g(directory);
+        result.Assign(directory);
+        if (result.Length()>0 && !result.StartsWith("/")) {
+          result.Assign("/");
+          result.Append(directory);
         }
-        result.g("/");
-        result.g(name);
+        result.Append("/");
+        result.Append(name);
       }
     }
     /// <summary>
@@ -1631,20 +1631,20 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// </summary>
     private void FormatDate(TextBuilder date){
       TextBuilder format=new TextBuilder();
-      format.M(dateFormat.a());
-      if (date.h()>0 && format.h()>0) {
-        fV parsed=new fV(fV.H(date.a(),DateFormats,true));
+      format.Assign(dateFormat.GetString());
+      if (date.Length()>0 && format.Length()>0) {
+        fV parsed=new fV(fV.H(date.GetString(),DateFormats,true));
         if (serviceProvider!=1) {
-          if (date.Jp("Z")) {
+          if (date.EndsWith("Z")) {
             int offset=parsed.N();
             parsed.X(offset);
           }
         }
-        date.M(parsed.e(dateFormat.a()));
+        date.Assign(parsed.e(dateFormat.GetString()));
       }
     }
     private bool MatchesMask(TextBuilder name,TextBuilder mask,bool ignoreCase){
-      return bD.N(name.a(),mask.a(),ignoreCase);
+      return bD.N(name.GetString(),mask.GetString(),ignoreCase);
     }
     private void SplitPath(string path,string separator,StringList result){
       result.RemoveAll();
@@ -1662,15 +1662,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
 	/// </summary>
 	public void AddDirListItem(string fileName,bool isDir,long fileSize,string fileTime,string fileId){
       TextBuilder name=new TextBuilder();
-      if (fileName!=null) name.M(fileName);
+      if (fileName!=null) name.Assign(fileName);
       if (currentAction==7) {
-        if (remoteFile.h()==0 || MatchesMask(name,remoteFile,ignoreFileMaskCasing)) {
+        if (remoteFile.Length()==0 || MatchesMask(name,remoteFile,ignoreFileMaskCasing)) {
           TextBuilder time=new TextBuilder();
-          time.M(fileTime);
+          time.Assign(fileTime);
           // The time is reformatted before both the stored item and the DirList event, so they
           // carry the same text.
           FormatDate(time);
-          fileTime=time.a();
+          fileTime=time.GetString();
           DirListItem item=new DirListItem(fileName,fileTime,isDir,fileSize,fileId);
 		  dirList.S(item);
           FireDirList(fileName,isDir,fileSize,fileTime);

@@ -42,7 +42,7 @@ namespace App.Uploads
             TextBuilder url = new TextBuilder();
             BuildObjectUrl(GetBucketName(), key, url);
             AddFormField("Destination", key.Substring(0, key.LastIndexOf('/') + 1) + newName);
-            SendText(url.a(), 8, "");
+            SendText(url.GetString(), 8, "");
         }
     }
 }

@@ -13,14 +13,14 @@ namespace AppTests
             TextBuilder bucket = new TextBuilder();
             TextBuilder key = new TextBuilder();
             PathParser.SplitPath("/photos/2024/cat.jpg", bucket, key, true);
-            Assert.Equal("photos", bucket.a());
-            Assert.Equal("2024/cat.jpg", key.a());
+            Assert.Equal("photos", bucket.GetString());
+            Assert.Equal("2024/cat.jpg", key.GetString());
 
             TextBuilder parent = new TextBuilder();
             TextBuilder name = new TextBuilder();
             PathParser.SplitPath("/photos/2024/cat.jpg", parent, name, false);
-            Assert.Equal("/photos/2024", parent.a());
-            Assert.Equal("cat.jpg", name.a());
+            Assert.Equal("/photos/2024", parent.GetString());
+            Assert.Equal("cat.jpg", name.GetString());
         }
 
         [Fact]
@@ -34,7 +34,7 @@ namespace AppTests
             signer.SetFixedTime(1369353600);
             TextBuilder signature = new TextBuilder();
             signer.Sign(true, "GET", "us-east-1", "https://examplebucket.s3.amazonaws.com/test.txt", new EntryList(), new EntryList(), "UNSIGNED-PAYLOAD", signature);
-            Assert.Equal("aeeed9bbccd4d02ee5c0109b86d86835f995330da4c265957d157751f604d404", signature.a());
+            Assert.Equal("aeeed9bbccd4d02ee5c0109b86d86835f995330da4c265957d157751f604d404", signature.GetString());
         }
 
         [Fact]
@@ -42,12 +42,12 @@ namespace AppTests
         {
             PartUploadHandler s3 = new PartUploadHandler(null, null);
             TextBuilder xml = new TextBuilder();
-            xml.M("<?xml version=\"1.0\"?><ListBucketResult xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Name>b</Name>"
+            xml.Assign("<?xml version=\"1.0\"?><ListBucketResult xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Name>b</Name>"
                 + "<Contents><Key>a.txt</Key><Size>3</Size></Contents><Contents><Key>b.txt</Key><Size>12</Size></Contents></ListBucketResult>");
             s3.WriteResponseLog(xml);
             TextBuilder value = new TextBuilder();
             Assert.True(s3.TryReadValue("/ListBucketResult/[3]/Key", value));
-            Assert.Equal("b.txt", value.a());
+            Assert.Equal("b.txt", value.GetString());
             s3.SetIndexedPath("/ListBucketResult", 3, "/Size");
             Assert.Equal(12L, s3.GetLongSize());
             Assert.False(s3.TryReadValue("/ListBucketResult/Missing", value));
@@ -55,7 +55,7 @@ namespace AppTests
             // The JSON clients hide some of these names with their own members, so read through the base.
             JsonXPathAdapter b2 = new B2Client(null, null);
             TextBuilder json = new TextBuilder();
-            json.M("{\"buckets\":[{\"bucketName\":\"one\"},{\"bucketName\":\"two\",\"revision\":7,\"info\":null}]}");
+            json.Assign("{\"buckets\":[{\"bucketName\":\"one\"},{\"bucketName\":\"two\",\"revision\":7,\"info\":null}]}");
             b2.WriteContent(json);
             Assert.Equal(2, CountChildren(b2, "/json/buckets"));
             Assert.True(b2.IsDefinedPair("/json/buckets/[2]", "/bucketName"));

@@ -17,7 +17,7 @@ namespace App.Uploads
         protected internal XPathCursor xmlWriter { get { return SetupNavigator; } }
 
         /// <summary>Writes the next block id of a block upload (fixed width, unique per client).</summary>
-        protected internal void NextBlockId(TextBuilder id) { id.M((++blockCounter).ToString("D8")); }
+        protected internal void NextBlockId(TextBuilder id) { id.Assign((++blockCounter).ToString("D8")); }
 
         protected internal string ElementText() { return GetText(); }
         protected internal string ElementName() { return GetName(); }

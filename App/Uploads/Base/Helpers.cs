@@ -319,7 +319,7 @@ namespace App.Uploads
         /// <summary>Formats into output with a pattern ("xxx" = milliseconds).</summary>
         public void Format(TextBuilder output, string pattern)
         {
-            output.M(time.ToString(JavaDate.ToNetPattern(pattern.Replace("xxx", "SSS")), CultureInfo.InvariantCulture));
+            output.Assign(time.ToString(JavaDate.ToNetPattern(pattern.Replace("xxx", "SSS")), CultureInfo.InvariantCulture));
         }
         public void o(TextBuilder output, string pattern) { Format(output, pattern); }
     }

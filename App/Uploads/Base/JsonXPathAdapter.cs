@@ -71,10 +71,10 @@ namespace App.Uploads
         protected internal override void WriteResponseLog(TextBuilder response)
         {
             document.Clear();
-            if (response.h() == 0) return;
+            if (response.Length() == 0) return;
             try
             {
-                document.LoadJson(response.a());
+                document.LoadJson(response.GetString());
             }
             catch (JsonException e)
             {
@@ -86,9 +86,9 @@ namespace App.Uploads
         /// <summary>True when the response Content-Type is JSON.</summary>
         public bool IsJson()
         {
-            scratch.M(GetResponseContentType());
-            scratch.F();
-            return scratch.Jq("json");
+            scratch.Assign(GetResponseContentType());
+            scratch.ToLower();
+            return scratch.Contains("json");
         }
 
         /// <summary>Moves to a path (throws when missing).</summary>
@@ -132,16 +132,16 @@ namespace App.Uploads
             string saved = document.Path;
             if (!document.TryMove(path)) return false;
             bool found = !(nullIsMissing && document.IsNull);
-            result.M(found ? document.Text : "");
+            result.Assign(found ? document.Text : "");
             if (saved.Length > 0) document.TryMove(saved);
             return found;
         }
 
         /// <summary>Current text as a long.</summary>
-        public long GetLongValue() { scratch.M(GetText()); return scratch.Y(); }
+        public long GetLongValue() { scratch.Assign(GetText()); return scratch.ParseLong(); }
 
         /// <summary>Current text as an int.</summary>
-        public int GetIntValue() { scratch.M(GetText()); return scratch.d(); }
+        public int GetIntValue() { scratch.Assign(GetText()); return scratch.ParseInt(); }
 
         /// <summary>True when the current text is "true".</summary>
         public bool IsTrueLiteral() { return CompareStrings(GetText(), "true") == 0; }

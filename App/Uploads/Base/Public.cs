@@ -167,7 +167,7 @@ namespace App.Uploads
         private readonly TextBuilder text = new TextBuilder();
 
         /// <summary>Replaces the text.</summary>
-        public void Assign(string value) { text.M(value); }
+        public void Assign(string value) { text.Assign(value); }
         public void M(string value) { Assign(value); }
 
         /// <summary>Appends formatted text (%s).</summary>
@@ -175,11 +175,11 @@ namespace App.Uploads
         public void M(string format, string arg) { AppendFormat(format, arg); }
 
         /// <summary>Appends text.</summary>
-        public void Append(string value) { text.g(value); }
+        public void Append(string value) { text.Append(value); }
         public void g(string value) { Append(value); }
 
         /// <summary>The text.</summary>
-        public string GetText() { return text.a(); }
+        public string GetText() { return text.GetString(); }
         public string a() { return GetText(); }
     }
 }

@@ -117,8 +117,8 @@ namespace App.Uploads
             string[] segments = path.Split('/');
             for (int i = 0; i < segments.Length; i++)
             {
-                if (i > 0) url.N('/');
-                url.JN(segments[i]);
+                if (i > 0) url.AppendChar('/');
+                url.AppendEncoded(segments[i]);
             }
         }
 
@@ -167,7 +167,7 @@ namespace App.Uploads
                 sts.Append('\n').Append(p.Key).Append(':').Append(string.Join(",", p.Value));
             }
             contentLength = 0;
-            authorization.M("SharedKey " + account + ":" + Hmac(sts.ToString()));
+            authorization.Assign("SharedKey " + account + ":" + Hmac(sts.ToString()));
         }
 
         /// <summary>Signs a service SAS for a resource ("container" or "container/blob") and writes the signature.</summary>
@@ -181,7 +181,7 @@ namespace App.Uploads
             foreach (string name in new[] { "si", "sip", "spr", "sv", "sr", "snapshot", "rscc", "rscd", "rsce", "rscl" })
                 sts.Append(Value(query, name)).Append('\n');
             sts.Append(Value(query, "rsct"));
-            signature.M(Hmac(sts.ToString()));
+            signature.Assign(Hmac(sts.ToString()));
         }
 
         private string Hmac(string text)

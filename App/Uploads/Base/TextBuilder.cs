@@ -14,79 +14,62 @@ namespace App.Uploads
 
         /// <summary>Current text.</summary>
         public string GetString() { return text.ToString(); }
-        public string a() { return GetString(); }
         public string Value() { return GetString(); }
         public string RawValue() { return GetString(); }
 
         /// <summary>Length in characters.</summary>
         public int Length() { return text.Length; }
-        public int h() { return Length(); }
 
         /// <summary>Replaces the text.</summary>
         public void Assign(string value) { text.Clear(); if (value != null) text.Append(value); }
-        public void M(string value) { Assign(value); }
         public void Set(string value) { Assign(value); }
         public void AssignText(string value) { Assign(value); }
 
         /// <summary>Empties the buffer.</summary>
         public void Clear() { text.Clear(); }
-        public void x() { Clear(); }
 
         /// <summary>Appends text.</summary>
         public void Append(string value) { if (value != null) text.Append(value); }
-        public void g(string value) { Append(value); }
 
         /// <summary>Appends a character.</summary>
         public void AppendChar(char c) { text.Append(c); }
-        public void N(char c) { AppendChar(c); }
 
         /// <summary>Appends an int in decimal.</summary>
         public void AppendInt(int value) { text.Append(value.ToString(CultureInfo.InvariantCulture)); }
-        public void O(int value) { AppendInt(value); }
 
         /// <summary>Appends a long in decimal.</summary>
         public void AppendLong(long value) { text.Append(value.ToString(CultureInfo.InvariantCulture)); }
-        public void Y(long value) { AppendLong(value); }
         public void AppendNumber(long value) { AppendLong(value); }
 
         /// <summary>Replaces the text with the decimal form of a long.</summary>
         public void SetLong(long value) { Assign(value.ToString(CultureInfo.InvariantCulture)); }
-        public void V(long value) { SetLong(value); }
 
         /// <summary>Appends the first n characters of a string.</summary>
         public void AppendPart(string value, int n) { text.Append(value, 0, Math.Min(n, value.Length)); }
-        public void v(string value, int n) { AppendPart(value, n); }
 
         /// <summary>Replaces the text with the first n characters of a string.</summary>
         public void AssignPart(string value, int n) { text.Clear(); AppendPart(value, n); }
-        public void y(string value, int n) { AssignPart(value, n); }
 
         /// <summary>Appends bytes, one character per byte.</summary>
         public void AppendBytes(byte[] data) { if (data != null) AppendBytes(data, data.Length); }
-        public void q(byte[] data) { AppendBytes(data); }
 
         /// <summary>Appends the first length bytes, one character per byte.</summary>
         public void AppendBytes(byte[] data, int length) { for (int i = 0; i < length; i++) text.Append((char)data[i]); }
-        public void E(byte[] data, int length) { AppendBytes(data, length); }
 
         /// <summary>Replaces the text with bytes, one character per byte.</summary>
         public void SetBytes(byte[] data) { text.Clear(); AppendBytes(data); }
-        public void d(byte[] data) { SetBytes(data); }
 
         /// <summary>Replaces the text with the first length bytes.</summary>
         public void SetBytes(byte[] data, int length) { text.Clear(); AppendBytes(data, length); }
-        public void X(byte[] data, int length) { SetBytes(data, length); }
 
         /// <summary>Replaces the text with UTF-8 decoded bytes.</summary>
         public void SetUtf8(byte[] data) { Assign(Encoding.UTF8.GetString(data)); }
 
         /// <summary>The text as bytes: one byte per character, or UTF-8 when a character is above 255.</summary>
         public byte[] ToBytes() { return Codec.ToBytes(GetString()); }
-        public byte[] V() { return ToBytes(); }
 
         /// <summary>Replaces the text with the lower-case hex form of bytes.</summary>
         public void SetHex(byte[] data) { Assign(Codec.ToHex(data)); }
-        public void JH(byte[] data) { SetHex(data); }
 
         /// <summary>Replaces the text with the base64 form of the first n characters of a string.</summary>
         public void SetBase64(string value, int n) { Assign(Convert.ToBase64String(Codec.ToBytes(value.Substring(0, n)))); }
@@ -96,16 +79,13 @@ namespace App.Uploads
 
         /// <summary>Appends formatted text (printf style: %s, %d, %lld).</summary>
         public void AppendFormat(string format, params object[] args) { Append(Printf(format, args)); }
-        public void M(string format, params object[] args) { AppendFormat(format, args); }
 
         /// <summary>Replaces the text with formatted text (printf style).</summary>
         public void SetFormat(string format, params object[] args) { Assign(Printf(format, args)); }
-        public void C(string format, params object[] args) { SetFormat(format, args); }
         public void Format(string format, object[] args) { SetFormat(format, args); }
 
         /// <summary>Appends URL-encoded text (RFC 3986 unreserved characters stay).</summary>
         public void AppendEncoded(string value) { AppendEncoded(value, null, ""); }
-        public void JN(string value) { AppendEncoded(value); }
 
         /// <summary>Appends URL-encoded text; a character c with unreserved[c - 32] or in extraSafe stays as is.</summary>
         public void AppendEncoded(string value, bool[] unreserved, string extraSafe)
@@ -118,7 +98,6 @@ namespace App.Uploads
                 else text.Append('%').Append(b.ToString("X2"));
             }
         }
-        public void v(string value, bool[] unreserved, string extraSafe) { AppendEncoded(value, unreserved, extraSafe); }
 
         /// <summary>URL-decodes the text in place ("+" stays).</summary>
         public void UrlDecode() { Assign(Uri.UnescapeDataString(GetString())); }
@@ -126,105 +105,79 @@ namespace App.Uploads
 
         /// <summary>Copies another buffer.</summary>
         public void CopyFrom(TextBuilder other) { Assign(other.GetString()); }
-        public void JR(TextBuilder other) { CopyFrom(other); }
 
         /// <summary>Trims white space at both ends.</summary>
         public void Trim() { Assign(GetString().Trim()); }
-        public void C() { Trim(); }
-        public void I() { Trim(); }
         public void Normalize() { Trim(); }
         public void NormalizeUrl() { Trim(); }
 
         /// <summary>Lower-cases the text (container names are lower case).</summary>
         public void ToLower() { Assign(GetString().ToLowerInvariant()); }
-        public void F() { ToLower(); }
-        public void s() { ToLower(); }
         public void NormalizeName() { ToLower(); }
 
         /// <summary>Strips a character from both ends.</summary>
         public void TrimChar(char c) { Assign(GetString().Trim(c)); }
-        public void JL(char c) { TrimChar(c); }
 
         /// <summary>Strips a character from the end.</summary>
         public void TrimEnd(char c) { Assign(GetString().TrimEnd(c)); }
-        public void JO(char c) { TrimEnd(c); }
 
         /// <summary>Removes the first n characters.</summary>
         public void RemoveStart(int n) { text.Remove(0, Math.Min(n, text.Length)); }
-        public void H(int n) { RemoveStart(n); }
-        public void JA(int n) { RemoveStart(n); }
         public void SkipStart(int n) { RemoveStart(n); }
 
         /// <summary>Keeps count characters from start.</summary>
         public void KeepRange(int start, int count) { Assign(GetString().Substring(start, Math.Min(count, text.Length - start))); }
-        public void h(int start, int count) { KeepRange(start, count); }
         public void Keep(int start, int count) { KeepRange(start, count); }
 
         /// <summary>Text from index to the end.</summary>
         public string SubstringFrom(int index) { return GetString().Substring(index); }
-        public string JE(int index) { return SubstringFrom(index); }
 
         /// <summary>Character at an index.</summary>
         public char CharAt(int index) { return text[index]; }
-        public char JM(int index) { return CharAt(index); }
 
         /// <summary>Sets the character at an index.</summary>
         public void SetCharAt(int index, char c) { text[index] = c; }
-        public void I(int index, char c) { SetCharAt(index, c); }
 
         /// <summary>Replaces all occurrences.</summary>
         public void Replace(string oldValue, string newValue) { text.Replace(oldValue, newValue ?? ""); }
-        public void j(string oldValue, string newValue) { Replace(oldValue, newValue); }
 
         /// <summary>Index of a character, -1 when absent.</summary>
         public int IndexOf(char c) { return GetString().IndexOf(c); }
-        public int JK(char c) { return IndexOf(c); }
 
         /// <summary>Index of a string, -1 when absent.</summary>
         public int IndexOf(string s) { return GetString().IndexOf(s, StringComparison.Ordinal); }
-        public int JI(string s) { return IndexOf(s); }
 
         /// <summary>Index of a string ignoring case.</summary>
         public int IndexOfIgnoreCase(string s) { return GetString().IndexOf(s, StringComparison.OrdinalIgnoreCase); }
-        public int Jg(string s) { return IndexOfIgnoreCase(s); }
 
         /// <summary>Last index of a string.</summary>
         public int LastIndexOf(string s) { return GetString().LastIndexOf(s, StringComparison.Ordinal); }
-        public int JT(string s) { return LastIndexOf(s); }
 
         /// <summary>Last index of a character.</summary>
         public int LastIndexOf(char c) { return GetString().LastIndexOf(c); }
-        public int JU(char c) { return LastIndexOf(c); }
 
         /// <summary>True when the text starts with s.</summary>
         public bool StartsWith(string s) { return GetString().StartsWith(s, StringComparison.Ordinal); }
-        public bool JJ(string s) { return StartsWith(s); }
 
         /// <summary>True when the text ends with s.</summary>
         public bool EndsWith(string s) { return GetString().EndsWith(s, StringComparison.Ordinal); }
-        public bool Jp(string s) { return EndsWith(s); }
 
         /// <summary>True when the text contains s.</summary>
         public bool Contains(string s) { return IndexOf(s) >= 0; }
-        public bool Jq(string s) { return Contains(s); }
 
         /// <summary>True when the text equals s.</summary>
         public bool EqualsText(string s) { return string.Equals(GetString(), s ?? "", StringComparison.Ordinal); }
-        public bool W(string s) { return EqualsText(s); }
         public bool Matches(string s) { return EqualsText(s); }
 
         /// <summary>True when the text equals s, ignoring case.</summary>
         public bool EqualsIgnoreCase(string s) { return string.Equals(GetString(), s ?? "", StringComparison.OrdinalIgnoreCase); }
-        public bool z(string s) { return EqualsIgnoreCase(s); }
         public bool MatchesIgnoreCase(string s) { return EqualsIgnoreCase(s); }
 
         /// <summary>The text as a long (0 when not a number).</summary>
         public long ParseLong() { long v; return long.TryParse(GetString().Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, out v) ? v : 0; }
-        public long Y() { return ParseLong(); }
 
         /// <summary>The text as an int (0 when not a number).</summary>
         public int ParseInt() { return (int)ParseLong(); }
-        public int d() { return ParseInt(); }
 
         public override string ToString() { return GetString(); }
 
