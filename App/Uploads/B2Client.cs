@@ -562,24 +562,24 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       BuildApiUrl("b2_finish_large_file", nx);
 
       base.SetupWriter();
-      resultWriter.EV();
+      resultWriter.BeginObject();
       WriteAttribute("fileId", multipartFileId);
-      resultWriter.l("partSha1Array");
+      resultWriter.WritePropertyName("partSha1Array");
 
-      resultWriter.ED();
+      resultWriter.BeginArray();
 
       mgb = null;
 
       for (iq = 0; iq < vxb.Size(); iq++) {
         mgb = (ElementState) vxb.ItemAt(iq);
-          resultWriter.j(mgb.GetDescription(), 2);
+          resultWriter.WriteValue(mgb.GetDescription(), 2);
       }
 
-      resultWriter.Ek();
+      resultWriter.EndArray();
 
-      resultWriter.EJ();
+      resultWriter.EndObject();
 
-      SendText(nx.GetString(), 2, resultWriter.V());
+      SendText(nx.GetString(), 2, resultWriter.GetJson());
     }
     finally {
       beq = false;
@@ -598,7 +598,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     BuildApiUrl("b2_copy_file", nx);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
     WriteAttribute("sourceFileId", srcFileId);
     WriteValue("destinationBucketId", destBucketId, 2);
     WriteAttribute("fileName", destFileName);
@@ -618,9 +618,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       WriteAttribute("metadataDirective", "COPY");
     }
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/fileId");
 
@@ -638,7 +638,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     BuildApiUrl("b2_copy_part", nx);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
     WriteAttribute("sourceFileId", srcFileId);
     WriteAttribute("largeFileId", multipartFileId);
 
@@ -646,9 +646,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     WriteValue("range", Range.GetString(), 2);
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
   }
 
   public String CreateKey(String keyName, String capabilities, String allowedBucketId, String allowedPrefix, long validDuration) {
@@ -669,7 +669,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SplitList(capabilities, ",", eeg);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
     WriteAttribute("accountId", accountInfo.GetHeader());
     WriteArrayItems("capabilities", eeg, 2);
     WriteAttribute("keyName", keyName);
@@ -683,9 +683,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     WriteValue("bucketId", allowedBucketId, 2);
     WriteValue("namePrefix", allowedPrefix, 2);
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/applicationKeyId");
     // Returns id and secret on two lines, id first.
@@ -711,16 +711,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     BuildApiUrl("b2_create_bucket", nx);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
     WriteAttribute("accountId", accountInfo.GetHeader());
     WriteAttribute("bucketName", bucketName);
     WriteAttribute("bucketType", bucketType);
     
     WriteFileInfo("bucketInfo", false);
     
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/bucketId");
 
@@ -1076,7 +1076,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     BuildApiUrl("b2_start_large_file", nx);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
 
     WriteAttribute("bucketId", bucketId);
     WriteAttribute("fileName", fileName);
@@ -1084,9 +1084,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     WriteFileInfo("fileInfo", false);
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/fileId");
 
@@ -1106,7 +1106,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     BuildApiUrl("b2_update_bucket", nx);
 
     base.SetupWriter();
-    resultWriter.EV();
+    resultWriter.BeginObject();
     WriteAttribute("accountId", accountInfo.GetHeader());
     WriteAttribute("bucketId", bucketId);
     WriteValue("bucketType", bucketType, 2);
@@ -1124,9 +1124,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       WriteLong("ifRevisionIs", ifRevision.ParseLong());
     }
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.V());
+    SendText(nx.GetString(), 2, resultWriter.GetJson());
   }
 
   public String UploadFile(String bucketId, String fileName) {
@@ -1228,8 +1228,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv = !commaBefore && fileMetadata.Size() == 0 && !src;
     if (nfv) return;
 
-    resultWriter.l(field);
-    resultWriter.EV();
+    resultWriter.WritePropertyName(field);
+    resultWriter.BeginObject();
 
     nfv = !src;
     if (!nfv) {
@@ -1242,7 +1242,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       WriteAttribute(eg.GetLabel(), eg.GetText());
     }
 
-    resultWriter.EJ();
+    resultWriter.EndObject();
   }
 
   private void EnsureAuthorized() {
@@ -2173,9 +2173,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetupJsonWriter();
 
     try {
-      jsonWriter.d(result.GetString());
-      jsonWriter.En();
-      jsonWriter.q("/json/code");
+      jsonWriter.SetInput(result.GetString());
+      jsonWriter.Parse();
+      jsonWriter.SelectPath("/json/code");
       cvar.SetFormat("Server Error [%s]", new object[] { base.GetText() });
 
       bool nfv = !base.IsDefined("/json/message") || IsNullLiteral();

@@ -30,37 +30,37 @@ namespace App.Uploads {
 
 	public int GetChildCount()
 	{
-		return Navigator.S();
+		return Navigator.GetChildCount();
 	}
 
 	public string GetName()
 	{
-		return Navigator.C();
+		return Navigator.GetName();
 	}
 
 	public string GetParentPath()
 	{
-		return Navigator.k();
+		return Navigator.GetParentPath();
 	}
 
 	public string GetXPath()
 	{
-		return Navigator.g();
+		return Navigator.GetXPath();
 	}
 
 	public void SetPath(string path)
 	{
-		Navigator.C(path);
+		Navigator.SetXPath(path);
 	}
 
 	public string GetSubTree()
 	{
-		return Navigator.e();
+		return Navigator.GetSubTree();
 	}
 
 	public string GetText()
 	{
-		return Navigator.j();
+		return Navigator.GetText();
 	}
 
 	/// <summary>
@@ -184,33 +184,33 @@ namespace App.Uploads {
 		if (response.Length() == 0) return;
 		
 		// Set the data for the component
-		Navigator.V(response.GetString());
-		Navigator.d();
+		Navigator.SetInput(response.GetString());
+		Navigator.Parse();
 	}
 
 	internal void InitializeDocument()
 	{
 		// Clear 
-		SetupNavigator.q();
-		SetupNavigator.a(true);
+		SetupNavigator.Reset();
+		SetupNavigator.SetOption(true);
 	}
 
 	internal void SetOption(string name, string value)
 	{
-		SetupNavigator.e(name, "", value);
+		SetupNavigator.WriteElement(name, "", value);
 	}
 
 	internal void ConfigureOptions()
 	{
 		// Clear 
-		Navigator.q();
-		Navigator.a(true);
+		Navigator.Reset();
+		Navigator.SetOption(true);
 
 		// Turn off XPath caching
-		Navigator.i("StringProcessingOptions=1");
+		Navigator.Configure("StringProcessingOptions=1");
 
 		// Turn off reevaluation of XPath after setting the value
-		Navigator.i("ResolveXPathOnSet=False");
+		Navigator.Configure("ResolveXPathOnSet=False");
 	}
 
 	/// <summary>
@@ -246,7 +246,7 @@ namespace App.Uploads {
 
 	internal bool TryMoveTo(string path)
 	{
-		return Navigator.d(path);
+		return Navigator.TrySelect(path);
 	}
 
 	internal bool TryMoveToJoined(string path, string suffix)
@@ -261,14 +261,14 @@ namespace App.Uploads {
 	internal bool TryReadPath(string path, string attribute, TextBuilder result)
 	{
 		String savedPath;
-		savedPath = Navigator.g();
+		savedPath = Navigator.GetXPath();
 		// On a failed move this returns before the saved path is put back.
 		if (!MoveToPath(path))
 		{
 			return false;
 		}
-		result.Assign(Navigator.t(attribute));
-		Navigator.C(savedPath);
+		result.Assign(Navigator.GetAttribute(attribute));
+		Navigator.SetXPath(savedPath);
 
 		return result.Length() > 0;
 	}
@@ -279,20 +279,20 @@ namespace App.Uploads {
 	internal bool TryReadValue(string path, TextBuilder result)
 	{
 		String savedPath;
-		savedPath = Navigator.g();
+		savedPath = Navigator.GetXPath();
 		if (!MoveToPath(path))
 		{
 			return false;
 		}
-		result.Assign(Navigator.j());
-		Navigator.C(savedPath);
+		result.Assign(Navigator.GetText());
+		Navigator.SetXPath(savedPath);
 
 		return true;
 	}
 
 	internal bool MoveToPath(string path)
 	{
-		return Navigator.k(path);
+		return Navigator.TrySelect(path);
 	}
 
 	internal bool MoveToJoinedPath(string path, string suffix)

@@ -371,12 +371,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            ResolveParentPath(ur);
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", ur.GetString());
            WriteBool("autorename", renameIfExists);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText("https://api.dropboxapi.com/2/files/create_folder_v2", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/files/create_folder_v2", 2, this.resultWriter.GetJson());
            SetPath("/json/metadata/id");
 
            return GetText();
@@ -392,10 +392,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if ((createLinkVisibility == 2) && (createLinkPassword.Length() == 0)) throw new ProviderException(202, "Must set CreateLinkPassword before calling this method when CreateLinkVisibility is set to 2.");
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", ur.GetString());
-           this.resultWriter.l("settings");
-           this.resultWriter.EV();
+           this.resultWriter.WritePropertyName("settings");
+           this.resultWriter.BeginObject();
            FormatVisibility(createLinkVisibility, ur);
            WriteAttribute("requested_visibility", ur.GetString());
            // The same builder ur is reused here. It first held the path and then the visibility
@@ -403,10 +403,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            ur.Assign((createLinkVisibility == 2) ? createLinkPassword.GetString() : "");
            WriteValue("link_password", ur.GetString(), 2);
            WriteValue("expires", createLinkExpiration.GetString(), 2);
-           this.resultWriter.EJ();
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
+           this.resultWriter.EndObject();
 
-           SendText("https://api.dropboxapi.com/2/sharing/create_shared_link_with_settings", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/sharing/create_shared_link_with_settings", 2, this.resultWriter.GetJson());
            SetPath("/json/url");
 
            return GetText();
@@ -418,12 +418,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            ValidateResourcePath("Resource", s, true, true, true, false, false, ur);
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", ur.GetString());
            WriteValue("parent_rev", revisionId.GetString(), 2);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.V());
+           SendText(permanentlyDelete ? "https://api.dropboxapi.com/2/files/permanently_delete" : "https://api.dropboxapi.com/2/files/delete_v2", 2, this.resultWriter.GetJson());
        }
 
        public void DownloadResource(string s) {
@@ -443,7 +443,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            bool isExport = !isFolder && (TextLength(metaData.GetExportAs()) > 0);
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", ur.GetString());
 
            // Thumbnail format, mode and size are written only for file thumbnails. Previews and
@@ -457,8 +457,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                WriteAttribute("size", ur.GetString());
            }
 
-           this.resultWriter.EJ();
-           SetExtraField("arg", this.resultWriter.V());
+           this.resultWriter.EndObject();
+           SetExtraField("arg", this.resultWriter.GetJson());
 
            if (isFolder) {
                ExecuteDownload("https://content.dropboxapi.com/2/files/download_zip", false);
@@ -531,7 +531,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            rs.Append("/get_latest_cursor");
            
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", ur.GetString());
            WriteBool("recursive", recurseSubfolders);
            WriteBool("include_deleted", includeDeleted);
@@ -539,9 +539,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (maxResults > 0) {
                WriteInt("limit", maxResults);
            }
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText(rs.GetString(), 2, this.resultWriter.V());
+           SendText(rs.GetString(), 2, this.resultWriter.GetJson());
 
            SetChangeMarker(IsDefined("/json/cursor") ? GetText() : "");
        }
@@ -586,21 +586,21 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // A stored cursor takes precedence over the path. With neither, the body is empty and
            // no content type is sent.
            if (this.sharedLinkCursor.Length() > 0) {
-               this.resultWriter.EV();
+               this.resultWriter.BeginObject();
                WriteAttribute("cursor", this.sharedLinkCursor.GetString());
-               this.resultWriter.EJ();
+               this.resultWriter.EndObject();
            }
            else if (ur.Length() > 0)
            {
-               this.resultWriter.EV();
+               this.resultWriter.BeginObject();
                WriteAttribute("path", ur.GetString());
-               this.resultWriter.EJ();
+               this.resultWriter.EndObject();
            }
            else {
                noContentType = true;
            }
 
-           SendText("https://api.dropboxapi.com/2/sharing/list_shared_links", 2, this.resultWriter.V());
+           SendText("https://api.dropboxapi.com/2/sharing/list_shared_links", 2, this.resultWriter.GetJson());
 
            // Earlier links are kept only when the previous call left a cursor and base.U holds.
            // The cursor check comes before the cursor is replaced below.
@@ -632,12 +632,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
      ur.RemoveStart(4);
 
      SetupWriter();
-     this.resultWriter.EV();
+     this.resultWriter.BeginObject();
      WriteAttribute("rev", ur.GetString());
      WriteAttribute("path", tt.GetString());
-     this.resultWriter.EJ();
+     this.resultWriter.EndObject();
 
-     SendText("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.V());
+     SendText("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.GetJson());
      SetPath("/json/id");
 
      return GetText();
@@ -647,11 +647,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            RequireNonEmpty(s, "Invalid value provided for SharedLink.");
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("url", s);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText("https://api.dropboxapi.com/2/sharing/revoke_shared_link", 2, this.resultWriter.V(), false);
+           SendText("https://api.dropboxapi.com/2/sharing/revoke_shared_link", 2, this.resultWriter.GetJson(), false);
        }
 
    public void SearchFolder(String folderPath, String query) {
@@ -727,10 +727,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if (changeMarker.Length() == 0) throw new ProviderException(202, "NextChangeMarker must be populated before calling this method.");
 
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("cursor", changeMarker.GetString());
            WriteInt("timeout", iTimeout);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
            bool bRet = false;
            int oldTimeout = ((HttpClientBase)this).d();
@@ -742,7 +742,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SetTimeout(iTimeout + 90);
                // The long-poll request is sent without the authorization value.
                noAuthorization = true;
-               SendText("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.V());
+               SendText("https://notify.dropboxapi.com/2/files/list_folder/longpoll", 2, this.resultWriter.GetJson());
 
                bRet = IsDefined("/json/changes") && IsTrueLiteral();
            }
@@ -765,7 +765,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private void BuildUploadArgs(string path, string upMode, long commitLength, TextBuilder jsonObj) {
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
 
            // When a session is committed, the usual upload fields move inside a "commit" object
            // next to a "cursor" object that holds the session id and the offset. The matching
@@ -773,14 +773,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            if ((commitLength > 0) && bel) {
                if (uploadSessionId.Length() == 0) throw new ProviderException(508, "UploadSessionId must be set before attempting to commit a resumable upload.");
 
-               this.resultWriter.l("cursor");
-               this.resultWriter.EV();
+               this.resultWriter.WritePropertyName("cursor");
+               this.resultWriter.BeginObject();
                WriteAttribute("session_id", uploadSessionId.GetString());
                WriteLong("offset", commitLength);
-               this.resultWriter.EJ();
+               this.resultWriter.EndObject();
 
-               this.resultWriter.l("commit");
-               this.resultWriter.EV();
+               this.resultWriter.WritePropertyName("commit");
+               this.resultWriter.BeginObject();
            }
 
            WriteAttribute("path", path);
@@ -788,11 +788,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // An update mode is sent as an object with ".tag" set to "update" and the revision to
            // replace. The other modes are sent as a plain string.
            if (CompareStrings(upMode, "update") == 0) {
-               this.resultWriter.l("mode");
-               this.resultWriter.EV();
+               this.resultWriter.WritePropertyName("mode");
+               this.resultWriter.BeginObject();
                WriteAttribute(".tag", upMode);
                WriteAttribute("update", revisionId.GetString());
-               this.resultWriter.EJ();
+               this.resultWriter.EndObject();
            }
            else {
                WriteAttribute("mode", upMode);
@@ -801,13 +801,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteBool("autorename", renameIfExists);
            WriteValue("client_modified", clientModifiedTime.GetString(), 2);
            WriteBool("mute", muteFileUploads);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
            if ((commitLength > 0) && bel) {
-               this.resultWriter.EJ();
+               this.resultWriter.EndObject();
            }
 
-           jsonObj.Assign(this.resultWriter.V());
+           jsonObj.Assign(this.resultWriter.GetJson());
        }
 
 //***************************************************************************
@@ -863,14 +863,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        private void CopyOrMove(string fromPath, string toPath, bool toCopy) {
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("from_path", fromPath);
            WriteAttribute("to_path", toPath);
            WriteBool("autorename", renameIfExists);
            WriteBool(toCopy ? "allow_shared_folder" : "allow_ownership_transfer", toCopy ? allowCopySharedFolders : allowOwnershipTransfers);
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText(toCopy ? "https://api.dropboxapi.com/2/files/copy_v2" : "https://api.dropboxapi.com/2/files/move_v2", 2, this.resultWriter.V());
+           SendText(toCopy ? "https://api.dropboxapi.com/2/files/copy_v2" : "https://api.dropboxapi.com/2/files/move_v2", 2, this.resultWriter.GetJson());
        }
 
 //***************************************************************************
@@ -1059,11 +1059,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //***************************************************************************
        protected internal void FetchMetadata(string path, MetadataEntry entry) {
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            WriteAttribute("path", path);
            WriteBool("include_deleted", includeDeleted);
-           this.resultWriter.EJ();
-           SendText("https://api.dropboxapi.com/2/files/get_metadata", 2, this.resultWriter.V());
+           this.resultWriter.EndObject();
+           SendText("https://api.dropboxapi.com/2/files/get_metadata", 2, this.resultWriter.GetJson());
 
            ParseMetadata("/json", entry);
        }
@@ -1208,7 +1208,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            bool isCursoredRequest = false;
            
            SetupWriter();
-           this.resultWriter.EV();
+           this.resultWriter.BeginObject();
            switch (requestType) {
                case 0:
                case 1:
@@ -1277,8 +1277,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                        
                        url.Assign("https://api.dropboxapi.com/2/files/search_v2");
                        WriteAttribute("query", id);
-                       this.resultWriter.l("options");
-                       this.resultWriter.EV();
+                       this.resultWriter.WritePropertyName("options");
+                       this.resultWriter.BeginObject();
                        WriteValue("path", path, 2);
                        FormatFileStatus(searchMode, tmp);
                        WriteAttribute("file_status", tmp.GetString());
@@ -1292,13 +1292,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                        if (maxSearchResults > 0) {
                            WriteInt("max_results", maxSearchResults);
                        }
-                       this.resultWriter.EJ();
+                       this.resultWriter.EndObject();
                    }
                    break;
            }
-           this.resultWriter.EJ();
+           this.resultWriter.EndObject();
 
-           SendText(url.GetString(), 2, this.resultWriter.V());
+           SendText(url.GetString(), 2, this.resultWriter.GetJson());
 
            // Earlier results are kept only when the same list type is continued through a cursor
            // and base.U holds. lastRequestType starts at -1, so the first list call after a reset
@@ -1916,9 +1916,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupJsonWriter();
            try {
-               jsonWriter.d(resBody.GetString());
-               jsonWriter.En();
-               jsonWriter.q("/json/error/.tag");
+               jsonWriter.SetInput(resBody.GetString());
+               jsonWriter.Parse();
+               jsonWriter.SelectPath("/json/error/.tag");
                errorMessage.SetFormat("Server Error [%s]", new object[] { GetText() });
                if (IsDefined("/json/user_message")) {
                    errorMessage.AppendFormat(": %s", new object[] { GetText() });

@@ -1899,10 +1899,10 @@ namespace App.Uploads
 		private void Execute(TextBuilder method, string url)
 		{
 			isJson = false;
-			jsonReader.q();
-			jsonReader.H(true);
-			xmlReader.OU();
-			xmlReader.AU(true);
+			jsonReader.Reset();
+			jsonReader.SetOption(true);
+			xmlReader.Reset();
+			xmlReader.SetOption(true);
 
 			try
 			{
@@ -1927,7 +1927,7 @@ namespace App.Uploads
 					isJson = IsJsonResponse();
 					if(isJson)
 					{
-						jsonReader.JR(response.GetString());
+						jsonReader.Parse(response.GetString());
 						TextBuilder field = new TextBuilder();
 						ReadValue("/json/code", field);
 						if(field.Length() > 0)
@@ -1941,17 +1941,17 @@ namespace App.Uploads
 					}
 					else if(IsXmlResponse())
 					{
-						xmlReader.X(response.GetString());
-						if(xmlReader.AW("/Code"))
+						xmlReader.Parse(response.GetString());
+						if(xmlReader.Exists("/Code"))
 						{
-							xmlReader.Ar("/Code");
-							message.Assign(xmlReader.OA());
+							xmlReader.SetXPath("/Code");
+							message.Assign(xmlReader.GetText());
 							message.AppendChar(':');
 						}
-						if(xmlReader.AW("/Message"))
+						if(xmlReader.Exists("/Message"))
 						{
-							xmlReader.Ar("/Message");
-							message.Append(xmlReader.OA());
+							xmlReader.SetXPath("/Message");
+							message.Append(xmlReader.GetText());
 						}
 					}
 				}
@@ -1965,11 +1965,11 @@ namespace App.Uploads
 			isJson = IsJsonResponse();
 			if(isJson)
 			{
-				jsonReader.JR(Codec.cx(GetResponseBody()));
+				jsonReader.Parse(Codec.cx(GetResponseBody()));
 			}
 			else if(IsXmlResponse())
 			{
-				xmlReader.X(Codec.cx(GetResponseBody()));
+				xmlReader.Parse(Codec.cx(GetResponseBody()));
 			}
 		}
 
@@ -2000,10 +2000,10 @@ namespace App.Uploads
 			output.Clear();
 			if(isJson)
 			{
-				if(jsonReader.Jq(path))
+				if(jsonReader.Exists(path))
 				{
-					jsonReader.JH(path);
-					output.Assign(jsonReader.Ja());
+					jsonReader.SetXPath(path);
+					output.Assign(jsonReader.GetValue());
 					// A JSON literal null is returned as an empty string, so callers never see the
 					// text "null".
 					if(output.EqualsText("null"))
@@ -2015,10 +2015,10 @@ namespace App.Uploads
 			}
 			else
 			{
-				if(xmlReader.AW(path))
+				if(xmlReader.Exists(path))
 				{
-					xmlReader.Ar(path);
-					output.Assign(xmlReader.OA());
+					xmlReader.SetXPath(path);
+					output.Assign(xmlReader.GetText());
 				}
 			}
 		}
@@ -2031,13 +2031,13 @@ namespace App.Uploads
 		{
 			if(isJson)
 			{
-				jsonReader.JH(path);
-				return jsonReader.JE();
+				jsonReader.SetXPath(path);
+				return jsonReader.GetChildCount();
 			}
 			else
 			{
-				xmlReader.Ar(path);
-				return xmlReader.OY();
+				xmlReader.SetXPath(path);
+				return xmlReader.GetChildCount();
 			}
 		}
 

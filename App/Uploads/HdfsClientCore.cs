@@ -920,9 +920,9 @@ namespace App.Uploads
 			base.SetupJsonWriter();
 			try
 			{
-				this.jsonWriter.d(response.GetString());
-				this.jsonWriter.En();
-				this.jsonWriter.q("/json/RemoteException/exception");
+				this.jsonWriter.SetInput(response.GetString());
+				this.jsonWriter.Parse();
+				this.jsonWriter.SelectPath("/json/RemoteException/exception");
 				message.SetFormat("Server Error [%s]", new object[]
 				{
 					base.GetText()

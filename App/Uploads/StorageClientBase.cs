@@ -963,8 +963,8 @@ namespace App.Uploads {
      // A completion request can fail and still return 200, so the XML body is checked for an Error
      // element before the ETag is read.
      CheckErrorResponse();
-     base.Navigator.C("/CompleteMultipartUploadResult/ETag");
-     etagBuffer.Assign(base.Navigator.j());
+     base.Navigator.SetXPath("/CompleteMultipartUploadResult/ETag");
+     etagBuffer.Assign(base.Navigator.GetText());
     }
     finally {
      beq = false;
@@ -1979,20 +1979,20 @@ namespace App.Uploads {
      http.SetFirewall(this.GetFirewall());
     }
     try {
-     json.H(true);
-     json.a(3);
+     json.SetOption(true);
+     json.SetOption(3);
      url.Assign("http://169.254.169.254/latest/meta-data/iam/security-credentials/");
      http.Get(url.GetString());
      url.AppendBytes(http.GetResponseBody());
      http.Get(url.GetString());
      url.SetBytes(http.GetResponseBody());
-     json.JR(url.GetString());
-     json.JH("/json/AccessKeyId");
-     SetAccessKey(json.Ja());
-     json.JH("/json/SecretAccessKey");
-     SetSessionToken(json.Ja());
-     json.JH("/json/Token");
-     sessionTokenBuffer.Assign(json.Ja());
+     json.Parse(url.GetString());
+     json.SetXPath("/json/AccessKeyId");
+     SetAccessKey(json.GetValue());
+     json.SetXPath("/json/SecretAccessKey");
+     SetSessionToken(json.GetValue());
+     json.SetXPath("/json/Token");
+     sessionTokenBuffer.Assign(json.GetValue());
     }
     catch (System.Exception) {
      throw new ProviderException(202, "Failed to retrieve temporary security credentials from EC2 instance.");
@@ -2571,8 +2571,8 @@ namespace App.Uploads {
     var msg = new TextBuilder();
     this.ConfigureOptions();
     try {
-     base.Navigator.V(a.GetString());
-     base.Navigator.d();
+     base.Navigator.SetInput(a.GetString());
+     base.Navigator.Parse();
      base.SetPath("/Error/Code");
      msg.Assign(this.GetText());
      if (base.TryMoveTo("/Error/Message")) {

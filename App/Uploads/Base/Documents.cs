@@ -197,19 +197,15 @@ namespace App.Uploads
 
         /// <summary>Clears input, document and output.</summary>
         public void Reset() { doc.Clear(); input = ""; output = new StringBuilder(); writer = null; }
-        public void q() { Reset(); }
 
         /// <summary>Accepts an option flag (kept for the callers; no effect).</summary>
         public void SetOption(bool value) { }
-        public void a(bool value) { SetOption(value); }
 
         /// <summary>Accepts a "Name=Value" option (no effect).</summary>
         public void Configure(string option) { }
-        public void i(string option) { Configure(option); }
 
         /// <summary>Sets the XML text to parse.</summary>
         public void SetInput(string text) { input = text ?? ""; }
-        public void V(string text) { SetInput(text); }
 
         /// <summary>Parses the input.</summary>
         public void Parse()
@@ -217,44 +213,33 @@ namespace App.Uploads
             try { doc.LoadXml(input); }
             catch (XmlException e) { throw new ProviderException(e, 202, "Invalid XML: " + e.Message); }
         }
-        public void d() { Parse(); }
 
         /// <summary>Moves to a path (throws when missing).</summary>
         public void SetXPath(string path) { doc.Move(path); }
-        public void C(string path) { SetXPath(path); }
 
         /// <summary>Moves to a path; false when missing.</summary>
         public bool TrySelect(string path) { return doc.TryMove(path); }
-        public bool d(string path) { return TrySelect(path); }
-        public bool k(string path) { return TrySelect(path); }
 
         /// <summary>Current path.</summary>
         public string GetXPath() { return doc.Path; }
-        public string g() { return GetXPath(); }
 
         /// <summary>Parent path.</summary>
         public string GetParentPath() { return doc.ParentPath; }
-        public string k() { return GetParentPath(); }
 
         /// <summary>Name of the current element.</summary>
         public string GetName() { return doc.Name; }
-        public string C() { return GetName(); }
 
         /// <summary>Text of the current element.</summary>
         public string GetText() { return doc.Text; }
-        public string j() { return GetText(); }
 
         /// <summary>XML of the current element.</summary>
         public string GetSubTree() { return doc.Raw; }
-        public string e() { return GetSubTree(); }
 
         /// <summary>Number of children of the current element.</summary>
         public int GetChildCount() { return doc.Children.Count; }
-        public int S() { return GetChildCount(); }
 
         /// <summary>Attribute of the current element.</summary>
         public string GetAttribute(string name) { return doc.Attribute(name); }
-        public string t(string name) { return GetAttribute(name); }
 
         /// <summary>Children of the current element (NodeItem).</summary>
         public EntryList GetChildren()
@@ -282,7 +267,6 @@ namespace App.Uploads
 
         /// <summary>Builder: writes an element with text.</summary>
         public void WriteElement(string name, string ns, string value) { StartElement(name, ns); Writer.WriteString(value ?? ""); EndElement(); }
-        public void e(string name, string ns, string value) { WriteElement(name, ns, value); }
 
         /// <summary>Builder: closes all elements.</summary>
         public void Finish() { Writer.WriteEndDocument(); Writer.Flush(); }
@@ -306,11 +290,9 @@ namespace App.Uploads
 
         /// <summary>Clears the document.</summary>
         public void Reset() { doc.Clear(); }
-        public void OU() { Reset(); }
 
         /// <summary>Option flag (no effect).</summary>
         public void SetOption(bool value) { }
-        public void AU(bool value) { SetOption(value); }
 
         /// <summary>Parses XML text.</summary>
         public void Parse(string text)
@@ -318,23 +300,18 @@ namespace App.Uploads
             try { doc.LoadXml(text); }
             catch (XmlException e) { throw new ProviderException(e, 202, "Invalid XML: " + e.Message); }
         }
-        public void X(string text) { Parse(text); }
 
         /// <summary>True when a path exists.</summary>
         public bool Exists(string path) { return doc.Exists(path); }
-        public bool AW(string path) { return Exists(path); }
 
         /// <summary>Moves to a path.</summary>
         public void SetXPath(string path) { doc.Move(path); }
-        public void Ar(string path) { SetXPath(path); }
 
         /// <summary>Text at the current path.</summary>
         public string GetText() { return doc.Text; }
-        public string OA() { return GetText(); }
 
         /// <summary>Number of children at the current path.</summary>
         public int GetChildCount() { return doc.Children.Count; }
-        public int OY() { return GetChildCount(); }
     }
 
     /// <summary>JSON path reader.</summary>
@@ -346,15 +323,12 @@ namespace App.Uploads
 
         /// <summary>Clears the document.</summary>
         public void Reset() { doc.Clear(); }
-        public void q() { Reset(); }
 
         /// <summary>Option flag (no effect).</summary>
         public void SetOption(bool value) { }
-        public void H(bool value) { SetOption(value); }
 
         /// <summary>Option value (no effect).</summary>
         public void SetOption(int value) { }
-        public void a(int value) { SetOption(value); }
 
         /// <summary>Parses JSON text.</summary>
         public void Parse(string text)
@@ -362,23 +336,18 @@ namespace App.Uploads
             try { doc.LoadJson(text); }
             catch (JsonException e) { throw new ProviderException(e, 202, "Invalid JSON: " + e.Message); }
         }
-        public void JR(string text) { Parse(text); }
 
         /// <summary>Moves to a path.</summary>
         public void SetXPath(string path) { doc.Move(path); }
-        public void JH(string path) { SetXPath(path); }
 
         /// <summary>Value at the current path.</summary>
         public string GetValue() { return doc.Text; }
-        public string Ja() { return GetValue(); }
 
         /// <summary>True when a path exists.</summary>
         public bool Exists(string path) { return doc.Exists(path); }
-        public bool Jq(string path) { return Exists(path); }
 
         /// <summary>Number of children at the current path.</summary>
         public int GetChildCount() { return doc.Children.Count; }
-        public int JE() { return GetChildCount(); }
     }
 
     /// <summary>JSON reader for error bodies.</summary>
@@ -392,7 +361,6 @@ namespace App.Uploads
 
         /// <summary>Sets the JSON text.</summary>
         public void SetInput(string text) { input = text ?? ""; }
-        public void d(string text) { SetInput(text); }
 
         /// <summary>Parses the input.</summary>
         public void Parse()
@@ -400,11 +368,9 @@ namespace App.Uploads
             try { doc.LoadJson(input); }
             catch (JsonException e) { throw new ProviderException(e, 202, "Invalid JSON: " + e.Message); }
         }
-        public void En() { Parse(); }
 
         /// <summary>Moves to a path (stays put when missing).</summary>
         public void SelectPath(string path) { doc.TryMove(path); }
-        public void q(string path) { SelectPath(path); }
         public void SetXPath(string path) { SelectPath(path); }
 
         /// <summary>Value at the current path.</summary>
@@ -428,24 +394,19 @@ namespace App.Uploads
 
         /// <summary>Opens an object.</summary>
         public void BeginObject() { writer.WriteStartObject(); }
-        public void EV() { BeginObject(); }
         public void StartObject() { BeginObject(); }
 
         /// <summary>Closes an object.</summary>
         public void EndObject() { writer.WriteEndObject(); }
-        public void EJ() { EndObject(); }
 
         /// <summary>Opens an array.</summary>
         public void BeginArray() { writer.WriteStartArray(); }
-        public void ED() { BeginArray(); }
 
         /// <summary>Closes an array.</summary>
         public void EndArray() { writer.WriteEndArray(); }
-        public void Ek() { EndArray(); }
 
         /// <summary>Writes a property name.</summary>
         public void WritePropertyName(string name) { writer.WritePropertyName(name); }
-        public void l(string name) { WritePropertyName(name); }
         public void WriteName(string name) { WritePropertyName(name); }
 
         /// <summary>Writes a value with a type code: 2 string, 3 number, otherwise raw (true, false, null, JSON).</summary>
@@ -454,13 +415,11 @@ namespace App.Uploads
             if (kind == 2) writer.WriteValue(value ?? "");
             else writer.WriteRawValue(string.IsNullOrEmpty(value) ? (kind == 3 ? "0" : "null") : value);
         }
-        public void j(string value, int kind) { WriteValue(value, kind); }
 
         /// <summary>Writes a property with a type code.</summary>
         public void WriteProperty(string name, string value, int kind) { WritePropertyName(name); WriteValue(value, kind); }
 
         /// <summary>The JSON text.</summary>
         public string GetJson() { writer.Flush(); return text.ToString(); }
-        public string V() { return GetJson(); }
     }
 }

@@ -185,16 +185,16 @@ namespace App.Uploads
         /// <summary>Writes an array property.</summary>
         public void WriteNamedArray(string name, StringList items, int kind)
         {
-            resultWriter.l(name);
+            resultWriter.WritePropertyName(name);
             WriteArrayItems(name, items, kind);
         }
 
         /// <summary>Writes an array of items.</summary>
         public void WriteArrayItems(string name, StringList items, int kind)
         {
-            resultWriter.ED();
-            for (int i = 0; i < items.Size(); i++) resultWriter.j(items.ItemAt(i), kind);
-            resultWriter.Ek();
+            resultWriter.BeginArray();
+            for (int i = 0; i < items.Size(); i++) resultWriter.WriteValue(items.ItemAt(i), kind);
+            resultWriter.EndArray();
         }
     }
 }
