@@ -361,8 +361,8 @@ namespace App.Uploads
 			{
 				try
 				{
-					this.dateConverter.l(timestamp);
-					this.dateConverter.o(timestampBuffer, "yyyy-MM-ddTHH:mm:ss.xxx'Z'");
+					this.dateConverter.SetMillis(timestamp);
+					this.dateConverter.Format(timestampBuffer, "yyyy-MM-ddTHH:mm:ss.xxx'Z'");
 				}
 				catch (System.Exception)
 				{

@@ -1985,7 +1985,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         // Only 702 gets a retry, and only once. The part URL and token are fetched again and the
         // same SHA-1 in nx is reused, so the data is not hashed twice. nextPartNumber rises only
         // after a send returns, so the retry sends the same part number.
-        if (e.j() == 702) {
+        if (e.GetCode() == 702) {
           retryingPart = true;
 
           // Clears per-request state before the extra upload-URL call. retryingPart makes

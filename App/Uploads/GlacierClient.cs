@@ -135,7 +135,7 @@ namespace App.Uploads
 
 		public byte[] GetResponseBytes()
 		{
-			return Codec.cZ(responseText.GetString());
+			return Codec.ToBytes(responseText.GetString());
 		}
 
 		public string GetJobMarker()
@@ -408,12 +408,12 @@ namespace App.Uploads
 				// The raw request can be read only after TransferredRequest is turned on.
 				// Otherwise error 602 is thrown.
 				if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-				if(property.IsQuery()) return Codec.cF(ayy) + Codec.cF(ayz.ToArray());
+				if(property.IsQuery()) return Codec.FromLatin1(ayy) + Codec.FromLatin1(ayz.ToArray());
 				return "";
 			}
 			if(property.IsNamed("RawResponse") || property.IsNamed("FullResponse"))
 			{
-				if(property.IsQuery()) return GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cx(GetResponseBody());
+				if(property.IsQuery()) return GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.FromUtf8(GetResponseBody());
 				return "";
 			}
 			if(property.IsNamed("LastCanonicalRequest") && property.IsQuery())
@@ -1522,7 +1522,7 @@ namespace App.Uploads
 				default:
 					break;
 			}
-			SetBody(Codec.cZ(body.GetString()));
+			SetBody(Codec.ToBytes(body.GetString()));
 			SignatureBuilder.HashSha256Hex(body, contentHash);
 			// Only the two upload operations send the body hash as its own header. The hash is
 			// still computed for every request because signing uses it.
@@ -1675,7 +1675,7 @@ namespace App.Uploads
 			{
 				// The file is checked first, so a missing file gives error 611 with its name
 				// instead of the generic code 2801.
-				if(false == new FileReader(GetHeaderText()).C())
+				if(false == new FileReader(GetHeaderText()).Exists())
 				{
 					throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
 				}
@@ -1965,11 +1965,11 @@ namespace App.Uploads
 			isJson = IsJsonResponse();
 			if(isJson)
 			{
-				jsonReader.Parse(Codec.cx(GetResponseBody()));
+				jsonReader.Parse(Codec.FromUtf8(GetResponseBody()));
 			}
 			else if(IsXmlResponse())
 			{
-				xmlReader.Parse(Codec.cx(GetResponseBody()));
+				xmlReader.Parse(Codec.FromUtf8(GetResponseBody()));
 			}
 		}
 

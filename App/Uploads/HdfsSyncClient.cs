@@ -18,8 +18,8 @@ namespace App.Uploads
 			this.timestamp.Clear();
 			try
 			{
-				this.dateConverter.l(value);
-				this.dateConverter.o(this.timestamp, "yyyy-MM-ddTHH:mm:ss.xxx'Z'");
+				this.dateConverter.SetMillis(value);
+				this.dateConverter.Format(this.timestamp, "yyyy-MM-ddTHH:mm:ss.xxx'Z'");
 			}
 			catch (System.Exception)
 			{

@@ -91,8 +91,8 @@ namespace App.Uploads
       TempPath.Clear();
       ((TransferOptions)this).i("AlwaysFireStartTransfer=True");
       allowTransferEventOnly = false;
-      un.V("utf-8");
-      un.S("utf-8");
+      un.SetRequestCharset("utf-8");
+      un.SetResponseCharset("utf-8");
     }
     public int GetNodeSet()
     {
@@ -414,7 +414,7 @@ namespace App.Uploads
       }
       catch (System.IO.IOException e)
       {
-        throw new ProviderException(612, ProviderException.t(e));
+        throw new ProviderException(612, ProviderException.GetMessage(e));
       }
     }
     protected internal long GetUploadPosition()
@@ -534,17 +534,17 @@ namespace App.Uploads
         {
           if (EncryptionAlgorithm == 0)
           {
-            algorithm = CryptoProviderFactory.r("AES");
-            CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
-            CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
+            algorithm = CryptoProviderFactory.CreateSymmetric("AES");
+            CryptoProviderFactory.SetMode(algorithm, System.Security.Cryptography.CipherMode.CBC);
+            CryptoProviderFactory.SetPadding(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
             algorithm.FeedbackSize = 128;
             return algorithm.CreateDecryptor(key.ToBytes(), iv.ToBytes());
           }
           else if (EncryptionAlgorithm == 8)
           {
-            algorithm = CryptoProviderFactory.r("tripledes");
-            CryptoProviderFactory.n(algorithm, System.Security.Cryptography.CipherMode.CBC);
-            CryptoProviderFactory.V(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
+            algorithm = CryptoProviderFactory.CreateSymmetric("tripledes");
+            CryptoProviderFactory.SetMode(algorithm, System.Security.Cryptography.CipherMode.CBC);
+            CryptoProviderFactory.SetPadding(algorithm, System.Security.Cryptography.PaddingMode.PKCS7);
             algorithm.FeedbackSize = 64;
             return algorithm.CreateDecryptor(key.ToBytes(), iv.ToBytes());
           }
@@ -589,7 +589,7 @@ namespace App.Uploads
         }
         catch (CryptographicException e)
         {
-          throw new ProviderException(2801, ProviderException.t(e));
+          throw new ProviderException(2801, ProviderException.GetMessage(e));
         }
       }
       else throw new ProviderException(2801, "Error when creating decryptor.");
@@ -650,11 +650,11 @@ namespace App.Uploads
       {
         try
         {
-          new LocalFileHandle(GetHeaderText()).N();
+          new LocalFileHandle(GetHeaderText()).Create();
         }
         catch (System.IO.IOException e)
         {
-          throw new ProviderException(611, ProviderException.t(e));
+          throw new ProviderException(611, ProviderException.GetMessage(e));
         }
       }
     }
@@ -664,22 +664,22 @@ namespace App.Uploads
         return;
       try
       {
-        new LocalFileHandle(path).u();
+        new LocalFileHandle(path).Delete();
       }
       catch (Exception) { }
     }
 
     protected internal void LoadTempFileText(TextBuilder path)
     {
-      LocalFileHandle file = LocalFileHandle.l(TempPath.GetString());
-      string name = file.W();
+      LocalFileHandle file = LocalFileHandle.CreateTemp(TempPath.GetString());
+      string name = file.GetPath();
       path.Assign(name);
     }
 
     protected internal long GetRemoteFileSize(string path)
     {
       if (TextLength(path) > 0)
-        return new LocalFileHandle(path).x();
+        return new LocalFileHandle(path).Size();
       return 0;
     }
 
@@ -693,7 +693,7 @@ namespace App.Uploads
       if (UploadStream != null)
         return UploadStream.g.Length - UploadStream.g.Position;
       else if (Headers.GetLength() != 0)
-        return new LocalFileHandle(GetHeaderText()).x();
+        return new LocalFileHandle(GetHeaderText()).Size();
       else if (data.GetLength() != 0)
         return data.GetLength();
       return 0;
@@ -701,13 +701,13 @@ namespace App.Uploads
     protected internal void CheckLocalFileReadable()
     {
       if (Headers.GetLength() <= 0) return;
-      if (!new LocalFileHandle(GetHeaderText()).C())
+      if (!new LocalFileHandle(GetHeaderText()).Exists())
         throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
     }
     protected internal void CheckOverwriteAllowed()
     {
       if (Headers.GetLength() <= 0) return;
-      bool exists = new LocalFileHandle(GetHeaderText()).C();
+      bool exists = new LocalFileHandle(GetHeaderText()).Exists();
       // An existing file blocks the download only when it would be written from the start. A
       // resumed or partial-range download may write into the existing file.
       if ((!Overwrite && exists) && ((StartByte == 0) && (rangeApplied || Range.Length() == 0 || Range.StartsWith("0-"))))
@@ -908,8 +908,8 @@ namespace App.Uploads
           {
             fragment.Clear();
             if (fromFile)
-              throw new ProviderException(611, "Error when reading file: " + ProviderException.t(e));
-            else throw new ProviderException(612, "Error when reading stream: " + ProviderException.t(e));
+              throw new ProviderException(611, "Error when reading file: " + ProviderException.GetMessage(e));
+            else throw new ProviderException(612, "Error when reading stream: " + ProviderException.GetMessage(e));
           }
         }
       }
@@ -1039,7 +1039,7 @@ namespace App.Uploads
           }
           catch (System.Exception e)
           {
-            throw new ProviderException(612, "Error when closing stream: " + ProviderException.t(e));
+            throw new ProviderException(612, "Error when closing stream: " + ProviderException.GetMessage(e));
           }
         }
         if (fromFile)
@@ -1050,7 +1050,7 @@ namespace App.Uploads
           }
           catch (System.IO.IOException e)
           {
-            throw new ProviderException(611, "Error when closing file: " + ProviderException.t(e));
+            throw new ProviderException(611, "Error when closing file: " + ProviderException.GetMessage(e));
           }
         }
       }
@@ -1272,7 +1272,7 @@ namespace App.Uploads
 
     protected internal void SendText(String name, int code, String text, bool last)
     {
-      SendData(name, code, un.j(text), -1, last);
+      SendData(name, code, un.Encode(text), -1, last);
     }
     /// <summary>
     /// The current stream is read before the targets are detached, so a decryption stream can still
@@ -1296,10 +1296,10 @@ namespace App.Uploads
     protected internal void GetResponseText(TextBuilder text)
     {
       byte[] data = GetResponseBody();
-      if (ByteUtil.i(data, Utf8Bom))
-        text.Assign(un.p(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
+      if (ByteUtil.StartsWith(data, Utf8Bom))
+        text.Assign(un.Decode(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
       else
-        text.Assign(un.P(data));
+        text.Assign(un.Decode(data));
     }
     protected internal virtual void OnErrorResponse() { }
     protected internal void WriteTransferData(ByteBuffer data)
@@ -1344,7 +1344,7 @@ namespace App.Uploads
         // An error with a response body, other than 301 (interrupted) or 201, is written to the
         // request log and not thrown. Errors without a body are rethrown. Because PATCH and MOVE
         // were remapped to 5, only a real HEAD (3) calls OnErrorResponse.
-        if (text.Length() > 0 && error.j() != 301 && error.j() != 201)
+        if (text.Length() > 0 && error.GetCode() != 301 && error.GetCode() != 201)
         {
           WriteRequestLog(text);
         }
@@ -1366,13 +1366,13 @@ namespace App.Uploads
     void AppendRequestLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.Append((ayy != null ? Codec.cs(ayy) : "") + Codec.cs(ayz.ToArray()));
+      text.Append((ayy != null ? Codec.FromUtf8(ayy) : "") + Codec.FromUtf8(ayz.ToArray()));
     }
 
     void AppendResponseLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.Append(GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.cF(GetResponseBody()));
+      text.Append(GetStatusLine() + "\r\n" + GetRawHeaders() + "\r\n" + Codec.FromLatin1(GetResponseBody()));
     }
 
     protected internal String FindHeaderValue(String name)
@@ -1528,7 +1528,7 @@ namespace App.Uploads
 
     protected internal void SetDefaultHeader(TextBuilder header)
     {
-      header.Assign(Codec.V());
+      header.Assign(Codec.DefaultUserAgent());
     }
 
     protected internal void JoinList(StringList list, String separator, TextBuilder output)

@@ -503,16 +503,16 @@ namespace App.Uploads
 
 	public static void Sha256Latin1(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.GetString());
+		byte[] data = Codec.ToBytes(text.GetString());
 		byte[] decoded = ResponseDecoder.MR(data);
-		result.Assign(Codec.l(decoded, "ISO-8859-1"));
+		result.Assign(Codec.Decode(decoded, "ISO-8859-1"));
 	}
 
 	public static void Sha256HexString(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.GetString());
+		byte[] data = Codec.ToBytes(text.GetString());
 		byte[] encoded = ResponseDecoder.k(data, false);
-		result.Assign(Codec.l(encoded, "US-ASCII"));
+		result.Assign(Codec.Decode(encoded, "US-ASCII"));
 	}
 
 	public static void HashSha256Hex(TextBuilder text, TextBuilder result)
@@ -588,7 +588,7 @@ namespace App.Uploads
 		catch (System.IO.IOException ex)
 		{
 			// I/O errors are rethrown as ProviderException 611 with the file name.
-			throw new ProviderException(611, "Failed to read data from file '" + fileName + "': " + ProviderException.t(ex));
+			throw new ProviderException(611, "Failed to read data from file '" + fileName + "': " + ProviderException.GetMessage(ex));
 		}
 		finally
 		{
@@ -610,12 +610,12 @@ namespace App.Uploads
 	/// </summary>
 	public static void HashSha256(TextBuilder text, TextBuilder result)
 	{
-		byte[] data = Codec.cZ(text.GetString());
+		byte[] data = Codec.ToBytes(text.GetString());
 		byte[] hash = TransferOptions.G;
 
 		try
 		{
-			hash = CryptoProviderFactory.g("sha-256", data);
+			hash = CryptoProviderFactory.Hash("sha-256", data);
 		}
 		catch (System.Exception)
 		{
@@ -632,7 +632,7 @@ namespace App.Uploads
 		TextBuilder mac = new TextBuilder();
 		try
 		{
-			mac.Assign(Codec.cF(CryptoProviderFactory.m("HMACSHA256", key.ToBytes(), message.ToBytes())));
+			mac.Assign(Codec.FromLatin1(CryptoProviderFactory.Hmac("HMACSHA256", key.ToBytes(), message.ToBytes())));
 		}
 		catch (System.Exception)
 		{

@@ -1659,7 +1659,7 @@ namespace App.Uploads {
     SeekUploadStream(len);
     // d selects a base64-encoded digest, as Content-MD5 needs; otherwise a lower-case hex string,
     // as x-amz-content-sha256 needs.
-    if (d) e.Assign(Codec.cF(Codec.j(digestContext.y(), false))); else {
+    if (d) e.Assign(Codec.FromLatin1(Codec.Base64(digestContext.y(), false))); else {
      e.SetBytes(digestContext.y());
      e.ToLower();
     }
@@ -1670,7 +1670,7 @@ namespace App.Uploads {
      // The hash object is reused only for the same algorithm and reset before use; a different id
      // makes a new one.
      if (!(hashAlgorithm != null && a==hashAlgorithmId)) {
-      hashAlgorithm=RandomSource.w(GetAlgorithmName(a), 3);
+      hashAlgorithm=RandomSource.CreateHash(GetAlgorithmName(a), 3);
       hashAlgorithmId=a;
      }
      else {
@@ -1715,7 +1715,7 @@ namespace App.Uploads {
      }
     }
     if (d) {
-     e.Assign(Codec.cF(Codec.j(digest, false)));
+     e.Assign(Codec.FromLatin1(Codec.Base64(digest, false)));
     }
     else {
      e.Clear();

@@ -833,7 +833,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           // Code 211 triggers a log entry, bT on the client, and one retry of Wp. A
           // ProviderException with any other code is caught and not rethrown, so the action
           // continues.
-          if (ex.j()==211) {
+          if (ex.GetCode()==211) {
 		    FireLog(1,"Firewall changed, disconnect the current connection","Info");
             client.Disconnect();
             client.SetProxy(proxy);
@@ -850,7 +850,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         } catch (ProviderException ex) {
           // Same 211 handling as ApplyProxySettings: log, bT, then one retry. Other
           // ProviderException codes are caught and not rethrown.
-          if (ex.j()==211) {
+          if (ex.GetCode()==211) {
 		    FireLog(1,"LocalHost changed, disconnect the current connection","Info");
             client.Disconnect();
             client.SetLocalHost(this.localHost.GetString());
@@ -1615,7 +1615,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     private bool LocalFileExists(LocalFileInfo file){
       bool exists=false;
       FileReader reader=new FileReader(file.GetPath());
-      if (reader.C()) {
+      if (reader.Exists()) {
         exists=true;
       }
       return exists;
@@ -1633,22 +1633,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       TextBuilder format=new TextBuilder();
       format.Assign(dateFormat.GetString());
       if (date.Length()>0 && format.Length()>0) {
-        fV parsed=new fV(fV.H(date.GetString(),DateFormats,true));
+        fV parsed=new fV(fV.Normalize(date.GetString(),DateFormats,true));
         if (serviceProvider!=1) {
           if (date.EndsWith("Z")) {
-            int offset=parsed.N();
-            parsed.X(offset);
+            int offset=parsed.LocalOffsetMinutes();
+            parsed.ShiftTo(offset);
           }
         }
-        date.Assign(parsed.e(dateFormat.GetString()));
+        date.Assign(parsed.Format(dateFormat.GetString()));
       }
     }
     private bool MatchesMask(TextBuilder name,TextBuilder mask,bool ignoreCase){
-      return bD.N(name.GetString(),mask.GetString(),ignoreCase);
+      return bD.Matches(name.GetString(),mask.GetString(),ignoreCase);
     }
     private void SplitPath(string path,string separator,StringList result){
       result.RemoveAll();
-      string[] parts=Codec.y(path,separator);
+      string[] parts=Codec.Split(path,separator);
       for (int i=0; i<parts.Length; i++) {
         if (parts[i].Length>0) {
           result.Append(parts[i]);

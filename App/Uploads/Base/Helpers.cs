@@ -27,11 +27,9 @@ namespace App.Uploads
 
         /// <summary>The error code.</summary>
         public int GetCode() { return code; }
-        public int j() { return GetCode(); }
 
         /// <summary>Message of any exception.</summary>
         public static string GetMessage(Exception e) { return e == null ? "" : e.Message; }
-        public static string t(Exception e) { return GetMessage(e); }
 
         /// <summary>Code of a ProviderException, else 0.</summary>
         public static int GetCode(Exception e) { ProviderException p = e as ProviderException; return p == null ? 0 : p.code; }
@@ -55,17 +53,11 @@ namespace App.Uploads
             return Latin1.GetBytes(text);
         }
 
-        /// <summary>String -> bytes, one byte per character.</summary>
-        public static byte[] cZ(string text) { return ToBytes(text); }
-
         /// <summary>Bytes -> string, one character per byte.</summary>
         public static string FromLatin1(byte[] data) { return data == null ? "" : Latin1.GetString(data); }
-        public static string cF(byte[] data) { return FromLatin1(data); }
 
         /// <summary>Bytes -> string as UTF-8.</summary>
         public static string FromUtf8(byte[] data) { return data == null ? "" : Encoding.UTF8.GetString(data); }
-        public static string cs(byte[] data) { return FromUtf8(data); }
-        public static string cx(byte[] data) { return FromUtf8(data); }
 
         /// <summary>Decodes bytes with a named charset.</summary>
         public static string Decode(byte[] data, string charset)
@@ -76,7 +68,6 @@ namespace App.Uploads
             catch (ArgumentException) { encoding = Encoding.UTF8; }
             return encoding.GetString(data);
         }
-        public static string l(byte[] data, string charset) { return Decode(data, charset); }
 
         /// <summary>True when bytes are valid UTF-8.</summary>
         public static bool IsUtf8(byte[] data)
@@ -87,22 +78,18 @@ namespace App.Uploads
 
         /// <summary>True when a text holds percent escapes already (a "%XX" sequence).</summary>
         public static bool IsUrlEncoded(string text) { return text != null && Regex.IsMatch(text, "%[0-9A-Fa-f]{2}"); }
-        public static bool QL(string text) { return IsUrlEncoded(text); }
 
         /// <summary>Default User-Agent text.</summary>
         public static string DefaultUserAgent() { return "App.Uploads/1.0"; }
-        public static string V() { return DefaultUserAgent(); }
 
         /// <summary>Base64 of bytes, as bytes.</summary>
         public static byte[] Base64(byte[] data, bool lineBreaks)
         {
             return Latin1.GetBytes(Convert.ToBase64String(data, lineBreaks ? Base64FormattingOptions.InsertLineBreaks : Base64FormattingOptions.None));
         }
-        public static byte[] j(byte[] data, bool lineBreaks) { return Base64(data, lineBreaks); }
 
         /// <summary>Splits a text by a separator.</summary>
         public static string[] Split(string text, string separator) { return (text ?? "").Split(new[] { separator }, StringSplitOptions.None); }
-        public static string[] y(string text, string separator) { return Split(text, separator); }
 
         /// <summary>Lower-case hex of bytes.</summary>
         public static string ToHex(byte[] data)
@@ -133,7 +120,6 @@ namespace App.Uploads
             for (int i = 0; i < prefix.Length; i++) if (data[i] != prefix[i]) return false;
             return true;
         }
-        public static bool i(byte[] data, byte[] prefix) { return StartsWith(data, prefix); }
     }
 
     /// <summary>Decoding for the public event arguments.</summary>
@@ -153,7 +139,6 @@ namespace App.Uploads
 
         /// <summary>Creates a hash algorithm by name ("MD5", "SHA1", "SHA256"...).</summary>
         public static HashAlgorithm CreateHash(string name, int option) { return CryptoProviderFactory.CreateHash(name); }
-        public static HashAlgorithm w(string name, int option) { return CreateHash(name, option); }
     }
 
     /// <summary>Platform crypto helpers.</summary>
@@ -174,7 +159,6 @@ namespace App.Uploads
 
         /// <summary>Hashes bytes with a named algorithm.</summary>
         public static byte[] Hash(string name, byte[] data) { using (HashAlgorithm h = CreateHash(name)) return h.ComputeHash(data); }
-        public static byte[] g(string name, byte[] data) { return Hash(name, data); }
 
         /// <summary>HMAC of data with a key ("HMACSHA256", "HMACSHA1"...).</summary>
         public static byte[] Hmac(string name, byte[] key, byte[] data)
@@ -189,22 +173,18 @@ namespace App.Uploads
             }
             using (mac) return mac.ComputeHash(data);
         }
-        public static byte[] m(string name, byte[] key, byte[] data) { return Hmac(name, key, data); }
 
         /// <summary>Creates a symmetric algorithm by name ("AES", "tripledes").</summary>
         public static SymmetricAlgorithm CreateSymmetric(string name)
         {
             return string.Equals(name, "AES", StringComparison.OrdinalIgnoreCase) ? (SymmetricAlgorithm)Aes.Create() : TripleDES.Create();
         }
-        public static SymmetricAlgorithm r(string name) { return CreateSymmetric(name); }
 
         /// <summary>Sets the cipher mode.</summary>
         public static void SetMode(SymmetricAlgorithm algorithm, CipherMode mode) { algorithm.Mode = mode; }
-        public static void n(SymmetricAlgorithm algorithm, CipherMode mode) { SetMode(algorithm, mode); }
 
         /// <summary>Sets the padding.</summary>
         public static void SetPadding(SymmetricAlgorithm algorithm, PaddingMode padding) { algorithm.Padding = padding; }
-        public static void V(SymmetricAlgorithm algorithm, PaddingMode padding) { SetPadding(algorithm, padding); }
     }
 
     /// <summary>
@@ -266,7 +246,6 @@ namespace App.Uploads
 
         /// <summary>True when the file exists.</summary>
         public bool Exists() { return !string.IsNullOrEmpty(path) && File.Exists(path); }
-        public bool C() { return Exists(); }
     }
 
     /// <summary>Local file handle: exists, create, delete, size, temp file.</summary>
@@ -284,27 +263,21 @@ namespace App.Uploads
             File.WriteAllBytes(file, new byte[0]);
             return new LocalFileHandle(file);
         }
-        public static LocalFileHandle l(string directory) { return CreateTemp(directory); }
 
         /// <summary>Full path.</summary>
         public string GetPath() { return path; }
-        public string W() { return GetPath(); }
 
         /// <summary>True when the file exists.</summary>
         public bool Exists() { return File.Exists(path); }
-        public bool C() { return Exists(); }
 
         /// <summary>Creates (or truncates to) an empty file.</summary>
         public void Create() { File.WriteAllBytes(path, new byte[0]); }
-        public void N() { Create(); }
 
         /// <summary>Deletes the file.</summary>
         public void Delete() { if (File.Exists(path)) File.Delete(path); }
-        public void u() { Delete(); }
 
         /// <summary>File size in bytes.</summary>
         public long Size() { return new FileInfo(path).Length; }
-        public long x() { return Size(); }
     }
 
     /// <summary>Formats a time given in milliseconds since 1970 (UTC).</summary>
@@ -314,14 +287,12 @@ namespace App.Uploads
 
         /// <summary>Sets the time from milliseconds since 1970.</summary>
         public void SetMillis(long millis) { time = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc).AddMilliseconds(millis); }
-        public void l(long millis) { SetMillis(millis); }
 
         /// <summary>Formats into output with a pattern ("xxx" = milliseconds).</summary>
         public void Format(TextBuilder output, string pattern)
         {
             output.Assign(time.ToString(JavaDate.ToNetPattern(pattern.Replace("xxx", "SSS")), CultureInfo.InvariantCulture));
         }
-        public void o(TextBuilder output, string pattern) { Format(output, pattern); }
     }
 
     /// <summary>Parses provider time strings and formats them with a pattern.</summary>
@@ -347,19 +318,15 @@ namespace App.Uploads
             DateTimeOffset any;
             return DateTimeOffset.TryParse(date, CultureInfo.InvariantCulture, styles, out any) ? any.ToString("o") : "";
         }
-        public static string H(string date, string[] patterns, bool assumeUtc) { return Normalize(date, patterns, assumeUtc); }
 
         /// <summary>Offset of the local time zone from UTC in minutes at this time.</summary>
         public int LocalOffsetMinutes() { return (int)TimeZoneInfo.Local.GetUtcOffset(time.UtcDateTime).TotalMinutes; }
-        public int N() { return LocalOffsetMinutes(); }
 
         /// <summary>Moves the time to a zone offset given in minutes.</summary>
         public void ShiftTo(int minutes) { time = time.ToOffset(TimeSpan.FromMinutes(minutes)); }
-        public void X(int minutes) { ShiftTo(minutes); }
 
         /// <summary>Formats with a Java-style pattern.</summary>
         public string Format(string pattern) { return time.ToString(JavaDate.ToNetPattern(pattern), CultureInfo.InvariantCulture); }
-        public string e(string pattern) { return Format(pattern); }
     }
 
     /// <summary>Java date pattern letters in .NET form.</summary>
@@ -399,7 +366,6 @@ namespace App.Uploads
             string regex = "^" + Regex.Escape(mask).Replace("\\*", ".*").Replace("\\?", ".") + "$";
             return Regex.IsMatch(name ?? "", regex, ignoreCase ? RegexOptions.IgnoreCase | RegexOptions.Singleline : RegexOptions.Singleline);
         }
-        public bool N(string name, string mask, bool ignoreCase) { return Matches(name, mask, ignoreCase); }
     }
 
     /// <summary>Request and response charsets.</summary>
@@ -410,23 +376,18 @@ namespace App.Uploads
 
         /// <summary>Sets the request charset.</summary>
         public void SetRequestCharset(string charset) { requestEncoding = Encoding.GetEncoding(charset); }
-        public void V(string charset) { SetRequestCharset(charset); }
 
         /// <summary>Sets the response charset.</summary>
         public void SetResponseCharset(string charset) { responseEncoding = Encoding.GetEncoding(charset); }
-        public void S(string charset) { SetResponseCharset(charset); }
 
         /// <summary>Encodes request text.</summary>
         public byte[] Encode(string text) { return requestEncoding.GetBytes(text ?? ""); }
-        public byte[] j(string text) { return Encode(text); }
 
         /// <summary>Decodes response bytes.</summary>
         public string Decode(byte[] data) { return data == null ? "" : responseEncoding.GetString(data); }
-        public string P(byte[] data) { return Decode(data); }
 
         /// <summary>Decodes a range of response bytes.</summary>
         public string Decode(byte[] data, int offset, int count) { return responseEncoding.GetString(data, offset, count); }
-        public string p(byte[] data, int offset, int count) { return Decode(data, offset, count); }
     }
 
     /// <summary>The byte count of one transfer direction.</summary>
