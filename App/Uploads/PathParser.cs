@@ -447,36 +447,36 @@ namespace App.Uploads
       EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
       if (encrypt)
       {
-        ((CryptoSettings)context).N(true);
-        context.o(target);
+        ((CryptoSettings)context).SetOverwrite(true);
+        context.SetOutputFile(target);
         if (stream != null)
         {
-          context.SC(Tx());
-          context.Sk(stream);
+          context.SetCloseStream(Tx());
+          context.SetInputStream(stream);
         }
         else if (data != null && data.GetLength() > 0)
         {
-          context.q(data.ToArray());
+          context.SetInputData(data.ToArray());
         }
         else
         {
-          context.d(GetHeaderText());
+          context.SetInputFile(GetHeaderText());
         }
       }
       else
       {
-        context.d(target);
+        context.SetInputFile(target);
         if (TextLength(GetHeaderText()) > 0)
         {
-          ((CryptoSettings)context).N(GetOverwrite());
-          context.o(GetHeaderText());
+          ((CryptoSettings)context).SetOverwrite(GetOverwrite());
+          context.SetOutputFile(GetHeaderText());
         }
       }
-      context.N(EncryptionAlgorithm);
+      context.SetAlgorithm(EncryptionAlgorithm);
       // When LocalFile is set it is used in place of the hex EncryptionKey and EncryptionIV.
       if (LocalFile.Length() > 0)
       {
-        context.r(LocalFile.GetString());
+        context.SetPassword(LocalFile.GetString());
       }
       else
       {
@@ -484,19 +484,19 @@ namespace App.Uploads
         TextBuilder key = new TextBuilder();
         DecodeHex(EncryptionIV.ToBytes(), iv);
         DecodeHex(EncryptionKey.ToBytes(), key);
-        context.H(iv.ToBytes());
-        context.S(key.ToBytes());
+        context.SetIV(iv.ToBytes());
+        context.SetKey(key.ToBytes());
       }
       if (encrypt)
       {
-        ((CryptoSettings)context).k();
+        ((CryptoSettings)context).Encrypt();
       }
       else
       {
-        context.r();
+        context.Decrypt();
         if (TextLength(GetHeaderText()) == 0)
         {
-          data.Set(context.g());
+          data.Set(context.GetOutputData());
         }
       }
     }
@@ -613,13 +613,13 @@ namespace App.Uploads
       else
       {
         EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
-        context.N(EncryptionAlgorithm);
-        keyBytes = new byte[((CryptoSettings)context).j() / 8];
-        ivBytes = new byte[context.Sd(context.a())];
-        derivation.b(LocalFile.GetString());
+        context.SetAlgorithm(EncryptionAlgorithm);
+        keyBytes = new byte[((CryptoSettings)context).GetKeySize() / 8];
+        ivBytes = new byte[context.GetIvSize(context.GetAlgorithmName())];
+        derivation.SetPassword(LocalFile.GetString());
         try
         {
-          derivation.L(10, keyBytes, ivBytes, false);
+          derivation.Derive(10, keyBytes, ivBytes, false);
           key.SetBytes(keyBytes);
           iv.SetBytes(ivBytes);
         }catch (System.Exception)
@@ -631,17 +631,17 @@ namespace App.Uploads
     protected internal void DecodeHex(byte[] data, TextBuilder output)
     {
       ResponseDecoder decoder = new ResponseDecoder(null, ((TransferOptions)this).k);
-      decoder.t(false);
-      decoder.b(data);
-      decoder.j(8);
+      decoder.SetEncode(false);
+      decoder.SetInput(data);
+      decoder.SetFormat(8);
       try
       {
-        decoder.y();
+        decoder.Run();
       }catch (ProviderException)
       {
         output.SetBytes(TransferOptions.G);
       }
-      output.SetBytes(decoder.b());
+      output.SetBytes(decoder.GetOutput());
     }
 
     protected internal void EnsureLocalFileExists()

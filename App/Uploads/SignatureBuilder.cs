@@ -504,14 +504,14 @@ namespace App.Uploads
 	public static void Sha256Latin1(TextBuilder text, TextBuilder result)
 	{
 		byte[] data = Codec.ToBytes(text.GetString());
-		byte[] decoded = ResponseDecoder.MR(data);
+		byte[] decoded = ResponseDecoder.HexDecode(data);
 		result.Assign(Codec.Decode(decoded, "ISO-8859-1"));
 	}
 
 	public static void Sha256HexString(TextBuilder text, TextBuilder result)
 	{
 		byte[] data = Codec.ToBytes(text.GetString());
-		byte[] encoded = ResponseDecoder.k(data, false);
+		byte[] encoded = ResponseDecoder.HexEncode(data, false);
 		result.Assign(Codec.Decode(encoded, "US-ASCII"));
 	}
 

@@ -425,7 +425,6 @@ namespace App.Uploads
 
         /// <summary>Sets the password.</summary>
         public void SetPassword(string value) { password = Encoding.UTF8.GetBytes(value ?? ""); }
-        public void b(string value) { SetPassword(value); }
 
         /// <summary>Fills key and iv; each round hashes the previous digest and the password iterations times.</summary>
         public void Derive(int iterations, byte[] key, byte[] iv, bool unused)
@@ -449,7 +448,6 @@ namespace App.Uploads
             Array.Copy(output, key, key.Length);
             Array.Copy(output, key.Length, iv, 0, iv.Length);
         }
-        public void L(int iterations, byte[] key, byte[] iv, bool unused) { Derive(iterations, key, iv, unused); }
     }
 
     /// <summary>Settings shared by the encryption components.</summary>
@@ -460,15 +458,12 @@ namespace App.Uploads
 
         /// <summary>Sets whether an existing output file is replaced.</summary>
         public void SetOverwrite(bool value) { overwrite = value; }
-        public void N(bool value) { SetOverwrite(value); }
 
         /// <summary>Key size in bits of the chosen algorithm.</summary>
         public abstract int GetKeySize();
-        public int j() { return GetKeySize(); }
 
         /// <summary>Encrypts the input.</summary>
         public abstract void Encrypt();
-        public void k() { Encrypt(); }
     }
 
     /// <summary>
@@ -496,66 +491,53 @@ namespace App.Uploads
             if (value < 0 || value > 12) throw new ProviderException(202, "Invalid encryption algorithm.");
             algorithm = value;
         }
-        public void N(int value) { SetAlgorithm(value); }
 
         /// <summary>Name of the chosen algorithm.</summary>
         public string GetAlgorithmName() { return CipherSuite.Name(algorithm); }
-        public string a() { return GetAlgorithmName(); }
 
         /// <summary>IV size in bytes of a named algorithm.</summary>
         public int GetIvSize(string name) { return CipherSuite.IvSize(name); }
-        public int Sd(string name) { return GetIvSize(name); }
 
         public override int GetKeySize() { return CipherSuite.KeySize(algorithm); }
 
         /// <summary>Sets the IV bytes.</summary>
         public void SetIV(byte[] value) { iv = value ?? new byte[0]; }
-        public void H(byte[] value) { SetIV(value); }
 
         /// <summary>Sets the key bytes.</summary>
         public void SetKey(byte[] value) { key = value ?? new byte[0]; }
-        public void S(byte[] value) { SetKey(value); }
 
         /// <summary>Derives key and IV from a password.</summary>
         public void SetPassword(string password)
         {
             KeyDerivation derivation = new KeyDerivation();
-            derivation.b(password);
+            derivation.SetPassword(password);
             key = new byte[GetKeySize() / 8];
             iv = new byte[GetIvSize(GetAlgorithmName())];
-            derivation.L(Iterations, key, iv, false);
+            derivation.Derive(Iterations, key, iv, false);
         }
-        public void r(string password) { SetPassword(password); }
 
         /// <summary>Closes the input stream after use.</summary>
         public void SetCloseStream(bool value) { closeStream = value; }
-        public void SC(bool value) { SetCloseStream(value); }
 
         /// <summary>Input stream.</summary>
         public void SetInputStream(TransferStream value) { inputStream = value; }
-        public void Sk(TransferStream value) { SetInputStream(value); }
 
         /// <summary>Input bytes.</summary>
         public void SetInputData(byte[] value) { inputData = value; }
-        public void q(byte[] value) { SetInputData(value); }
 
         /// <summary>Input file.</summary>
         public void SetInputFile(string path) { inputFile = path ?? ""; }
-        public void d(string path) { SetInputFile(path); }
 
         /// <summary>Output file ("" = memory).</summary>
         public void SetOutputFile(string path) { outputFile = path ?? ""; }
-        public void o(string path) { SetOutputFile(path); }
 
         /// <summary>Output bytes (when no output file is set).</summary>
         public byte[] GetOutputData() { return outputData; }
-        public byte[] g() { return GetOutputData(); }
 
         public override void Encrypt() { Run(true); }
 
         /// <summary>Decrypts the input.</summary>
         public void Decrypt() { Run(false); }
-        public void r() { Decrypt(); }
 
         private void Run(bool encrypt)
         {
@@ -600,19 +582,15 @@ namespace App.Uploads
 
         /// <summary>True to encode, false to decode.</summary>
         public void SetEncode(bool value) { encode = value; }
-        public void t(bool value) { SetEncode(value); }
 
         /// <summary>Format: 8 hex, otherwise base64.</summary>
         public void SetFormat(int value) { format = value; }
-        public void j(int value) { SetFormat(value); }
 
         /// <summary>Input bytes.</summary>
         public void SetInput(byte[] value) { input = value ?? new byte[0]; }
-        public void b(byte[] value) { SetInput(value); }
 
         /// <summary>Output bytes.</summary>
         public byte[] GetOutput() { return output; }
-        public byte[] b() { return GetOutput(); }
 
         /// <summary>Runs the coding; bad input throws ProviderException.</summary>
         public void Run()
@@ -628,11 +606,9 @@ namespace App.Uploads
                 throw new ProviderException(e, 202, "Invalid encoded data.");
             }
         }
-        public void y() { Run(); }
 
         /// <summary>Hex text bytes -> bytes.</summary>
         public static byte[] HexDecode(byte[] hex) { return Codec.FromHex(Encoding.ASCII.GetString(hex)); }
-        public static byte[] MR(byte[] hex) { return HexDecode(hex); }
 
         /// <summary>Bytes -> hex text bytes.</summary>
         public static byte[] HexEncode(byte[] data, bool upperCase)
@@ -640,6 +616,5 @@ namespace App.Uploads
             string hex = Codec.ToHex(data);
             return Encoding.ASCII.GetBytes(upperCase ? hex.ToUpperInvariant() : hex);
         }
-        public static byte[] k(byte[] data, bool upperCase) { return HexEncode(data, upperCase); }
     }
 }
