@@ -992,18 +992,18 @@ namespace App.Uploads {
      }
      AddObjectHeaders();
     }
-    doc.M("<ComposeRequest>");
+    doc.Assign("<ComposeRequest>");
     for(int i=0;i<ComposeObjects().Size();i++) {
      TEntry item=(TEntry) ComposeObjects().ItemAt(i);
      if (provider==2) {
-      doc.M("<Component><Name>%s</Name></Component>", item.GetKey());
+      doc.AppendFormat("<Component><Name>%s</Name></Component>", item.GetKey());
      }
      else {
-      doc.M("<Component><Key>%s</Key></Component>", item.GetKey());
+      doc.AppendFormat("<Component><Key>%s</Key></Component>", item.GetKey());
      }
     }
-    doc.g("</ComposeRequest>");
-    SendText(url.GetString(), 5, doc.a());
+    doc.Append("</ComposeRequest>");
+    SendText(url.GetString(), 5, doc.GetText());
    }
     public void CopyObject (string a, string b, string c) {
     RequireBucket();

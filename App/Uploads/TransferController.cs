@@ -123,7 +123,7 @@ namespace App.Uploads {
       linodeClient=null;
       sessionClient=null;
       objectStorageClient=null;
-      settings.H();
+      settings.Clear();
       localPath.Clear();
       // Default output pattern for listing times. An empty DateFormat makes FormatDate leave
       // provider times unchanged.
@@ -370,7 +370,7 @@ namespace App.Uploads {
         if (serviceProvider!=3) throw new ProviderException(601,"NormalizedFileName can only be used with the GoogleDrive provider.");
         int index=property.GetIndex();
         if (index >= 0 && index < dirList.Size()) {
-          return ((DirListItem)dirList.ItemAt(index)).W();
+          return ((DirListItem)dirList.ItemAt(index)).GetFileId();
         }
         return "";
       }
@@ -504,8 +504,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           s3Client.SetSslProvider(sslProvider);
           s3Client.SetSslCert(sslSettings);
           remoteInfo=s3Client.GetServerCert();
-          s3Client.SetAccessKey(settings.e());
-          s3Client.SetSessionToken(settings.UG());
+          s3Client.SetAccessKey(settings.getAccessKey());
+          s3Client.SetSessionToken(settings.getSecretKey());
           s3Client.SetEncryptionAlgorithm(timeout);
           s3Client.SetLocalFile(accessKey.GetString());
           s3Client.SetEncryptionIV(encryptionIv.GetString());
@@ -527,8 +527,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureBlobClient.SetSslProvider(sslProvider);
           azureBlobClient.SetSslCert(sslSettings);
           remoteInfo=azureBlobClient.GetServerCert();
-          azureBlobClient.SetAccessKey(settings.e());
-          azureBlobClient.SetAccountName(settings.i());
+          azureBlobClient.SetAccessKey(settings.getAccessKey());
+          azureBlobClient.SetAccountName(settings.getAccount());
           ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
           ((PathParser)azureBlobClient).SetLocalFile(accessKey.GetString());
           azureBlobClient.SetEncryptionIV(encryptionIv.GetString());
@@ -551,8 +551,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureFileClient.SetSslProvider(sslProvider);
           azureFileClient.SetSslCert(sslSettings);
           remoteInfo=azureFileClient.GetServerCert();
-          ((FileStoreBase)azureFileClient).o(settings.e());
-          azureFileClient.k(settings.i());
+          ((FileStoreBase)azureFileClient).o(settings.getAccessKey());
+          azureFileClient.k(settings.getAccount());
           azureFileClient.SetEncryptionAlgorithm(timeout);
           azureFileClient.SetLocalFile(accessKey.GetString());
           ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
@@ -574,8 +574,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.SetSslProvider(sslProvider);
           b2Client.SetSslCert(sslSettings);
           remoteInfo=b2Client.GetServerCert();
-          ((B2Client)b2Client).SetApplicationKeyId(settings.m());
-          b2Client.SetApplicationKey(settings.V());
+          ((B2Client)b2Client).SetApplicationKeyId(settings.getApplicationKeyId());
+          b2Client.SetApplicationKey(settings.getApplicationKey());
           b2Client.SetEncryptionAlgorithm(timeout);
           b2Client.SetLocalFile(accessKey.GetString());
           b2Client.SetEncryptionIV(encryptionIv.GetString());
@@ -619,8 +619,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           digitalOceanClient.SetSslProvider(sslProvider);
           digitalOceanClient.SetSslCert(sslSettings);
           remoteInfo=digitalOceanClient.GetServerCert();
-          digitalOceanClient.SetAccessKey(settings.e());
-          digitalOceanClient.SetSessionToken(settings.UG());
+          digitalOceanClient.SetAccessKey(settings.getAccessKey());
+          digitalOceanClient.SetSessionToken(settings.getSecretKey());
           digitalOceanClient.SetEncryptionAlgorithm(timeout);
           digitalOceanClient.SetLocalFile(accessKey.GetString());
           digitalOceanClient.SetEncryptionIV(encryptionIv.GetString());
@@ -686,9 +686,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetSslProvider(sslProvider);
           googleStorageClient.SetSslCert(sslSettings);
           remoteInfo=googleStorageClient.GetServerCert();
-          googleStorageClient.SetAccessKey(settings.e());
+          googleStorageClient.SetAccessKey(settings.getAccessKey());
           googleStorageClient.SetSecretKeyBuffer(localPath.GetString());
-          googleStorageClient.SetSessionToken(settings.UG());
+          googleStorageClient.SetSessionToken(settings.getSecretKey());
           googleStorageClient.SetEncryptionAlgorithm(timeout);
           ((PathParser)googleStorageClient).SetLocalFile(accessKey.GetString());
           googleStorageClient.SetEncryptionIV(encryptionIv.GetString());
@@ -696,7 +696,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(googleStorageClient);
           googleStorageClient.SetHeaders(localFile);
-          googleStorageClient.SetResponseCacheControl(settings.W());
+          googleStorageClient.SetResponseCacheControl(settings.getProjectId());
           googleStorageClient.SetStartByte(startByte);
           googleStorageClient.SetTimeout(d());
           break;
@@ -711,7 +711,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetSslProvider(sslProvider);
           hdfsClient.SetSslCert(sslSettings);
           remoteInfo=hdfsClient.GetServerCert();
-          hdfsClient.SetAuthMechanism(settings.b());
+          hdfsClient.SetAuthMechanism(settings.getAuthMechanism());
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.GetString());
           hdfsClient.SetEncryptionAlgorithm(timeout);
           hdfsClient.SetLocalFile(accessKey.GetString());
@@ -720,10 +720,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetOverwrite(overwrite);
           ApplyLocalHost(hdfsClient);
           hdfsClient.SetHeaders(localFile);
-          hdfsClient.SetGroup(settings.r());
+          hdfsClient.SetGroup(settings.getPassword());
           hdfsClient.SetStartByte(startByte);
-          hdfsClient.SetBasePath(settings.f());
-          ((HdfsClientCore)hdfsClient).SetAuthUser(settings.UU());
+          hdfsClient.SetBasePath(settings.getHadoopURL());
+          ((HdfsClientCore)hdfsClient).SetAuthUser(settings.getUser());
           hdfsClient.SetTimeout(d());
           break;
         case 13:
@@ -737,8 +737,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ibmClient.SetSslProvider(sslProvider);
           ibmClient.SetSslCert(sslSettings);
           remoteInfo=ibmClient.GetServerCert();
-          ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.e());
-          ibmClient.SetSessionToken(settings.UG());
+          ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.getAccessKey());
+          ibmClient.SetSessionToken(settings.getSecretKey());
           ibmClient.SetEncryptionAlgorithm(timeout);
           ibmClient.SetLocalFile(accessKey.GetString());
           ibmClient.SetEncryptionIV(encryptionIv.GetString());
@@ -760,8 +760,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.SetSslProvider(sslProvider);
           linodeClient.SetSslCert(sslSettings);
           remoteInfo=linodeClient.GetServerCert();
-          linodeClient.SetAccessKey(settings.e());
-          linodeClient.SetSessionToken(settings.UG());
+          linodeClient.SetAccessKey(settings.getAccessKey());
+          linodeClient.SetSessionToken(settings.getSecretKey());
           linodeClient.SetEncryptionAlgorithm(timeout);
           linodeClient.SetLocalFile(accessKey.GetString());
           linodeClient.SetEncryptionIV(encryptionIv.GetString());
@@ -805,8 +805,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           objectStorageClient.SetSslProvider(sslProvider);
           objectStorageClient.SetSslCert(sslSettings);
           remoteInfo=objectStorageClient.GetServerCert();
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.e());
-          objectStorageClient.SetSessionToken(settings.UG());
+          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.getAccessKey());
+          objectStorageClient.SetSessionToken(settings.getSecretKey());
           objectStorageClient.SetEncryptionAlgorithm(timeout);
           objectStorageClient.SetLocalFile(accessKey.GetString());
           objectStorageClient.SetEncryptionIV(encryptionIv.GetString());

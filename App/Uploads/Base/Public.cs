@@ -51,7 +51,6 @@ namespace App.Uploads
 
         /// <summary>The provider's own id or normalized name of the item.</summary>
         public string GetFileId() { return fileId; }
-        public string W() { return GetFileId(); }
 
         /// <summary>A copy of this entry.</summary>
         public object Clone() { return MemberwiseClone(); }
@@ -66,52 +65,42 @@ namespace App.Uploads
 
         /// <summary>Access key.</summary>
         public string getAccessKey() { return accessKey; }
-        public string e() { return getAccessKey(); }
         public void setAccessKey(string value) { accessKey = value ?? ""; }
 
         /// <summary>Account name.</summary>
         public string getAccount() { return account; }
-        public string i() { return getAccount(); }
         public void setAccount(string value) { account = value ?? ""; }
 
         /// <summary>Application key.</summary>
         public string getApplicationKey() { return applicationKey; }
-        public string V() { return getApplicationKey(); }
         public void setApplicationKey(string value) { applicationKey = value ?? ""; }
 
         /// <summary>Application key id.</summary>
         public string getApplicationKeyId() { return applicationKeyId; }
-        public string m() { return getApplicationKeyId(); }
         public void setApplicationKeyId(string value) { applicationKeyId = value ?? ""; }
 
         /// <summary>Auth mechanism (HDFS).</summary>
         public int getAuthMechanism() { return authMechanism; }
-        public int b() { return getAuthMechanism(); }
         public void setAuthMechanism(int value) { authMechanism = value; }
 
         /// <summary>HDFS URL.</summary>
         public string getHadoopURL() { return hadoopUrl; }
-        public string f() { return getHadoopURL(); }
         public void setHadoopURL(string value) { hadoopUrl = value ?? ""; }
 
         /// <summary>Password.</summary>
         public string getPassword() { return password; }
-        public string r() { return getPassword(); }
         public void setPassword(string value) { password = value ?? ""; }
 
         /// <summary>Project id.</summary>
         public string getProjectId() { return projectId; }
-        public string W() { return getProjectId(); }
         public void setProjectId(string value) { projectId = value ?? ""; }
 
         /// <summary>Secret key.</summary>
         public string getSecretKey() { return secretKey; }
-        public string UG() { return getSecretKey(); }
         public void setSecretKey(string value) { secretKey = value ?? ""; }
 
         /// <summary>User.</summary>
         public string getUser() { return user; }
-        public string UU() { return getUser(); }
         public void setUser(string value) { user = value ?? ""; }
 
         /// <summary>Clears all settings.</summary>
@@ -120,7 +109,6 @@ namespace App.Uploads
             accessKey = account = applicationKey = applicationKeyId = hadoopUrl = password = projectId = secretKey = user = "";
             authMechanism = 0;
         }
-        public void H() { Clear(); }
 
         /// <summary>A copy of these settings.</summary>
         public object Clone() { return MemberwiseClone(); }
@@ -168,19 +156,15 @@ namespace App.Uploads
 
         /// <summary>Replaces the text.</summary>
         public void Assign(string value) { text.Assign(value); }
-        public void M(string value) { Assign(value); }
 
         /// <summary>Appends formatted text (%s).</summary>
         public void AppendFormat(string format, string arg) { text.AppendFormat(format, arg); }
-        public void M(string format, string arg) { AppendFormat(format, arg); }
 
         /// <summary>Appends text.</summary>
         public void Append(string value) { text.Append(value); }
-        public void g(string value) { Append(value); }
 
         /// <summary>The text.</summary>
         public string GetText() { return text.GetString(); }
-        public string a() { return GetText(); }
     }
 }
 
