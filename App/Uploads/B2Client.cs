@@ -88,7 +88,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     fileData.Clear();
     startFileName.Clear();
     files.Clear();
-    hashContext.j();
+    hashContext.Reset();
     ifRevision.Clear();
 
     fileMetadata.Clear();
@@ -1295,10 +1295,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void ComputeSha1(String filePath, ByteBuffer sourceStream, TextBuilder result) {
-    hashContext.j();
-    hashContext.k(UsePlatformHash);
-    hashContext.i(0);
-    hashContext.i("CloseInputStreamAfterProcessing=False");
+    hashContext.Reset();
+    hashContext.SetUsePlatformHash(UsePlatformHash);
+    hashContext.Configure(0);
+    hashContext.Configure("CloseInputStreamAfterProcessing=False");
 
     long sourceStreamLength = -1;
     
@@ -1306,37 +1306,37 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // stored file data.
     bool nfv = sourceStream == null;
     if (!nfv) {
-      hashContext.N(sourceStream.ToArray());
+      hashContext.SetInputData(sourceStream.ToArray());
     }
     else {
       nfv = TextLength(filePath) <= 0;
       if (!nfv) {
-        hashContext.S(filePath);
+        hashContext.SetInputFile(filePath);
       }
       else {
         nfv = UploadStream == null;
         if (!nfv) {
           sourceStreamLength = GetUploadPosition();
-          hashContext.o(UploadStream);
+          hashContext.SetInputStream(UploadStream);
         }
         else {
           nfv = Headers.GetLength() <= 0;
           if (!nfv) {
-            hashContext.S(GetHeaderText());
+            hashContext.SetInputFile(GetHeaderText());
           }
           else {
-            hashContext.N(fileData.ToArray());
+            hashContext.SetInputData(fileData.ToArray());
           }
         }
       }
     }
 
-    hashContext.C();
+    hashContext.Compute();
 
     // Passes the stream length, -1 unless the base input stream was hashed.
     base.SeekUploadStream(sourceStreamLength);
 
-    result.SetBytes(hashContext.y());
+    result.SetBytes(hashContext.GetResult());
     result.ToLower();
   }
   

@@ -170,7 +170,7 @@ namespace App.Uploads {
     customHttpMethodBuffer.Clear(); 
     etagBuffer.Clear(); 
     secretKeyBuffer.Clear(); 
-    digestContext.j();
+    digestContext.Reset();
     ifMatchBuffer.Clear(); 
     contentBuffer.Clear(); 
     prefixBuffer.Clear(); 
@@ -1633,37 +1633,37 @@ namespace App.Uploads {
      ComputeLocalDigest(a, b, c, d, e);
      return;
     }
-    digestContext.j();
-    digestContext.k(base.UsePlatformHash);
-    digestContext.i(a);
-    digestContext.u(!d);
-    digestContext.i("CloseInputStreamAfterProcessing=False");
+    digestContext.Reset();
+    digestContext.SetUsePlatformHash(base.UsePlatformHash);
+    digestContext.Configure(a);
+    digestContext.SetHexOutput(!d);
+    digestContext.Configure("CloseInputStreamAfterProcessing=False");
     long len=-1;
     if (c!=null) {
-     digestContext.N(c.ToArray());
+     digestContext.SetInputData(c.ToArray());
     }
     else if (TextLength(b)>0) {
-     digestContext.S(b);
+     digestContext.SetInputFile(b);
     }
     else if (UploadStream!=null) {
      len=base.GetUploadPosition();
-     digestContext.o(UploadStream);
+     digestContext.SetInputStream(UploadStream);
     }
     else if (base.Headers.GetLength()>0) {
-     digestContext.S(base.GetHeaderText());
+     digestContext.SetInputFile(base.GetHeaderText());
     }
     else {
-     digestContext.N(contentBuffer.ToArray());
+     digestContext.SetInputData(contentBuffer.ToArray());
     }
-    digestContext.C();
+    digestContext.Compute();
     SeekUploadStream(len);
     // d selects a base64-encoded digest, as Content-MD5 needs; otherwise a lower-case hex string,
     // as x-amz-content-sha256 needs.
-    if (d) e.Assign(Codec.FromLatin1(Codec.Base64(digestContext.y(), false))); else {
-     e.SetBytes(digestContext.y());
+    if (d) e.Assign(Codec.FromLatin1(Codec.Base64(digestContext.GetResult(), false))); else {
+     e.SetBytes(digestContext.GetResult());
      e.ToLower();
     }
-    digestContext.j();
+    digestContext.Reset();
    }
    private void ComputeLocalDigest(int a, string b, ByteBuffer c, bool d, TextBuilder e) {
     try {

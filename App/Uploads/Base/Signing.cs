@@ -25,11 +25,9 @@ namespace App.Uploads
 
         /// <summary>Resets inputs and options (hex output, stream closed after use).</summary>
         public void Reset() { algorithm = 2; hex = true; closeInput = true; data = null; file = ""; stream = null; result = new byte[0]; }
-        public void j() { Reset(); }
 
         /// <summary>Platform-hash flag (the platform providers are always used here).</summary>
         public void SetUsePlatformHash(bool value) { }
-        public void k(bool value) { SetUsePlatformHash(value); }
 
         /// <summary>Sets the algorithm id (0 SHA-1, 1 SHA-224, 2 SHA-256, 3 SHA-384, 4 SHA-512, 7 MD5) or a "Name=Value" option.</summary>
         public void Configure(object option)
@@ -39,23 +37,18 @@ namespace App.Uploads
             ConfigProperty p = new ConfigProperty(text);
             if (p.IsNamed("CloseInputStreamAfterProcessing")) closeInput = p.GetBoolValue();
         }
-        public void i(object option) { Configure(option); }
 
         /// <summary>Hex (true) or raw (false) output.</summary>
         public void SetHexOutput(bool value) { hex = value; }
-        public void u(bool value) { SetHexOutput(value); }
 
         /// <summary>Input bytes.</summary>
         public void SetInputData(byte[] value) { data = value; file = ""; stream = null; }
-        public void N(byte[] value) { SetInputData(value); }
 
         /// <summary>Input file.</summary>
         public void SetInputFile(string path) { file = path ?? ""; data = null; stream = null; }
-        public void S(string path) { SetInputFile(path); }
 
         /// <summary>Input stream (read from its current position).</summary>
         public void SetInputStream(TransferStream value) { stream = value; data = null; file = ""; }
-        public void o(TransferStream value) { SetInputStream(value); }
 
         /// <summary>Computes the digest.</summary>
         public void Compute()
@@ -70,11 +63,9 @@ namespace App.Uploads
                 result = hex ? Encoding.ASCII.GetBytes(Codec.ToHex(digest)) : digest;
             }
         }
-        public void C() { Compute(); }
 
         /// <summary>The digest (hex text bytes in hex mode).</summary>
         public byte[] GetResult() { return result; }
-        public byte[] y() { return GetResult(); }
 
         private HashAlgorithm Create()
         {
