@@ -1262,7 +1262,7 @@ namespace App.Uploads
 
 				byte[] buffer = new byte[65536];
 				int count;
-				while((count = stream.cJ(buffer)) > 0)
+				while((count = stream.ReadFully(buffer)) > 0)
 				{
 					output.AppendBytes(buffer, count);
 				}
@@ -1277,7 +1277,7 @@ namespace App.Uploads
 				{
 					try
 					{
-						stream.s();
+						stream.Close();
 					}
 					catch(Exception)
 					{

@@ -421,7 +421,7 @@ namespace App.Uploads
     {
       if (UploadStream == null)
         return -1;
-      if (!UploadStream.I()) throw new ProviderException(612, "Upload stream must support seeking.");
+      if (!UploadStream.CanSeekStream()) throw new ProviderException(612, "Upload stream must support seeking.");
       return UploadStream.g.Position;
     }
 
@@ -511,7 +511,7 @@ namespace App.Uploads
       {
         try
         {
-          stream.F();
+          stream.Finish();
         }
         catch (Exception e)
         {
@@ -902,7 +902,7 @@ namespace App.Uploads
         {
           try
           {
-            remaining -= source.w(fragment.GetStorage(), length - remaining, remaining);
+            remaining -= source.Read(fragment.GetStorage(), length - remaining, remaining);
           }
           catch (System.IO.IOException e)
           {
@@ -954,7 +954,7 @@ namespace App.Uploads
           {
             file = new ReadStream(fileName);
             if (StartByte > 0)
-              file.Z(StartByte);
+              file.SeekTo(StartByte);
           }
           catch (System.Exception)
           {
@@ -962,7 +962,7 @@ namespace App.Uploads
             {
               try
               {
-                file.s();
+                file.Close();
               }
               catch (System.IO.IOException) { }
             }
@@ -974,7 +974,7 @@ namespace App.Uploads
         {
           try
           {
-            UploadStream.Z(StartByte);
+            UploadStream.SeekTo(StartByte);
           }
           catch (Exception)
           {
@@ -1016,7 +1016,7 @@ namespace App.Uploads
             {
               try
               {
-                file.s();
+                file.Close();
               }
               catch (System.IO.IOException) { }
             }
@@ -1035,7 +1035,7 @@ namespace App.Uploads
         {
           try
           {
-            UploadStream.s();
+            UploadStream.Close();
           }
           catch (System.Exception e)
           {
@@ -1046,7 +1046,7 @@ namespace App.Uploads
         {
           try
           {
-            file.s();
+            file.Close();
           }
           catch (System.IO.IOException e)
           {

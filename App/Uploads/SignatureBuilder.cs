@@ -580,7 +580,7 @@ namespace App.Uploads
 			// The file is read in chunks of 1 MiB (1048576 bytes).
 			byte[] buffer = new byte[1048576];
 			int read = 0;
-			while ((read = stream.cJ(buffer)) > 0)
+			while ((read = stream.ReadFully(buffer)) > 0)
 			{
 				content.AppendBytes(buffer, read);
 			}
@@ -596,7 +596,7 @@ namespace App.Uploads
 			{
 				try
 				{
-					stream.s();
+					stream.Close();
 				}
 				catch (System.Exception)
 				{

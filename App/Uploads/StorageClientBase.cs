@@ -1709,7 +1709,7 @@ namespace App.Uploads {
     finally {
      if (stream!=null) {
       try {
-       stream.s();
+       stream.Close();
       }
       catch(System.Exception) { }
      }

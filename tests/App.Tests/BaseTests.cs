@@ -94,7 +94,7 @@ namespace AppTests
                 TransferStream decrypting = new DecryptionStream(new TransferStream(target), client.CreateDecryptor());
                 byte[] cipher = File.ReadAllBytes(file);
                 decrypting.Write(cipher, 0, cipher.Length);
-                decrypting.F();
+                decrypting.Finish();
                 Assert.Equal("seventeen bytes!! and more", Encoding.UTF8.GetString(target.ToArray()));
             }
             finally

@@ -16,14 +16,9 @@ namespace App.Uploads
 
         /// <summary>True when the stream can seek.</summary>
         public bool CanSeekStream() { return g.CanSeek; }
-        public bool I() { return CanSeekStream(); }
 
         /// <summary>Seeks to an absolute position.</summary>
         public void SeekTo(long position) { g.Seek(position, SeekOrigin.Begin); }
-        public void Z(long position) { SeekTo(position); }
-
-        /// <summary>Reads into part of a buffer; returns the bytes read.</summary>
-        public int w(byte[] buffer, int offset, int count) { return Read(buffer, offset, count); }
 
         /// <summary>Reads until the buffer is full or the end is reached; returns the bytes read.</summary>
         public int ReadFully(byte[] buffer)
@@ -32,14 +27,9 @@ namespace App.Uploads
             while (total < buffer.Length && (read = Read(buffer, total, buffer.Length - total)) > 0) total += read;
             return total;
         }
-        public int cJ(byte[] buffer) { return ReadFully(buffer); }
 
         /// <summary>Finishes the stream (writes any final data).</summary>
         public virtual void Finish() { g.Flush(); }
-        public void F() { Finish(); }
-
-        /// <summary>Closes the stream.</summary>
-        public void s() { Close(); }
 
         public override bool CanRead { get { return g.CanRead; } }
         public override bool CanSeek { get { return g.CanSeek; } }
