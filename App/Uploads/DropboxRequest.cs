@@ -1425,7 +1425,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                
                // If no per-user allocation is set, the team's allocated value is used in its
                // place.
-               if (acctData.LL() == 0) {
+               if (acctData.GetTotalSpace() == 0) {
                    acctData.SetTotalSpace(acctData.GetTeamTotalSpace());
                }
            }

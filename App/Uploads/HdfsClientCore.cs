@@ -597,7 +597,7 @@ namespace App.Uploads
 					long quota = this.GetLongValue();
 					this.WriteIndexedPath("/json/ContentSummary/typeQuota", i, "/consumed");
 					long consumed = this.GetLongValue();
-					summary.i(quota, storageType.GetString(), consumed);
+					summary.AddTypeQuota(quota, storageType.GetString(), consumed);
 				}
 			}
 		}

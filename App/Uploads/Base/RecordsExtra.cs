@@ -13,8 +13,6 @@ namespace App.Uploads
     /// <summary>Dropbox account record.</summary>
     internal partial class AccountInfo
     {
-        /// <summary>The user's allocation (total space).</summary>
-        public long LL() { return GetTotalSpace(); }
     }
 
     /// <summary>HDFS content summary.</summary>
@@ -32,6 +30,5 @@ namespace App.Uploads
 
         /// <summary>Adds a storage type quota.</summary>
         public void AddTypeQuota(long quota, string storageType, long consumed) { typeQuotas.Add(new TypeQuota { Quota = quota, StorageType = storageType, Consumed = consumed }); }
-        public void i(long quota, string storageType, long consumed) { AddTypeQuota(quota, storageType, consumed); }
     }
 }
