@@ -770,7 +770,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            // When a session is committed, the usual upload fields move inside a "commit" object
            // next to a "cursor" object that holds the session id and the offset. The matching
            // extra close is at the end of this method.
-           if ((commitLength > 0) && bel) {
+           if ((commitLength > 0) && resumableUpload) {
                if (uploadSessionId.Length() == 0) throw new ProviderException(508, "UploadSessionId must be set before attempting to commit a resumable upload.");
 
                this.resultWriter.WritePropertyName("cursor");
@@ -803,7 +803,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            WriteBool("mute", muteFileUploads);
            this.resultWriter.EndObject();
 
-           if ((commitLength > 0) && bel) {
+           if ((commitLength > 0) && resumableUpload) {
                this.resultWriter.EndObject();
            }
 
@@ -1654,7 +1654,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void HandleUpload(string resource, string mode) {
            // To resume a chunked upload, the caller must supply the session id that the earlier
            // chunks were sent under.
-           if (bel && StartByte > 0 && uploadSessionId.Length() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
+           if (resumableUpload && StartByte > 0 && uploadSessionId.Length() == 0) throw new ProviderException(609, "UploadSessionId must be set before attempting to resume an upload.");
 
            CheckLocalFileReadable();
 
@@ -1693,7 +1693,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // A chunked upload sends the data through session start and append calls. The
                // finish call then carries only the JSON arguments, with the total length as the
                // commit offset.
-               if (commitLength > 0 && bel) {
+               if (commitLength > 0 && resumableUpload) {
                    SetFollowRedirects(0);
                    UploadFragments(commitLength, content, tmpFile.GetString());
 

@@ -27,9 +27,6 @@ namespace App.Uploads
         /// <summary>Same flag as <see cref="resumableUpload"/>.</summary>
         protected internal bool useResumableUpload { get { return resumableUpload; } set { resumableUpload = value; } }
 
-        /// <summary>Same flag as <see cref="resumableUpload"/>.</summary>
-        protected internal bool bel { get { return resumableUpload; } set { resumableUpload = value; } }
-
         /// <summary>Request mode kept for the session clients (1 whole requests, 0 fragments).</summary>
         public int GetRequestMode() { return requestMode; }
 
