@@ -39,14 +39,6 @@ namespace App.Uploads
         }
 
         /// <summary>
-        /// Config: Endpoint (one base URL for the API and upload hosts); other names go to the base.
-        /// </summary>
-        public string F(ConfigProperty property)
-        {
-            return GetAttributeValue(property);
-        }
-
-        /// <summary>
         /// Serves Endpoint and passes every other name on.
         /// </summary>
         protected internal override string GetAttributeValue(ConfigProperty property)

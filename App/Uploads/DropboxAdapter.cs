@@ -14,30 +14,6 @@ namespace App.Uploads
         }
 
         /// <summary>
-        /// Gets or sets a configuration setting of the Dropbox client.
-        /// </summary>
-        public string F(ConfigProperty property)
-        {
-            return GetAttributeValue(property);
-        }
-
-        /// <summary>
-        /// Deletes a file.
-        /// </summary>
-        public void i(string path)
-        {
-            DeleteResource(path);
-        }
-
-        /// <summary>
-        /// Downloads a file to the local file or download stream.
-        /// </summary>
-        public void b(string path)
-        {
-            DownloadResource(path);
-        }
-
-        /// <summary>
         /// Lists a folder, following the page cursor to the end; every listing starts afresh.
         /// </summary>
         public void r(string path)
@@ -57,14 +33,6 @@ namespace App.Uploads
         public void u(string path)
         {
             CreateFolder(path);
-        }
-
-        /// <summary>
-        /// Deletes a folder with its contents.
-        /// </summary>
-        public void d(string path)
-        {
-            DeleteResource(path);
         }
 
         /// <summary>

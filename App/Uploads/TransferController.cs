@@ -390,9 +390,9 @@ return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {yf 
 return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {ya events=new ya(this); azureFileClient=new AzureFileStore((Pj)events,k); events.wn(azureFileClient);}
 return azureFileClient.F(property); case 12:if (b2Client==null) {yJ events=new yJ(this); b2Client=new BucketStore((Pj)events,k); events.a(b2Client);}
 return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {yq events=new yq(this); cloudDriveClient=new wI((Pj)events,k); events.q(cloudDriveClient);}
-return cloudDriveClient.F(property); case 8:if (digitalOceanClient==null) {yx events=new yx(this); digitalOceanClient=new GV((Pj)events,k); events.H(digitalOceanClient);}
+return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {yx events=new yx(this); digitalOceanClient=new GV((Pj)events,k); events.H(digitalOceanClient);}
 return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {yb events=new yb(this); cloudSyncClient=new wa((Pj)events,k,this); events.H(cloudSyncClient);}
-return cloudSyncClient.F(property); case 3:if (googleDriveClient==null) {ye events=new ye(this); googleDriveClient=new RemotePathResolver((Pj)events,k,this); events.m(googleDriveClient);}
+return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {ye events=new ye(this); googleDriveClient=new RemotePathResolver((Pj)events,k,this); events.m(googleDriveClient);}
 return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {yT events=new yT(this); googleStorageClient=new GoogleStorageClient((Pj)events,k,this); events.H(googleStorageClient);}
 return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {yw events=new yw(this); hdfsClient=new HdfsSyncClient((Pj)events,k,this); events.C(hdfsClient);}
 return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {yZ events=new yZ(this); ibmClient=new IbmStorageClient((Pj)events,k,this); events.H(ibmClient);}
@@ -895,7 +895,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           digitalOceanClient.DeleteObject(oceanKey.GetString());
           break;
         case 2:
-          cloudSyncClient.i(path.GetString());
+          cloudSyncClient.DeleteResource(path.GetString());
           break;
         case 3:
           googleDriveClient.Delete(path.GetString());
@@ -980,7 +980,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 2:
           cloudSyncClient.SetDownloadStream(downloadStream);
-          cloudSyncClient.b(path.GetString());
+          cloudSyncClient.DownloadResource(path.GetString());
           break;
         case 3:
           googleDriveClient.SetDownloadStream(downloadStream);
@@ -1318,7 +1318,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 2:
-          cloudSyncClient.d(path.GetString());
+          cloudSyncClient.DeleteResource(path.GetString());
           break;
         case 3:
           googleDriveClient.Trash(path.GetString());
