@@ -28,14 +28,6 @@ namespace App.Uploads
         }
 
         /// <summary>
-        /// Creates a folder.
-        /// </summary>
-        public void u(string path)
-        {
-            CreateFolder(path);
-        }
-
-        /// <summary>
         /// Renames an item within its folder.
         /// </summary>
         public void C(string path, string newName)
@@ -61,14 +53,6 @@ namespace App.Uploads
             {
                 return false;
             }
-        }
-
-        /// <summary>
-        /// Uploads the local file or upload stream to the path.
-        /// </summary>
-        public void y(string path)
-        {
-            UploadFile(path);
         }
     }
 }

@@ -89,7 +89,7 @@ namespace App.Uploads
       Range.Clear();
       ScratchBuffer.Clear();
       TempPath.Clear();
-      ((TransferOptions)this).i("AlwaysFireStartTransfer=True");
+      ((TransferOptions)this).Config("AlwaysFireStartTransfer=True");
       allowTransferEventOnly = false;
       un.SetRequestCharset("utf-8");
       un.SetResponseCharset("utf-8");

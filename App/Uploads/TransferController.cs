@@ -1213,7 +1213,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 2:
-          cloudSyncClient.u(path.GetString());
+          cloudSyncClient.CreateFolder(path.GetString());
           break;
         case 3:
           TextBuilder driveParent=new TextBuilder();
@@ -1514,7 +1514,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           if ((!overwrite && cloudSyncClient.q(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
           ((PathParser)cloudSyncClient).SetUploadStream(uploadStream);
           cloudSyncClient.SetStartByte(0);
-          cloudSyncClient.y(path.GetString());
+          cloudSyncClient.UploadFile(path.GetString());
           break;
         case 3:
           TextBuilder driveParent=new TextBuilder();
@@ -1672,7 +1672,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           FormatDate(time);
           fileTime=time.GetString();
           DirListItem item=new DirListItem(fileName,fileTime,isDir,fileSize,fileId);
-		  dirList.S(item);
+		  dirList.Add(item);
           FireDirList(fileName,isDir,fileSize,fileTime);
         }
       }

@@ -18,9 +18,6 @@ namespace App.Uploads
         public object ItemAt(int index) { return this[index]; }
         public object Get(int index) { return ItemAt(index); }
 
-        /// <summary>Adds an item.</summary>
-        public void S(object item) { Add(item); }
-
         /// <summary>Inserts an item at an index.</summary>
         public void I(object item, int index) { Insert(index, item); }
     }

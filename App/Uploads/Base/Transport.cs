@@ -47,7 +47,6 @@ namespace App.Uploads
 
         /// <summary>Runs a Config request ("Name=Value" sets, "Name" queries).</summary>
         public string Config(string request) { return GetConfigurationValue(new ConfigProperty(request)); }
-        public void i(string request) { Config(request); }
 
         /// <summary>Interrupts the running request.</summary>
         public virtual void Cancel() { }
