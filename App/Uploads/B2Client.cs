@@ -534,7 +534,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
     try {
-      beq = true;
+      keepRequestState = true;
 
       ResetForNewTransfer();
 
@@ -582,7 +582,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       SendText(nx.GetString(), 2, resultWriter.GetJson());
     }
     finally {
-      beq = false;
+      keepRequestState = false;
       ClearRequestState();
     }
   }
@@ -762,7 +762,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
     try {
-      beq = true;
+      keepRequestState = true;
 
       ResetForNewTransfer();
 
@@ -783,7 +783,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       }
     }
     finally {
-      beq = false;
+      keepRequestState = false;
       ClearRequestState();
     }
   }
@@ -794,7 +794,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
     try {
-      beq = true;
+      keepRequestState = true;
 
       ResetForNewTransfer();
 
@@ -812,7 +812,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       SendText(nx.GetString(), 1, "");
     }
     finally {
-      beq = false;
+      keepRequestState = false;
       ClearRequestState();
     }
   }
@@ -1150,7 +1150,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     }
 
     try {
-      beq = true;
+      keepRequestState = true;
 
       ResetForNewTransfer();
 
@@ -1185,7 +1185,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       UploadData(nx.GetString(), eeg.GetString(), true);
     }
     finally {
-      beq = false;
+      keepRequestState = false;
       ClearRequestState();
     }
 
@@ -1200,7 +1200,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
     
     try {
-      beq = true;
+      keepRequestState = true;
       
       ResetForNewTransfer();
 
@@ -1216,7 +1216,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       UploadData(nx.GetString(), eeg.GetString(), false);
     }
     finally {
-      beq = false;
+      keepRequestState = false;
       ClearRequestState();
     }
   }
@@ -1875,7 +1875,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     bool localCache = false;
     try {
-      beq = true;
+      keepRequestState = true;
       
       ResetForNewTransfer();
       
@@ -1925,7 +1925,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       return ScratchBuffer.GetString();
     }
     finally {
-      beq = false;
+      keepRequestState = false;
 
       if (localCache) DeleteLocalFile(vy.GetString());
 
@@ -2142,7 +2142,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       SendRequest(method, closeAfter);
     }
     finally {
-      nfv = beq;
+      nfv = keepRequestState;
       if (!nfv) ResetForNewTransfer();
 
       LogExchange();

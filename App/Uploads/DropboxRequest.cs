@@ -500,9 +500,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
        public void LoadAccountDetails() {
            try {
-               // beq is set only for the two account calls and is cleared even when one of them
+               // keepRequestState is set only for the two account calls and is cleared even when one of them
                // fails.
-               beq = true;
+               keepRequestState = true;
                ResetForNewTransfer();
 
                accountInfo.Clear();
@@ -518,7 +518,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                ParseSpaceUsage(accountInfo);
            }
            finally {
-               beq = false;
+               keepRequestState = false;
            }
        }
 
@@ -1686,7 +1686,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            try {
                ResetForNewTransfer();
                Tz("application/octet-stream");
-               beq = true;
+               keepRequestState = true;
 
                TextBuilder jsonObj=new TextBuilder();
 
@@ -1719,7 +1719,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                SetOtherHeaders(fStream.GetString());
                SetFollowRedirects(origTimeout);
 
-               beq = false;
+               keepRequestState = false;
 
                Cleanup();
            }
@@ -1889,9 +1889,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                    Tz(tempType.GetString());
                }
 
-               // While beq is set, wt() is not called here. Multi-step operations set beq around
-               // their calls and call wt() themselves.
-               if (!beq) ResetForNewTransfer();
+               // While keepRequestState is set, ResetForNewTransfer() is not called here. Multi-step operations set it around
+               // their calls and call ResetForNewTransfer() themselves.
+               if (!keepRequestState) ResetForNewTransfer();
 
                LogExchange();
                Cleanup();

@@ -736,7 +736,7 @@ namespace App.Uploads
 			}
 			try
 			{
-				this.beq = true;
+				this.keepRequestState = true;
 				TextBuilder location = new TextBuilder();
 				this.ResetForNewTransfer();
 				this.GetWriteLocation(path, append ? "APPEND" : "CREATE", location);
@@ -755,7 +755,7 @@ namespace App.Uploads
 			}
 			finally
 			{
-				this.beq = false;
+				this.keepRequestState = false;
 				this.EndProgressScope();
 				if (usesTempFile)
 				{
@@ -898,7 +898,7 @@ namespace App.Uploads
 			}
 			finally
 			{
-				if (!this.beq)
+				if (!this.keepRequestState)
 				{
 					this.ResetForNewTransfer();
 				}

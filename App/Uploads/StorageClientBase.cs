@@ -940,7 +940,7 @@ namespace App.Uploads {
     RequireNonEmpty(a, "ObjectName must be specified when calling this method.");
     RequireNonEmpty(b, "UploadId must be specified when calling this method.");
     try {
-     beq = true;
+     keepRequestState = true;
      base.ResetForNewTransfer();
      var ctx = new EntryList();
      ScratchBuffer.Clear();
@@ -967,7 +967,7 @@ namespace App.Uploads {
      etagBuffer.Assign(base.Navigator.GetText());
     }
     finally {
-     beq = false;
+     keepRequestState = false;
      this.FinishTransfer();
     }
    }
@@ -2170,7 +2170,7 @@ namespace App.Uploads {
     var id = new TextBuilder();
     bool mustAbort = false;
     try {
-     beq = true;
+     keepRequestState = true;
      base.ResetForNewTransfer();
      // An empty resume id starts a new multipart upload at part 1; a non-empty one, from
      // SetResumableUploadState, carries on the existing upload from resumePartNumber.
@@ -2198,7 +2198,7 @@ namespace App.Uploads {
      resumeUploadIdBuffer.Clear();
     }
     finally {
-     beq = false;
+     keepRequestState = false;
      partObjectNameBuffer.Clear();
      if (mustAbort) DeleteLocalFile(id.GetString());
      this.FinishTransfer();
@@ -2238,7 +2238,7 @@ namespace App.Uploads {
     finally {
      base.EndProgressScope();
      if (mustAbort) DeleteLocalFile(id.GetString());
-     beq = false;
+     keepRequestState = false;
      this.FinishTransfer();
     }
    }
@@ -2551,9 +2551,9 @@ namespace App.Uploads {
      this.SendRequest(b, g);
     }
     finally {
-     // During multipart work beq is set so that per-part requests do not reset the shared upload
+     // During multipart work keepRequestState is set so that per-part requests do not reset the shared upload
      // state.
-     if (!beq) base.ResetForNewTransfer();
+     if (!keepRequestState) base.ResetForNewTransfer();
      base.LogExchange();
      this.FinishTransfer();
     }

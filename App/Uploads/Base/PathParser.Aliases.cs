@@ -13,7 +13,6 @@ namespace App.Uploads
         // ---- fields under other names ----
 
         /// <summary>A request sequence (multipart, session) is running: skip the per-request reset.</summary>
-        protected internal bool beq { get { return requestSequence; } set { requestSequence = value; } }
         protected internal bool inBlockUpload { get { return requestSequence; } set { requestSequence = value; } }
         protected internal bool inUploadSequence { get { return requestSequence; } set { requestSequence = value; } }
         protected internal bool keepRequestState { get { return requestSequence; } set { requestSequence = value; } }
