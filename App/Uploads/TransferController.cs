@@ -385,20 +385,20 @@ namespace App.Uploads {
       // provider-specific values can be set before the first action. The client instance is then
       // reused by PrepareProvider. Unknown provider codes fall back to the base class.
       switch (serviceProvider) {
-        case 0:if (s3Client==null) {yI events=new yI(this); s3Client=new PartUploadHandler((Pj)events,k); events.H(s3Client);}
-return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {yf events=new yf(this); azureBlobClient=new AzureBlobStore((Pj)events,k); events.g(azureBlobClient);}
-return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {ya events=new ya(this); azureFileClient=new AzureFileStore((Pj)events,k); events.wn(azureFileClient);}
-return azureFileClient.F(property); case 12:if (b2Client==null) {yJ events=new yJ(this); b2Client=new BucketStore((Pj)events,k); events.a(b2Client);}
-return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {yq events=new yq(this); cloudDriveClient=new wI((Pj)events,k); events.q(cloudDriveClient);}
-return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {yx events=new yx(this); digitalOceanClient=new GV((Pj)events,k); events.H(digitalOceanClient);}
-return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {yb events=new yb(this); cloudSyncClient=new wa((Pj)events,k,this); events.H(cloudSyncClient);}
-return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {ye events=new ye(this); googleDriveClient=new RemotePathResolver((Pj)events,k,this); events.m(googleDriveClient);}
-return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {yT events=new yT(this); googleStorageClient=new GoogleStorageClient((Pj)events,k,this); events.H(googleStorageClient);}
-return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {yw events=new yw(this); hdfsClient=new HdfsSyncClient((Pj)events,k,this); events.C(hdfsClient);}
-return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {yZ events=new yZ(this); ibmClient=new IbmStorageClient((Pj)events,k,this); events.H(ibmClient);}
-return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {wS events=new wS(this); linodeClient=new LinodeStorageClient((Pj)events,k,this); events.H(linodeClient);}
-return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {wD events=new wD(this); sessionClient=new SessionCommand((Pj)events,k,this); events.o(sessionClient);}
-return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {wk events=new wk(this); objectStorageClient=new ZN((Pj)events,k); events.H(objectStorageClient);}
+        case 0:if (s3Client==null) {S3Bridge events=new S3Bridge(this); s3Client=new PartUploadHandler((ProviderBridge)events,k); events.SetClient(s3Client);}
+return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {AzureBlobBridge events=new AzureBlobBridge(this); azureBlobClient=new AzureBlobStore((ProviderBridge)events,k); events.SetClient(azureBlobClient);}
+return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {AzureFilesBridge events=new AzureFilesBridge(this); azureFileClient=new AzureFileStore((ProviderBridge)events,k); events.SetClient(azureFileClient);}
+return azureFileClient.F(property); case 12:if (b2Client==null) {B2Bridge events=new B2Bridge(this); b2Client=new BucketStore((ProviderBridge)events,k); events.SetClient(b2Client);}
+return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {BoxBridge events=new BoxBridge(this); cloudDriveClient=new wI((ProviderBridge)events,k); events.SetClient(cloudDriveClient);}
+return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {DigitalOceanBridge events=new DigitalOceanBridge(this); digitalOceanClient=new GV((ProviderBridge)events,k); events.SetClient(digitalOceanClient);}
+return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {DropboxBridge events=new DropboxBridge(this); cloudSyncClient=new wa((ProviderBridge)events,k,this); events.SetClient(cloudSyncClient);}
+return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {GoogleDriveBridge events=new GoogleDriveBridge(this); googleDriveClient=new RemotePathResolver((ProviderBridge)events,k,this); events.SetClient(googleDriveClient);}
+return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {GoogleStorageBridge events=new GoogleStorageBridge(this); googleStorageClient=new GoogleStorageClient((ProviderBridge)events,k,this); events.SetClient(googleStorageClient);}
+return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {HdfsBridge events=new HdfsBridge(this); hdfsClient=new HdfsSyncClient((ProviderBridge)events,k,this); events.SetClient(hdfsClient);}
+return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {IbmBridge events=new IbmBridge(this); ibmClient=new IbmStorageClient((ProviderBridge)events,k,this); events.SetClient(ibmClient);}
+return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {LinodeBridge events=new LinodeBridge(this); linodeClient=new LinodeStorageClient((ProviderBridge)events,k,this); events.SetClient(linodeClient);}
+return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {OneDriveBridge events=new OneDriveBridge(this); sessionClient=new SessionCommand((ProviderBridge)events,k,this); events.SetClient(sessionClient);}
+return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {WasabiBridge events=new WasabiBridge(this); objectStorageClient=new ZN((ProviderBridge)events,k); events.SetClient(objectStorageClient);}
 return objectStorageClient.GetConfigValue(property); default:return base.GetConfigurationValue(property);}
     }
     public void DeleteFile(string name){
@@ -493,9 +493,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       switch (serviceProvider) {
         case 0:
           if (s3Client==null) {
-            yI events=new yI(this);
-            s3Client=new PartUploadHandler((Pj)events,k);
-            events.H(s3Client);
+            S3Bridge events=new S3Bridge(this);
+            s3Client=new PartUploadHandler((ProviderBridge)events,k);
+            events.SetClient(s3Client);
           }
           // Proxy and local host go through helpers that may drop the client's current connection
           // when the change is refused with code 211.
@@ -518,9 +518,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 6:
           if (azureBlobClient==null) {
-            yf events=new yf(this);
-            azureBlobClient=new AzureBlobStore((Pj)events,k);
-            events.g(azureBlobClient);
+            AzureBlobBridge events=new AzureBlobBridge(this);
+            azureBlobClient=new AzureBlobStore((ProviderBridge)events,k);
+            events.SetClient(azureBlobClient);
           }
           ApplyProxySettings((IGlacierOperations)azureBlobClient);
           azureBlobClient.SetFirewall(firewall);
@@ -542,9 +542,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 11:
           if (azureFileClient==null) {
-            ya events=new ya(this);
-            azureFileClient=new AzureFileStore((Pj)events,k);
-            events.wn(azureFileClient);
+            AzureFilesBridge events=new AzureFilesBridge(this);
+            azureFileClient=new AzureFileStore((ProviderBridge)events,k);
+            events.SetClient(azureFileClient);
           }
           ApplyProxySettings((IGlacierOperations)azureFileClient);
           azureFileClient.SetFirewall(firewall);
@@ -565,9 +565,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 12:
           if (b2Client==null) {
-            yJ events=new yJ(this);
-            b2Client=new BucketStore((Pj)events,k);
-            events.a(b2Client);
+            B2Bridge events=new B2Bridge(this);
+            b2Client=new BucketStore((ProviderBridge)events,k);
+            events.SetClient(b2Client);
           }
           ApplyProxySettings((IGlacierOperations)b2Client);
           b2Client.SetFirewall(firewall);
@@ -588,9 +588,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 1:
           if (cloudDriveClient==null) {
-            yq events=new yq(this);
-            cloudDriveClient=new wI((Pj)events,k);
-            events.q(cloudDriveClient);
+            BoxBridge events=new BoxBridge(this);
+            cloudDriveClient=new wI((ProviderBridge)events,k);
+            events.SetClient(cloudDriveClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudDriveClient);
           cloudDriveClient.SetFirewall(firewall);
@@ -610,9 +610,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 8:
           if (digitalOceanClient==null) {
-            yx events=new yx(this);
-            digitalOceanClient=new GV((Pj)events,k);
-            events.H(digitalOceanClient);
+            DigitalOceanBridge events=new DigitalOceanBridge(this);
+            digitalOceanClient=new GV((ProviderBridge)events,k);
+            events.SetClient(digitalOceanClient);
           }
           ApplyProxySettings((IGlacierOperations)digitalOceanClient);
           digitalOceanClient.SetFirewall(firewall);
@@ -633,9 +633,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 2:
           if (cloudSyncClient==null) {
-            yb events=new yb(this);
-            cloudSyncClient=new wa((Pj)events,k,this);
-            events.H(cloudSyncClient);
+            DropboxBridge events=new DropboxBridge(this);
+            cloudSyncClient=new wa((ProviderBridge)events,k,this);
+            events.SetClient(cloudSyncClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudSyncClient);
           cloudSyncClient.SetFirewall(firewall);
@@ -655,9 +655,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 3:
           if (googleDriveClient==null) {
-            ye events=new ye(this);
-            googleDriveClient=new RemotePathResolver((Pj)events,k,this);
-            events.m(googleDriveClient);
+            GoogleDriveBridge events=new GoogleDriveBridge(this);
+            googleDriveClient=new RemotePathResolver((ProviderBridge)events,k,this);
+            events.SetClient(googleDriveClient);
           }
           ApplyProxySettings((IGlacierOperations)googleDriveClient);
           googleDriveClient.SetFirewall(firewall);
@@ -677,9 +677,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 9:
           if (googleStorageClient==null) {
-            yT events=new yT(this);
-            googleStorageClient=new GoogleStorageClient((Pj)events,k,this);
-            events.H(googleStorageClient);
+            GoogleStorageBridge events=new GoogleStorageBridge(this);
+            googleStorageClient=new GoogleStorageClient((ProviderBridge)events,k,this);
+            events.SetClient(googleStorageClient);
           }
           ApplyProxySettings((IGlacierOperations)googleStorageClient);
           googleStorageClient.SetFirewall(firewall);
@@ -702,9 +702,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 10:
           if (hdfsClient==null) {
-            yw events=new yw(this);
-            hdfsClient=new HdfsSyncClient((Pj)events,k,this);
-            events.C(hdfsClient);
+            HdfsBridge events=new HdfsBridge(this);
+            hdfsClient=new HdfsSyncClient((ProviderBridge)events,k,this);
+            events.SetClient(hdfsClient);
           }
           ApplyProxySettings((IGlacierOperations)hdfsClient);
           hdfsClient.SetFirewall(firewall);
@@ -728,9 +728,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 13:
           if (ibmClient==null) {
-            yZ events=new yZ(this);
-            ibmClient=new IbmStorageClient((Pj)events,k,this);
-            events.H(ibmClient);
+            IbmBridge events=new IbmBridge(this);
+            ibmClient=new IbmStorageClient((ProviderBridge)events,k,this);
+            events.SetClient(ibmClient);
           }
           ApplyProxySettings((IGlacierOperations)ibmClient);
           ibmClient.SetFirewall(firewall);
@@ -751,9 +751,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 14:
           if (linodeClient==null) {
-            wS events=new wS(this);
-            linodeClient=new LinodeStorageClient((Pj)events,k,this);
-            events.H(linodeClient);
+            LinodeBridge events=new LinodeBridge(this);
+            linodeClient=new LinodeStorageClient((ProviderBridge)events,k,this);
+            events.SetClient(linodeClient);
           }
           ApplyProxySettings((IGlacierOperations)linodeClient);
           linodeClient.SetFirewall(firewall);
@@ -774,9 +774,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 4:
           if (sessionClient==null) {
-            wD events=new wD(this);
-            sessionClient=new SessionCommand((Pj)events,k,this);
-            events.o(sessionClient);
+            OneDriveBridge events=new OneDriveBridge(this);
+            sessionClient=new SessionCommand((ProviderBridge)events,k,this);
+            events.SetClient(sessionClient);
           }
           ApplyProxySettings((IGlacierOperations)sessionClient);
           sessionClient.SetFirewall(firewall);
@@ -796,9 +796,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 7:
           if (objectStorageClient==null) {
-            wk events=new wk(this);
-            objectStorageClient=new ZN((Pj)events,k);
-            events.H(objectStorageClient);
+            WasabiBridge events=new WasabiBridge(this);
+            objectStorageClient=new ZN((ProviderBridge)events,k);
+            events.SetClient(objectStorageClient);
           }
           ApplyProxySettings((IGlacierOperations)objectStorageClient);
           objectStorageClient.SetFirewall(firewall);

@@ -6,12 +6,12 @@ namespace App.Uploads
     /// Owner of a provider client on behalf of a TransferController: passes the client's transfer,
     /// log and error events on to the controller, and its listing events as directory entries.
     /// </summary>
-    internal abstract class Pj : IApiParameters, ISslEventSink
+    internal abstract class ProviderBridge : IApiParameters, ISslEventSink
     {
         /// <summary>The controller the events go to.</summary>
         protected readonly TransferController controller;
 
-        protected Pj(TransferController controller) { this.controller = controller; }
+        protected ProviderBridge(TransferController controller) { this.controller = controller; }
 
         public void FireEndTransfer(int direction) { controller.NotifyEndTransfer(direction); }
         public void FireError(int errorCode, string description) { controller.NotifyError(errorCode, description); }
@@ -41,7 +41,7 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of the S3-compatible clients: objects, folders (common prefixes) and buckets.</summary>
-    internal abstract class ObjectStoreBridge : Pj, BucketListener
+    internal abstract class ObjectStoreBridge : ProviderBridge, BucketListener
     {
         protected ObjectStoreBridge(TransferController controller) : base(controller) { }
 
@@ -56,65 +56,65 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of Amazon S3.</summary>
-    internal sealed class yI : ObjectStoreBridge, IUploadListener
+    internal sealed class S3Bridge : ObjectStoreBridge, IUploadListener
     {
         private PartUploadHandler client;
-        public yI(TransferController controller) : base(controller) { }
-        public void H(PartUploadHandler value) { client = value; }
+        public S3Bridge(TransferController controller) : base(controller) { }
+        public void SetClient(PartUploadHandler value) { client = value; }
         protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of DigitalOcean Spaces.</summary>
-    internal sealed class yx : ObjectStoreBridge
+    internal sealed class DigitalOceanBridge : ObjectStoreBridge
     {
         private GV client;
-        public yx(TransferController controller) : base(controller) { }
-        public void H(GV value) { client = value; }
+        public DigitalOceanBridge(TransferController controller) : base(controller) { }
+        public void SetClient(GV value) { client = value; }
         protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Wasabi.</summary>
-    internal sealed class wk : ObjectStoreBridge
+    internal sealed class WasabiBridge : ObjectStoreBridge
     {
         private ZN client;
-        public wk(TransferController controller) : base(controller) { }
-        public void H(ZN value) { client = value; }
+        public WasabiBridge(TransferController controller) : base(controller) { }
+        public void SetClient(ZN value) { client = value; }
         protected override string ListPrefix() { return ((StorageClientBase<ZS, ZD, Zk>)client).GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Google Cloud Storage.</summary>
-    internal sealed class yT : ObjectStoreBridge
+    internal sealed class GoogleStorageBridge : ObjectStoreBridge
     {
         private GoogleStorageClient client;
-        public yT(TransferController controller) : base(controller) { }
-        public void H(GoogleStorageClient value) { client = value; }
+        public GoogleStorageBridge(TransferController controller) : base(controller) { }
+        public void SetClient(GoogleStorageClient value) { client = value; }
         protected override string ListPrefix() { return ((StorageClientBase<ConfigSection, RequestContext, ResponseContext>)client).GetMaxObjects(); }
     }
 
     /// <summary>Bridge of IBM Cloud Object Storage.</summary>
-    internal sealed class yZ : ObjectStoreBridge, IStorageListener
+    internal sealed class IbmBridge : ObjectStoreBridge, IStorageListener
     {
         private IbmStorageClient client;
-        public yZ(TransferController controller) : base(controller) { }
-        public void H(IbmStorageClient value) { client = value; }
+        public IbmBridge(TransferController controller) : base(controller) { }
+        public void SetClient(IbmStorageClient value) { client = value; }
         protected override string ListPrefix() { return ((StorageClientBase<RequestOptions, ListEntry, ResponseContext>)client).GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Linode Object Storage.</summary>
-    internal sealed class wS : ObjectStoreBridge, ILinodeListener
+    internal sealed class LinodeBridge : ObjectStoreBridge, ILinodeListener
     {
         private LinodeStorageClient client;
-        public wS(TransferController controller) : base(controller) { }
-        public void H(LinodeStorageClient value) { client = value; }
+        public LinodeBridge(TransferController controller) : base(controller) { }
+        public void SetClient(LinodeStorageClient value) { client = value; }
         protected override string ListPrefix() { return ((StorageClientBase<RequestOptions, ListEntry, ResponseContext>)client).GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Azure Blob storage; listings made while the adapter is busy are its own.</summary>
-    internal sealed class yf : Pj, IBlobListener
+    internal sealed class AzureBlobBridge : ProviderBridge, IBlobListener
     {
         private AzureBlobStore client;
-        public yf(TransferController controller) : base(controller) { }
-        public void g(AzureBlobStore value) { client = value; }
+        public AzureBlobBridge(TransferController controller) : base(controller) { }
+        public void SetClient(AzureBlobStore value) { client = value; }
 
         public void FireBlobList(string name, string container, int blobType, string snapshotId, long contentLength, string contentType, string creationTime, string modifiedDate, string etag, bool deleted, bool leased, int leaseState)
         {
@@ -127,20 +127,20 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of Azure Files; listings made while the adapter works are its own.</summary>
-    internal sealed class ya : Pj, IFileStoreListener
+    internal sealed class AzureFilesBridge : ProviderBridge, IFileStoreListener
     {
         private AzureFileStore client;
-        public ya(TransferController controller) : base(controller) { }
-        public void wn(AzureFileStore value) { client = value; }
+        public AzureFilesBridge(TransferController controller) : base(controller) { }
+        public void SetClient(AzureFileStore value) { client = value; }
         public void FireFileList(string name, bool isDirectory, long size, string lastModified) { if (!client.IsWorking) controller.AddDirListItem(name, isDirectory, size, lastModified, ""); }
     }
 
     /// <summary>Bridge of Backblaze B2; bucket-id lookups inside a listing are skipped.</summary>
-    internal sealed class yJ : Pj, IFileEventSink
+    internal sealed class B2Bridge : ProviderBridge, IFileEventSink
     {
         private BucketStore client;
-        public yJ(TransferController controller) : base(controller) { }
-        public void a(BucketStore value) { client = value; }
+        public B2Bridge(TransferController controller) : base(controller) { }
+        public void SetClient(BucketStore value) { client = value; }
 
         // B2Client passes (id, name, bucket id, length, type, upload time, ...) in that order (B2Client.ParseFiles).
         public void FireFileList(string fileId, string fileName, string bucketId, long contentLength, string contentType, long uploadTimestamp, long timeCreated, string action, string sha1)
@@ -154,18 +154,18 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of Box.</summary>
-    internal sealed class yq : Pj, IBoxListener
+    internal sealed class BoxBridge : ProviderBridge, IBoxListener
     {
-        public yq(TransferController controller) : base(controller) { }
-        public void q(wI value) { }
+        public BoxBridge(TransferController controller) : base(controller) { }
+        public void SetClient(wI value) { }
         public void FireItemList(string id, string name, bool isFolder, long size, string modifiedAt) { controller.AddDirListItem(name, isFolder, size, modifiedAt, id); }
     }
 
     /// <summary>Bridge of Dropbox.</summary>
-    internal sealed class yb : Pj, IDropboxEvents
+    internal sealed class DropboxBridge : ProviderBridge, IDropboxEvents
     {
-        public yb(TransferController controller) : base(controller) { }
-        public void H(wa value) { }
+        public DropboxBridge(TransferController controller) : base(controller) { }
+        public void SetClient(wa value) { }
         public void FireResourceList(string path, string name, string id, int resourceType, string owningUser, long size, int sharingPermissions, string sharedFolder, string parentSharedFolder, bool readOnly)
         {
             controller.AddDirListItem(name, resourceType == 1, size, "", id);
@@ -174,11 +174,11 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of Google Drive: the fifth value is the item's normalized file name.</summary>
-    internal sealed class ye : Pj, IDriveEventListener
+    internal sealed class GoogleDriveBridge : ProviderBridge, IDriveEventListener
     {
         private RemotePathResolver client;
-        public ye(TransferController controller) : base(controller) { }
-        public void m(RemotePathResolver value) { client = value; }
+        public GoogleDriveBridge(TransferController controller) : base(controller) { }
+        public void SetClient(RemotePathResolver value) { client = value; }
 
         public void FireResourceList(string id, string name, string ownerName, string description, int itemType, string ownerEmail, string createdTime, string modifiedTime, long size, bool trashed)
         {
@@ -196,11 +196,11 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of HDFS.</summary>
-    internal sealed class yw : Pj, IResourceListener
+    internal sealed class HdfsBridge : ProviderBridge, IResourceListener
     {
         private HdfsSyncClient client;
-        public yw(TransferController controller) : base(controller) { }
-        public void C(HdfsSyncClient value) { client = value; }
+        public HdfsBridge(TransferController controller) : base(controller) { }
+        public void SetClient(HdfsSyncClient value) { client = value; }
 
         public void FireResourceList(string name, string path, int resourceType, long size, long modifiedTime, long accessTime, string owner, string group, string permission, int replication)
         {
@@ -209,10 +209,10 @@ namespace App.Uploads
     }
 
     /// <summary>Bridge of OneDrive.</summary>
-    internal sealed class wD : Pj, IOneDrive
+    internal sealed class OneDriveBridge : ProviderBridge, IOneDrive
     {
-        public wD(TransferController controller) : base(controller) { }
-        public void o(SessionCommand value) { }
+        public OneDriveBridge(TransferController controller) : base(controller) { }
+        public void SetClient(SessionCommand value) { }
         public void FireResourceList(string id, string name, string path, string description, int resourceType, string modifiedTime, string mimeType, long size, string eTag, bool deleted)
         {
             controller.AddDirListItem(name, resourceType == 1, size, modifiedTime, id);
