@@ -5,7 +5,7 @@ using System.Text;
 namespace App.Uploads
 {
     /// <summary>
-    /// Receives the items a <see cref="wI"/> folder listing finds.
+    /// Receives the items a <see cref="BoxClient"/> folder listing finds.
     /// </summary>
     internal interface IBoxListener
     {
@@ -22,7 +22,7 @@ namespace App.Uploads
     /// Requests go to https://api.box.com and https://upload.box.com unless Config Endpoint names
     /// one base URL for both.
     /// </summary>
-    internal class wI : JsonXPathAdapter
+    internal class BoxClient : JsonXPathAdapter
     {
         private const int PageSize = 1000;
         private readonly IBoxListener listener;
@@ -33,7 +33,7 @@ namespace App.Uploads
         /// <summary>
         /// A client whose events go to owner (when it is an <see cref="IBoxListener"/>).
         /// </summary>
-        public wI(object owner, object context) : base(owner, context)
+        public BoxClient(object owner, object context) : base(owner, context)
         {
             listener = owner as IBoxListener;
         }
@@ -49,7 +49,7 @@ namespace App.Uploads
         /// <summary>
         /// Lists a folder: one event per item.
         /// </summary>
-        public void q(string path)
+        public void ListFolderItems(string path)
         {
             bool isFolder;
             string id = Find(path, true);
@@ -59,7 +59,7 @@ namespace App.Uploads
         /// <summary>
         /// Tells whether a file or folder exists at a path.
         /// </summary>
-        public bool g(string path)
+        public bool ItemExists(string path)
         {
             bool isFolder;
             return Resolve(path, out isFolder).Length > 0;
@@ -68,7 +68,7 @@ namespace App.Uploads
         /// <summary>
         /// Deletes a file.
         /// </summary>
-        public void i(string path)
+        public void DeleteFileItem(string path)
         {
             Send(ApiUrl("/files/" + Find(path, false)), 6, null);
         }
@@ -76,7 +76,7 @@ namespace App.Uploads
         /// <summary>
         /// Creates a folder in the folder at parent.
         /// </summary>
-        public void u(string parent, string name)
+        public void CreateFolderIn(string parent, string name)
         {
             Send(ApiUrl("/folders"), 2, Attributes(name, Find(parent, true)));
         }
@@ -84,7 +84,7 @@ namespace App.Uploads
         /// <summary>
         /// Deletes a folder with its contents.
         /// </summary>
-        public void H(string path)
+        public void DeleteFolderTree(string path)
         {
             string id = Find(path, true);
             SetExtraField("recursive", "true");
@@ -94,7 +94,7 @@ namespace App.Uploads
         /// <summary>
         /// Renames the file or folder at a path within its folder.
         /// </summary>
-        public void r(string path, string newName)
+        public void RenameItem(string path, string newName)
         {
             bool isFolder;
             string id = Resolve(path, out isFolder);
@@ -113,7 +113,7 @@ namespace App.Uploads
         /// Downloads a file to the local file or download stream (or into memory), from StartByte
         /// on, decrypting when encryption is set.
         /// </summary>
-        public void e(string path)
+        public void DownloadItem(string path)
         {
             string url = ApiUrl("/files/" + Find(path, false) + "/content");
             TextBuilder range = new TextBuilder();
@@ -142,7 +142,7 @@ namespace App.Uploads
         /// <summary>
         /// Uploads the local file or upload stream as a new version of the file at a path.
         /// </summary>
-        public void d(string path)
+        public void UploadNewVersion(string path)
         {
             Upload(UploadUrl("/files/" + Find(path, false) + "/content"), "{}", Path.GetFileName(path));
         }
@@ -150,7 +150,7 @@ namespace App.Uploads
         /// <summary>
         /// Uploads the local file or upload stream as a new file in the folder at parent.
         /// </summary>
-        public void g(string parent, string name)
+        public void UploadNewFile(string parent, string name)
         {
             Upload(UploadUrl("/files/content"), Attributes(name, Find(parent, true)), name);
         }

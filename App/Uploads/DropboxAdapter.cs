@@ -4,19 +4,19 @@ namespace App.Uploads
     /// Maps the transfer controller's seven actions onto DropboxRequest (provider 2). Paths are
     /// Dropbox paths such as "/dir/file.txt"; the root is "" or "/".
     /// </summary>
-    internal sealed class wa : DropboxRequest
+    internal sealed class DropboxAdapter : DropboxRequest
     {
         /// <summary>
         /// Creates the adapter for its owner (the event bridge); the controller is not needed here.
         /// </summary>
-        public wa(object owner, object context, object controller) : base(owner, context)
+        public DropboxAdapter(object owner, object context, object controller) : base(owner, context)
         {
         }
 
         /// <summary>
         /// Lists a folder, following the page cursor to the end; every listing starts afresh.
         /// </summary>
-        public void r(string path)
+        public void ListWholeFolder(string path)
         {
             SetChangeMarker("");
             SetFolderCursor("");
@@ -30,7 +30,7 @@ namespace App.Uploads
         /// <summary>
         /// Renames an item within its folder.
         /// </summary>
-        public void C(string path, string newName)
+        public void RenameItem(string path, string newName)
         {
             TextBuilder target = new TextBuilder();
             target.Assign(path);
@@ -42,7 +42,7 @@ namespace App.Uploads
         /// <summary>
         /// True when an item exists at the path.
         /// </summary>
-        public bool q(string path)
+        public bool ItemExists(string path)
         {
             try
             {

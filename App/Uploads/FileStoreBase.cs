@@ -44,14 +44,6 @@ namespace App.Uploads
         }
 
         /// <summary>
-        /// Config: URL (the service's base URL); other names go to the base.
-        /// </summary>
-        protected internal virtual string F(ConfigProperty property)
-        {
-            return GetAttributeValue(property);
-        }
-
-        /// <summary>
         /// Serves URL and passes every other name on.
         /// </summary>
         protected internal override string GetAttributeValue(ConfigProperty property)
@@ -62,7 +54,7 @@ namespace App.Uploads
         /// <summary>
         /// Sets the account access key (base64).
         /// </summary>
-        public void o(string key)
+        public void SetAccountKey(string key)
         {
             accessKey.Assign(key);
         }
@@ -70,7 +62,7 @@ namespace App.Uploads
         /// <summary>
         /// Sets the account name.
         /// </summary>
-        public void k(string account)
+        public void SetStorageAccount(string account)
         {
             accountName.Assign(account);
         }
@@ -78,7 +70,7 @@ namespace App.Uploads
         /// <summary>
         /// Selects the share the other calls work in.
         /// </summary>
-        public void r(string share)
+        public void UseShare(string share)
         {
             shareName.Assign(share);
         }
@@ -86,7 +78,7 @@ namespace App.Uploads
         /// <summary>
         /// The marker of the next page of shares ("" after the last page).
         /// </summary>
-        public string RP()
+        public string GetShareMarker()
         {
             return shareMarker.GetString();
         }
@@ -94,7 +86,7 @@ namespace App.Uploads
         /// <summary>
         /// The marker of the next page of a directory listing ("" after the last page).
         /// </summary>
-        public string RS()
+        public string GetDirectoryMarker()
         {
             return directoryMarker.GetString();
         }
@@ -102,7 +94,7 @@ namespace App.Uploads
         /// <summary>
         /// Lists one page of the account's shares, from the share marker on.
         /// </summary>
-        public void hg()
+        public void ListShares()
         {
             SetExtraField("comp", "list");
             SetExtraFieldIfSet("marker", shareMarker.GetString());
@@ -128,7 +120,7 @@ namespace App.Uploads
         /// Lists one page of a directory of the selected share ("" = its top level), from the
         /// directory marker on.
         /// </summary>
-        public void wl(string directory)
+        public void ListShareDirectory(string directory)
         {
             SetExtraField("restype", "directory");
             SetExtraField("comp", "list");
@@ -155,7 +147,7 @@ namespace App.Uploads
         /// <summary>
         /// Creates the selected share.
         /// </summary>
-        public void hw()
+        public void CreateShare()
         {
             SetExtraField("restype", "share");
             Send(ItemUrl(""), 5, false);
@@ -164,7 +156,7 @@ namespace App.Uploads
         /// <summary>
         /// Deletes the selected share with its contents.
         /// </summary>
-        public void hR()
+        public void DeleteShare()
         {
             SetExtraField("restype", "share");
             Send(ItemUrl(""), 6, false);
@@ -173,7 +165,7 @@ namespace App.Uploads
         /// <summary>
         /// Creates a directory in the selected share (its parent must exist).
         /// </summary>
-        public void V(string name)
+        public void CreateShareDirectory(string name)
         {
             SetExtraField("restype", "directory");
             SetFileProperties("Directory");
@@ -183,7 +175,7 @@ namespace App.Uploads
         /// <summary>
         /// Deletes an empty directory of the selected share.
         /// </summary>
-        public void wA(string name)
+        public void DeleteShareDirectory(string name)
         {
             SetExtraField("restype", "directory");
             Send(ItemUrl(name), 6, false);
@@ -192,7 +184,7 @@ namespace App.Uploads
         /// <summary>
         /// Deletes a file of the selected share.
         /// </summary>
-        public void ww(string name)
+        public void DeleteShareFile(string name)
         {
             Send(ItemUrl(name), 6, false);
         }
@@ -200,7 +192,7 @@ namespace App.Uploads
         /// <summary>
         /// Reads a file's properties; throws a ProviderException when it does not exist.
         /// </summary>
-        public void wk(string name)
+        public void GetFileProperties(string name)
         {
             Send(ItemUrl(name), 3, false);
         }
@@ -209,7 +201,7 @@ namespace App.Uploads
         /// Downloads a file to the local file or download stream (or into memory), from StartByte
         /// on, decrypting when encryption is set.
         /// </summary>
-        public void wo(string name)
+        public void DownloadShareFile(string name)
         {
             TextBuilder range = new TextBuilder();
             BuildRangeHeader(range);
@@ -234,7 +226,7 @@ namespace App.Uploads
         /// Creates a file from the local file or upload stream (encrypted first when encryption is
         /// set) and writes its content in ranges of at most 4 MiB.
         /// </summary>
-        public void wb(string name)
+        public void UploadShareFile(string name)
         {
             CheckLocalFileReadable();
             ByteBuffer data = new ByteBuffer();

@@ -2,7 +2,7 @@ namespace App.Uploads
 {
     /// <summary>
     /// The S3-compatible client with a provider code and its callers' record types, and no config
-    /// or events of its own: the common body of the DigitalOcean (GV) and Wasabi (ZN) clients.
+    /// or events of its own: the common body of the DigitalOcean (DigitalOceanClient) and Wasabi (WasabiClient) clients.
     /// </summary>
     internal abstract class S3CompatibleClient<TBucket, TEntry, TPart> : StorageClientBase<TBucket, TEntry, TPart>
         where TBucket : RequestOptions, new()

@@ -57,16 +57,16 @@ namespace App.Uploads {
     private AzureBlobStore azureBlobClient=null;
     private AzureFileStore azureFileClient=null;
     private BucketStore b2Client=null;
-    private wI cloudDriveClient=null;
-    private GV digitalOceanClient=null;
-    private wa cloudSyncClient=null;
+    private BoxClient cloudDriveClient=null;
+    private DigitalOceanClient digitalOceanClient=null;
+    private DropboxAdapter cloudSyncClient=null;
     private RemotePathResolver googleDriveClient=null;
     private GoogleStorageClient googleStorageClient=null;
     private HdfsSyncClient hdfsClient=null;
     private IbmStorageClient ibmClient=null;
     private LinodeStorageClient linodeClient=null;
     private SessionCommand sessionClient=null;
-    private ZN objectStorageClient=null;
+    private WasabiClient objectStorageClient=null;
     /// <summary>
     /// Zero means idle. RunAction sets this to the running action code, and AddDirListItem accepts
     /// entries only while it equals 7.
@@ -388,17 +388,17 @@ namespace App.Uploads {
         case 0:if (s3Client==null) {S3Bridge events=new S3Bridge(this); s3Client=new PartUploadHandler((ProviderBridge)events,k); events.SetClient(s3Client);}
 return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {AzureBlobBridge events=new AzureBlobBridge(this); azureBlobClient=new AzureBlobStore((ProviderBridge)events,k); events.SetClient(azureBlobClient);}
 return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {AzureFilesBridge events=new AzureFilesBridge(this); azureFileClient=new AzureFileStore((ProviderBridge)events,k); events.SetClient(azureFileClient);}
-return azureFileClient.F(property); case 12:if (b2Client==null) {B2Bridge events=new B2Bridge(this); b2Client=new BucketStore((ProviderBridge)events,k); events.SetClient(b2Client);}
-return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {BoxBridge events=new BoxBridge(this); cloudDriveClient=new wI((ProviderBridge)events,k); events.SetClient(cloudDriveClient);}
-return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {DigitalOceanBridge events=new DigitalOceanBridge(this); digitalOceanClient=new GV((ProviderBridge)events,k); events.SetClient(digitalOceanClient);}
-return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {DropboxBridge events=new DropboxBridge(this); cloudSyncClient=new wa((ProviderBridge)events,k,this); events.SetClient(cloudSyncClient);}
+return azureFileClient.GetAttributeValue(property); case 12:if (b2Client==null) {B2Bridge events=new B2Bridge(this); b2Client=new BucketStore((ProviderBridge)events,k); events.SetClient(b2Client);}
+return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {BoxBridge events=new BoxBridge(this); cloudDriveClient=new BoxClient((ProviderBridge)events,k); events.SetClient(cloudDriveClient);}
+return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {DigitalOceanBridge events=new DigitalOceanBridge(this); digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,k); events.SetClient(digitalOceanClient);}
+return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {DropboxBridge events=new DropboxBridge(this); cloudSyncClient=new DropboxAdapter((ProviderBridge)events,k,this); events.SetClient(cloudSyncClient);}
 return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {GoogleDriveBridge events=new GoogleDriveBridge(this); googleDriveClient=new RemotePathResolver((ProviderBridge)events,k,this); events.SetClient(googleDriveClient);}
 return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {GoogleStorageBridge events=new GoogleStorageBridge(this); googleStorageClient=new GoogleStorageClient((ProviderBridge)events,k,this); events.SetClient(googleStorageClient);}
 return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {HdfsBridge events=new HdfsBridge(this); hdfsClient=new HdfsSyncClient((ProviderBridge)events,k,this); events.SetClient(hdfsClient);}
 return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {IbmBridge events=new IbmBridge(this); ibmClient=new IbmStorageClient((ProviderBridge)events,k,this); events.SetClient(ibmClient);}
 return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {LinodeBridge events=new LinodeBridge(this); linodeClient=new LinodeStorageClient((ProviderBridge)events,k,this); events.SetClient(linodeClient);}
 return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {OneDriveBridge events=new OneDriveBridge(this); sessionClient=new SessionCommand((ProviderBridge)events,k,this); events.SetClient(sessionClient);}
-return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {WasabiBridge events=new WasabiBridge(this); objectStorageClient=new ZN((ProviderBridge)events,k); events.SetClient(objectStorageClient);}
+return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {WasabiBridge events=new WasabiBridge(this); objectStorageClient=new WasabiClient((ProviderBridge)events,k); events.SetClient(objectStorageClient);}
 return objectStorageClient.GetConfigValue(property); default:return base.GetConfigurationValue(property);}
     }
     public void DeleteFile(string name){
@@ -551,8 +551,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureFileClient.SetSslProvider(sslProvider);
           azureFileClient.SetSslCert(sslSettings);
           remoteInfo=azureFileClient.GetServerCert();
-          ((FileStoreBase)azureFileClient).o(settings.getAccessKey());
-          azureFileClient.k(settings.getAccount());
+          ((FileStoreBase)azureFileClient).SetAccountKey(settings.getAccessKey());
+          azureFileClient.SetStorageAccount(settings.getAccount());
           azureFileClient.SetEncryptionAlgorithm(timeout);
           azureFileClient.SetLocalFile(accessKey.GetString());
           ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
@@ -589,7 +589,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 1:
           if (cloudDriveClient==null) {
             BoxBridge events=new BoxBridge(this);
-            cloudDriveClient=new wI((ProviderBridge)events,k);
+            cloudDriveClient=new BoxClient((ProviderBridge)events,k);
             events.SetClient(cloudDriveClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudDriveClient);
@@ -611,7 +611,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 8:
           if (digitalOceanClient==null) {
             DigitalOceanBridge events=new DigitalOceanBridge(this);
-            digitalOceanClient=new GV((ProviderBridge)events,k);
+            digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,k);
             events.SetClient(digitalOceanClient);
           }
           ApplyProxySettings((IGlacierOperations)digitalOceanClient);
@@ -634,7 +634,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 2:
           if (cloudSyncClient==null) {
             DropboxBridge events=new DropboxBridge(this);
-            cloudSyncClient=new wa((ProviderBridge)events,k,this);
+            cloudSyncClient=new DropboxAdapter((ProviderBridge)events,k,this);
             events.SetClient(cloudSyncClient);
           }
           ApplyProxySettings((IGlacierOperations)cloudSyncClient);
@@ -797,7 +797,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 7:
           if (objectStorageClient==null) {
             WasabiBridge events=new WasabiBridge(this);
-            objectStorageClient=new ZN((ProviderBridge)events,k);
+            objectStorageClient=new WasabiClient((ProviderBridge)events,k);
             events.SetClient(objectStorageClient);
           }
           ApplyProxySettings((IGlacierOperations)objectStorageClient);
@@ -805,7 +805,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           objectStorageClient.SetSslProvider(sslProvider);
           objectStorageClient.SetSslCert(sslSettings);
           remoteInfo=objectStorageClient.GetServerCert();
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetAccessKey(settings.getAccessKey());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetAccessKey(settings.getAccessKey());
           objectStorageClient.SetSessionToken(settings.getSecretKey());
           objectStorageClient.SetEncryptionAlgorithm(timeout);
           objectStorageClient.SetLocalFile(accessKey.GetString());
@@ -884,7 +884,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.IsDefined(path.GetString());
           break;
         case 1:
-          cloudDriveClient.i(path.GetString());
+          cloudDriveClient.DeleteFileItem(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
@@ -920,7 +920,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
           objectStorageClient.DeleteObject(storeKey.GetString());
           break;
       }
@@ -967,7 +967,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 1:
           cloudDriveClient.SetDownloadStream(downloadStream);
-          cloudDriveClient.e(path.GetString());
+          cloudDriveClient.DownloadItem(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
@@ -1012,7 +1012,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           objectStorageClient.SetDownloadStream(downloadStream);
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
           objectStorageClient.GetObject(storeKey.GetString());
           break;
       }
@@ -1070,7 +1070,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.PurgeContainer(path.GetString(),recursiveDirList);
           break;
         case 1:
-          cloudDriveClient.q(path.GetString());
+          cloudDriveClient.ListFolderItems(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
@@ -1103,7 +1103,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 2:
-          cloudSyncClient.r(path.GetString());
+          cloudSyncClient.ListWholeFolder(path.GetString());
           break;
         case 3:
           googleDriveClient.VerifyParents(path.GetString());
@@ -1130,7 +1130,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           if (storeBucket.Length()==0) {
             objectStorageClient.ConfigureServiceProvider();
           } else {
-            ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+            ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
             if (!recursiveDirList) {
               objectStorageClient.SetIfMatch("/");
             }
@@ -1195,7 +1195,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder cloudParent=new TextBuilder();
           TextBuilder cloudName=new TextBuilder();
           PathParser.SplitPath(path.GetString(),cloudParent,cloudName,false);
-          cloudDriveClient.u(cloudParent.GetString(),cloudName.GetString());
+          cloudDriveClient.CreateFolderIn(cloudParent.GetString(),cloudName.GetString());
           break;
         case 8:
           ((PathParser)digitalOceanClient).r().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
@@ -1247,7 +1247,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
           if (storeKey.Length()==0) {
             objectStorageClient.CreateBucket();
           } else {
@@ -1295,7 +1295,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.SetApplicationKeyId(path.GetString());
           break;
         case 1:
-          cloudDriveClient.H(path.GetString());
+          cloudDriveClient.DeleteFolderTree(path.GetString());
           break;
         case 8:
           TextBuilder oceanBucket=new TextBuilder();
@@ -1342,7 +1342,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
           // Provider 7 calls DeleteBucket directly, without the per-entry deletes done for
           // providers 0 and 8.
           if (storeKey.Length()==0) {
@@ -1381,13 +1381,13 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
         case 1:
           ((PathParser)cloudDriveClient).r().Clear();
-          cloudDriveClient.r(path.GetString(),newName);
+          cloudDriveClient.RenameItem(path.GetString(),newName);
           break;
         case 8:
           throw new ProviderException(601,"RenameFile is not supported for DigitalOcean.");
         case 2:
           cloudSyncClient.r().Clear();
-          cloudSyncClient.C(path.GetString(),newName);
+          cloudSyncClient.RenameItem(path.GetString(),newName);
           break;
         case 3:
           ((PathParser)googleDriveClient).r().Clear();
@@ -1415,8 +1415,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
-          objectStorageClient.AddMetadata(storeKey.GetString(),newName);
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.RenameObject(storeKey.GetString(),newName);
           break;
       }
     }
@@ -1473,22 +1473,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           // If the item exists, Overwrite false throws 608. With Overwrite and
           // NewVersionOnOverwrite, the upload goes through d on the existing path. With Overwrite
           // only, the item is removed with i and then uploaded as new through g.
-          if (cloudDriveClient.g(path.GetString())) {
+          if (cloudDriveClient.ItemExists(path.GetString())) {
             if (overwrite) {
               if (newVersionOnOverwrite) {
                 createNewVersion=true;
               } else {
-                cloudDriveClient.i(path.GetString());
+                cloudDriveClient.DeleteFileItem(path.GetString());
               }
             } else throw new ProviderException(608,"Item with the same name already exists.");
           }
           cloudDriveClient.SetUploadStream(uploadStream);
           cloudDriveClient.SetStartByte(0);
           if (createNewVersion) {
-            cloudDriveClient.d(path.GetString());
+            cloudDriveClient.UploadNewVersion(path.GetString());
           } else {
             PathParser.SplitPath(path.GetString(),cloudParent,cloudName,false);
-            cloudDriveClient.g(cloudParent.GetString(),cloudName.GetString());
+            cloudDriveClient.UploadNewFile(cloudParent.GetString(),cloudName.GetString());
           }
           break;
         case 8:
@@ -1511,7 +1511,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           digitalOceanClient.PutObject(oceanKey.GetString());
           break;
         case 2:
-          if ((!overwrite && cloudSyncClient.q(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
+          if ((!overwrite && cloudSyncClient.ItemExists(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
           ((PathParser)cloudSyncClient).SetUploadStream(uploadStream);
           cloudSyncClient.SetStartByte(0);
           cloudSyncClient.UploadFile(path.GetString());
@@ -1567,7 +1567,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           objectStorageClient.SetStartByte(0);
-          ((StorageClientBase<ZS,ZD,Zk>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
           if (!overwrite) {
             bool exists=false;
             try {

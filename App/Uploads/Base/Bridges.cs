@@ -67,19 +67,19 @@ namespace App.Uploads
     /// <summary>Bridge of DigitalOcean Spaces.</summary>
     internal sealed class DigitalOceanBridge : ObjectStoreBridge
     {
-        private GV client;
+        private DigitalOceanClient client;
         public DigitalOceanBridge(TransferController controller) : base(controller) { }
-        public void SetClient(GV value) { client = value; }
+        public void SetClient(DigitalOceanClient value) { client = value; }
         protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Wasabi.</summary>
     internal sealed class WasabiBridge : ObjectStoreBridge
     {
-        private ZN client;
+        private WasabiClient client;
         public WasabiBridge(TransferController controller) : base(controller) { }
-        public void SetClient(ZN value) { client = value; }
-        protected override string ListPrefix() { return ((StorageClientBase<ZS, ZD, Zk>)client).GetMaxObjects(); }
+        public void SetClient(WasabiClient value) { client = value; }
+        protected override string ListPrefix() { return ((StorageClientBase<WasabiRequestOptions, WasabiListEntry, WasabiPart>)client).GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Google Cloud Storage.</summary>
@@ -157,7 +157,7 @@ namespace App.Uploads
     internal sealed class BoxBridge : ProviderBridge, IBoxListener
     {
         public BoxBridge(TransferController controller) : base(controller) { }
-        public void SetClient(wI value) { }
+        public void SetClient(BoxClient value) { }
         public void FireItemList(string id, string name, bool isFolder, long size, string modifiedAt) { controller.AddDirListItem(name, isFolder, size, modifiedAt, id); }
     }
 
@@ -165,7 +165,7 @@ namespace App.Uploads
     internal sealed class DropboxBridge : ProviderBridge, IDropboxEvents
     {
         public DropboxBridge(TransferController controller) : base(controller) { }
-        public void SetClient(wa value) { }
+        public void SetClient(DropboxAdapter value) { }
         public void FireResourceList(string path, string name, string id, int resourceType, string owningUser, long size, int sharingPermissions, string sharedFolder, string parentSharedFolder, bool readOnly)
         {
             controller.AddDirListItem(name, resourceType == 1, size, "", id);

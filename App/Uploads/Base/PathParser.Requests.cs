@@ -1,7 +1,7 @@
 namespace App.Uploads
 {
     /// <summary>
-    /// Request pieces the Box (wI) and Azure Files (FileStoreBase) clients share.
+    /// Request pieces the Box (BoxClient) and Azure Files (FileStoreBase) clients share.
     /// </summary>
     internal abstract partial class PathParser
     {

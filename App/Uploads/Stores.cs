@@ -233,7 +233,7 @@ namespace App.Uploads
 			IsWorking = true;
 			try
 			{
-				this.wk(fileName);
+				this.GetFileProperties(fileName);
 				exists = true;
 			}
 			catch (ProviderException)
@@ -245,7 +245,7 @@ namespace App.Uploads
 		private void SelectShare(TextBuilder share)
 		{
 			if (share.Length() == 0) throw new ProviderException(604, "RemotePath must be specified.");
-			r(share.GetString());
+			UseShare(share.GetString());
 		}
 		public void DeleteFileObject(string path)
 		{
@@ -254,7 +254,7 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
-			this.ww(name.GetString());
+			this.DeleteShareFile(name.GetString());
 		}
 		public void RemoveFileObject(string path)
 		{
@@ -263,7 +263,7 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			if (name.Length() == 0) throw new ProviderException(604, "Invalid file name.");
-			this.wo(name.GetString());
+			this.DownloadShareFile(name.GetString());
 		}
 		public void PurgeShareDirectory(string path)
 		{
@@ -276,19 +276,19 @@ namespace App.Uploads
 			{
 				do
 				{
-					hg();
-					flag = this.TextLength(this.RP()) > 0;
+					ListShares();
+					flag = this.TextLength(this.GetShareMarker()) > 0;
 				}
 				while(flag);
 			}
 			else
 			{
-				r(share.GetString());
+				UseShare(share.GetString());
 				do
 				{
 					// The directory part may be empty, which lists at the share's top level.
-					wl(directory.GetString());
-					flag = this.TextLength(this.RS()) > 0;
+					ListShareDirectory(directory.GetString());
+					flag = this.TextLength(this.GetDirectoryMarker()) > 0;
 				}
 				while(flag);
 			}
@@ -300,8 +300,8 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share itself through hw.
-			if (name.Length() == 0) hw();
-			else this.V(name.GetString());
+			if (name.Length() == 0) CreateShare();
+			else this.CreateShareDirectory(name.GetString());
 		}
 		public void DeleteFolder(string path)
 		{
@@ -310,8 +310,8 @@ namespace App.Uploads
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
 			// An empty name part acts on the share through hR.
-			if (name.Length() == 0) hR();
-			else wA(name.GetString());
+			if (name.Length() == 0) DeleteShare();
+			else DeleteShareDirectory(name.GetString());
 		}
 		public void UploadFileObject(string path)
 		{
@@ -329,11 +329,11 @@ namespace App.Uploads
 				flag = !Overwrite;
 				if (!flag)
 				{
-					this.ww(name.GetString());
+					this.DeleteShareFile(name.GetString());
 				}
 				else throw new ProviderException(608, "Item with the same name already exists.");
 			}
-			this.wb(name.GetString());
+			this.UploadShareFile(name.GetString());
 		}
 	}
 	/// <summary>

@@ -3,21 +3,21 @@ namespace App.Uploads
     /// <summary>
     /// Request options of the Wasabi client.
     /// </summary>
-    internal class ZS : RequestOptions
+    internal class WasabiRequestOptions : RequestOptions
     {
     }
 
     /// <summary>
     /// Listing entry of the Wasabi client.
     /// </summary>
-    internal class ZD : ListEntry
+    internal class WasabiListEntry : ListEntry
     {
     }
 
     /// <summary>
     /// Part record of the Wasabi client.
     /// </summary>
-    internal class Zk : ResponseContext
+    internal class WasabiPart : ResponseContext
     {
     }
 
@@ -25,18 +25,17 @@ namespace App.Uploads
     /// Wasabi client (TransferController provider 7): the S3-compatible client with Wasabi's
     /// provider code 3, plus Wasabi's own rename.
     /// </summary>
-    internal sealed class ZN : S3CompatibleClient<ZS, ZD, Zk>
+    internal sealed class WasabiClient : S3CompatibleClient<WasabiRequestOptions, WasabiListEntry, WasabiPart>
     {
-        public ZN(object owner, object context) : base(owner, context, 3)
+        public WasabiClient(object owner, object context) : base(owner, context, 3)
         {
         }
 
         /// <summary>
         /// Renames the object key of the current bucket to newName in the same folder: Wasabi's
-        /// MOVE request with the new key in its Destination header. (Hides the base AddMetadata,
-        /// which queues a metadata header; TransferController calls this one to rename.)
+        /// MOVE request with the new key in its Destination header.
         /// </summary>
-        public new void AddMetadata(string key, string newName)
+        public void RenameObject(string key, string newName)
         {
             RequireBucket();
             TextBuilder url = new TextBuilder();
