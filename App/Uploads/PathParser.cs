@@ -1428,7 +1428,7 @@ namespace App.Uploads
     {
       HeaderEntry entry = new HeaderEntry();
       entry.SetName(name);
-      entry.a(value);
+      entry.SetInt(value);
       AddEntry(FormFields, entry, true);
     }
 
@@ -1436,7 +1436,7 @@ namespace App.Uploads
     {
       HeaderEntry entry = new HeaderEntry();
       entry.SetName(name);
-      entry.b(value);
+      entry.SetLong(value);
       AddEntry(FormFields, entry, true);
     }
 
@@ -1449,7 +1449,7 @@ namespace App.Uploads
     {
       HeaderEntry entry = new HeaderEntry();
       entry.SetName(name);
-      entry.a(value);
+      entry.SetInt(value);
       AddEntry(ExtraFields, entry, false);
     }
 
@@ -1457,7 +1457,7 @@ namespace App.Uploads
     {
       HeaderEntry entry = new HeaderEntry();
       entry.SetName(name);
-      entry.b(value);
+      entry.SetLong(value);
       AddEntry(ExtraFields, entry, false);
     }
 

@@ -662,7 +662,7 @@ namespace App.Uploads
 				{
 					HeaderEntry entry = (HeaderEntry)list.ItemAt(j);
 					list.RemoveAt(j);
-					list.I(entry, j - 1);
+					list.Insert(j - 1, entry);
 					swapped = true;
 				}
 			}

@@ -909,7 +909,7 @@ namespace App.Uploads {
 
     public void AddMetadata (string a, string b) {
       RequireNonEmpty(a, "Name must be specified when calling this method.");
-      GG item=new GG();
+      ObjectMetadataItem item=new ObjectMetadataItem();
       item.SetName(a);
       item.SetValue(b);
       metadataItems.Add(item);
@@ -980,7 +980,7 @@ namespace App.Uploads {
     if (this.ComposeObjects().Size()==0)
      throw new ProviderException(700, "You must supply the names of the Objects to compose together when calling this method.");
     var url = new TextBuilder();
-    var doc = new ek();
+    var doc = new RequestXmlBuilder();
     BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("compose", "");
     if (provider==2) {
@@ -1246,7 +1246,7 @@ namespace App.Uploads {
     this.ReadMetadataHeaders();
     FireObjectListEntry(bucketBuffer.GetString(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
     for (int i=0;i<metadataItems.Size();i++) {
-     var meta=(GG)metadataItems.ItemAt(i);
+     var meta=(ObjectMetadataItem)metadataItems.ItemAt(i);
      this.FireMetadataList(meta.GetName(), meta.GetValue());
     }
    }
@@ -1526,7 +1526,7 @@ namespace App.Uploads {
    private void AddMetadataHeaders () {
     var tx=new TextBuilder();
     for(int i=0;i<metadataItems.Size();i++) {
-     var item=(GG) metadataItems.ItemAt(i);
+     var item=(ObjectMetadataItem) metadataItems.ItemAt(i);
      tx.Assign("x-amz-meta-");
      tx.Append(item.GetName());
      AddFormField(tx.GetString(), item.GetValue());
@@ -2543,7 +2543,7 @@ namespace App.Uploads {
      this.ApplyHeaders();
      base.SetUrl(doc.GetString());
      if (d>0) {
-      this.SetBody(new Lx(c,0,d));
+      this.SetBody(new BodyRange(c,0,d));
      }
      else {
       this.SetBody(StorageParser.G);

@@ -842,9 +842,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       }
     }
     private void ApplyLocalHost(IGlacierOperations client){
-      // Reads the client's c field by casting to PR, so every client passed here must be a PR.
+      // Reads the client's localHost field by casting to LocalHostClient, so every client passed here must be one.
       // Nothing is applied when the value already matches.
-      if (!((PR)client).c.Equals(this.localHost.GetString())) {
+      if (!((LocalHostClient)client).localHost.Equals(this.localHost.GetString())) {
         try {
           client.SetLocalHost(this.localHost.GetString());
         } catch (ProviderException ex) {
@@ -1633,7 +1633,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       TextBuilder format=new TextBuilder();
       format.Assign(dateFormat.GetString());
       if (date.Length()>0 && format.Length()>0) {
-        fV parsed=new fV(fV.Normalize(date.GetString(),DateFormats,true));
+        ProviderTime parsed=new ProviderTime(ProviderTime.Normalize(date.GetString(),DateFormats,true));
         if (serviceProvider!=1) {
           if (date.EndsWith("Z")) {
             int offset=parsed.LocalOffsetMinutes();

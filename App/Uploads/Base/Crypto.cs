@@ -31,7 +31,7 @@ namespace App.Uploads
         private static readonly ConditionalWeakTable<uint[], ICryptoTransform> Decryptors = new ConditionalWeakTable<uint[], ICryptoTransform>();
 
         /// <summary>Key schedule: fills both subkey arrays from the key; returns the round count (10, 12, 14).</summary>
-        public static int a(byte[] key, int offset, int length, uint[] encSubkeys, uint[] decSubkeys)
+        public static int ExpandKey(byte[] key, int offset, int length, uint[] encSubkeys, uint[] decSubkeys)
         {
             if (length != 16 && length != 24 && length != 32) throw new CryptographicException("Invalid AES key length.");
             for (int i = 0; i < length / 4; i++)
@@ -44,10 +44,10 @@ namespace App.Uploads
         }
 
         /// <summary>Encrypts one block in place.</summary>
-        public static void k(byte[] block, uint[] subkeys, int rounds) { Run(Encryptors, block, subkeys, rounds, true); }
+        public static void EncryptBlock(byte[] block, uint[] subkeys, int rounds) { Run(Encryptors, block, subkeys, rounds, true); }
 
         /// <summary>Decrypts one block in place.</summary>
-        public static void Y(byte[] block, uint[] subkeys, int rounds) { Run(Decryptors, block, subkeys, rounds, false); }
+        public static void DecryptBlock(byte[] block, uint[] subkeys, int rounds) { Run(Decryptors, block, subkeys, rounds, false); }
 
         private static void Run(ConditionalWeakTable<uint[], ICryptoTransform> cache, byte[] block, uint[] subkeys, int rounds, bool encrypt)
         {

@@ -296,12 +296,12 @@ namespace App.Uploads
     }
 
     /// <summary>Parses provider time strings and formats them with a pattern.</summary>
-    internal class fV
+    internal class ProviderTime
     {
         private DateTimeOffset time;
 
         /// <summary>Wraps a time in round-trip ("o") form.</summary>
-        public fV(string normalized)
+        public ProviderTime(string normalized)
         {
             DateTimeOffset.TryParse(normalized, CultureInfo.InvariantCulture, DateTimeStyles.None, out time);
         }

@@ -17,9 +17,6 @@ namespace App.Uploads
         /// <summary>Item at an index.</summary>
         public object ItemAt(int index) { return this[index]; }
         public object Get(int index) { return ItemAt(index); }
-
-        /// <summary>Inserts an item at an index.</summary>
-        public void I(object item, int index) { Insert(index, item); }
     }
 
     /// <summary>
@@ -128,8 +125,8 @@ namespace App.Uploads
 
         /// <summary>Sets the value.</summary>
         public void SetValue(string v) { value = v ?? ""; }
-        public void a(int v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
-        public void b(long v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
+        public void SetInt(int v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
+        public void SetLong(long v) { SetValue(v.ToString(CultureInfo.InvariantCulture)); }
 
         /// <summary>Appends to the value.</summary>
         public void AppendValue(string v) { value += v; }
@@ -293,13 +290,13 @@ namespace App.Uploads
     }
 
     /// <summary>A byte range used as a request body.</summary>
-    internal class Lx
+    internal class BodyRange
     {
         internal readonly byte[] Data;
         internal readonly int Offset;
         internal readonly int Count;
 
-        public Lx(byte[] data, int offset, int count) { Data = data; Offset = offset; Count = count; }
+        public BodyRange(byte[] data, int offset, int count) { Data = data; Offset = offset; Count = count; }
     }
 
     /// <summary>Wraps a native item in its public type.</summary>

@@ -150,7 +150,7 @@ namespace App.Uploads
     }
 
     /// <summary>Small text builder for request XML.</summary>
-    internal class ek
+    internal class RequestXmlBuilder
     {
         private readonly TextBuilder text = new TextBuilder();
 

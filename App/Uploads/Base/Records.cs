@@ -1526,8 +1526,8 @@ namespace App.Uploads
         public void SetValue(string value) { _Value = value ?? ""; }
     }
 
-    /// <summary>Record GG.</summary>
-    internal partial class GG
+    /// <summary>A metadata name and value of an object.</summary>
+    internal partial class ObjectMetadataItem
     {
         private string _Name = "";
         private string _Value = "";

@@ -93,12 +93,12 @@ namespace App.Uploads
     }
 
     /// <summary>Holds the local host (interface address) requests go out from.</summary>
-    internal class PR : StorageParser
+    internal class LocalHostClient : StorageParser
     {
         /// <summary>Current local host ("" = any).</summary>
-        protected internal string c = "";
+        protected internal string localHost = "";
 
-        public PR(object owner) : base(owner) { }
+        public LocalHostClient(object owner) : base(owner) { }
     }
 
     /// <summary>Receives the SSL events of a client's connections (implemented by a client's owner).</summary>
@@ -175,7 +175,7 @@ namespace App.Uploads
     /// Plain HTTP client core on HttpWebRequest: one request at a time, body from memory, file or
     /// stream, response to memory, file or stream, with events for headers and transferred data.
     /// </summary>
-    internal class IGlacierOperations : PR
+    internal class IGlacierOperations : LocalHostClient
     {
         /// <summary>Byte counts per direction: [0] upload, [1] download.</summary>
         protected internal TransferCounter[] w = { new TransferCounter(), new TransferCounter() };
@@ -198,7 +198,7 @@ namespace App.Uploads
         private string contentType = "";
         private string customVerb = "";
         private byte[] body;
-        private Lx bodyRange;
+        private BodyRange bodyRange;
         protected string uploadFile = "";
         private TransferStream uploadStream;
         private string downloadFile = "";
@@ -278,10 +278,10 @@ namespace App.Uploads
         public void SetBody(byte[] data) { body = data; bodyRange = null; }
 
         /// <summary>Request body from a byte range.</summary>
-        public void SetBody(Lx range) { bodyRange = range; body = null; }
+        public void SetBody(BodyRange range) { bodyRange = range; body = null; }
 
         /// <summary>Request body from part of an array.</summary>
-        public void SetRequestBody(byte[] data, int offset, int length) { SetBody(new Lx(data, offset, length)); }
+        public void SetRequestBody(byte[] data, int offset, int length) { SetBody(new BodyRange(data, offset, length)); }
         public void SetBody(byte[] data, int offset, int length) { SetRequestBody(data, offset, length); }
 
         /// <summary>Upload body from a stream (null detaches).</summary>
@@ -362,7 +362,7 @@ namespace App.Uploads
         }
 
         /// <summary>Sets the local host requests go out from.</summary>
-        public void SetLocalHost(string value) { c = value ?? ""; }
+        public void SetLocalHost(string value) { localHost = value ?? ""; }
 
         // ---- response ----
 
@@ -517,9 +517,9 @@ namespace App.Uploads
                     webProxy = tunnel;
                 }
                 request.Proxy = webProxy;
-                if (c.Length > 0)
+                if (localHost.Length > 0)
                 {
-                    IPAddress local = IPAddress.Parse(c);
+                    IPAddress local = IPAddress.Parse(localHost);
                     request.ServicePoint.BindIPEndPointDelegate = (sp, remote, retry) => new IPEndPoint(local, 0);
                 }
                 if (sslCert != null && sslCert.Certificate != null) request.ClientCertificates.Add(sslCert.Certificate);

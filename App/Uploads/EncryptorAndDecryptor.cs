@@ -8,13 +8,13 @@ namespace App.Uploads {
 
     internal Encryptor(byte[] key, byte[] iv, System.Security.Cryptography.CipherMode cipherMode,System.Security.Cryptography.PaddingMode paddingMode, int securityLevel) : base(iv, 16, 16, cipherMode,paddingMode, securityLevel) {
       // The returned value replaces the default round count.
-      rounds=BlockCipherCore.a(key, 0, key.Length, subkeys,new uint[64]);
+      rounds=BlockCipherCore.ExpandKey(key, 0, key.Length, subkeys,new uint[64]);
       ar=true;
       at = true;
     }
     /// <exclude/>
     protected override void EncryptBlock(){
-      BlockCipherCore.k(bl, subkeys, rounds);
+      BlockCipherCore.EncryptBlock(bl, subkeys, rounds);
     }
   }
 
@@ -33,9 +33,9 @@ namespace App.Uploads {
       // schedule from the fourth argument, as the encryptor does. Other modes keep the fifth, and
       // the unused array is discarded.
       if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
-        rounds = BlockCipherCore.a(key, 0, key.Length, subkeys, new uint[64]);
+        rounds = BlockCipherCore.ExpandKey(key, 0, key.Length, subkeys, new uint[64]);
       } 
-      else { rounds = BlockCipherCore.a(key, 0, key.Length, new uint[64], subkeys); }
+      else { rounds = BlockCipherCore.ExpandKey(key, 0, key.Length, new uint[64], subkeys); }
       ar=true;
       at = true;
     }
@@ -44,10 +44,10 @@ namespace App.Uploads {
       // This test must match the one in the constructor, or a block would run with the wrong
       // schedule.
       if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
-        BlockCipherCore.k(bl, subkeys, rounds);
+        BlockCipherCore.EncryptBlock(bl, subkeys, rounds);
       }
       else {
-        BlockCipherCore.Y(bl, subkeys, rounds);
+        BlockCipherCore.DecryptBlock(bl, subkeys, rounds);
       }
     }
   }
