@@ -1320,9 +1320,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           hashContext.SetInputStream(UploadStream);
         }
         else {
-          nfv = Headers.GetLength() <= 0;
+          nfv = LocalFile.GetLength() <= 0;
           if (!nfv) {
-            hashContext.SetInputFile(GetHeaderText());
+            hashContext.SetInputFile(GetLocalFilePath());
           }
           else {
             hashContext.SetInputData(fileData.ToArray());

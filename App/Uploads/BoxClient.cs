@@ -231,7 +231,7 @@ namespace App.Uploads
         {
             CheckLocalFileReadable();
             TextBuilder tempFile = new TextBuilder();
-            string source = GetHeaderText();
+            string source = GetLocalFilePath();
             try
             {
                 if (HasEncryptionInput())

@@ -467,20 +467,20 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // The export extension is built as "." plus the export format, compared in the case
                // form given by s(), and appended to the local name only when the Jp test on the
                // current name fails.
-               if (isExport && (this.Headers.GetLength() > 0) && (DownloadStream == null)) {
+               if (isExport && (this.LocalFile.GetLength() > 0) && (DownloadStream == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
                    tmp.Assign(".");
                    tmp.Append(metaData.GetExportAs());
                    tmp.ToLower();
 
-                   inp.Assign(this.Headers.GetPath());
+                   inp.Assign(this.LocalFile.GetPath());
                    inp.ToLower();
 
                    if (!inp.EndsWith(tmp.GetString())) {
-                       this.Headers.AddExtension(".");
-                       this.Headers.AddExtension(metaData.GetExportAs());
+                       this.LocalFile.AddExtension(".");
+                       this.LocalFile.AddExtension(metaData.GetExportAs());
 
-                       SetHeaders(this.Headers);
+                       SetLocalFile(this.LocalFile);
                    }
                }
 

@@ -536,7 +536,7 @@ namespace App.Uploads
 			}
 			if(false == (DownloadTempFile.Length() > 0 || DownloadStream != null))
 			{
-				if(base.Headers.GetLength() > 0)
+				if(base.LocalFile.GetLength() > 0)
 				{
 					EnsureLocalFileExists();
 					if(isBinary)
@@ -1254,9 +1254,9 @@ namespace App.Uploads
 					stream = new EncryptStream(fileName);
 					ownsStream = true;
 				}
-				else if(null == stream && base.Headers.GetLength() > 0)
+				else if(null == stream && base.LocalFile.GetLength() > 0)
 				{
-					stream = new EncryptStream(GetHeaderText());
+					stream = new EncryptStream(GetLocalFilePath());
 					ownsStream = true;
 				}
 
@@ -1671,13 +1671,13 @@ namespace App.Uploads
 			{
 				ReadEncryptedData(data, "");
 			}
-			else if(base.Headers.GetLength() > 0)
+			else if(base.LocalFile.GetLength() > 0)
 			{
 				// The file is checked first, so a missing file gives error 611 with its name
 				// instead of the generic code 2801.
-				if(false == new FileReader(GetHeaderText()).Exists())
+				if(false == new FileReader(GetLocalFilePath()).Exists())
 				{
-					throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
+					throw new ProviderException(611, "Cannot open file \"" + GetLocalFilePath() + "\" for reading.");
 				}
 				ReadEncryptedData(data, "");
 			}

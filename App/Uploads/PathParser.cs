@@ -22,8 +22,8 @@ namespace App.Uploads
     protected internal TextBuilder DownloadTempFile = new TextBuilder();
     protected internal TextBuilder EncryptionIV = new TextBuilder();
     protected internal TextBuilder EncryptionKey = new TextBuilder();
-    protected internal TextBuilder LocalFile = new TextBuilder();
-    protected internal LocalFileInfo Headers = new LocalFileInfo();
+    protected internal TextBuilder EncryptionPassword = new TextBuilder();
+    protected internal LocalFileInfo LocalFile = new LocalFileInfo();
     protected internal TextBuilder Range = new TextBuilder();
     protected internal TextBuilder Request = new TextBuilder();
     protected internal TextBuilder Response = new TextBuilder();
@@ -82,8 +82,8 @@ namespace App.Uploads
       DownloadTempFile.Clear();
       EncryptionIV.Clear();
       EncryptionKey.Clear();
+      EncryptionPassword.Clear();
       LocalFile.Clear();
-      Headers.Clear();
       FormFields.Clear();
       ExtraFields.Clear();
       Range.Clear();
@@ -125,14 +125,14 @@ namespace App.Uploads
       EncryptionKey.Assign(value);
     }
 
-    public String GetParentPath()
+    public String GetEncryptionPassword()
     {
-      return LocalFile.GetString();
+      return EncryptionPassword.GetString();
     }
 
-    public void SetLocalFile(String value)
+    public void SetEncryptionPassword(String value)
     {
-      LocalFile.Assign(value);
+      EncryptionPassword.Assign(value);
     }
 
     public int GetFragmentSize()
@@ -148,37 +148,37 @@ namespace App.Uploads
 
     public String GetLocalPath()
     {
-      return GetHeaderText();
+      return GetLocalFilePath();
     }
 
     /// <summary>
     /// A local path and the streams exclude each other. Setting a non-empty path drops both
     /// streams, and setting a stream clears the path.
     /// </summary>
-    public void SetHeaderText(String value)
+    public void SetLocalFilePath(String value)
     {
-      Headers.SetPath(value);
-      if (Headers.GetLength() != 0)
+      LocalFile.SetPath(value);
+      if (LocalFile.GetLength() != 0)
       {
         SetDownloadStream(null);
         SetUploadStream(null);
       }
     }
 
-    public String GetHeaderText()
+    public String GetLocalFilePath()
     {
-      return Headers.GetPath();
+      return LocalFile.GetPath();
     }
 
-    public LocalFileInfo GetHeaders()
+    public LocalFileInfo GetLocalFile()
     {
-      return Headers;
+      return LocalFile;
     }
 
-    public void SetHeaders(LocalFileInfo value)
+    public void SetLocalFile(LocalFileInfo value)
     {
-      Headers.CopyFrom(value);
-      if (Headers.GetLength() != 0)
+      LocalFile.CopyFrom(value);
+      if (LocalFile.GetLength() != 0)
       {
         SetDownloadStream(null);
         SetUploadStream(null);
@@ -331,14 +331,14 @@ namespace App.Uploads
     {
       DownloadStream = stream;
       if (DownloadStream != null)
-        Headers.Clear();
+        LocalFile.Clear();
     }
 
     public void SetUploadStream(TransferStream stream)
     {
       UploadStream = stream;
       if (UploadStream != null)
-        Headers.Clear();
+        LocalFile.Clear();
     }
 
     /// <summary>
@@ -432,17 +432,17 @@ namespace App.Uploads
 
     protected internal bool HasEncryptionInput()
     {
-      return LocalFile.Length() > 0 || EncryptionIV.Length() > 0 || EncryptionKey.Length() > 0;
+      return EncryptionPassword.Length() > 0 || EncryptionIV.Length() > 0 || EncryptionKey.Length() > 0;
     }
 
     /// <summary>
-    /// encrypt=true writes target from a stream, from data or from the LocalFile path in Headers,
-    /// in that order. encrypt=false reads target and writes to the Headers path, or into data when
+    /// encrypt=true writes target from a stream, from data or from the path in LocalFile,
+    /// in that order. encrypt=false reads target and writes to the LocalFile path, or into data when
     /// no path is set.
     /// </summary>
     protected internal void ProcessEncryption(String target, bool encrypt, ByteBuffer data, TransferStream stream)
     {
-      if (data == null && TextLength(GetHeaderText()) == 0)
+      if (data == null && TextLength(GetLocalFilePath()) == 0)
         throw new ProviderException(508, "Must provide either a file or data to encrypt/decrypt.");
       EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
       if (encrypt)
@@ -460,23 +460,23 @@ namespace App.Uploads
         }
         else
         {
-          context.SetInputFile(GetHeaderText());
+          context.SetInputFile(GetLocalFilePath());
         }
       }
       else
       {
         context.SetInputFile(target);
-        if (TextLength(GetHeaderText()) > 0)
+        if (TextLength(GetLocalFilePath()) > 0)
         {
           ((CryptoSettings)context).SetOverwrite(GetOverwrite());
-          context.SetOutputFile(GetHeaderText());
+          context.SetOutputFile(GetLocalFilePath());
         }
       }
       context.SetAlgorithm(EncryptionAlgorithm);
-      // When LocalFile is set it is used in place of the hex EncryptionKey and EncryptionIV.
-      if (LocalFile.Length() > 0)
+      // When EncryptionPassword is set it is used in place of the hex EncryptionKey and EncryptionIV.
+      if (EncryptionPassword.Length() > 0)
       {
-        context.SetPassword(LocalFile.GetString());
+        context.SetPassword(EncryptionPassword.GetString());
       }
       else
       {
@@ -494,7 +494,7 @@ namespace App.Uploads
       else
       {
         context.Decrypt();
-        if (TextLength(GetHeaderText()) == 0)
+        if (TextLength(GetLocalFilePath()) == 0)
         {
           data.Set(context.GetOutputData());
         }
@@ -597,7 +597,7 @@ namespace App.Uploads
 
     /// <summary>
     /// The hex key and IV are used only when both are set. Otherwise both are derived from
-    /// LocalFile with a key length of the cipher's bit size / 8 bytes, e.g. 256 bits gives 32
+    /// EncryptionPassword with a key length of the cipher's bit size / 8 bytes, e.g. 256 bits gives 32
     /// bytes.
     /// </summary>
     protected internal void GetKeyAndIV(TextBuilder key, TextBuilder iv)
@@ -616,7 +616,7 @@ namespace App.Uploads
         context.SetAlgorithm(EncryptionAlgorithm);
         keyBytes = new byte[((CryptoSettings)context).GetKeySize() / 8];
         ivBytes = new byte[context.GetIvSize(context.GetAlgorithmName())];
-        derivation.SetPassword(LocalFile.GetString());
+        derivation.SetPassword(EncryptionPassword.GetString());
         try
         {
           derivation.Derive(10, keyBytes, ivBytes, false);
@@ -650,7 +650,7 @@ namespace App.Uploads
       {
         try
         {
-          new LocalFileHandle(GetHeaderText()).Create();
+          new LocalFileHandle(GetLocalFilePath()).Create();
         }
         catch (System.IO.IOException e)
         {
@@ -692,22 +692,22 @@ namespace App.Uploads
     {
       if (UploadStream != null)
         return UploadStream.g.Length - UploadStream.g.Position;
-      else if (Headers.GetLength() != 0)
-        return new LocalFileHandle(GetHeaderText()).Size();
+      else if (LocalFile.GetLength() != 0)
+        return new LocalFileHandle(GetLocalFilePath()).Size();
       else if (data.GetLength() != 0)
         return data.GetLength();
       return 0;
     }
     protected internal void CheckLocalFileReadable()
     {
-      if (Headers.GetLength() <= 0) return;
-      if (!new LocalFileHandle(GetHeaderText()).Exists())
-        throw new ProviderException(611, "Cannot open file \"" + GetHeaderText() + "\" for reading.");
+      if (LocalFile.GetLength() <= 0) return;
+      if (!new LocalFileHandle(GetLocalFilePath()).Exists())
+        throw new ProviderException(611, "Cannot open file \"" + GetLocalFilePath() + "\" for reading.");
     }
     protected internal void CheckOverwriteAllowed()
     {
-      if (Headers.GetLength() <= 0) return;
-      bool exists = new LocalFileHandle(GetHeaderText()).Exists();
+      if (LocalFile.GetLength() <= 0) return;
+      bool exists = new LocalFileHandle(GetLocalFilePath()).Exists();
       // An existing file blocks the download only when it would be written from the start. A
       // resumed or partial-range download may write into the existing file.
       if ((!Overwrite && exists) && ((StartByte == 0) && (rangeApplied || Range.Length() == 0 || Range.StartsWith("0-"))))
@@ -771,7 +771,7 @@ namespace App.Uploads
         // DownloadTempFile instead, because decryption runs only over the complete ciphertext.
         if (!(decrypt && HasEncryptionInput()))
         {
-          if (Headers.GetLength() > 0)
+          if (LocalFile.GetLength() > 0)
           {
             SetAppendDownload(true);
           }
@@ -801,7 +801,7 @@ namespace App.Uploads
     /// </summary>
     protected internal void StartDownload(bool decrypt, long total, bool beginProgress)
     {
-      if (DownloadStream == null && Headers.GetLength() > 0)
+      if (DownloadStream == null && LocalFile.GetLength() > 0)
       {
         CheckOverwriteAllowed();
       }
@@ -827,7 +827,7 @@ namespace App.Uploads
       {
         if (DownloadStream != null)
           base.SetDownloadTarget(DownloadStream);
-        else if (Headers.GetLength() > 0)
+        else if (LocalFile.GetLength() > 0)
         {
           base.SetDownloadFile(GetLocalPath());
         }
@@ -854,7 +854,7 @@ namespace App.Uploads
       if ((!completed || DownloadTempFile.Length() == 0) && DownloadStream == null)
       {
         // With no local file and no stream, the response body is copied into data.
-        if (Headers.GetLength() == 0)
+        if (LocalFile.GetLength() == 0)
         {
           WriteTransferData(data);
         }
@@ -880,8 +880,8 @@ namespace App.Uploads
         ((TransferStatus)this).SetUploadFile(path);
       else if (UploadStream != null)
         base.SetUploadSource(UploadStream);
-      else if (Headers.GetLength() > 0)
-        ((TransferStatus)this).SetUploadFile(GetHeaderText());
+      else if (LocalFile.GetLength() > 0)
+        ((TransferStatus)this).SetUploadFile(GetLocalFilePath());
       else 
         return true;
       return false;
@@ -945,11 +945,11 @@ namespace App.Uploads
       {
         bool fromFile = false;
         ReadStream file = null;
-        // An explicit path wins over UploadStream, and UploadStream wins over the LocalFile path
-        // in Headers.
-        if (TextLength(path) > 0 || (UploadStream == null && Headers.GetLength() > 0))
+        // An explicit path wins over UploadStream, and UploadStream wins over the path in
+        // LocalFile.
+        if (TextLength(path) > 0 || (UploadStream == null && LocalFile.GetLength() > 0))
         {
-          string fileName = TextLength(path) > 0 ? path : GetHeaderText();
+          string fileName = TextLength(path) > 0 ? path : GetLocalFilePath();
           try
           {
             file = new ReadStream(fileName);

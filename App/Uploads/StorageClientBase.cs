@@ -563,7 +563,7 @@ namespace App.Uploads {
    }
    public override void ResetTransfer() { base.ResetTransfer(); this.ResetFields(); }
    public void ClearState() {
-    base.Headers.Clear(); 
+    base.LocalFile.Clear(); 
     metadataItems.Clear();
     queryParams.Clear(); 
     extraHeadersBuffer.Clear();
@@ -1264,7 +1264,7 @@ namespace App.Uploads {
      base.ResetForNewTransfer();
     }
     // Torrent content is copied into the buffer only when no output file or stream is set.
-    if (base.Headers.GetLength()==0&&DownloadStream==null)
+    if (base.LocalFile.GetLength()==0&&DownloadStream==null)
      WriteTransferData(contentBuffer);
    }
     public void ConfigureServiceProvider () {
@@ -1649,8 +1649,8 @@ namespace App.Uploads {
      len=base.GetUploadPosition();
      digestContext.SetInputStream(UploadStream);
     }
-    else if (base.Headers.GetLength()>0) {
-     digestContext.SetInputFile(base.GetHeaderText());
+    else if (base.LocalFile.GetLength()>0) {
+     digestContext.SetInputFile(base.GetLocalFilePath());
     }
     else {
      digestContext.SetInputData(contentBuffer.ToArray());
@@ -1695,8 +1695,8 @@ namespace App.Uploads {
       digest=hashAlgorithm.ComputeHash(UploadStream);
       SeekUploadStream(offset);
      }
-     else if (base.Headers.GetLength()>0) {
-      stream=new EncryptStream(base.GetHeaderText());
+     else if (base.LocalFile.GetLength()>0) {
+      stream=new EncryptStream(base.GetLocalFilePath());
       digest=hashAlgorithm.ComputeHash(stream);
      }
      else {

@@ -35,7 +35,7 @@ namespace App.Uploads {
     private EntryList dirList=new EntryList();
     private TextBuilder localPath=new TextBuilder();
     private TextBuilder dateFormat=new TextBuilder();
-    private TextBuilder accessKey=new TextBuilder();
+    private TextBuilder encryptionPassword=new TextBuilder();
     private TextBuilder encryptionIv=new TextBuilder();
     private TextBuilder encryptionKey=new TextBuilder();
     private LocalFileInfo localFile=new LocalFileInfo();
@@ -129,7 +129,7 @@ namespace App.Uploads {
       // provider times unchanged.
       dateFormat.Assign("yyyy-MM-dd'T'HH:mm:ss");
       dirList.Clear();
-      accessKey.Clear();
+      encryptionPassword.Clear();
       encryptionIv.Clear();
       encryptionKey.Clear();
       localFile.Clear();
@@ -161,11 +161,11 @@ namespace App.Uploads {
     public void SetEncryptionKey(string value){
       encryptionKey.Assign(value);
     }
-    public string GetAccessKey(){
-      return accessKey.GetString();
+    public string GetEncryptionPassword(){
+      return encryptionPassword.GetString();
     }
-    public void SetAccessKey(string value){
-      accessKey.Assign(value);
+    public void SetEncryptionPassword(string value){
+      encryptionPassword.Assign(value);
     }
     public bool IsIdle(){
       return currentAction==0;
@@ -507,12 +507,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           s3Client.SetAccessKey(settings.getAccessKey());
           s3Client.SetSessionToken(settings.getSecretKey());
           s3Client.SetEncryptionAlgorithm(timeout);
-          s3Client.SetLocalFile(accessKey.GetString());
+          s3Client.SetEncryptionPassword(encryptionPassword.GetString());
           s3Client.SetEncryptionIV(encryptionIv.GetString());
           s3Client.SetEncryptionKey(encryptionKey.GetString());
           s3Client.SetOverwrite(overwrite);
           ApplyLocalHost(s3Client);
-          s3Client.SetHeaders(localFile);
+          s3Client.SetLocalFile(localFile);
           s3Client.SetStartByte(startByte);
           s3Client.SetTimeout(d());
           break;
@@ -530,12 +530,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureBlobClient.SetAccessKey(settings.getAccessKey());
           azureBlobClient.SetAccountName(settings.getAccount());
           ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
-          ((PathParser)azureBlobClient).SetLocalFile(accessKey.GetString());
+          ((PathParser)azureBlobClient).SetEncryptionPassword(encryptionPassword.GetString());
           azureBlobClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.GetString());
           azureBlobClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureBlobClient);
-          azureBlobClient.SetHeaders(localFile);
+          azureBlobClient.SetLocalFile(localFile);
           azureBlobClient.SetPrefix("");
           azureBlobClient.SetStartByte(startByte);
           azureBlobClient.SetTimeout(d());
@@ -554,12 +554,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((FileStoreBase)azureFileClient).SetAccountKey(settings.getAccessKey());
           azureFileClient.SetStorageAccount(settings.getAccount());
           azureFileClient.SetEncryptionAlgorithm(timeout);
-          azureFileClient.SetLocalFile(accessKey.GetString());
+          azureFileClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
           azureFileClient.SetEncryptionKey(encryptionKey.GetString());
           azureFileClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureFileClient);
-          azureFileClient.SetHeaders(localFile);
+          azureFileClient.SetLocalFile(localFile);
           azureFileClient.SetStartByte(startByte);
           azureFileClient.SetTimeout(d());
           break;
@@ -577,11 +577,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((B2Client)b2Client).SetApplicationKeyId(settings.getApplicationKeyId());
           b2Client.SetApplicationKey(settings.getApplicationKey());
           b2Client.SetEncryptionAlgorithm(timeout);
-          b2Client.SetLocalFile(accessKey.GetString());
+          b2Client.SetEncryptionPassword(encryptionPassword.GetString());
           b2Client.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)b2Client).SetEncryptionKey(encryptionKey.GetString());
           ((PathParser)b2Client).SetOverwrite(overwrite);
-          b2Client.SetHeaders(localFile);
+          b2Client.SetLocalFile(localFile);
           ApplyLocalHost(b2Client);
           b2Client.SetStartByte(startByte);
           b2Client.SetTimeout(d());
@@ -599,11 +599,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=cloudDriveClient.GetServerCert();
           cloudDriveClient.SetAuthorization(localPath.GetString());
           cloudDriveClient.SetEncryptionAlgorithm(timeout);
-          cloudDriveClient.SetLocalFile(accessKey.GetString());
+          cloudDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudDriveClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.GetString());
           cloudDriveClient.SetOverwrite(overwrite);
-          cloudDriveClient.SetHeaders(localFile);
+          cloudDriveClient.SetLocalFile(localFile);
           ApplyLocalHost(cloudDriveClient);
           cloudDriveClient.SetStartByte(startByte);
           cloudDriveClient.SetTimeout(d());
@@ -622,12 +622,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           digitalOceanClient.SetAccessKey(settings.getAccessKey());
           digitalOceanClient.SetSessionToken(settings.getSecretKey());
           digitalOceanClient.SetEncryptionAlgorithm(timeout);
-          digitalOceanClient.SetLocalFile(accessKey.GetString());
+          digitalOceanClient.SetEncryptionPassword(encryptionPassword.GetString());
           digitalOceanClient.SetEncryptionIV(encryptionIv.GetString());
           digitalOceanClient.SetEncryptionKey(encryptionKey.GetString());
           digitalOceanClient.SetOverwrite(overwrite);
           ApplyLocalHost(digitalOceanClient);
-          digitalOceanClient.SetHeaders(localFile);
+          digitalOceanClient.SetLocalFile(localFile);
           digitalOceanClient.SetStartByte(startByte);
           digitalOceanClient.SetTimeout(d());
           break;
@@ -644,10 +644,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=cloudSyncClient.GetServerCert();
           cloudSyncClient.SetAuthorization(localPath.GetString());
           cloudSyncClient.SetEncryptionAlgorithm(timeout);
-          cloudSyncClient.SetLocalFile(accessKey.GetString());
+          cloudSyncClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudSyncClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.GetString());
-          cloudSyncClient.SetHeaders(localFile);
+          cloudSyncClient.SetLocalFile(localFile);
           ApplyLocalHost(cloudSyncClient);
           cloudSyncClient.SetOverwrite(overwrite);
           cloudSyncClient.SetStartByte(startByte);
@@ -666,10 +666,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=googleDriveClient.GetServerCert();
           googleDriveClient.SetAuthorization(localPath.GetString());
           googleDriveClient.SetEncryptionAlgorithm(timeout);
-          googleDriveClient.SetLocalFile(accessKey.GetString());
+          googleDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.GetString());
-          googleDriveClient.SetHeaders(localFile);
+          googleDriveClient.SetLocalFile(localFile);
           ApplyLocalHost(googleDriveClient);
           googleDriveClient.SetOverwrite(overwrite);
           googleDriveClient.SetStartByte(startByte);
@@ -690,12 +690,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetSecretKeyBuffer(localPath.GetString());
           googleStorageClient.SetSessionToken(settings.getSecretKey());
           googleStorageClient.SetEncryptionAlgorithm(timeout);
-          ((PathParser)googleStorageClient).SetLocalFile(accessKey.GetString());
+          ((PathParser)googleStorageClient).SetEncryptionPassword(encryptionPassword.GetString());
           googleStorageClient.SetEncryptionIV(encryptionIv.GetString());
           googleStorageClient.SetEncryptionKey(encryptionKey.GetString());
           googleStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(googleStorageClient);
-          googleStorageClient.SetHeaders(localFile);
+          googleStorageClient.SetLocalFile(localFile);
           googleStorageClient.SetResponseCacheControl(settings.getProjectId());
           googleStorageClient.SetStartByte(startByte);
           googleStorageClient.SetTimeout(d());
@@ -714,12 +714,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetAuthMechanism(settings.getAuthMechanism());
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.GetString());
           hdfsClient.SetEncryptionAlgorithm(timeout);
-          hdfsClient.SetLocalFile(accessKey.GetString());
+          hdfsClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.GetString());
           hdfsClient.SetOverwrite(overwrite);
           ApplyLocalHost(hdfsClient);
-          hdfsClient.SetHeaders(localFile);
+          hdfsClient.SetLocalFile(localFile);
           hdfsClient.SetGroup(settings.getPassword());
           hdfsClient.SetStartByte(startByte);
           hdfsClient.SetBasePath(settings.getHadoopURL());
@@ -740,12 +740,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.getAccessKey());
           ibmClient.SetSessionToken(settings.getSecretKey());
           ibmClient.SetEncryptionAlgorithm(timeout);
-          ibmClient.SetLocalFile(accessKey.GetString());
+          ibmClient.SetEncryptionPassword(encryptionPassword.GetString());
           ibmClient.SetEncryptionIV(encryptionIv.GetString());
           ibmClient.SetEncryptionKey(encryptionKey.GetString());
           ibmClient.SetOverwrite(overwrite);
           ApplyLocalHost(ibmClient);
-          ibmClient.SetHeaders(localFile);
+          ibmClient.SetLocalFile(localFile);
           ibmClient.SetStartByte(startByte);
           ibmClient.SetTimeout(d());
           break;
@@ -763,12 +763,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.SetAccessKey(settings.getAccessKey());
           linodeClient.SetSessionToken(settings.getSecretKey());
           linodeClient.SetEncryptionAlgorithm(timeout);
-          linodeClient.SetLocalFile(accessKey.GetString());
+          linodeClient.SetEncryptionPassword(encryptionPassword.GetString());
           linodeClient.SetEncryptionIV(encryptionIv.GetString());
           linodeClient.SetEncryptionKey(encryptionKey.GetString());
           linodeClient.SetOverwrite(overwrite);
           ApplyLocalHost(linodeClient);
-          linodeClient.SetHeaders(localFile);
+          linodeClient.SetLocalFile(localFile);
           linodeClient.SetStartByte(startByte);
           linodeClient.SetTimeout(d());
           break;
@@ -785,10 +785,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=sessionClient.GetServerCert();
           sessionClient.SetAuthorization(localPath.GetString());
           sessionClient.SetEncryptionAlgorithm(timeout);
-          sessionClient.SetLocalFile(accessKey.GetString());
+          sessionClient.SetEncryptionPassword(encryptionPassword.GetString());
           sessionClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.GetString());
-          sessionClient.SetHeaders(localFile);
+          sessionClient.SetLocalFile(localFile);
           ApplyLocalHost(sessionClient);
           ((PathParser)sessionClient).SetOverwrite(overwrite);
           sessionClient.SetStartByte(startByte);
@@ -808,12 +808,12 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetAccessKey(settings.getAccessKey());
           objectStorageClient.SetSessionToken(settings.getSecretKey());
           objectStorageClient.SetEncryptionAlgorithm(timeout);
-          objectStorageClient.SetLocalFile(accessKey.GetString());
+          objectStorageClient.SetEncryptionPassword(encryptionPassword.GetString());
           objectStorageClient.SetEncryptionIV(encryptionIv.GetString());
           objectStorageClient.SetEncryptionKey(encryptionKey.GetString());
           objectStorageClient.SetOverwrite(overwrite);
           ApplyLocalHost(objectStorageClient);
-          objectStorageClient.SetHeaders(localFile);
+          objectStorageClient.SetLocalFile(localFile);
           objectStorageClient.SetStartByte(startByte);
           objectStorageClient.SetTimeout(d());
           break;
@@ -937,9 +937,9 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       // An existing local file blocks only a download from byte 0 with Overwrite false. With
       // StartByte above 0 the existing file is expected.
       if ((startByte==0 && localFile.GetLength()>0 && LocalFileExists(localFile)) && !overwrite) throw new ProviderException(608,"LocalFile already exists and Overwrite is False.");
-      // Resuming requires the local file to exist, unless any of AccessKey, EncryptionKey or
+      // Resuming requires the local file to exist, unless any of EncryptionPassword, EncryptionKey or
       // EncryptionIV is set. In that case this check is skipped.
-      if ((startByte>0 && ((accessKey.Length()==0 && encryptionKey.Length()==0) && encryptionIv.Length()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
+      if ((startByte>0 && ((encryptionPassword.Length()==0 && encryptionKey.Length()==0) && encryptionIv.Length()==0)) && !LocalFileExists(localFile)) throw new ProviderException(611,"Local file does not exist and StartByte > 0.");
       ResolveRemotePath(remoteFile.GetString(),remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
@@ -1166,7 +1166,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       ResolveRemotePath(directory,remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
-          ((PathParser)s3Client).r().Clear(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
+          ((PathParser)s3Client).GetLocalFile().Clear(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
           PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
@@ -1181,14 +1181,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
-          ((PathParser)azureBlobClient).r().Clear(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
+          ((PathParser)azureBlobClient).GetLocalFile().Clear(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
           azureBlobClient.ClearDirectory(path.GetString());
           break;
         case 11:
           azureFileClient.DeleteItem(path.GetString());
           break;
         case 12:
-          ((PathParser)b2Client).r().Clear(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
+          ((PathParser)b2Client).GetLocalFile().Clear(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
           b2Client.SetRawResponseHeaders(path.GetString());
           break;
         case 1:
@@ -1198,7 +1198,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.CreateFolderIn(cloudParent.GetString(),cloudName.GetString());
           break;
         case 8:
-          ((PathParser)digitalOceanClient).r().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
+          ((PathParser)digitalOceanClient).GetLocalFile().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
@@ -1222,18 +1222,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.Rename(driveParent.GetString(),driveName.GetString());
           break;
         case 9:
-          ((PathParser)googleStorageClient).r().Clear(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
+          ((PathParser)googleStorageClient).GetLocalFile().Clear(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
           googleStorageClient.RemoveFolder(path.GetString());
           break;
         case 10:
           hdfsClient.IsDefined(path.GetString());
           break;
         case 13:
-          ((PathParser)ibmClient).r().Clear(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
+          ((PathParser)ibmClient).GetLocalFile().Clear(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
           ibmClient.RemoveEmptyFolder(path.GetString());
           break;
         case 14:
-          ((PathParser)linodeClient).r().Clear(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
+          ((PathParser)linodeClient).GetLocalFile().Clear(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
           linodeClient.RemoveEmptyFolder(path.GetString());
           break;
         case 4:
@@ -1243,7 +1243,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SelectItem(sessionParent.GetString(),sessionName.GetString());
           break;
         case 7:
-          ((PathParser)objectStorageClient).r().Clear(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
+          ((PathParser)objectStorageClient).GetLocalFile().Clear(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
@@ -1380,24 +1380,24 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 12:
           throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
         case 1:
-          ((PathParser)cloudDriveClient).r().Clear();
+          ((PathParser)cloudDriveClient).GetLocalFile().Clear();
           cloudDriveClient.RenameItem(path.GetString(),newName);
           break;
         case 8:
           throw new ProviderException(601,"RenameFile is not supported for DigitalOcean.");
         case 2:
-          cloudSyncClient.r().Clear();
+          cloudSyncClient.GetLocalFile().Clear();
           cloudSyncClient.RenameItem(path.GetString(),newName);
           break;
         case 3:
-          ((PathParser)googleDriveClient).r().Clear();
+          ((PathParser)googleDriveClient).GetLocalFile().Clear();
           googleDriveClient.IsDefinedPair(path.GetString(),newName);
           break;
         case 9:
           googleStorageClient.RenameFile(path.GetString(),newName);
           break;
         case 10:
-          hdfsClient.r().Clear();
+          hdfsClient.GetLocalFile().Clear();
           hdfsClient.RenameFile(path.GetString(),newName);
           break;
         case 13:
@@ -1407,7 +1407,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.ListParts(path.GetString(),newName);
           break;
         case 4:
-          ((PathParser)sessionClient).r().Clear();
+          ((PathParser)sessionClient).GetLocalFile().Clear();
           sessionClient.AppendWithValue(path.GetString(),newName);
           break;
         case 7:

@@ -83,7 +83,7 @@ namespace AppTests
             {
                 PartUploadHandler client = new PartUploadHandler(null, null);
                 client.SetEncryptionAlgorithm(algorithm);
-                client.SetLocalFile("pass phrase");
+                client.SetEncryptionPassword("pass phrase");
                 ByteBuffer plain = new ByteBuffer();
                 plain.Set(Encoding.UTF8.GetBytes("seventeen bytes!! and more"));
                 File.Delete(file);

@@ -32,7 +32,7 @@ namespace App.Uploads
         protected internal TextBuilder workBuffer { get { return ScratchBuffer; } }
         protected internal bool accumulateResults { get { return AccumulatePages; } set { AccumulatePages = value; } }
         protected internal bool appendResults { get { return AccumulatePages; } set { AccumulatePages = value; } }
-        protected internal LocalFileInfo localFile { get { return Headers; } }
+        protected internal LocalFileInfo localFile { get { return LocalFile; } }
         protected internal int fragmentSize { get { return FragmentSize; } set { FragmentSize = value; } }
         protected internal int blockSize { get { return FragmentSize; } set { FragmentSize = value; } }
         protected internal TextBuilder pageRange { get { return Range; } }
@@ -147,8 +147,7 @@ namespace App.Uploads
         protected internal void WriteTempFile(string target, bool encrypt, ByteBuffer data, TransferStream stream) { ProcessEncryption(target, encrypt, data, stream); }
         protected internal void EncryptToFile(string target, bool encrypt, ByteBuffer data, TransferStream stream) { ProcessEncryption(target, encrypt, data, stream); }
         protected internal void TransformToFile(string target, bool encrypt, ByteBuffer data, TransferStream stream) { ProcessEncryption(target, encrypt, data, stream); }
-        public void ApplyLocalFile(LocalFileInfo file) { SetHeaders(file); }
-        public LocalFileInfo r() { return GetHeaders(); }
+        public void ApplyLocalFile(LocalFileInfo file) { SetLocalFile(file); }
         protected internal void ResetRequestState() { ResetForNewTransfer(); }
         protected internal void ResetTransferState() { ResetForNewTransfer(); }
         protected internal void EndTransfer() { ResetForNewTransfer(); }

@@ -116,8 +116,8 @@ namespace nsoftware.IPWorksCloud
         /// </summary>
         public string EncryptionPassword
         {
-            get { return tc.GetAccessKey(); }
-            set { Run(() => tc.SetAccessKey(value)); }
+            get { return tc.GetEncryptionPassword(); }
+            set { Run(() => tc.SetEncryptionPassword(value)); }
         }
 
         /// <summary>
