@@ -1163,7 +1163,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       mgb.AppendEncoded(fileName);
 
       AddFormField("X-Bz-File-Name", mgb.GetString());
-      Tz(contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
+      base.SetContentType(contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
       AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.GetString());
 
       ValuePair eg;
@@ -2163,9 +2163,9 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetUser("");
     SetPassword("");
     SetAuthorization("");
-    Tz("");
+    base.SetContentType("");
     SetOtherHeaders("");
-    ((IGlacierOperations) this).SetCustomVerb("");
+    ((HttpTransport) this).SetCustomVerb("");
   }
 
   protected internal override void WriteRequestLog(TextBuilder result) {

@@ -1555,7 +1555,7 @@ base.FinishTransfer();
 SetAuthorization("");
 base.SetResponseStatus("");
 base.SetRequestHeaderText("");
-((IGlacierOperations)this).SetOperation("");}
+((HttpTransport)this).SetOperation("");}
 protected internal override void OnErrorResponse(){
 string errorCode=GetResponseHeader("x-ms-error-code");
 // Only responses carrying x-ms-error-code raise an error here. Errors raised while building the

@@ -245,7 +245,7 @@ namespace App.Uploads
                     return File.ReadAllBytes(source);
                 }
                 MemoryStream copy = new MemoryStream();
-                UploadStream.g.CopyTo(copy);
+                UploadStream.inner.CopyTo(copy);
                 return copy.ToArray();
             }
             catch (IOException e)

@@ -25,7 +25,7 @@ namespace App.Uploads {
 	}
 	public EntryList GetNodeSet()
 	{
-		return Navigator.u();
+		return Navigator.GetChildren();
 	}
 
 	public int GetChildCount()

@@ -733,7 +733,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            this.resultWriter.EndObject();
 
            bool bRet = false;
-           int oldTimeout = ((HttpClientBase)this).d();
+           int oldTimeout = GetTimeout();
 
            try {
                // The HTTP timeout is set 90 seconds longer than the wait, so the connection
@@ -1685,7 +1685,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            origTimeout = GetFollowRedirects();
            try {
                ResetForNewTransfer();
-               Tz("application/octet-stream");
+               SetContentType("application/octet-stream");
                keepRequestState = true;
 
                TextBuilder jsonObj=new TextBuilder();
@@ -1715,7 +1715,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            finally {
                if (inited) DeleteLocalFile(tmpFile.GetString());
 
-               Tz(tmpContentType.GetString());
+               SetContentType(tmpContentType.GetString());
                SetOtherHeaders(fStream.GetString());
                SetFollowRedirects(origTimeout);
 
@@ -1871,7 +1871,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
                if (noContentType) {
                    tempType.Assign(GetContentType());
-                   Tz("");
+                   SetContentType("");
                }
 
                BuildRequestUrl(m, temp);
@@ -1886,7 +1886,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                }
 
                if (tempType.Length() > 0) {
-                   Tz(tempType.GetString());
+                   SetContentType(tempType.GetString());
                }
 
                // While keepRequestState is set, ResetForNewTransfer() is not called here. Multi-step operations set it around
@@ -2044,7 +2044,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
       thumbnailMode = 0;
       thumbnailSize = 1;
       
-      Tz("application/json");
+      SetContentType("application/json");
 
       accountInfo.Clear();
       folderCursor.Clear();

@@ -14,7 +14,7 @@ namespace App.Uploads {
     }
     /// <exclude/>
     protected override void EncryptBlock(){
-      BlockCipherCore.EncryptBlock(bl, subkeys, rounds);
+      BlockCipherCore.EncryptBlock(block, subkeys, rounds);
     }
   }
 
@@ -32,7 +32,7 @@ namespace App.Uploads {
       // CFB, OFB and mode 6 only run the cipher forward, even when decrypting, so they keep the
       // schedule from the fourth argument, as the encryptor does. Other modes keep the fifth, and
       // the unused array is discarded.
-      if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
+      if (chainingMode == System.Security.Cryptography.CipherMode.CFB || chainingMode == System.Security.Cryptography.CipherMode.OFB || chainingMode == InterleavedCfb) {
         rounds = BlockCipherCore.ExpandKey(key, 0, key.Length, subkeys, new uint[64]);
       } 
       else { rounds = BlockCipherCore.ExpandKey(key, 0, key.Length, new uint[64], subkeys); }
@@ -43,11 +43,11 @@ namespace App.Uploads {
     protected override void TransformBlock() {
       // This test must match the one in the constructor, or a block would run with the wrong
       // schedule.
-      if (cd == System.Security.Cryptography.CipherMode.CFB || cd == System.Security.Cryptography.CipherMode.OFB || cd == InterleavedCfb) {
-        BlockCipherCore.EncryptBlock(bl, subkeys, rounds);
+      if (chainingMode == System.Security.Cryptography.CipherMode.CFB || chainingMode == System.Security.Cryptography.CipherMode.OFB || chainingMode == InterleavedCfb) {
+        BlockCipherCore.EncryptBlock(block, subkeys, rounds);
       }
       else {
-        BlockCipherCore.DecryptBlock(bl, subkeys, rounds);
+        BlockCipherCore.DecryptBlock(block, subkeys, rounds);
       }
     }
   }

@@ -408,7 +408,7 @@ namespace App.Uploads
 				// The raw request can be read only after TransferredRequest is turned on.
 				// Otherwise error 602 is thrown.
 				if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to On first.");
-				if(property.IsQuery()) return Codec.FromLatin1(ayy) + Codec.FromLatin1(ayz.ToArray());
+				if(property.IsQuery()) return Codec.FromLatin1(capturedRequestHeaders) + Codec.FromLatin1(capturedRequestBody.ToArray());
 				return "";
 			}
 			if(property.IsNamed("RawResponse") || property.IsNamed("FullResponse"))
@@ -1908,10 +1908,10 @@ namespace App.Uploads
 			{
 				// The verb decides the call, and HEAD is handled even though no operation code
 				// maps to it.
-				if(method.EqualsText("GET")) ((IGlacierOperations)this).Get(url);
-				else if(method.EqualsText("POST")) ((IGlacierOperations)this).Post(url);
+				if(method.EqualsText("GET")) ((HttpTransport)this).Get(url);
+				else if(method.EqualsText("POST")) ((HttpTransport)this).Post(url);
 				else if(method.EqualsText("PUT")) Put(url);
-				else if(method.EqualsText("DELETE")) ((IGlacierOperations)this).Delete(url);
+				else if(method.EqualsText("DELETE")) ((HttpTransport)this).Delete(url);
 				else if(method.EqualsText("HEAD")) Head(url);
 			}
 			catch(ProviderException error)

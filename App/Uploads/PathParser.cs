@@ -91,8 +91,8 @@ namespace App.Uploads
       TempPath.Clear();
       ((TransferOptions)this).Config("AlwaysFireStartTransfer=True");
       allowTransferEventOnly = false;
-      un.SetRequestCharset("utf-8");
-      un.SetResponseCharset("utf-8");
+      charsets.SetRequestCharset("utf-8");
+      charsets.SetResponseCharset("utf-8");
     }
     public int GetNodeSet()
     {
@@ -410,7 +410,7 @@ namespace App.Uploads
         return;
       try
       {
-        UploadStream.g.Seek(position, SeekOrigin.Begin);
+        UploadStream.inner.Seek(position, SeekOrigin.Begin);
       }
       catch (System.IO.IOException e)
       {
@@ -422,7 +422,7 @@ namespace App.Uploads
       if (UploadStream == null)
         return -1;
       if (!UploadStream.CanSeekStream()) throw new ProviderException(612, "Upload stream must support seeking.");
-      return UploadStream.g.Position;
+      return UploadStream.inner.Position;
     }
 
     protected internal void ApplyTransferLimit(bool enabled)
@@ -444,14 +444,14 @@ namespace App.Uploads
     {
       if (data == null && TextLength(GetLocalFilePath()) == 0)
         throw new ProviderException(508, "Must provide either a file or data to encrypt/decrypt.");
-      EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
+      EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).runtimeContext);
       if (encrypt)
       {
         ((CryptoSettings)context).SetOverwrite(true);
         context.SetOutputFile(target);
         if (stream != null)
         {
-          context.SetCloseStream(Tx());
+          context.SetCloseStream(ShouldCloseStream());
           context.SetInputStream(stream);
         }
         else if (data != null && data.GetLength() > 0)
@@ -507,7 +507,7 @@ namespace App.Uploads
     /// </summary>
     void FinishDecryption(TransferStream stream)
     {
-      if (stream != null && stream is DecryptionStream && !Tx())
+      if (stream != null && stream is DecryptionStream && !ShouldCloseStream())
       {
         try
         {
@@ -528,7 +528,7 @@ namespace App.Uploads
       SymmetricAlgorithm algorithm;
       // In FIPS mode only algorithms 0 and 8 are accepted, through the platform providers. Errors
       // are rethrown as ProviderException.
-      if (TransferOptions.h)
+      if (TransferOptions.platformCryptoOnly)
       {
         try
         {
@@ -612,7 +612,7 @@ namespace App.Uploads
       }
       else
       {
-        EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).k);
+        EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).runtimeContext);
         context.SetAlgorithm(EncryptionAlgorithm);
         keyBytes = new byte[((CryptoSettings)context).GetKeySize() / 8];
         ivBytes = new byte[context.GetIvSize(context.GetAlgorithmName())];
@@ -630,7 +630,7 @@ namespace App.Uploads
     }
     protected internal void DecodeHex(byte[] data, TextBuilder output)
     {
-      ResponseDecoder decoder = new ResponseDecoder(null, ((TransferOptions)this).k);
+      ResponseDecoder decoder = new ResponseDecoder(null, ((TransferOptions)this).runtimeContext);
       decoder.SetEncode(false);
       decoder.SetInput(data);
       decoder.SetFormat(8);
@@ -639,14 +639,14 @@ namespace App.Uploads
         decoder.Run();
       }catch (ProviderException)
       {
-        output.SetBytes(TransferOptions.G);
+        output.SetBytes(TransferOptions.EmptyBytes);
       }
       output.SetBytes(decoder.GetOutput());
     }
 
     protected internal void EnsureLocalFileExists()
     {
-      if (((TransferStatus)this).w[1].O == 0)
+      if (((TransferStatus)this).transferCounters[1].contentLength == 0)
       {
         try
         {
@@ -691,7 +691,7 @@ namespace App.Uploads
     protected internal long GetRemainingUploadLength(ByteBuffer data)
     {
       if (UploadStream != null)
-        return UploadStream.g.Length - UploadStream.g.Position;
+        return UploadStream.inner.Length - UploadStream.inner.Position;
       else if (LocalFile.GetLength() != 0)
         return new LocalFileHandle(GetLocalFilePath()).Size();
       else if (data.GetLength() != 0)
@@ -1031,7 +1031,7 @@ namespace App.Uploads
         // keeps StartByte for a resume.
         StartByte = 0;
         currentFragment = totalFragments = 0;
-        if (UploadStream != null && Tx())
+        if (UploadStream != null && ShouldCloseStream())
         {
           try
           {
@@ -1224,7 +1224,7 @@ namespace App.Uploads
             }
             else
             {
-              progressTotal = ((TransferStatus)this).w[1].O;
+              progressTotal = ((TransferStatus)this).transferCounters[1].contentLength;
               if (ProgressAbsolute) progressTotal += StartByte;
             }
           }
@@ -1272,7 +1272,7 @@ namespace App.Uploads
 
     protected internal void SendText(String name, int code, String text, bool last)
     {
-      SendData(name, code, un.Encode(text), -1, last);
+      SendData(name, code, charsets.Encode(text), -1, last);
     }
     /// <summary>
     /// The current stream is read before the targets are detached, so a decryption stream can still
@@ -1297,9 +1297,9 @@ namespace App.Uploads
     {
       byte[] data = GetResponseBody();
       if (ByteUtil.StartsWith(data, Utf8Bom))
-        text.Assign(un.Decode(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
+        text.Assign(charsets.Decode(data, Utf8Bom.Length, data.Length - Utf8Bom.Length));
       else
-        text.Assign(un.Decode(data));
+        text.Assign(charsets.Decode(data));
     }
     protected internal virtual void OnErrorResponse() { }
     protected internal void WriteTransferData(ByteBuffer data)
@@ -1366,7 +1366,7 @@ namespace App.Uploads
     void AppendRequestLog(TextBuilder text)
     {
       if (!IsCapturing()) throw new ProviderException(602, "You must set TransferredRequest to ON first.");
-      text.Append((ayy != null ? Codec.FromUtf8(ayy) : "") + Codec.FromUtf8(ayz.ToArray()));
+      text.Append((capturedRequestHeaders != null ? Codec.FromUtf8(capturedRequestHeaders) : "") + Codec.FromUtf8(capturedRequestBody.ToArray()));
     }
 
     void AppendResponseLog(TextBuilder text)

@@ -611,7 +611,7 @@ namespace App.Uploads
 	public static void HashSha256(TextBuilder text, TextBuilder result)
 	{
 		byte[] data = Codec.ToBytes(text.GetString());
-		byte[] hash = TransferOptions.G;
+		byte[] hash = TransferOptions.EmptyBytes;
 
 		try
 		{

@@ -1109,7 +1109,7 @@ namespace App.Uploads {
     }
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.GetString(), a, url);
-    base.Tz(contentTypeBuffer.GetString());
+    base.SetContentType(contentTypeBuffer.GetString());
     AddObjectHeaders();
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
@@ -1327,7 +1327,7 @@ namespace App.Uploads {
       SetExtraFieldIfSet(this.GetVersionParam(), versionIdBuffer.GetString());
      }
      AddFormFieldIfSet("Content-Disposition", contentDispositionBuffer.GetString());
-     base.Tz(contentTypeBuffer.GetString());
+     base.SetContentType(contentTypeBuffer.GetString());
      // An unsigned custom request sets skipSigning, and the finally block clears it so that later
      // requests are signed again.
      if (signCustomRequest) {
@@ -1362,7 +1362,7 @@ namespace App.Uploads {
     var url = new TextBuilder();
     BuildObjectUrl(bucketBuffer.GetString(), a, url);
     SetExtraField("uploads", "");
-    base.Tz(contentTypeBuffer.GetString());
+    base.SetContentType(contentTypeBuffer.GetString());
     AddObjectHeaders();
     if (sendObjectAcls && provider!=4) {
      AddAclHeader();
@@ -1972,7 +1972,7 @@ namespace App.Uploads {
    }
    private void LoadInstanceCredentials () {
     var url=new TextBuilder();
-    IGlacierOperations http=new IGlacierOperations(null, this);
+    HttpTransport http=new HttpTransport(null, this);
     JsonPathReader json=new JsonPathReader(null, this);
     if (useFirewallForEc2Credentials) {
      http.SetProxy(this.GetProxy());
@@ -2546,7 +2546,7 @@ namespace App.Uploads {
       this.SetBody(new BodyRange(c,0,d));
      }
      else {
-      this.SetBody(StorageParser.G);
+      this.SetBody(StorageParser.EmptyBytes);
      }
      this.SendRequest(b, g);
     }
@@ -2563,7 +2563,7 @@ namespace App.Uploads {
     payloadHashBuffer.Clear();
     includePayloadMd5 = false;
     SetAuthorization("");
-    base.Tz("");
+    base.SetContentType("");
     base.SetOtherHeaders("");
     base.SetUploadFile("");
    }

@@ -12,7 +12,7 @@ namespace App.Uploads {
     /// NotifyTransfer call also calls yK on the active client.
     /// </summary>
     private bool allowTransferEventOnly=false;
-    private int timeout=0;
+    private int encryptionAlgorithm=0;
     private bool ignoreFileMaskCasing=true;
     private bool newVersionOnOverwrite=false;
     private bool overwrite=false;
@@ -100,7 +100,7 @@ namespace App.Uploads {
       this.allowTransferEventOnly=false;
       currentAction=0;
       downloadStream=null;
-      timeout=0;
+      encryptionAlgorithm=0;
       ignoreFileMaskCasing=true;
       newVersionOnOverwrite=false;
       overwrite=false;
@@ -143,11 +143,11 @@ namespace App.Uploads {
     public void SetLocalPath(string value){
       localPath.Assign(value);
     }
-    public int GetTimeout(){
-      return timeout;
+    public int GetEncryptionAlgorithm(){
+      return encryptionAlgorithm;
     }
-    public void SetTimeout(int value){
-      timeout=value;
+    public void SetEncryptionAlgorithm(int value){
+      encryptionAlgorithm=value;
     }
     public string GetEncryptionIv(){
       return encryptionIv.GetString();
@@ -385,20 +385,20 @@ namespace App.Uploads {
       // provider-specific values can be set before the first action. The client instance is then
       // reused by PrepareProvider. Unknown provider codes fall back to the base class.
       switch (serviceProvider) {
-        case 0:if (s3Client==null) {S3Bridge events=new S3Bridge(this); s3Client=new PartUploadHandler((ProviderBridge)events,k); events.SetClient(s3Client);}
-return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {AzureBlobBridge events=new AzureBlobBridge(this); azureBlobClient=new AzureBlobStore((ProviderBridge)events,k); events.SetClient(azureBlobClient);}
-return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {AzureFilesBridge events=new AzureFilesBridge(this); azureFileClient=new AzureFileStore((ProviderBridge)events,k); events.SetClient(azureFileClient);}
-return azureFileClient.GetAttributeValue(property); case 12:if (b2Client==null) {B2Bridge events=new B2Bridge(this); b2Client=new BucketStore((ProviderBridge)events,k); events.SetClient(b2Client);}
-return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {BoxBridge events=new BoxBridge(this); cloudDriveClient=new BoxClient((ProviderBridge)events,k); events.SetClient(cloudDriveClient);}
-return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {DigitalOceanBridge events=new DigitalOceanBridge(this); digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,k); events.SetClient(digitalOceanClient);}
-return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {DropboxBridge events=new DropboxBridge(this); cloudSyncClient=new DropboxAdapter((ProviderBridge)events,k,this); events.SetClient(cloudSyncClient);}
-return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {GoogleDriveBridge events=new GoogleDriveBridge(this); googleDriveClient=new RemotePathResolver((ProviderBridge)events,k,this); events.SetClient(googleDriveClient);}
-return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {GoogleStorageBridge events=new GoogleStorageBridge(this); googleStorageClient=new GoogleStorageClient((ProviderBridge)events,k,this); events.SetClient(googleStorageClient);}
-return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {HdfsBridge events=new HdfsBridge(this); hdfsClient=new HdfsSyncClient((ProviderBridge)events,k,this); events.SetClient(hdfsClient);}
-return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {IbmBridge events=new IbmBridge(this); ibmClient=new IbmStorageClient((ProviderBridge)events,k,this); events.SetClient(ibmClient);}
-return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {LinodeBridge events=new LinodeBridge(this); linodeClient=new LinodeStorageClient((ProviderBridge)events,k,this); events.SetClient(linodeClient);}
-return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {OneDriveBridge events=new OneDriveBridge(this); sessionClient=new SessionCommand((ProviderBridge)events,k,this); events.SetClient(sessionClient);}
-return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {WasabiBridge events=new WasabiBridge(this); objectStorageClient=new WasabiClient((ProviderBridge)events,k); events.SetClient(objectStorageClient);}
+        case 0:if (s3Client==null) {S3Bridge events=new S3Bridge(this); s3Client=new PartUploadHandler((ProviderBridge)events,runtimeContext); events.SetClient(s3Client);}
+return s3Client.GetConfigValue(property); case 6:if (azureBlobClient==null) {AzureBlobBridge events=new AzureBlobBridge(this); azureBlobClient=new AzureBlobStore((ProviderBridge)events,runtimeContext); events.SetClient(azureBlobClient);}
+return azureBlobClient.GetPropertyValue(property); case 11:if (azureFileClient==null) {AzureFilesBridge events=new AzureFilesBridge(this); azureFileClient=new AzureFileStore((ProviderBridge)events,runtimeContext); events.SetClient(azureFileClient);}
+return azureFileClient.GetAttributeValue(property); case 12:if (b2Client==null) {B2Bridge events=new B2Bridge(this); b2Client=new BucketStore((ProviderBridge)events,runtimeContext); events.SetClient(b2Client);}
+return b2Client.EvaluateFunction(property); case 1:if (cloudDriveClient==null) {BoxBridge events=new BoxBridge(this); cloudDriveClient=new BoxClient((ProviderBridge)events,runtimeContext); events.SetClient(cloudDriveClient);}
+return cloudDriveClient.GetAttributeValue(property); case 8:if (digitalOceanClient==null) {DigitalOceanBridge events=new DigitalOceanBridge(this); digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,runtimeContext); events.SetClient(digitalOceanClient);}
+return digitalOceanClient.GetConfigValue(property); case 2:if (cloudSyncClient==null) {DropboxBridge events=new DropboxBridge(this); cloudSyncClient=new DropboxAdapter((ProviderBridge)events,runtimeContext,this); events.SetClient(cloudSyncClient);}
+return cloudSyncClient.GetAttributeValue(property); case 3:if (googleDriveClient==null) {GoogleDriveBridge events=new GoogleDriveBridge(this); googleDriveClient=new RemotePathResolver((ProviderBridge)events,runtimeContext,this); events.SetClient(googleDriveClient);}
+return googleDriveClient.EvaluateFunction(property); case 9:if (googleStorageClient==null) {GoogleStorageBridge events=new GoogleStorageBridge(this); googleStorageClient=new GoogleStorageClient((ProviderBridge)events,runtimeContext,this); events.SetClient(googleStorageClient);}
+return googleStorageClient.GetConfigValue(property); case 10:if (hdfsClient==null) {HdfsBridge events=new HdfsBridge(this); hdfsClient=new HdfsSyncClient((ProviderBridge)events,runtimeContext,this); events.SetClient(hdfsClient);}
+return hdfsClient.EvaluateFunction(property); case 13:if (ibmClient==null) {IbmBridge events=new IbmBridge(this); ibmClient=new IbmStorageClient((ProviderBridge)events,runtimeContext,this); events.SetClient(ibmClient);}
+return ibmClient.GetConfigValue(property); case 14:if (linodeClient==null) {LinodeBridge events=new LinodeBridge(this); linodeClient=new LinodeStorageClient((ProviderBridge)events,runtimeContext,this); events.SetClient(linodeClient);}
+return linodeClient.GetConfigValue(property); case 4:if (sessionClient==null) {OneDriveBridge events=new OneDriveBridge(this); sessionClient=new SessionCommand((ProviderBridge)events,runtimeContext,this); events.SetClient(sessionClient);}
+return sessionClient.EvaluateFunction(property); case 7:if (objectStorageClient==null) {WasabiBridge events=new WasabiBridge(this); objectStorageClient=new WasabiClient((ProviderBridge)events,runtimeContext); events.SetClient(objectStorageClient);}
 return objectStorageClient.GetConfigValue(property); default:return base.GetConfigurationValue(property);}
     }
     public void DeleteFile(string name){
@@ -494,19 +494,19 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 0:
           if (s3Client==null) {
             S3Bridge events=new S3Bridge(this);
-            s3Client=new PartUploadHandler((ProviderBridge)events,k);
+            s3Client=new PartUploadHandler((ProviderBridge)events,runtimeContext);
             events.SetClient(s3Client);
           }
           // Proxy and local host go through helpers that may drop the client's current connection
           // when the change is refused with code 211.
-          ApplyProxySettings((IGlacierOperations)s3Client);
+          ApplyProxySettings((HttpTransport)s3Client);
           s3Client.SetFirewall(firewall);
           s3Client.SetSslProvider(sslProvider);
           s3Client.SetSslCert(sslSettings);
           remoteInfo=s3Client.GetServerCert();
           s3Client.SetAccessKey(settings.getAccessKey());
           s3Client.SetSessionToken(settings.getSecretKey());
-          s3Client.SetEncryptionAlgorithm(timeout);
+          s3Client.SetEncryptionAlgorithm(encryptionAlgorithm);
           s3Client.SetEncryptionPassword(encryptionPassword.GetString());
           s3Client.SetEncryptionIV(encryptionIv.GetString());
           s3Client.SetEncryptionKey(encryptionKey.GetString());
@@ -514,22 +514,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(s3Client);
           s3Client.SetLocalFile(localFile);
           s3Client.SetStartByte(startByte);
-          s3Client.SetTimeout(d());
+          s3Client.SetTimeout(GetTimeout());
           break;
         case 6:
           if (azureBlobClient==null) {
             AzureBlobBridge events=new AzureBlobBridge(this);
-            azureBlobClient=new AzureBlobStore((ProviderBridge)events,k);
+            azureBlobClient=new AzureBlobStore((ProviderBridge)events,runtimeContext);
             events.SetClient(azureBlobClient);
           }
-          ApplyProxySettings((IGlacierOperations)azureBlobClient);
+          ApplyProxySettings((HttpTransport)azureBlobClient);
           azureBlobClient.SetFirewall(firewall);
           azureBlobClient.SetSslProvider(sslProvider);
           azureBlobClient.SetSslCert(sslSettings);
           remoteInfo=azureBlobClient.GetServerCert();
           azureBlobClient.SetAccessKey(settings.getAccessKey());
           azureBlobClient.SetAccountName(settings.getAccount());
-          ((PathParser)azureBlobClient).SetEncryptionAlgorithm(timeout);
+          ((PathParser)azureBlobClient).SetEncryptionAlgorithm(encryptionAlgorithm);
           ((PathParser)azureBlobClient).SetEncryptionPassword(encryptionPassword.GetString());
           azureBlobClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.GetString());
@@ -538,22 +538,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureBlobClient.SetLocalFile(localFile);
           azureBlobClient.SetPrefix("");
           azureBlobClient.SetStartByte(startByte);
-          azureBlobClient.SetTimeout(d());
+          azureBlobClient.SetTimeout(GetTimeout());
           break;
         case 11:
           if (azureFileClient==null) {
             AzureFilesBridge events=new AzureFilesBridge(this);
-            azureFileClient=new AzureFileStore((ProviderBridge)events,k);
+            azureFileClient=new AzureFileStore((ProviderBridge)events,runtimeContext);
             events.SetClient(azureFileClient);
           }
-          ApplyProxySettings((IGlacierOperations)azureFileClient);
+          ApplyProxySettings((HttpTransport)azureFileClient);
           azureFileClient.SetFirewall(firewall);
           azureFileClient.SetSslProvider(sslProvider);
           azureFileClient.SetSslCert(sslSettings);
           remoteInfo=azureFileClient.GetServerCert();
           ((FileStoreBase)azureFileClient).SetAccountKey(settings.getAccessKey());
           azureFileClient.SetStorageAccount(settings.getAccount());
-          azureFileClient.SetEncryptionAlgorithm(timeout);
+          azureFileClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           azureFileClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
           azureFileClient.SetEncryptionKey(encryptionKey.GetString());
@@ -561,22 +561,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(azureFileClient);
           azureFileClient.SetLocalFile(localFile);
           azureFileClient.SetStartByte(startByte);
-          azureFileClient.SetTimeout(d());
+          azureFileClient.SetTimeout(GetTimeout());
           break;
         case 12:
           if (b2Client==null) {
             B2Bridge events=new B2Bridge(this);
-            b2Client=new BucketStore((ProviderBridge)events,k);
+            b2Client=new BucketStore((ProviderBridge)events,runtimeContext);
             events.SetClient(b2Client);
           }
-          ApplyProxySettings((IGlacierOperations)b2Client);
+          ApplyProxySettings((HttpTransport)b2Client);
           b2Client.SetFirewall(firewall);
           b2Client.SetSslProvider(sslProvider);
           b2Client.SetSslCert(sslSettings);
           remoteInfo=b2Client.GetServerCert();
           ((B2Client)b2Client).SetApplicationKeyId(settings.getApplicationKeyId());
           b2Client.SetApplicationKey(settings.getApplicationKey());
-          b2Client.SetEncryptionAlgorithm(timeout);
+          b2Client.SetEncryptionAlgorithm(encryptionAlgorithm);
           b2Client.SetEncryptionPassword(encryptionPassword.GetString());
           b2Client.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)b2Client).SetEncryptionKey(encryptionKey.GetString());
@@ -584,21 +584,21 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.SetLocalFile(localFile);
           ApplyLocalHost(b2Client);
           b2Client.SetStartByte(startByte);
-          b2Client.SetTimeout(d());
+          b2Client.SetTimeout(GetTimeout());
           break;
         case 1:
           if (cloudDriveClient==null) {
             BoxBridge events=new BoxBridge(this);
-            cloudDriveClient=new BoxClient((ProviderBridge)events,k);
+            cloudDriveClient=new BoxClient((ProviderBridge)events,runtimeContext);
             events.SetClient(cloudDriveClient);
           }
-          ApplyProxySettings((IGlacierOperations)cloudDriveClient);
+          ApplyProxySettings((HttpTransport)cloudDriveClient);
           cloudDriveClient.SetFirewall(firewall);
           cloudDriveClient.SetSslProvider(sslProvider);
           cloudDriveClient.SetSslCert(sslSettings);
           remoteInfo=cloudDriveClient.GetServerCert();
           cloudDriveClient.SetAuthorization(localPath.GetString());
-          cloudDriveClient.SetEncryptionAlgorithm(timeout);
+          cloudDriveClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           cloudDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudDriveClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.GetString());
@@ -606,22 +606,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.SetLocalFile(localFile);
           ApplyLocalHost(cloudDriveClient);
           cloudDriveClient.SetStartByte(startByte);
-          cloudDriveClient.SetTimeout(d());
+          cloudDriveClient.SetTimeout(GetTimeout());
           break;
         case 8:
           if (digitalOceanClient==null) {
             DigitalOceanBridge events=new DigitalOceanBridge(this);
-            digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,k);
+            digitalOceanClient=new DigitalOceanClient((ProviderBridge)events,runtimeContext);
             events.SetClient(digitalOceanClient);
           }
-          ApplyProxySettings((IGlacierOperations)digitalOceanClient);
+          ApplyProxySettings((HttpTransport)digitalOceanClient);
           digitalOceanClient.SetFirewall(firewall);
           digitalOceanClient.SetSslProvider(sslProvider);
           digitalOceanClient.SetSslCert(sslSettings);
           remoteInfo=digitalOceanClient.GetServerCert();
           digitalOceanClient.SetAccessKey(settings.getAccessKey());
           digitalOceanClient.SetSessionToken(settings.getSecretKey());
-          digitalOceanClient.SetEncryptionAlgorithm(timeout);
+          digitalOceanClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           digitalOceanClient.SetEncryptionPassword(encryptionPassword.GetString());
           digitalOceanClient.SetEncryptionIV(encryptionIv.GetString());
           digitalOceanClient.SetEncryptionKey(encryptionKey.GetString());
@@ -629,21 +629,21 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(digitalOceanClient);
           digitalOceanClient.SetLocalFile(localFile);
           digitalOceanClient.SetStartByte(startByte);
-          digitalOceanClient.SetTimeout(d());
+          digitalOceanClient.SetTimeout(GetTimeout());
           break;
         case 2:
           if (cloudSyncClient==null) {
             DropboxBridge events=new DropboxBridge(this);
-            cloudSyncClient=new DropboxAdapter((ProviderBridge)events,k,this);
+            cloudSyncClient=new DropboxAdapter((ProviderBridge)events,runtimeContext,this);
             events.SetClient(cloudSyncClient);
           }
-          ApplyProxySettings((IGlacierOperations)cloudSyncClient);
+          ApplyProxySettings((HttpTransport)cloudSyncClient);
           cloudSyncClient.SetFirewall(firewall);
           cloudSyncClient.SetSslProvider(sslProvider);
           cloudSyncClient.SetSslCert(sslSettings);
           remoteInfo=cloudSyncClient.GetServerCert();
           cloudSyncClient.SetAuthorization(localPath.GetString());
-          cloudSyncClient.SetEncryptionAlgorithm(timeout);
+          cloudSyncClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           cloudSyncClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudSyncClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.GetString());
@@ -651,21 +651,21 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(cloudSyncClient);
           cloudSyncClient.SetOverwrite(overwrite);
           cloudSyncClient.SetStartByte(startByte);
-          cloudSyncClient.SetTimeout(d());
+          cloudSyncClient.SetTimeout(GetTimeout());
           break;
         case 3:
           if (googleDriveClient==null) {
             GoogleDriveBridge events=new GoogleDriveBridge(this);
-            googleDriveClient=new RemotePathResolver((ProviderBridge)events,k,this);
+            googleDriveClient=new RemotePathResolver((ProviderBridge)events,runtimeContext,this);
             events.SetClient(googleDriveClient);
           }
-          ApplyProxySettings((IGlacierOperations)googleDriveClient);
+          ApplyProxySettings((HttpTransport)googleDriveClient);
           googleDriveClient.SetFirewall(firewall);
           googleDriveClient.SetSslProvider(sslProvider);
           googleDriveClient.SetSslCert(sslSettings);
           remoteInfo=googleDriveClient.GetServerCert();
           googleDriveClient.SetAuthorization(localPath.GetString());
-          googleDriveClient.SetEncryptionAlgorithm(timeout);
+          googleDriveClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           googleDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.GetString());
@@ -673,15 +673,15 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(googleDriveClient);
           googleDriveClient.SetOverwrite(overwrite);
           googleDriveClient.SetStartByte(startByte);
-          googleDriveClient.SetTimeout(d());
+          googleDriveClient.SetTimeout(GetTimeout());
           break;
         case 9:
           if (googleStorageClient==null) {
             GoogleStorageBridge events=new GoogleStorageBridge(this);
-            googleStorageClient=new GoogleStorageClient((ProviderBridge)events,k,this);
+            googleStorageClient=new GoogleStorageClient((ProviderBridge)events,runtimeContext,this);
             events.SetClient(googleStorageClient);
           }
-          ApplyProxySettings((IGlacierOperations)googleStorageClient);
+          ApplyProxySettings((HttpTransport)googleStorageClient);
           googleStorageClient.SetFirewall(firewall);
           googleStorageClient.SetSslProvider(sslProvider);
           googleStorageClient.SetSslCert(sslSettings);
@@ -689,7 +689,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetAccessKey(settings.getAccessKey());
           googleStorageClient.SetSecretKeyBuffer(localPath.GetString());
           googleStorageClient.SetSessionToken(settings.getSecretKey());
-          googleStorageClient.SetEncryptionAlgorithm(timeout);
+          googleStorageClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           ((PathParser)googleStorageClient).SetEncryptionPassword(encryptionPassword.GetString());
           googleStorageClient.SetEncryptionIV(encryptionIv.GetString());
           googleStorageClient.SetEncryptionKey(encryptionKey.GetString());
@@ -698,22 +698,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetLocalFile(localFile);
           googleStorageClient.SetResponseCacheControl(settings.getProjectId());
           googleStorageClient.SetStartByte(startByte);
-          googleStorageClient.SetTimeout(d());
+          googleStorageClient.SetTimeout(GetTimeout());
           break;
         case 10:
           if (hdfsClient==null) {
             HdfsBridge events=new HdfsBridge(this);
-            hdfsClient=new HdfsSyncClient((ProviderBridge)events,k,this);
+            hdfsClient=new HdfsSyncClient((ProviderBridge)events,runtimeContext,this);
             events.SetClient(hdfsClient);
           }
-          ApplyProxySettings((IGlacierOperations)hdfsClient);
+          ApplyProxySettings((HttpTransport)hdfsClient);
           hdfsClient.SetFirewall(firewall);
           hdfsClient.SetSslProvider(sslProvider);
           hdfsClient.SetSslCert(sslSettings);
           remoteInfo=hdfsClient.GetServerCert();
           hdfsClient.SetAuthMechanism(settings.getAuthMechanism());
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.GetString());
-          hdfsClient.SetEncryptionAlgorithm(timeout);
+          hdfsClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           hdfsClient.SetEncryptionPassword(encryptionPassword.GetString());
           ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.GetString());
@@ -724,22 +724,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           hdfsClient.SetStartByte(startByte);
           hdfsClient.SetBasePath(settings.getHadoopURL());
           ((HdfsClientCore)hdfsClient).SetAuthUser(settings.getUser());
-          hdfsClient.SetTimeout(d());
+          hdfsClient.SetTimeout(GetTimeout());
           break;
         case 13:
           if (ibmClient==null) {
             IbmBridge events=new IbmBridge(this);
-            ibmClient=new IbmStorageClient((ProviderBridge)events,k,this);
+            ibmClient=new IbmStorageClient((ProviderBridge)events,runtimeContext,this);
             events.SetClient(ibmClient);
           }
-          ApplyProxySettings((IGlacierOperations)ibmClient);
+          ApplyProxySettings((HttpTransport)ibmClient);
           ibmClient.SetFirewall(firewall);
           ibmClient.SetSslProvider(sslProvider);
           ibmClient.SetSslCert(sslSettings);
           remoteInfo=ibmClient.GetServerCert();
           ((StorageClientBase<RequestOptions,ListEntry,ResponseContext>)ibmClient).SetAccessKey(settings.getAccessKey());
           ibmClient.SetSessionToken(settings.getSecretKey());
-          ibmClient.SetEncryptionAlgorithm(timeout);
+          ibmClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           ibmClient.SetEncryptionPassword(encryptionPassword.GetString());
           ibmClient.SetEncryptionIV(encryptionIv.GetString());
           ibmClient.SetEncryptionKey(encryptionKey.GetString());
@@ -747,22 +747,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(ibmClient);
           ibmClient.SetLocalFile(localFile);
           ibmClient.SetStartByte(startByte);
-          ibmClient.SetTimeout(d());
+          ibmClient.SetTimeout(GetTimeout());
           break;
         case 14:
           if (linodeClient==null) {
             LinodeBridge events=new LinodeBridge(this);
-            linodeClient=new LinodeStorageClient((ProviderBridge)events,k,this);
+            linodeClient=new LinodeStorageClient((ProviderBridge)events,runtimeContext,this);
             events.SetClient(linodeClient);
           }
-          ApplyProxySettings((IGlacierOperations)linodeClient);
+          ApplyProxySettings((HttpTransport)linodeClient);
           linodeClient.SetFirewall(firewall);
           linodeClient.SetSslProvider(sslProvider);
           linodeClient.SetSslCert(sslSettings);
           remoteInfo=linodeClient.GetServerCert();
           linodeClient.SetAccessKey(settings.getAccessKey());
           linodeClient.SetSessionToken(settings.getSecretKey());
-          linodeClient.SetEncryptionAlgorithm(timeout);
+          linodeClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           linodeClient.SetEncryptionPassword(encryptionPassword.GetString());
           linodeClient.SetEncryptionIV(encryptionIv.GetString());
           linodeClient.SetEncryptionKey(encryptionKey.GetString());
@@ -770,21 +770,21 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(linodeClient);
           linodeClient.SetLocalFile(localFile);
           linodeClient.SetStartByte(startByte);
-          linodeClient.SetTimeout(d());
+          linodeClient.SetTimeout(GetTimeout());
           break;
         case 4:
           if (sessionClient==null) {
             OneDriveBridge events=new OneDriveBridge(this);
-            sessionClient=new SessionCommand((ProviderBridge)events,k,this);
+            sessionClient=new SessionCommand((ProviderBridge)events,runtimeContext,this);
             events.SetClient(sessionClient);
           }
-          ApplyProxySettings((IGlacierOperations)sessionClient);
+          ApplyProxySettings((HttpTransport)sessionClient);
           sessionClient.SetFirewall(firewall);
           sessionClient.SetSslProvider(sslProvider);
           sessionClient.SetSslCert(sslSettings);
           remoteInfo=sessionClient.GetServerCert();
           sessionClient.SetAuthorization(localPath.GetString());
-          sessionClient.SetEncryptionAlgorithm(timeout);
+          sessionClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           sessionClient.SetEncryptionPassword(encryptionPassword.GetString());
           sessionClient.SetEncryptionIV(encryptionIv.GetString());
           ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.GetString());
@@ -792,22 +792,22 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(sessionClient);
           ((PathParser)sessionClient).SetOverwrite(overwrite);
           sessionClient.SetStartByte(startByte);
-          sessionClient.SetTimeout(d());
+          sessionClient.SetTimeout(GetTimeout());
           break;
         case 7:
           if (objectStorageClient==null) {
             WasabiBridge events=new WasabiBridge(this);
-            objectStorageClient=new WasabiClient((ProviderBridge)events,k);
+            objectStorageClient=new WasabiClient((ProviderBridge)events,runtimeContext);
             events.SetClient(objectStorageClient);
           }
-          ApplyProxySettings((IGlacierOperations)objectStorageClient);
+          ApplyProxySettings((HttpTransport)objectStorageClient);
           objectStorageClient.SetFirewall(firewall);
           objectStorageClient.SetSslProvider(sslProvider);
           objectStorageClient.SetSslCert(sslSettings);
           remoteInfo=objectStorageClient.GetServerCert();
           ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetAccessKey(settings.getAccessKey());
           objectStorageClient.SetSessionToken(settings.getSecretKey());
-          objectStorageClient.SetEncryptionAlgorithm(timeout);
+          objectStorageClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           objectStorageClient.SetEncryptionPassword(encryptionPassword.GetString());
           objectStorageClient.SetEncryptionIV(encryptionIv.GetString());
           objectStorageClient.SetEncryptionKey(encryptionKey.GetString());
@@ -815,7 +815,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ApplyLocalHost(objectStorageClient);
           objectStorageClient.SetLocalFile(localFile);
           objectStorageClient.SetStartByte(startByte);
-          objectStorageClient.SetTimeout(d());
+          objectStorageClient.SetTimeout(GetTimeout());
           break;
         default:throw new ProviderException(601,"The specified ServiceProvider is not supported.");
       }
@@ -824,7 +824,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     /// Calls r on the client's bb() with proxy.g() first, then compares. Wp is called only when the
     /// client's settings still differ from this proxy.
     /// </summary>
-    private void ApplyProxySettings(IGlacierOperations client){
+    private void ApplyProxySettings(HttpTransport client){
       client.GetProxy().Restore(proxy.Snapshot());
       if (!client.GetProxy().Equals(proxy)) {
         try {
@@ -841,7 +841,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         }
       }
     }
-    private void ApplyLocalHost(IGlacierOperations client){
+    private void ApplyLocalHost(HttpTransport client){
       // Reads the client's localHost field by casting to LocalHostClient, so every client passed here must be one.
       // Nothing is applied when the value already matches.
       if (!((LocalHostClient)client).localHost.Equals(this.localHost.GetString())) {
@@ -1644,7 +1644,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       }
     }
     private bool MatchesMask(TextBuilder name,TextBuilder mask,bool ignoreCase){
-      return bD.Matches(name.GetString(),mask.GetString(),ignoreCase);
+      return wildcardMatcher.Matches(name.GetString(),mask.GetString(),ignoreCase);
     }
     private void SplitPath(string path,string separator,StringList result){
       result.RemoveAll();

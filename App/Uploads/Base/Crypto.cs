@@ -67,7 +67,7 @@ namespace App.Uploads
     }
 
     /// <summary>
-    /// Block chaining over a block primitive that works on <see cref="bl"/> in place: CBC, ECB,
+    /// Block chaining over a block primitive that works on <see cref="block"/> in place: CBC, ECB,
     /// CFB and OFB with PKCS7 or no padding.
     /// </summary>
     internal abstract class BlockChainTransform : ICryptoTransform
@@ -75,10 +75,10 @@ namespace App.Uploads
         private const CipherMode InterleavedCfb = (CipherMode)6;
 
         /// <summary>Current block.</summary>
-        protected internal byte[] bl;
+        protected internal byte[] block;
 
         /// <summary>Chaining mode.</summary>
-        protected internal CipherMode cd;
+        protected internal CipherMode chainingMode;
 
         /// <summary>Set once the subclass has its key schedule.</summary>
         protected internal bool ar, at;
@@ -92,15 +92,15 @@ namespace App.Uploads
         protected BlockChainTransform(byte[] iv, int blockBytes, int outputBytes, CipherMode mode, PaddingMode padding, int feedbackSize, bool encrypting)
         {
             size = blockBytes;
-            cd = mode;
+            chainingMode = mode;
             this.padding = padding;
             this.encrypting = encrypting;
-            bl = new byte[size];
+            block = new byte[size];
             chain = new byte[size];
             if (iv != null) Array.Copy(iv, chain, Math.Min(iv.Length, size));
         }
 
-        /// <summary>Runs the primitive on <see cref="bl"/>.</summary>
+        /// <summary>Runs the primitive on <see cref="block"/>.</summary>
         protected abstract void RunBlock();
 
         public int InputBlockSize { get { return size; } }
@@ -167,32 +167,32 @@ namespace App.Uploads
 
         private void Process(byte[] input, int offset, byte[] output, int outputOffset)
         {
-            if (cd == CipherMode.ECB)
+            if (chainingMode == CipherMode.ECB)
             {
-                Array.Copy(input, offset, bl, 0, size);
+                Array.Copy(input, offset, block, 0, size);
                 RunBlock();
-                Array.Copy(bl, 0, output, outputOffset, size);
+                Array.Copy(block, 0, output, outputOffset, size);
             }
-            else if (cd == CipherMode.CFB || cd == CipherMode.OFB || cd == InterleavedCfb)
+            else if (chainingMode == CipherMode.CFB || chainingMode == CipherMode.OFB || chainingMode == InterleavedCfb)
             {
-                Array.Copy(chain, bl, size);
+                Array.Copy(chain, block, size);
                 RunBlock();
-                for (int i = 0; i < size; i++) output[outputOffset + i] = (byte)(input[offset + i] ^ bl[i]);
-                if (cd == CipherMode.OFB) Array.Copy(bl, chain, size);
+                for (int i = 0; i < size; i++) output[outputOffset + i] = (byte)(input[offset + i] ^ block[i]);
+                if (chainingMode == CipherMode.OFB) Array.Copy(block, chain, size);
                 else Array.Copy(encrypting ? output : input, encrypting ? outputOffset : offset, chain, 0, size);
             }
             else if (encrypting)
             {
-                for (int i = 0; i < size; i++) bl[i] = (byte)(input[offset + i] ^ chain[i]);
+                for (int i = 0; i < size; i++) block[i] = (byte)(input[offset + i] ^ chain[i]);
                 RunBlock();
-                Array.Copy(bl, chain, size);
-                Array.Copy(bl, 0, output, outputOffset, size);
+                Array.Copy(block, chain, size);
+                Array.Copy(block, 0, output, outputOffset, size);
             }
             else
             {
-                Array.Copy(input, offset, bl, 0, size);
+                Array.Copy(input, offset, block, 0, size);
                 RunBlock();
-                for (int i = 0; i < size; i++) output[outputOffset + i] = (byte)(bl[i] ^ chain[i]);
+                for (int i = 0; i < size; i++) output[outputOffset + i] = (byte)(block[i] ^ chain[i]);
                 Array.Copy(input, offset, chain, 0, size);
             }
         }
@@ -200,7 +200,7 @@ namespace App.Uploads
         public void Dispose() { }
     }
 
-    /// <summary>Encrypting chain transform; subclasses encrypt <see cref="BlockChainTransform.bl"/>.</summary>
+    /// <summary>Encrypting chain transform; subclasses encrypt <see cref="BlockChainTransform.block"/>.</summary>
     internal abstract class BlockTransformBase : BlockChainTransform
     {
         protected BlockTransformBase(byte[] iv, int blockBytes, int outputBytes, CipherMode mode, PaddingMode padding, int feedbackSize)
@@ -212,7 +212,7 @@ namespace App.Uploads
         protected override void RunBlock() { EncryptBlock(); }
     }
 
-    /// <summary>Decrypting chain transform; subclasses transform <see cref="BlockChainTransform.bl"/>.</summary>
+    /// <summary>Decrypting chain transform; subclasses transform <see cref="BlockChainTransform.block"/>.</summary>
     internal abstract class ModalBlockBase : BlockChainTransform
     {
         protected ModalBlockBase(byte[] iv, int blockBytes, int outputBytes, CipherMode mode, PaddingMode padding, int feedbackSize)

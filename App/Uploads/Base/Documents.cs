@@ -248,7 +248,6 @@ namespace App.Uploads
             foreach (PathDocument.Element child in doc.Children) list.Add(new NodeItem(child.Name, child.Text));
             return list;
         }
-        public EntryList u() { return GetChildren(); }
 
         private XmlWriter Writer
         {

@@ -394,6 +394,6 @@ namespace App.Uploads
     internal class TransferCounter
     {
         /// <summary>Content length announced by the response (0 = none).</summary>
-        internal long O;
+        internal long contentLength;
     }
 }

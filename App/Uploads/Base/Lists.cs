@@ -265,7 +265,7 @@ namespace App.Uploads
         public string Current() { return position >= 0 && position < parts.Length ? parts[position] : ""; }
     }
 
-    /// <summary>Child of an XML node as listed by <see cref="XPathCursor.u"/>.</summary>
+    /// <summary>Child of an XML node as listed by <see cref="XPathCursor.GetChildren"/>.</summary>
     internal class NodeItem
     {
         private readonly string name;

@@ -5,20 +5,20 @@ using System.Security.Cryptography;
 namespace App.Uploads
 {
     /// <summary>
-    /// Upload or download stream handle: a Stream over the wrapped stream <see cref="g"/>.
+    /// Upload or download stream handle: a Stream over the wrapped stream <see cref="inner"/>.
     /// </summary>
     internal class TransferStream : Stream
     {
         /// <summary>The wrapped stream.</summary>
-        public Stream g;
+        public Stream inner;
 
-        public TransferStream(Stream inner) { g = inner; }
+        public TransferStream(Stream inner) { this.inner = inner; }
 
         /// <summary>True when the stream can seek.</summary>
-        public bool CanSeekStream() { return g.CanSeek; }
+        public bool CanSeekStream() { return inner.CanSeek; }
 
         /// <summary>Seeks to an absolute position.</summary>
-        public void SeekTo(long position) { g.Seek(position, SeekOrigin.Begin); }
+        public void SeekTo(long position) { inner.Seek(position, SeekOrigin.Begin); }
 
         /// <summary>Reads until the buffer is full or the end is reached; returns the bytes read.</summary>
         public int ReadFully(byte[] buffer)
@@ -29,22 +29,22 @@ namespace App.Uploads
         }
 
         /// <summary>Finishes the stream (writes any final data).</summary>
-        public virtual void Finish() { g.Flush(); }
+        public virtual void Finish() { inner.Flush(); }
 
-        public override bool CanRead { get { return g.CanRead; } }
-        public override bool CanSeek { get { return g.CanSeek; } }
-        public override bool CanWrite { get { return g.CanWrite; } }
-        public override long Length { get { return g.Length; } }
-        public override long Position { get { return g.Position; } set { g.Position = value; } }
-        public override void Flush() { g.Flush(); }
-        public override int Read(byte[] buffer, int offset, int count) { return g.Read(buffer, offset, count); }
-        public override long Seek(long offset, SeekOrigin origin) { return g.Seek(offset, origin); }
-        public override void SetLength(long value) { g.SetLength(value); }
-        public override void Write(byte[] buffer, int offset, int count) { g.Write(buffer, offset, count); }
+        public override bool CanRead { get { return inner.CanRead; } }
+        public override bool CanSeek { get { return inner.CanSeek; } }
+        public override bool CanWrite { get { return inner.CanWrite; } }
+        public override long Length { get { return inner.Length; } }
+        public override long Position { get { return inner.Position; } set { inner.Position = value; } }
+        public override void Flush() { inner.Flush(); }
+        public override int Read(byte[] buffer, int offset, int count) { return inner.Read(buffer, offset, count); }
+        public override long Seek(long offset, SeekOrigin origin) { return inner.Seek(offset, origin); }
+        public override void SetLength(long value) { inner.SetLength(value); }
+        public override void Write(byte[] buffer, int offset, int count) { inner.Write(buffer, offset, count); }
 
         protected override void Dispose(bool disposing)
         {
-            if (disposing) g.Dispose();
+            if (disposing) inner.Dispose();
             base.Dispose(disposing);
         }
     }
@@ -82,7 +82,7 @@ namespace App.Uploads
         public override void Finish()
         {
             if (!crypto.HasFlushedFinalBlock) crypto.FlushFinalBlock();
-            g.Flush();
+            inner.Flush();
         }
 
         protected override void Dispose(bool disposing) { }

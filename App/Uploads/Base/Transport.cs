@@ -14,27 +14,26 @@ namespace App.Uploads
     internal class HttpClientBase
     {
         /// <summary>Empty byte array.</summary>
-        public static readonly byte[] G = new byte[0];
+        public static readonly byte[] EmptyBytes = new byte[0];
 
         /// <summary>True when only platform (FIPS) crypto may be used.</summary>
-        public static bool h = false;
+        public static bool platformCryptoOnly = false;
 
         /// <summary>Runtime context passed on to helper components.</summary>
-        protected internal object k;
+        protected internal object runtimeContext;
 
         /// <summary>Wildcard matcher for name masks.</summary>
-        protected internal WildcardMatcher bD = new WildcardMatcher();
+        protected internal WildcardMatcher wildcardMatcher = new WildcardMatcher();
 
         private int timeoutSeconds = 60;
 
         public HttpClientBase(object component)
         {
-            k = component;
+            runtimeContext = component;
         }
 
         /// <summary>HTTP timeout in seconds (0 = none).</summary>
         public int GetTimeout() { return timeoutSeconds; }
-        public int d() { return GetTimeout(); }
 
         /// <summary>Sets the HTTP timeout in seconds.</summary>
         public virtual void SetTimeout(int seconds) { timeoutSeconds = seconds; }
@@ -175,19 +174,19 @@ namespace App.Uploads
     /// Plain HTTP client core on HttpWebRequest: one request at a time, body from memory, file or
     /// stream, response to memory, file or stream, with events for headers and transferred data.
     /// </summary>
-    internal class IGlacierOperations : LocalHostClient
+    internal class HttpTransport : LocalHostClient
     {
         /// <summary>Byte counts per direction: [0] upload, [1] download.</summary>
-        protected internal TransferCounter[] w = { new TransferCounter(), new TransferCounter() };
+        protected internal TransferCounter[] transferCounters = { new TransferCounter(), new TransferCounter() };
 
         /// <summary>Captured request headers of the last request (null when none).</summary>
-        protected internal byte[] ayy;
+        protected internal byte[] capturedRequestHeaders;
 
         /// <summary>Captured request body of the last request.</summary>
-        protected internal ByteBuffer ayz = new ByteBuffer();
+        protected internal ByteBuffer capturedRequestBody = new ByteBuffer();
 
         /// <summary>Request and response charsets.</summary>
-        protected internal TextCodec un = new TextCodec();
+        protected internal TextCodec charsets = new TextCodec();
 
         private string url = "";
         private string otherHeaders = "";
@@ -230,7 +229,7 @@ namespace App.Uploads
 
         private readonly ISslEventSink sslSink;
 
-        public IGlacierOperations(object owner, object context) : base(context)
+        public HttpTransport(object owner, object context) : base(context)
         {
             sslSink = owner as ISslEventSink;
         }
@@ -268,7 +267,6 @@ namespace App.Uploads
 
         /// <summary>Sets the request Content-Type.</summary>
         public void SetContentType(string value) { contentType = value ?? ""; }
-        public void Tz(string value) { SetContentType(value); }
 
         /// <summary>Custom verb used in place of PUT ("" = none).</summary>
         public void SetCustomVerb(string value) { customVerb = value ?? ""; }
@@ -308,7 +306,7 @@ namespace App.Uploads
         /// <summary>True when a target stream is left open after the transfer.</summary>
         public bool KeepStreamOpen() { return true; }
         /// <summary>True when the callers close a stream after the transfer; false, as streams are left open (a decrypting one is then finished instead).</summary>
-        public bool Tx() { return !KeepStreamOpen(); }
+        public bool ShouldCloseStream() { return !KeepStreamOpen(); }
 
         /// <summary>True when request and response are captured for the log.</summary>
         public bool IsCapturing() { return capture; }
@@ -393,7 +391,7 @@ namespace App.Uploads
         public string GetResponseContentType() { return responseContentType; }
 
         /// <summary>2 when the response length was unknown (chunked), else 0.</summary>
-        public int GetLengthState() { return w[1].O <= 0 ? 2 : 0; }
+        public int GetLengthState() { return transferCounters[1].contentLength <= 0 ? 2 : 0; }
 
         /// <summary>Bytes transferred so far in the current direction.</summary>
         public long GetTransferred() { return transferred; }
@@ -473,7 +471,7 @@ namespace App.Uploads
             if (p.IsNamed("AlwaysFireStartTransfer")) { if (p.IsQuery()) return alwaysFireStartTransfer ? "True" : "False"; alwaysFireStartTransfer = p.GetBoolValue(); }
             else if (p.IsNamed("FollowRedirects")) { if (p.IsQuery()) return "" + followRedirects; followRedirects = p.GetIntValue(); }
             else if (p.IsNamed("MaskSensitiveData")) { if (p.IsQuery()) return maskSecrets ? "True" : "False"; maskSecrets = p.GetBoolValue(); }
-            else if (p.IsNamed("Timeout")) { if (p.IsQuery()) return "" + d(); SetTimeout(p.GetIntValue()); }
+            else if (p.IsNamed("Timeout")) { if (p.IsQuery()) return "" + GetTimeout(); SetTimeout(p.GetIntValue()); }
             else if (p.IsNamed("TransferredRequest")) { if (p.IsQuery()) return capture ? "ON" : "OFF"; capture = string.Equals(p.GetValue().Trim(), "on", StringComparison.OrdinalIgnoreCase) || p.GetBoolValue(); }
             else return base.GetConfigurationValue(p);
             return "";
@@ -487,7 +485,7 @@ namespace App.Uploads
             statusLine = rawHeaders = responseContentType = "";
             responseHeaders.Clear();
             responseBody.SetLength(0);
-            w[0].O = w[1].O = 0;
+            transferCounters[0].contentLength = transferCounters[1].contentLength = 0;
         }
 
         private void Execute(string method)
@@ -496,9 +494,9 @@ namespace App.Uploads
             statusLine = rawHeaders = responseContentType = "";
             responseHeaders.Clear();
             responseBody.SetLength(0);
-            w[0].O = w[1].O = 0;
-            ayy = null;
-            ayz.Clear();
+            transferCounters[0].contentLength = transferCounters[1].contentLength = 0;
+            capturedRequestHeaders = null;
+            capturedRequestBody.Clear();
             HttpWebResponse response = null;
             try
             {
@@ -581,7 +579,7 @@ namespace App.Uploads
             }
             foreach (string name in request.Headers.AllKeys)
                 captured.Append(name).Append(": ").Append(MaskAccessKey(request.Headers[name])).Append("\r\n");
-            if (capture) ayy = Encoding.UTF8.GetBytes(captured.Append("\r\n").ToString());
+            if (capture) capturedRequestHeaders = Encoding.UTF8.GetBytes(captured.Append("\r\n").ToString());
         }
 
         private static void SetHeader(HttpWebRequest request, string name, string value)
@@ -633,7 +631,7 @@ namespace App.Uploads
             try
             {
                 if (length >= 0) request.ContentLength = length; else request.SendChunked = true;
-                w[0].O = Math.Max(length, 0);
+                transferCounters[0].contentLength = Math.Max(length, 0);
                 transferred = 0;
                 FireStartTransfer(0);
                 byte[] buffer = new byte[bufferSize];
@@ -644,7 +642,7 @@ namespace App.Uploads
                     {
                         if (interrupted) throw new ProviderException(301, "Interrupted.");
                         output.Write(buffer, 0, read);
-                        if (capture) { byte[] all = new byte[ayz.GetLength() + read]; Array.Copy(ayz.GetStorage(), all, ayz.GetLength()); Array.Copy(buffer, 0, all, ayz.GetLength(), read); ayz.Set(all); }
+                        if (capture) { byte[] all = new byte[capturedRequestBody.GetLength() + read]; Array.Copy(capturedRequestBody.GetStorage(), all, capturedRequestBody.GetLength()); Array.Copy(buffer, 0, all, capturedRequestBody.GetLength(), read); capturedRequestBody.Set(all); }
                         transferred += read;
                         byte[] chunk = new byte[read];
                         Array.Copy(buffer, chunk, read);
@@ -673,7 +671,7 @@ namespace App.Uploads
             }
             rawHeaders = raw.ToString();
             responseContentType = response.ContentType ?? "";
-            w[1].O = response.ContentLength > 0 ? response.ContentLength : 0;
+            transferCounters[1].contentLength = response.ContentLength > 0 ? response.ContentLength : 0;
             if (method == "HEAD") return;
             bool success = statusCode >= 200 && statusCode < 300;
             Stream target = responseBody;
@@ -700,7 +698,7 @@ namespace App.Uploads
                         byte[] chunk = new byte[read];
                         Array.Copy(buffer, chunk, read);
                         discardChunk = false;
-                        FireTransfer(1, transferred, w[1].O > 0 ? (int)(transferred * 100 / w[1].O) : 0, chunk);
+                        FireTransfer(1, transferred, transferCounters[1].contentLength > 0 ? (int)(transferred * 100 / transferCounters[1].contentLength) : 0, chunk);
                         if (!discardChunk || !success) target.Write(buffer, 0, read);
                         if (dataLimit > 0 && transferred >= dataLimit) break;
                     }
@@ -717,7 +715,7 @@ namespace App.Uploads
     /// <summary>
     /// Adds the upload source file and the current download stream to the HTTP core.
     /// </summary>
-    internal class TransferStatus : IGlacierOperations
+    internal class TransferStatus : HttpTransport
     {
         public TransferStatus(object owner, object context) : base(owner, context) { }
 

@@ -107,8 +107,8 @@ namespace nsoftware.IPWorksCloud
         /// </summary>
         public int EncryptionAlgorithm
         {
-            get { return tc.GetTimeout(); }
-            set { Run(() => tc.SetTimeout(value)); }
+            get { return tc.GetEncryptionAlgorithm(); }
+            set { Run(() => tc.SetEncryptionAlgorithm(value)); }
         }
 
         /// <summary>
@@ -285,8 +285,8 @@ namespace nsoftware.IPWorksCloud
         /// </summary>
         public int Timeout
         {
-            get { return tc.d(); }
-            set { Run(() => ((HttpClientBase)tc).SetTimeout(value)); }
+            get { return tc.GetTimeout(); }
+            set { Run(() => tc.SetTimeout(value)); }
         }
 
         /// <summary>
