@@ -73,7 +73,7 @@ namespace App.Uploads {
 	}
 
 	/// <summary>
-	/// Each X property is served only on the W() branch. Only XPath also accepts a value, which
+	/// Each X property is served only on the IsQuery() branch. Only XPath also accepts a value, which
 	/// moves Navigator. Other names go to the base class.
 	/// </summary>
 	protected internal override string GetAttributeValue(ConfigProperty property)

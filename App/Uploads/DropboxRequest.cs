@@ -237,7 +237,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        protected internal override string GetAttributeValue(ConfigProperty ln) {
-            // Each branch below returns the current value when its W() check holds. Otherwise it
+            // Each branch below returns the current value when its IsQuery() check holds. Otherwise it
             // stores the new value and falls through to the empty return. The three account
             // entries are read-only.
             if (ln.IsNamed("AccountHomeNamespace") && ln.IsQuery()) {
@@ -465,8 +465,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            }
            else {
                // The export extension is built as "." plus the export format, compared in the case
-               // form given by s(), and appended to the local name only when the Jp test on the
-               // current name fails.
+               // form given by ToLower(), and appended to the local name only when the current name
+               // does not already end with it.
                if (isExport && (this.LocalFile.GetLength() > 0) && (DownloadStream == null)) {
                    TextBuilder tmp = new TextBuilder(), inp = new TextBuilder();
                    tmp.Assign(".");
@@ -931,8 +931,8 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 //* @return cached Metadata
 //***************************************************************************
        private MetadataEntry FindCachedMetadata(string resource) {
-           // An empty key never matches. Otherwise, the first cached entry whose k(), r() or f()
-           // matches is returned; r() is compared through g().
+           // An empty key never matches. Otherwise, the first cached entry whose GetPath(), GetId() or
+           // GetSharedFolder() matches is returned; GetId() is compared ignoring case.
            if (TextLength(resource) == 0) return null;
 
            for (int i = 0; i < resources.Size(); ++i) {
@@ -1635,7 +1635,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            tmpUrl.Assign(ResourcePath.GetString());
            // Example: "id:abc/sub/new" is cut at its first '/' to give "id:abc". The metadata for
-           // that id is fetched, and its path from r() replaces the id part of the full text.
+           // that id is fetched, and its GetId() replaces the id part of the full text.
            tmpUrl.KeepRange(0, tmpUrl.IndexOf('/'));
 
            FetchMetadata(tmpUrl.GetString(), tmpMData);
@@ -1662,7 +1662,7 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
            bool inited = false;
            long commitLength = GetRemainingUploadLength(content);
 
-           // When there is data to send and wy() holds, the content is first written to a
+           // When there is data to send and HasEncryptionInput() holds, the content is first written to a
            // temporary file, and commitLength becomes that file's length. The finally block below
            // removes the file only if it was created.
            if ((commitLength > 0 || UploadStream != null) && HasEncryptionInput()) {

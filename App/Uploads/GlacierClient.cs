@@ -302,7 +302,7 @@ namespace App.Uploads
 		}
 
 		/// <summary>
-		/// The read-only entries answer only reads. A write to them falls through to base.F.
+		/// The read-only entries answer only reads. A write to them falls through to base.GetAttributeValue.
 		/// Settable entries return an empty string after a write.
 		/// </summary>
 		protected internal override string GetAttributeValue(ConfigProperty property)
@@ -507,7 +507,7 @@ namespace App.Uploads
 		}
 
 		/// <summary>
-		/// The payload is emptied before the request and wI() runs even if the request throws.
+		/// The payload is emptied before the request and ResetForNewTransfer() runs even if the request throws.
 		/// After the request, a binary output keeps the payload and drops the text, and any other
 		/// output does the reverse.
 		/// </summary>
@@ -647,7 +647,7 @@ namespace App.Uploads
 		}
 
 		/// <summary>
-		/// As its message states, this is refused with code 601 when wy() holds, before any request
+		/// As its message states, this is refused with code 601 when HasEncryptionInput() holds, before any request
 		/// state is changed.
 		/// </summary>
 		public void UploadMultipartPart(string vault, string multipartUploadId, int part)
@@ -718,7 +718,7 @@ namespace App.Uploads
 		/// 32-byte digests, is hashed into one. An odd digest left at the end is carried up to the
 		/// next level unchanged. For example, 96 bytes becomes a 32-byte pair hash plus the 32-byte
 		/// leftover, 64 bytes in all, and the next pass gives 32 bytes. The loop stops once 32
-		/// bytes or fewer remain. So it assumes every digest from SignatureBuilder.P is 32 bytes
+		/// bytes or fewer remain. So it assumes every digest from SignatureBuilder.HashSha256 is 32 bytes
 		/// long.
 		/// </summary>
 		private void CombineHashes(TextBuilder hashes, TextBuilder output, bool encode)
@@ -1854,7 +1854,7 @@ namespace App.Uploads
 					break;
 				case 12:
 					contentType.Assign(FindHeaderValue("Content-Type"));
-					// When wy() holds, neither the payload nor the tree hash is stored here.
+					// When HasEncryptionInput() holds, neither the payload nor the tree hash is stored here.
 					if(contentType.Contains("application/octet-stream"))
 					{
 						if(false == HasEncryptionInput())

@@ -241,7 +241,7 @@ namespace App.Uploads
     }
 
     /// <summary>
-    /// One property both reads and writes. When W() is true the current value is returned;
+    /// One property both reads and writes. When IsQuery() is true the current value is returned;
     /// otherwise the value is stored and "" is returned. Interrupt acts only on the read path.
     /// </summary>
     protected internal override String GetAttributeValue(ConfigProperty property)

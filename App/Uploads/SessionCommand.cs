@@ -37,7 +37,8 @@ namespace App.Uploads {
 
     public void PollUntilIdle(string target) {
       SetRemotePath(target);
-      // The do-while calls LA at least once, even when LC already yields zero.
+      // The do-while calls ListResources at least once, even when GetResourceMarker already yields
+      // nothing.
       do {
         ListResources();
       } while(TextLength(GetResourceMarker())>0);

@@ -2342,7 +2342,7 @@ namespace App.Uploads {
      ComputeDigest(7, "", stream, true, ScratchBuffer);
      AddFormField("Content-MD5", ScratchBuffer.GetString());
     }
-    // ww empties payloadHashBuffer after each request, so each request either reuses a hash
+    // FinishTransfer empties payloadHashBuffer after each request, so each request either reuses a hash
     // computed earlier or hashes its own body here.
     if (payloadHashBuffer.Length()==0) {
      var h = new TextBuilder();

@@ -4,7 +4,7 @@ using nsoftware.IPWorksCloud;
 namespace App.Uploads
 {
 	/// <summary>
-	/// Wraps BlobClient with path-based operations; every public path is split by PathParser.b into
+	/// Wraps BlobClient with path-based operations; every public path is split by PathParser.SplitPath into
 	/// a container part and a blob-name part.
 	/// </summary>
 	internal sealed class AzureBlobStore : BlobClient
@@ -225,7 +225,7 @@ namespace App.Uploads
 			IsWorking = false;
 		}
 		/// <summary>
-		/// Any ProviderException from wk is read as "file absent".
+		/// Any ProviderException from GetFileProperties is read as "file absent".
 		/// </summary>
 		private bool FileExists(string fileName)
 		{
@@ -270,7 +270,7 @@ namespace App.Uploads
 			TextBuilder share = new TextBuilder();
 			TextBuilder directory = new TextBuilder();
 			PathParser.SplitPath(path, share, directory, true);
-			// With no share part, shares are listed page by page until RP returns empty.
+			// With no share part, shares are listed page by page until GetShareMarker returns empty.
 			bool flag = !(share.Length() == 0);
 			if (!flag)
 			{
@@ -299,7 +299,7 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
-			// An empty name part acts on the share itself through hw.
+			// An empty name part acts on the share itself through CreateShare.
 			if (name.Length() == 0) CreateShare();
 			else this.CreateShareDirectory(name.GetString());
 		}
@@ -309,7 +309,7 @@ namespace App.Uploads
 			TextBuilder name = new TextBuilder();
 			PathParser.SplitPath(path, share, name, true);
 			SelectShare(share);
-			// An empty name part acts on the share through hR.
+			// An empty name part acts on the share through DeleteShare.
 			if (name.Length() == 0) DeleteShare();
 			else DeleteShareDirectory(name.GetString());
 		}
@@ -321,8 +321,8 @@ namespace App.Uploads
 			SelectShare(share);
 			bool flag = !(name.Length() == 0);
 			if (!flag) throw new ProviderException(604, "Cannot upload files to the root of an AzureFile account.");
-			// When the file already exists, it is removed with ww first if bee is set, otherwise
-			// the call fails with 608; wb runs only after that.
+			// When the file already exists, it is removed with DeleteShareFile first if Overwrite is set,
+			// otherwise the call fails with 608; UploadShareFile runs only after that.
 			flag = !this.FileExists(name.GetString());
 			if (!flag)
 			{

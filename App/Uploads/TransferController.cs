@@ -9,7 +9,7 @@ namespace App.Uploads {
   internal sealed class TransferController:HttpClientBase,ITransferEvents,IFileTransferClient {
     /// <summary>
     /// When true, a download may run with no local file and no download stream, and every
-    /// NotifyTransfer call also calls yK on the active client.
+    /// NotifyTransfer call also calls DiscardChunk on the active client.
     /// </summary>
     private bool allowTransferEventOnly=false;
     private int encryptionAlgorithm=0;
@@ -27,7 +27,7 @@ namespace App.Uploads {
     /// </summary>
     private int serviceProvider=0;
     /// <summary>
-    /// Only passed to the client in PrepareProvider. UploadRemoteFile overrides it with V(0) for
+    /// Only passed to the client in PrepareProvider. UploadRemoteFile overrides it with SetStartByte(0) for
     /// every provider, so a nonzero StartByte takes effect on the download path only.
     /// </summary>
     private long startByte=0;
@@ -314,7 +314,7 @@ namespace App.Uploads {
       this.ResetState();
     }
     /// <summary>
-    /// A "get" or "set" on named configuration values. When property.W() is true the current value
+    /// A "get" or "set" on named configuration values. When property.IsQuery() is true the current value
     /// is returned; otherwise the value is stored and "" returned. Names not handled here go to the
     /// current provider's client.
     /// </summary>
@@ -363,7 +363,7 @@ namespace App.Uploads {
         newVersionOnOverwrite=property.GetBoolValue();
         return "";
       }
-      // Read-only and valid only for provider 3, where it throws 601 otherwise. property.H() is
+      // Read-only and valid only for provider 3, where it throws 601 otherwise. property.GetIndex() is
       // treated as an index into dirList. An index outside the list returns "" instead of
       // throwing.
       if (property.IsNamed("NormalizedFileName") && property.IsQuery()) {
@@ -821,7 +821,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       }
     }
     /// <summary>
-    /// Calls r on the client's bb() with proxy.g() first, then compares. Wp is called only when the
+    /// Restores the client's GetProxy() from proxy.Snapshot() first, then compares. SetProxy is called only when the
     /// client's settings still differ from this proxy.
     /// </summary>
     private void ApplyProxySettings(HttpTransport client){
@@ -830,7 +830,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         try {
           client.SetProxy(proxy);
         } catch (ProviderException ex) {
-          // Code 211 triggers a log entry, bT on the client, and one retry of Wp. A
+          // Code 211 triggers a log entry, Disconnect on the client, and one retry of SetProxy. A
           // ProviderException with any other code is caught and not rethrown, so the action
           // continues.
           if (ex.GetCode()==211) {
@@ -848,7 +848,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         try {
           client.SetLocalHost(this.localHost.GetString());
         } catch (ProviderException ex) {
-          // Same 211 handling as ApplyProxySettings: log, bT, then one retry. Other
+          // Same 211 handling as ApplyProxySettings: log, Disconnect, then one retry. Other
           // ProviderException codes are caught and not rethrown.
           if (ex.GetCode()==211) {
 		    FireLog(1,"LocalHost changed, disconnect the current connection","Info");
@@ -860,7 +860,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     }
     /// <summary>
     /// The name is resolved against the current remote directory. For bucket-style providers (0, 8,
-    /// 7), the result is split by PathParser.b into bucket and key, and an empty bucket throws 604.
+    /// 7), the result is split by PathParser.SplitPath into bucket and key, and an empty bucket throws 604.
     /// </summary>
     private void DeleteRemoteFile(string fileName){
       TextBuilder path=new TextBuilder();
@@ -1037,7 +1037,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
             if (!recursiveDirList) {
               s3Client.SetIfMatch("/");
             }
-            // A non-empty prefix gets a trailing "/" when Jp("/") is false. The prefix is passed
+            // A non-empty prefix gets a trailing "/" when EndsWith("/") is false. The prefix is passed
             // through SetMaxObjects, with SetStorePrefixList(true).
             if (s3Prefix.Length()>0) {
               if (!s3Prefix.EndsWith("/")) {
@@ -1434,7 +1434,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder s3Key=new TextBuilder();
           PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
           RequireRemotePath(s3Bucket);
-          // Every provider gets V(0) before uploading, whatever StartByte holds.
+          // Every provider gets SetStartByte(0) before uploading, whatever StartByte holds.
           s3Client.SetStartByte(0);
           s3Client.SetBucketName(s3Bucket.GetString());
           // Existence probe. Any ProviderException from GetObjectMetadata counts as "not found",
@@ -1589,7 +1589,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       if (bucket.Length()==0) throw new ProviderException(604,"RemotePath must be specified.");
     }
     /// <summary>
-    /// An empty name leaves result empty. A name for which result.JJ("/") is true is returned
+    /// An empty name leaves result empty. A name for which result.StartsWith("/") is true is returned
     /// unchanged. Otherwise the directory, given a leading "/" when it lacks one, is joined to the
     /// name with "/". An empty directory gives "/" plus the name.
     /// </summary>
@@ -1609,7 +1609,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       }
     }
     /// <summary>
-    /// Checks existence through FileReader.C() on localFile.u(). An empty path is passed through as
+    /// Checks existence through FileReader.Exists() on file.GetPath(). An empty path is passed through as
     /// it is.
     /// </summary>
     private bool LocalFileExists(LocalFileInfo file){
@@ -1627,7 +1627,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     public static string[] DateFormats={"yyyy-MM-dd'T'HH:mm:ss.SSS'Z'","yyyy-MM-dd'T'HH:mm:ss.fff'Z'","yyyy-MM-dd'T'HH:mm:ss.SS'Z'","yyyy-MM-dd'T'HH:mm:ss.ff'Z'","yyyy-MM-dd'T'HH:mm:ss.S'Z'","yyyy-MM-dd'T'HH:mm:ss.f'Z'","yyyy-MM-dd'T'HH:mm:ss'Z'","yyyy-MM-dd'T'HH:mm:sszzzz","yyyy-MM-dd HH:mm:ss","yyyyMMdd HH:mm:ss","E, dd MMM yyyy HH:mm:ss z","ddd, dd MMM yyyy HH':'mm':'ss 'GMT'"};
     /// <summary>
     /// Leaves the value unchanged when either the date or DateFormat is empty. A value ending in
-    /// "Z" gets its offset applied through X(N()) for every provider except 1.
+    /// "Z" gets its offset applied through ShiftTo(LocalOffsetMinutes()) for every provider except 1.
     /// </summary>
     private void FormatDate(TextBuilder date){
       TextBuilder format=new TextBuilder();
@@ -1699,7 +1699,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       FireStartTransfer(direction);
     }
     /// <summary>
-    /// When AllowTransferEventOnly is set, yK is called on the current provider's client before the
+    /// When AllowTransferEventOnly is set, DiscardChunk is called on the current provider's client before the
     /// event fires. This assumes the client was already created by the running action.
     /// </summary>
     public void NotifyTransfer(int direction,long bytesTransferred,int percentDone,byte[] text){
