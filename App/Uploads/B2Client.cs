@@ -2165,7 +2165,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     SetAuthorization("");
     base.SetContentType("");
     SetOtherHeaders("");
-    ((HttpTransport) this).SetCustomVerb("");
+    this.SetCustomVerb("");
   }
 
   protected internal override void WriteRequestLog(TextBuilder result) {

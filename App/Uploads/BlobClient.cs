@@ -719,7 +719,7 @@ leaseId.Set(newLeaseId);}else {
 if(leaseAction==3){
 leaseId.Clear();}}}
 // The break period is recorded only after a break. Any other action resets it to -1.
-leaseBreakPeriod=leaseAction==4 ? ((StorageParser)this).ParseInt(GetResponseHeader("x-ms-lease-time")) : -1;}
+leaseBreakPeriod=leaseAction==4 ? this.ParseInt(GetResponseHeader("x-ms-lease-time")) : -1;}
 public void ListBlobs(){
 this.CheckContainer();
 TextBuilder url=new TextBuilder();
@@ -1555,7 +1555,7 @@ base.FinishTransfer();
 SetAuthorization("");
 base.SetResponseStatus("");
 base.SetRequestHeaderText("");
-((HttpTransport)this).SetOperation("");}
+this.SetOperation("");}
 protected internal override void OnErrorResponse(){
 string errorCode=GetResponseHeader("x-ms-error-code");
 // Only responses carrying x-ms-error-code raise an error here. Errors raised while building the

@@ -1908,10 +1908,10 @@ namespace App.Uploads
 			{
 				// The verb decides the call, and HEAD is handled even though no operation code
 				// maps to it.
-				if(method.EqualsText("GET")) ((HttpTransport)this).Get(url);
-				else if(method.EqualsText("POST")) ((HttpTransport)this).Post(url);
+				if(method.EqualsText("GET")) this.Get(url);
+				else if(method.EqualsText("POST")) this.Post(url);
 				else if(method.EqualsText("PUT")) Put(url);
-				else if(method.EqualsText("DELETE")) ((HttpTransport)this).Delete(url);
+				else if(method.EqualsText("DELETE")) this.Delete(url);
 				else if(method.EqualsText("HEAD")) Head(url);
 			}
 			catch(ProviderException error)

@@ -891,7 +891,7 @@ namespace App.Uploads
 			try
 			{
 				this.BuildRequestUrl(url, requestUrl);
-				((StorageParser)this).Config(Codec.IsUrlEncoded(requestUrl.GetString()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
+				this.Config(Codec.IsUrlEncoded(requestUrl.GetString()) ? "EncodeURL=FALSE" : "EncodeURL=TRUE");
 				base.SetUrl(requestUrl.GetString());
 				this.SetRequestBody(data, 0, length);
 				this.SendRequest(method, flag);

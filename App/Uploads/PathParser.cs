@@ -89,7 +89,7 @@ namespace App.Uploads
       Range.Clear();
       ScratchBuffer.Clear();
       TempPath.Clear();
-      ((TransferOptions)this).Config("AlwaysFireStartTransfer=True");
+      this.Config("AlwaysFireStartTransfer=True");
       allowTransferEventOnly = false;
       charsets.SetRequestCharset("utf-8");
       charsets.SetResponseCharset("utf-8");
@@ -444,10 +444,10 @@ namespace App.Uploads
     {
       if (data == null && TextLength(GetLocalFilePath()) == 0)
         throw new ProviderException(508, "Must provide either a file or data to encrypt/decrypt.");
-      EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).runtimeContext);
+      EncryptionContext context = new EncryptionContext(null, this.runtimeContext);
       if (encrypt)
       {
-        ((CryptoSettings)context).SetOverwrite(true);
+        context.SetOverwrite(true);
         context.SetOutputFile(target);
         if (stream != null)
         {
@@ -468,7 +468,7 @@ namespace App.Uploads
         context.SetInputFile(target);
         if (TextLength(GetLocalFilePath()) > 0)
         {
-          ((CryptoSettings)context).SetOverwrite(GetOverwrite());
+          context.SetOverwrite(GetOverwrite());
           context.SetOutputFile(GetLocalFilePath());
         }
       }
@@ -612,7 +612,7 @@ namespace App.Uploads
       }
       else
       {
-        EncryptionContext context = new EncryptionContext(null, ((TransferOptions)this).runtimeContext);
+        EncryptionContext context = new EncryptionContext(null, this.runtimeContext);
         context.SetAlgorithm(EncryptionAlgorithm);
         keyBytes = new byte[((CryptoSettings)context).GetKeySize() / 8];
         ivBytes = new byte[context.GetIvSize(context.GetAlgorithmName())];
@@ -630,7 +630,7 @@ namespace App.Uploads
     }
     protected internal void DecodeHex(byte[] data, TextBuilder output)
     {
-      ResponseDecoder decoder = new ResponseDecoder(null, ((TransferOptions)this).runtimeContext);
+      ResponseDecoder decoder = new ResponseDecoder(null, this.runtimeContext);
       decoder.SetEncode(false);
       decoder.SetInput(data);
       decoder.SetFormat(8);
@@ -646,7 +646,7 @@ namespace App.Uploads
 
     protected internal void EnsureLocalFileExists()
     {
-      if (((TransferStatus)this).transferCounters[1].contentLength == 0)
+      if (this.transferCounters[1].contentLength == 0)
       {
         try
         {
@@ -877,11 +877,11 @@ namespace App.Uploads
     protected internal bool TryReadLocalFile(String path)
     {
       if (TextLength(path) > 0)
-        ((TransferStatus)this).SetUploadFile(path);
+        this.SetUploadFile(path);
       else if (UploadStream != null)
         base.SetUploadSource(UploadStream);
       else if (LocalFile.GetLength() > 0)
-        ((TransferStatus)this).SetUploadFile(GetLocalFilePath());
+        this.SetUploadFile(GetLocalFilePath());
       else 
         return true;
       return false;
@@ -1224,7 +1224,7 @@ namespace App.Uploads
             }
             else
             {
-              progressTotal = ((TransferStatus)this).transferCounters[1].contentLength;
+              progressTotal = this.transferCounters[1].contentLength;
               if (ProgressAbsolute) progressTotal += StartByte;
             }
           }
@@ -1283,8 +1283,8 @@ namespace App.Uploads
       FormFields.Clear();
       ExtraFields.Clear();
       base.SetDownloadFile("");
-      ((TransferStatus)this).SetUploadFile("");
-      TransferStream stream = ((TransferStatus)this).GetDownloadTarget();
+      this.SetUploadFile("");
+      TransferStream stream = this.GetDownloadTarget();
       base.SetDownloadTarget(null);
       base.SetUploadSource((TransferStream)null);
       FinishDecryption(stream);

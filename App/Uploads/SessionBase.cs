@@ -830,10 +830,10 @@ namespace App.Uploads
             TextBuilder savedHeaders = new TextBuilder();
             // Extra headers are saved before the request and restored afterwards, so the Prefer
             // header added for a copy does not leak into later requests.
-            savedHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+            savedHeaders.Set(this.GetOtherHeaders());
             if (copy)
             {
-                requestHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+                requestHeaders.Set(this.GetOtherHeaders());
                 if (requestHeaders.Length() > 0 && !requestHeaders.EndsWith("\r\n"))
                 {
                     requestHeaders.Append("\r\n");
@@ -906,10 +906,10 @@ namespace App.Uploads
                 EnableDownload(true);
                 // A Range header is added only for a resumed or partial download; the saved
                 // headers are restored in finally even if the request fails.
-                savedHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+                savedHeaders.Set(this.GetOtherHeaders());
                 if (startByte > 0L || byteRange.Length() > 0)
                 {
-                    rangeHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+                    rangeHeaders.Set(this.GetOtherHeaders());
                     if (rangeHeaders.Length() > 0 && !rangeHeaders.EndsWith("\r\n"))
                     {
                         rangeHeaders.Append("\r\n");
@@ -1332,8 +1332,8 @@ namespace App.Uploads
             TextBuilder url = new TextBuilder();
             TextBuilder requestHeaders = new TextBuilder();
             TextBuilder savedHeaders = new TextBuilder();
-            savedHeaders.Set(((HttpTransport)this).GetOtherHeaders());
-            requestHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+            savedHeaders.Set(this.GetOtherHeaders());
+            requestHeaders.Set(this.GetOtherHeaders());
             if (requestHeaders.Length() > 0 && !requestHeaders.EndsWith("\r\n"))
             {
                 requestHeaders.Append("\r\n");
@@ -1430,7 +1430,7 @@ namespace App.Uploads
             try
             {
                 savedContentType.Set(GetContentType());
-                savedHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+                savedHeaders.Set(this.GetOtherHeaders());
                 ResetTransferState();
                 // While this flag is set, SendData does not reset transfer state after each
                 // request, so fragment progress survives between fragments.
@@ -1497,8 +1497,8 @@ namespace App.Uploads
             TextBuilder requestHeaders = new TextBuilder();
             TextBuilder savedHeaders = new TextBuilder();
             TextBuilder parent = new TextBuilder();
-            savedHeaders.Set(((HttpTransport)this).GetOtherHeaders());
-            requestHeaders.Set(((HttpTransport)this).GetOtherHeaders());
+            savedHeaders.Set(this.GetOtherHeaders());
+            requestHeaders.Set(this.GetOtherHeaders());
             if (requestHeaders.Length() > 0 && !requestHeaders.EndsWith("\r\n"))
             {
                 requestHeaders.Append("\r\n");

@@ -931,7 +931,7 @@ namespace App.Uploads {
      // returns false.
      if (TextLength(GetStatusLine())== 0) throw e;
     }
-    return ((StorageParser) this).ParseInt (DescribeStatus(GetStatusLine())) == 200;
+    return this.ParseInt (DescribeStatus(GetStatusLine())) == 200;
    }
 
     public void CompleteUpload (string a, string b) {

@@ -529,10 +529,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           remoteInfo=azureBlobClient.GetServerCert();
           azureBlobClient.SetAccessKey(settings.getAccessKey());
           azureBlobClient.SetAccountName(settings.getAccount());
-          ((PathParser)azureBlobClient).SetEncryptionAlgorithm(encryptionAlgorithm);
-          ((PathParser)azureBlobClient).SetEncryptionPassword(encryptionPassword.GetString());
+          azureBlobClient.SetEncryptionAlgorithm(encryptionAlgorithm);
+          azureBlobClient.SetEncryptionPassword(encryptionPassword.GetString());
           azureBlobClient.SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)azureBlobClient).SetEncryptionKey(encryptionKey.GetString());
+          azureBlobClient.SetEncryptionKey(encryptionKey.GetString());
           azureBlobClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureBlobClient);
           azureBlobClient.SetLocalFile(localFile);
@@ -551,11 +551,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           azureFileClient.SetSslProvider(sslProvider);
           azureFileClient.SetSslCert(sslSettings);
           remoteInfo=azureFileClient.GetServerCert();
-          ((FileStoreBase)azureFileClient).SetAccountKey(settings.getAccessKey());
+          azureFileClient.SetAccountKey(settings.getAccessKey());
           azureFileClient.SetStorageAccount(settings.getAccount());
           azureFileClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           azureFileClient.SetEncryptionPassword(encryptionPassword.GetString());
-          ((PathParser)azureFileClient).SetEncryptionIV(encryptionIv.GetString());
+          azureFileClient.SetEncryptionIV(encryptionIv.GetString());
           azureFileClient.SetEncryptionKey(encryptionKey.GetString());
           azureFileClient.SetOverwrite(overwrite);
           ApplyLocalHost(azureFileClient);
@@ -579,8 +579,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           b2Client.SetEncryptionAlgorithm(encryptionAlgorithm);
           b2Client.SetEncryptionPassword(encryptionPassword.GetString());
           b2Client.SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)b2Client).SetEncryptionKey(encryptionKey.GetString());
-          ((PathParser)b2Client).SetOverwrite(overwrite);
+          b2Client.SetEncryptionKey(encryptionKey.GetString());
+          b2Client.SetOverwrite(overwrite);
           b2Client.SetLocalFile(localFile);
           ApplyLocalHost(b2Client);
           b2Client.SetStartByte(startByte);
@@ -601,7 +601,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           cloudDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudDriveClient.SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)cloudDriveClient).SetEncryptionKey(encryptionKey.GetString());
+          cloudDriveClient.SetEncryptionKey(encryptionKey.GetString());
           cloudDriveClient.SetOverwrite(overwrite);
           cloudDriveClient.SetLocalFile(localFile);
           ApplyLocalHost(cloudDriveClient);
@@ -646,7 +646,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudSyncClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           cloudSyncClient.SetEncryptionPassword(encryptionPassword.GetString());
           cloudSyncClient.SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)cloudSyncClient).SetEncryptionKey(encryptionKey.GetString());
+          cloudSyncClient.SetEncryptionKey(encryptionKey.GetString());
           cloudSyncClient.SetLocalFile(localFile);
           ApplyLocalHost(cloudSyncClient);
           cloudSyncClient.SetOverwrite(overwrite);
@@ -667,8 +667,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.SetAuthorization(localPath.GetString());
           googleDriveClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           googleDriveClient.SetEncryptionPassword(encryptionPassword.GetString());
-          ((PathParser)googleDriveClient).SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)googleDriveClient).SetEncryptionKey(encryptionKey.GetString());
+          googleDriveClient.SetEncryptionIV(encryptionIv.GetString());
+          googleDriveClient.SetEncryptionKey(encryptionKey.GetString());
           googleDriveClient.SetLocalFile(localFile);
           ApplyLocalHost(googleDriveClient);
           googleDriveClient.SetOverwrite(overwrite);
@@ -690,7 +690,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleStorageClient.SetSecretKeyBuffer(localPath.GetString());
           googleStorageClient.SetSessionToken(settings.getSecretKey());
           googleStorageClient.SetEncryptionAlgorithm(encryptionAlgorithm);
-          ((PathParser)googleStorageClient).SetEncryptionPassword(encryptionPassword.GetString());
+          googleStorageClient.SetEncryptionPassword(encryptionPassword.GetString());
           googleStorageClient.SetEncryptionIV(encryptionIv.GetString());
           googleStorageClient.SetEncryptionKey(encryptionKey.GetString());
           googleStorageClient.SetOverwrite(overwrite);
@@ -715,8 +715,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           ((HdfsClientCore)hdfsClient).ContainsName(localPath.GetString());
           hdfsClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           hdfsClient.SetEncryptionPassword(encryptionPassword.GetString());
-          ((PathParser)hdfsClient).SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)hdfsClient).SetEncryptionKey(encryptionKey.GetString());
+          hdfsClient.SetEncryptionIV(encryptionIv.GetString());
+          hdfsClient.SetEncryptionKey(encryptionKey.GetString());
           hdfsClient.SetOverwrite(overwrite);
           ApplyLocalHost(hdfsClient);
           hdfsClient.SetLocalFile(localFile);
@@ -787,10 +787,10 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           sessionClient.SetEncryptionPassword(encryptionPassword.GetString());
           sessionClient.SetEncryptionIV(encryptionIv.GetString());
-          ((PathParser)sessionClient).SetEncryptionKey(encryptionKey.GetString());
+          sessionClient.SetEncryptionKey(encryptionKey.GetString());
           sessionClient.SetLocalFile(localFile);
           ApplyLocalHost(sessionClient);
-          ((PathParser)sessionClient).SetOverwrite(overwrite);
+          sessionClient.SetOverwrite(overwrite);
           sessionClient.SetStartByte(startByte);
           sessionClient.SetTimeout(GetTimeout());
           break;
@@ -805,7 +805,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           objectStorageClient.SetSslProvider(sslProvider);
           objectStorageClient.SetSslCert(sslSettings);
           remoteInfo=objectStorageClient.GetServerCert();
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetAccessKey(settings.getAccessKey());
+          objectStorageClient.SetAccessKey(settings.getAccessKey());
           objectStorageClient.SetSessionToken(settings.getSecretKey());
           objectStorageClient.SetEncryptionAlgorithm(encryptionAlgorithm);
           objectStorageClient.SetEncryptionPassword(encryptionPassword.GetString());
@@ -844,7 +844,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     private void ApplyLocalHost(HttpTransport client){
       // Reads the client's localHost field by casting to LocalHostClient, so every client passed here must be one.
       // Nothing is applied when the value already matches.
-      if (!((LocalHostClient)client).localHost.Equals(this.localHost.GetString())) {
+      if (!client.localHost.Equals(this.localHost.GetString())) {
         try {
           client.SetLocalHost(this.localHost.GetString());
         } catch (ProviderException ex) {
@@ -920,7 +920,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           objectStorageClient.DeleteObject(storeKey.GetString());
           break;
       }
@@ -1012,7 +1012,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           objectStorageClient.SetDownloadStream(downloadStream);
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           objectStorageClient.GetObject(storeKey.GetString());
           break;
       }
@@ -1130,7 +1130,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           if (storeBucket.Length()==0) {
             objectStorageClient.ConfigureServiceProvider();
           } else {
-            ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+            objectStorageClient.SetBucketName(storeBucket.GetString());
             if (!recursiveDirList) {
               objectStorageClient.SetIfMatch("/");
             }
@@ -1166,7 +1166,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
       ResolveRemotePath(directory,remoteDirectory.GetString(),path);
       switch (serviceProvider) {
         case 0:
-          ((PathParser)s3Client).GetLocalFile().Clear(); ((PathParser)s3Client).SetUploadStream((TransferStream)null);
+          s3Client.GetLocalFile().Clear(); s3Client.SetUploadStream((TransferStream)null);
           TextBuilder s3Bucket=new TextBuilder();
           TextBuilder s3Key=new TextBuilder();
           PathParser.SplitPath(path.GetString(),s3Bucket,s3Key,true);
@@ -1181,14 +1181,14 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           }
           break;
         case 6:
-          ((PathParser)azureBlobClient).GetLocalFile().Clear(); ((PathParser)azureBlobClient).SetUploadStream((TransferStream)null);
+          azureBlobClient.GetLocalFile().Clear(); azureBlobClient.SetUploadStream((TransferStream)null);
           azureBlobClient.ClearDirectory(path.GetString());
           break;
         case 11:
           azureFileClient.DeleteItem(path.GetString());
           break;
         case 12:
-          ((PathParser)b2Client).GetLocalFile().Clear(); ((PathParser)b2Client).SetUploadStream((TransferStream)null);
+          b2Client.GetLocalFile().Clear(); b2Client.SetUploadStream((TransferStream)null);
           b2Client.SetRawResponseHeaders(path.GetString());
           break;
         case 1:
@@ -1198,7 +1198,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudDriveClient.CreateFolderIn(cloudParent.GetString(),cloudName.GetString());
           break;
         case 8:
-          ((PathParser)digitalOceanClient).GetLocalFile().Clear(); ((PathParser)digitalOceanClient).SetUploadStream((TransferStream)null);
+          digitalOceanClient.GetLocalFile().Clear(); digitalOceanClient.SetUploadStream((TransferStream)null);
           TextBuilder oceanBucket=new TextBuilder();
           TextBuilder oceanKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),oceanBucket,oceanKey,true);
@@ -1222,18 +1222,18 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           googleDriveClient.Rename(driveParent.GetString(),driveName.GetString());
           break;
         case 9:
-          ((PathParser)googleStorageClient).GetLocalFile().Clear(); ((PathParser)googleStorageClient).SetUploadStream((TransferStream)null);
+          googleStorageClient.GetLocalFile().Clear(); googleStorageClient.SetUploadStream((TransferStream)null);
           googleStorageClient.RemoveFolder(path.GetString());
           break;
         case 10:
           hdfsClient.IsDefined(path.GetString());
           break;
         case 13:
-          ((PathParser)ibmClient).GetLocalFile().Clear(); ((PathParser)ibmClient).SetUploadStream((TransferStream)null);
+          ibmClient.GetLocalFile().Clear(); ibmClient.SetUploadStream((TransferStream)null);
           ibmClient.RemoveEmptyFolder(path.GetString());
           break;
         case 14:
-          ((PathParser)linodeClient).GetLocalFile().Clear(); ((PathParser)linodeClient).SetUploadStream((TransferStream)null);
+          linodeClient.GetLocalFile().Clear(); linodeClient.SetUploadStream((TransferStream)null);
           linodeClient.RemoveEmptyFolder(path.GetString());
           break;
         case 4:
@@ -1243,11 +1243,11 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           sessionClient.SelectItem(sessionParent.GetString(),sessionName.GetString());
           break;
         case 7:
-          ((PathParser)objectStorageClient).GetLocalFile().Clear(); ((PathParser)objectStorageClient).SetUploadStream((TransferStream)null);
+          objectStorageClient.GetLocalFile().Clear(); objectStorageClient.SetUploadStream((TransferStream)null);
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           if (storeKey.Length()==0) {
             objectStorageClient.CreateBucket();
           } else {
@@ -1342,7 +1342,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeBucket=new TextBuilder();
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           // Provider 7 calls DeleteBucket directly, without the per-entry deletes done for
           // providers 0 and 8.
           if (storeKey.Length()==0) {
@@ -1380,7 +1380,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
         case 12:
           throw new ProviderException(601,"RenameFile is not supported for BackblazeB2.");
         case 1:
-          ((PathParser)cloudDriveClient).GetLocalFile().Clear();
+          cloudDriveClient.GetLocalFile().Clear();
           cloudDriveClient.RenameItem(path.GetString(),newName);
           break;
         case 8:
@@ -1390,7 +1390,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           cloudSyncClient.RenameItem(path.GetString(),newName);
           break;
         case 3:
-          ((PathParser)googleDriveClient).GetLocalFile().Clear();
+          googleDriveClient.GetLocalFile().Clear();
           googleDriveClient.IsDefinedPair(path.GetString(),newName);
           break;
         case 9:
@@ -1407,7 +1407,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           linodeClient.ListParts(path.GetString(),newName);
           break;
         case 4:
-          ((PathParser)sessionClient).GetLocalFile().Clear();
+          sessionClient.GetLocalFile().Clear();
           sessionClient.AppendWithValue(path.GetString(),newName);
           break;
         case 7:
@@ -1415,7 +1415,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           TextBuilder storeKey=new TextBuilder();
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           objectStorageClient.RenameObject(storeKey.GetString(),newName);
           break;
       }
@@ -1512,7 +1512,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           break;
         case 2:
           if ((!overwrite && cloudSyncClient.ItemExists(path.GetString()))) throw new ProviderException(608,"Item with the same name already exists.");
-          ((PathParser)cloudSyncClient).SetUploadStream(uploadStream);
+          cloudSyncClient.SetUploadStream(uploadStream);
           cloudSyncClient.SetStartByte(0);
           cloudSyncClient.UploadFile(path.GetString());
           break;
@@ -1567,7 +1567,7 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
           PathParser.SplitPath(path.GetString(),storeBucket,storeKey,true);
           RequireRemotePath(storeBucket);
           objectStorageClient.SetStartByte(0);
-          ((StorageClientBase<WasabiRequestOptions,WasabiListEntry,WasabiPart>)objectStorageClient).SetBucketName(storeBucket.GetString());
+          objectStorageClient.SetBucketName(storeBucket.GetString());
           if (!overwrite) {
             bool exists=false;
             try {

@@ -79,7 +79,7 @@ namespace App.Uploads
         private WasabiClient client;
         public WasabiBridge(TransferController controller) : base(controller) { }
         public void SetClient(WasabiClient value) { client = value; }
-        protected override string ListPrefix() { return ((StorageClientBase<WasabiRequestOptions, WasabiListEntry, WasabiPart>)client).GetMaxObjects(); }
+        protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Google Cloud Storage.</summary>
@@ -88,7 +88,7 @@ namespace App.Uploads
         private GoogleStorageClient client;
         public GoogleStorageBridge(TransferController controller) : base(controller) { }
         public void SetClient(GoogleStorageClient value) { client = value; }
-        protected override string ListPrefix() { return ((StorageClientBase<ConfigSection, RequestContext, ResponseContext>)client).GetMaxObjects(); }
+        protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of IBM Cloud Object Storage.</summary>
@@ -97,7 +97,7 @@ namespace App.Uploads
         private IbmStorageClient client;
         public IbmBridge(TransferController controller) : base(controller) { }
         public void SetClient(IbmStorageClient value) { client = value; }
-        protected override string ListPrefix() { return ((StorageClientBase<RequestOptions, ListEntry, ResponseContext>)client).GetMaxObjects(); }
+        protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Linode Object Storage.</summary>
@@ -106,7 +106,7 @@ namespace App.Uploads
         private LinodeStorageClient client;
         public LinodeBridge(TransferController controller) : base(controller) { }
         public void SetClient(LinodeStorageClient value) { client = value; }
-        protected override string ListPrefix() { return ((StorageClientBase<RequestOptions, ListEntry, ResponseContext>)client).GetMaxObjects(); }
+        protected override string ListPrefix() { return client.GetMaxObjects(); }
     }
 
     /// <summary>Bridge of Azure Blob storage; listings made while the adapter is busy are its own.</summary>
