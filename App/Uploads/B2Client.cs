@@ -289,25 +289,25 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   public void ApplyResumableUploadState(String value) {
-    StringList eeg = new StringList();
-    SplitList(value, "<#[|]#>", eeg);
+    StringList stateParts = new StringList();
+    SplitList(value, "<#[|]#>", stateParts);
 
     // Only the 2-field and 4-field forms from GetResumableUploadState are accepted. A 3-field
     // value is rejected.
-    bool nfv = eeg.Size() == 2 || eeg.Size() == 4;
+    bool nfv = stateParts.Size() == 2 || stateParts.Size() == 4;
     if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
 
-    largeFileId.Assign(eeg.ItemAt(0));
-    nextPartNumber = eeg.IntAt(1);
+    largeFileId.Assign(stateParts.ItemAt(0));
+    nextPartNumber = stateParts.IntAt(1);
     
     // Part numbers start at 1, so zero or negative would not name a part to resume from.
     nfv = nextPartNumber > 0;
     if (!nfv) throw new ProviderException(202, "Invalid ResumableUploadState value.");
 
-    nfv = eeg.Size() == 4;
+    nfv = stateParts.Size() == 4;
     if (nfv) {
-      uploadPartUrl.Assign(eeg.ItemAt(2));
-      uploadPartAuthToken.Assign(eeg.ItemAt(3));
+      uploadPartUrl.Assign(stateParts.ItemAt(2));
+      uploadPartAuthToken.Assign(stateParts.ItemAt(3));
     }
   }
 
@@ -486,22 +486,22 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_cancel_large_file", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_cancel_large_file", url);
 
     SetExtraField("fileId", multipartFileId);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
   }
 
   public void AddFileMetadata(String name, String value) {
     RequireNonEmpty(name, "Name must be specified when calling this method.");
 
-    ValuePair eg = new ValuePair();
-    eg.SetLabel(name);
-    eg.SetText(value);
+    ValuePair entry = new ValuePair();
+    entry.SetLabel(name);
+    entry.SetText(value);
 
-    fileMetadata.Add(eg);
+    fileMetadata.Add(entry);
   }
 
   public void AddCustomHeader(String name, String value) {
@@ -544,10 +544,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // part.
       ScratchBuffer.Clear();
 
-      TextBuilder nx;
+      TextBuilder url;
       
-      ElementState mgb;
-      int iq;
+      ElementState part;
+      int index;
       bool nfv;
 
       do {
@@ -558,8 +558,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         nfv = ScratchBuffer.Length() > 0;
       } while (nfv);
 
-      nx = new TextBuilder();
-      BuildApiUrl("b2_finish_large_file", nx);
+      url = new TextBuilder();
+      BuildApiUrl("b2_finish_large_file", url);
 
       base.SetupWriter();
       resultWriter.BeginObject();
@@ -568,18 +568,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       resultWriter.BeginArray();
 
-      mgb = null;
+      part = null;
 
-      for (iq = 0; iq < vxb.Size(); iq++) {
-        mgb = (ElementState) vxb.ItemAt(iq);
-          resultWriter.WriteValue(mgb.GetDescription(), 2);
+      for (index = 0; index < vxb.Size(); index++) {
+        part = (ElementState) vxb.ItemAt(index);
+          resultWriter.WriteValue(part.GetDescription(), 2);
       }
 
       resultWriter.EndArray();
 
       resultWriter.EndObject();
 
-      SendText(nx.GetString(), 2, resultWriter.GetJson());
+      SendText(url.GetString(), 2, resultWriter.GetJson());
     }
     finally {
       keepRequestState = false;
@@ -594,8 +594,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(destFileName, "DestFileName must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_copy_file", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_copy_file", url);
 
     base.SetupWriter();
     resultWriter.BeginObject();
@@ -620,7 +620,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/fileId");
 
@@ -634,8 +634,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(multipartFileId, "MultipartFileId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_copy_part", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_copy_part", url);
 
     base.SetupWriter();
     resultWriter.BeginObject();
@@ -648,7 +648,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
   }
 
   public String CreateKey(String keyName, String capabilities, String allowedBucketId, String allowedPrefix, long validDuration) {
@@ -662,16 +662,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv = TextLength(allowedBucketId) != 0 || TextLength(allowedPrefix) <= 0;
     if (!nfv) throw new ProviderException(202, "A value must be specified for AllowedBucketId in order to specify a value for AllowedPrefix.");
 
-    TextBuilder nx = new TextBuilder();
-    StringList eeg = new StringList();
+    TextBuilder url = new TextBuilder();
+    StringList capabilityList = new StringList();
 
-    BuildApiUrl("b2_create_key", nx);
-    SplitList(capabilities, ",", eeg);
+    BuildApiUrl("b2_create_key", url);
+    SplitList(capabilities, ",", capabilityList);
 
     base.SetupWriter();
     resultWriter.BeginObject();
     WriteAttribute("accountId", accountInfo.GetHeader());
-    WriteArrayItems("capabilities", eeg, 2);
+    WriteArrayItems("capabilities", capabilityList, 2);
     WriteAttribute("keyName", keyName);
 
     // Zero or negative durations leave the field out.
@@ -685,7 +685,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/applicationKeyId");
     // Returns id and secret on two lines, id first.
@@ -707,8 +707,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // An empty bucket type becomes a private bucket.
     if (TextLength(bucketType) == 0) bucketType = "allPrivate";
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_create_bucket", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_create_bucket", url);
 
     base.SetupWriter();
     resultWriter.BeginObject();
@@ -720,7 +720,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/bucketId");
 
@@ -732,12 +732,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(keyId, "KeyId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_delete_key", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_delete_key", url);
 
     SetExtraField("applicationKeyId", keyId);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
   }
 
   public void DeleteBucket(String bucketId) {
@@ -745,13 +745,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_delete_bucket", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_delete_bucket", url);
 
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraField("bucketId", bucketId);
     
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
   }
 
   public void DeleteFileVersions(String bucketId, String fileName) {
@@ -766,20 +766,20 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       ResetForNewTransfer();
 
-      StringList eeg = new StringList();
+      StringList versionIds = new StringList();
 
-      TextBuilder nx = new TextBuilder();
+      TextBuilder url = new TextBuilder();
 
-      CollectFileVersionIds(bucketId, fileName, eeg);
+      CollectFileVersionIds(bucketId, fileName, versionIds);
 
-      BuildApiUrl("b2_delete_file_version", nx);
+      BuildApiUrl("b2_delete_file_version", url);
       
       // Ids are deleted in the reverse of the order they were listed.
-      for (int iq = eeg.Size() - 1; iq >= 0; iq--) {
+      for (int iq = versionIds.Size() - 1; iq >= 0; iq--) {
         SetExtraField("fileName", fileName);
-        SetExtraField("fileId", eeg.ItemAt(iq));
+        SetExtraField("fileId", versionIds.ItemAt(iq));
 
-        SendText(nx.GetString(), 1, "");
+        SendText(url.GetString(), 1, "");
       }
     }
     finally {
@@ -798,18 +798,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       ResetForNewTransfer();
 
-      TableInfo saiv = new TableInfo();
+      TableInfo fileInfo = new TableInfo();
 
-      TextBuilder nx = new TextBuilder();
+      TextBuilder url = new TextBuilder();
       
-      FetchFileInfo(fileId, saiv);
+      FetchFileInfo(fileId, fileInfo);
 
-      BuildApiUrl("b2_delete_file_version", nx);
+      BuildApiUrl("b2_delete_file_version", url);
 
-      SetExtraField("fileName", saiv.GetIsbn());
+      SetExtraField("fileName", fileInfo.GetIsbn());
       SetExtraField("fileId", fileId);
 
-      SendText(nx.GetString(), 1, "");
+      SendText(url.GetString(), 1, "");
     }
     finally {
       keepRequestState = false;
@@ -850,18 +850,18 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    nx.Assign(downloadUrl.GetString());
-    nx.Append("/file/");
-    nx.AppendEncoded(bucketName);
-    nx.AppendChar('/');
-    nx.AppendEncoded(fileName);
+    TextBuilder url = new TextBuilder();
+    url.Assign(downloadUrl.GetString());
+    url.Append("/file/");
+    url.AppendEncoded(bucketName);
+    url.AppendChar('/');
+    url.AppendEncoded(fileName);
 
     nfv = downloadAuthToken.Length() > 0;
     // Makes a token error here report code 701, and no token is cleared.
     if (nfv) requestKind = 1;
 
-    Download(nx.GetString(), downloadAuthToken.Length() > 0 ? downloadAuthToken.GetString() : authToken.GetString());
+    Download(url.GetString(), downloadAuthToken.Length() > 0 ? downloadAuthToken.GetString() : authToken.GetString());
   }
 
   public void DownloadFileById(String fileId) {
@@ -869,12 +869,12 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_download_file_by_id", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_download_file_by_id", url);
 
     SetExtraField("fileId", fileId);
 
-    Download(nx.GetString(), authToken.GetString());
+    Download(url.GetString(), authToken.GetString());
   }
 
   public void ListBucketById(String bucketId) {
@@ -882,13 +882,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(bucketId, "BucketId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_list_buckets", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_list_buckets", url);
 
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraField("bucketId", bucketId);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     SetPath("/json/buckets");
 
@@ -911,14 +911,14 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     // 604800 seconds is seven days.
     if (!(validDuration >= 1 && validDuration <= 604800)) throw new ProviderException(202, "ValidityDuration must be a value in the range 1 to 604800, inclusive");
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_get_download_authorization", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_get_download_authorization", url);
 
     SetExtraField("bucketId", allowedBucketId);
     SetExtraField("fileNamePrefix", allowedPrefix);
     SetExtraField("validDurationInSeconds", validDuration);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     SetPath("/json/authorizationToken");
 
@@ -930,16 +930,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(fileId, "FileId must be specified when calling this method.", true);
 
-    TableInfo saiv = new TableInfo();
+    TableInfo fileInfo = new TableInfo();
 
-    FetchFileInfo(fileId, saiv);
+    FetchFileInfo(fileId, fileInfo);
 
     files.Clear();
-    files.Add(saiv);
+    files.Add(fileInfo);
 
     fileMetadata.Clear();
-    FireFileList(saiv.GetAuthor(), saiv.GetIsbn(), saiv.GetTitle(), saiv.GetWeight(), saiv.GetSubtitle(), saiv.GetYear(), saiv.GetPages(), saiv.GetPublisher(), saiv.GetGenre());
-    ParseMetadata("/json/fileInfo", saiv.GetTitle(), saiv.GetAuthor(), fileMetadata);
+    FireFileList(fileInfo.GetAuthor(), fileInfo.GetIsbn(), fileInfo.GetTitle(), fileInfo.GetWeight(), fileInfo.GetSubtitle(), fileInfo.GetYear(), fileInfo.GetPages(), fileInfo.GetPublisher(), fileInfo.GetGenre());
+    ParseMetadata("/json/fileInfo", fileInfo.GetTitle(), fileInfo.GetAuthor(), fileMetadata);
   }
 
   public String HideFile(String bucketId, String fileName) {
@@ -949,13 +949,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_hide_file", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_hide_file", url);
 
     SetExtraField("bucketId", bucketId);
     SetExtraField("fileName", fileName);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     SetPath("/json/fileId");
 
@@ -965,8 +965,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListKeys() {
     EnsureAuthorized();
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_list_keys", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_list_keys", url);
 
     SetExtraField("accountId", accountInfo.GetHeader());
 
@@ -974,7 +974,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraFieldIfSet("startApplicationKeyId", appKeyCursor.GetString());
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     // Key results are appended only when continuing from a cursor and the base flag U is set.
     bool nfv = base.AccumulatePages && appKeyCursor.Length() != 0;
@@ -993,13 +993,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   public void ListBuckets() {
     EnsureAuthorized();
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_list_buckets", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_list_buckets", url);
 
     SetExtraField("accountId", accountInfo.GetHeader());
     SetExtraFieldIfSet("bucketId", accountInfo.GetFooter());
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     buckets.Clear();
 
@@ -1046,13 +1046,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(operation, "Operation must be specified when calling this method.");
 
-    TextBuilder nx = new TextBuilder();
+    TextBuilder url = new TextBuilder();
 
-    BuildApiUrl(operation, nx);
+    BuildApiUrl(operation, url);
 
     StartDownload(false, -1L, false);
 
-    SendText(nx.GetString(), method, data, false);
+    SendText(url.GetString(), method, data, false);
 
     CompleteDownload(fileData, false);
 
@@ -1072,8 +1072,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(fileName, "FileName must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_start_large_file", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_start_large_file", url);
 
     base.SetupWriter();
     resultWriter.BeginObject();
@@ -1086,7 +1086,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
 
     SetPath("/json/fileId");
 
@@ -1102,8 +1102,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     RequireNonEmpty(bucketId,"BucketId must be specified when calling this method.", true);
 
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_update_bucket", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_update_bucket", url);
 
     base.SetupWriter();
     resultWriter.BeginObject();
@@ -1126,7 +1126,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     resultWriter.EndObject();
 
-    SendText(nx.GetString(), 2, resultWriter.GetJson());
+    SendText(url.GetString(), 2, resultWriter.GetJson());
   }
 
   public String UploadFile(String bucketId, String fileName) {
@@ -1154,35 +1154,35 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
       ResetForNewTransfer();
 
-      TextBuilder nx = new TextBuilder();
-      TextBuilder eeg = new TextBuilder();
-      TextBuilder mgb = new TextBuilder();
+      TextBuilder url = new TextBuilder();
+      TextBuilder authorization = new TextBuilder();
+      TextBuilder encodedName = new TextBuilder();
 
-      GetUploadUrl(bucketId, false, nx, eeg);
+      GetUploadUrl(bucketId, false, url, authorization);
 
-      mgb.AppendEncoded(fileName);
+      encodedName.AppendEncoded(fileName);
 
-      AddFormField("X-Bz-File-Name", mgb.GetString());
+      AddFormField("X-Bz-File-Name", encodedName.GetString());
       base.SetContentType(contentType.Length() > 0 ? contentType.GetString() : "b2/x-auto");
       AddFormFieldIfSet("X-Bz-Info-src_last_modified_millis", clientModifiedTime.GetString());
 
-      ValuePair eg;
+      ValuePair entry;
       for (int iq = 0; iq < fileMetadata.Size(); iq++) {
-        eg = (ValuePair) fileMetadata.ItemAt(iq);
+        entry = (ValuePair) fileMetadata.ItemAt(iq);
 
         ScratchBuffer.Assign("X-Bz-Info-");
-        ScratchBuffer.Append(eg.GetLabel());
+        ScratchBuffer.Append(entry.GetLabel());
 
-        mgb.Clear();
-        mgb.AppendEncoded(eg.GetText());
+        encodedName.Clear();
+        encodedName.AppendEncoded(entry.GetText());
 
-        AddFormField(ScratchBuffer.GetString(), mgb.GetString());
+        AddFormField(ScratchBuffer.GetString(), encodedName.GetString());
       }
 
       // Kind 2 makes a token error report 702 without clearing any stored token.
       requestKind = 2;
 
-      UploadData(nx.GetString(), eeg.GetString(), true);
+      UploadData(url.GetString(), authorization.GetString(), true);
     }
     finally {
       keepRequestState = false;
@@ -1204,16 +1204,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       
       ResetForNewTransfer();
 
-      TextBuilder nx = new TextBuilder();
-      TextBuilder eeg = new TextBuilder();
-      GetUploadUrl(multipartFileId, true, nx, eeg);
+      TextBuilder url = new TextBuilder();
+      TextBuilder authorization = new TextBuilder();
+      GetUploadUrl(multipartFileId, true, url, authorization);
 
       AddFormField("X-Bz-Part-Number", partNumber);
 
       // Same as in UploadFile: a token error here reports 702.
       requestKind = 2;
 
-      UploadData(nx.GetString(), eeg.GetString(), false);
+      UploadData(url.GetString(), authorization.GetString(), false);
     }
     finally {
       keepRequestState = false;
@@ -1236,10 +1236,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       WriteAttribute("src_last_modified_millis", clientModifiedTime.GetString());
     }
 
-    ValuePair eg;
+    ValuePair entry;
     for (int iq = 0; iq < fileMetadata.Size(); iq++) {
-      eg = (ValuePair) fileMetadata.ItemAt(iq);
-      WriteAttribute(eg.GetLabel(), eg.GetText());
+      entry = (ValuePair) fileMetadata.ItemAt(iq);
+      WriteAttribute(entry.GetLabel(), entry.GetText());
     }
 
     resultWriter.EndObject();
@@ -1277,16 +1277,16 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   protected internal bool FileExists(String bucketName, String fileName) {
     EnsureAuthorized();
 
-    TextBuilder nx = new TextBuilder();
+    TextBuilder url = new TextBuilder();
     
-    nx.Assign(downloadUrl.GetString());
-    nx.Append("/file/");
-    nx.AppendEncoded(bucketName);
-    nx.AppendChar('/');
-    nx.AppendEncoded(fileName);
+    url.Assign(downloadUrl.GetString());
+    url.Append("/file/");
+    url.AppendEncoded(bucketName);
+    url.AppendChar('/');
+    url.AppendEncoded(fileName);
     
     try {
-      SendText(nx.GetString(), 3, "");
+      SendText(url.GetString(), 3, "");
       return true;
     }
     catch (ProviderException) {}
@@ -1341,24 +1341,24 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
   
   private void FetchFileInfo(String fileId, TableInfo fdc) {
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_get_file_info", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_get_file_info", url);
 
     SetExtraField("fileId", fileId);
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     ParseFileInfo("/json", fdc);
   }
 
   private void ListFiles(int listType, String bucketId) {
-    TextBuilder nx = new TextBuilder();
+    TextBuilder url = new TextBuilder();
 
     // A call continues from the saved cursor only when it lists the same kind as the previous call
     // and a cursor is present. Switching kinds starts again from the first page.
     bool more = lastListType == listType && ((listType == 2 && fileVersionCursor.Length() > 0) || startFileName.Length() > 0);
     	
-    StringList eeg;
+    StringList cursorParts;
 
     // With no prefix set, a key restricted to a name prefix at sign-in supplies it.
     bool nfv = TextLength(accountInfo.GetNotes()) <= 0 || namePrefix.Length() != 0;
@@ -1373,7 +1373,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     switch (listType) {
       case 2:
         
-        BuildApiUrl("b2_list_file_versions", nx);
+        BuildApiUrl("b2_list_file_versions", url);
 
         SetExtraFieldIfSet("delimiter", delimiter.GetString());
 
@@ -1381,19 +1381,19 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
         nfv = !more;
         if (!nfv) {
-          eeg = new StringList();
-          SplitList(fileVersionCursor.GetString(), "<#[|]#>", eeg);
+          cursorParts = new StringList();
+          SplitList(fileVersionCursor.GetString(), "<#[|]#>", cursorParts);
 
           // startFileId is sent only when the cursor held both parts.
-          SetExtraField("startFileName", eeg.ItemAt(0));
+          SetExtraField("startFileName", cursorParts.ItemAt(0));
 
-          SetExtraFieldIf(eeg.Size() == 2, "startFileId", eeg.ItemAt(1));
+          SetExtraFieldIf(cursorParts.Size() == 2, "startFileId", cursorParts.ItemAt(1));
         }
 
         break;
       case 1:
 
-        BuildApiUrl("b2_list_unfinished_large_files", nx);
+        BuildApiUrl("b2_list_unfinished_large_files", url);
 
         nfv = !more;
         if (!nfv) {
@@ -1404,7 +1404,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         break;
       case 0:
 
-        BuildApiUrl("b2_list_file_names", nx);
+        BuildApiUrl("b2_list_file_names", url);
 
         SetExtraFieldIfSet("delimiter", delimiter.GetString());
 
@@ -1418,7 +1418,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         break;
     }
 
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     // Results are appended only when continuing the same listing; otherwise earlier entries are
     // dropped.
@@ -1465,13 +1465,13 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   private void CollectFileVersionIds(String bucketId, String prefix, StringList allFiles) {
-    TextBuilder nx = new TextBuilder();
-    TextBuilder eeg = new TextBuilder();
-    TextBuilder mgb = new TextBuilder();
+    TextBuilder url = new TextBuilder();
+    TextBuilder nextFileName = new TextBuilder();
+    TextBuilder nextFileId = new TextBuilder();
 
-    BuildApiUrl("b2_list_file_versions", nx);
+    BuildApiUrl("b2_list_file_versions", url);
 
-    int iq, rug;
+    int index, count;
     bool nfv;
     
     do {
@@ -1479,42 +1479,42 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       // 10000 per page. The loop ends when the server returns no next name and no next id.
       SetExtraField("maxFileCount", 10000);
       SetExtraField("prefix", prefix);
-      SetExtraFieldIfSet("startFileName", eeg.GetString()); // could be the empty string
-      SetExtraFieldIfSet("startFileId", mgb.GetString()); // could be the empty string
+      SetExtraFieldIfSet("startFileName", nextFileName.GetString()); // could be the empty string
+      SetExtraFieldIfSet("startFileId", nextFileId.GetString()); // could be the empty string
 
-      SendText(nx.GetString(), 1, "");
+      SendText(url.GetString(), 1, "");
 
       SetPath("/json/files");
 
-      rug = GetChildCount();
+      count = GetChildCount();
 
-      for (iq = 1; iq <= rug; iq++) { // JSON arrays are 1-based
-        WriteIndexedPath("/json/files", iq, "/fileName");
+      for (index = 1; index <= count; index++) { // JSON arrays are 1-based
+        WriteIndexedPath("/json/files", index, "/fileName");
 
         nfv = CompareStrings(prefix, base.GetText()) == 0;
         if (!nfv) {
           continue; // if file doesn't match the desired prefix, skip to the next file
         }
 
-        WriteIndexedPath("/json/files", iq, "/fileId");
+        WriteIndexedPath("/json/files", index, "/fileId");
         allFiles.Append(base.GetText());
       }
 
-      nfv = TryGetValueAt("/json/nextFileName", true, eeg);
+      nfv = TryGetValueAt("/json/nextFileName", true, nextFileName);
       if (!nfv) {
-        eeg.Clear();
+        nextFileName.Clear();
       }
 
-      nfv = TryGetValueAt("/json/nextFileId", true, mgb);
+      nfv = TryGetValueAt("/json/nextFileId", true, nextFileId);
       if (!nfv) {
-        mgb.Clear();
+        nextFileId.Clear();
       }
-    } while (eeg.Length() > 0 || mgb.Length() > 0); // loop while there are more file names and/or files ids
+    } while (nextFileName.Length() > 0 || nextFileId.Length() > 0); // loop while there are more file names and/or files ids
   }
 
   private void ListPartsPage(String multipartFileId, int maxPartCount, bool resultsToList, EntryList partsList, TextBuilder startPartNumber) {
-    TextBuilder nx = new TextBuilder();
-    BuildApiUrl("b2_list_parts", nx);
+    TextBuilder url = new TextBuilder();
+    BuildApiUrl("b2_list_parts", url);
     
     SetExtraField("fileId", multipartFileId);
 
@@ -1522,7 +1522,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetExtraFieldIf(maxPartCount != -1, "maxPartCount", maxPartCount);
     
-    SendText(nx.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
 
     // The caller's list is cleared unless this page continues a cursor. Public listing also needs
     // the base flag U to keep earlier pages.
@@ -1572,10 +1572,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     nfv = !base.IsDefined("/json/allowed/capabilities");
     if (!nfv) {
-      StringList eeg = new StringList();
+      StringList capabilityList = new StringList();
 
-      CopyItemsTo(eeg);
-      JoinList(eeg, ",", ScratchBuffer);
+      CopyItemsTo(capabilityList);
+      JoinList(capabilityList, ",", ScratchBuffer);
 
       accountInfo.SetRemarks(ScratchBuffer.GetString());
     }
@@ -1587,8 +1587,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     nfv = !base.IsDefined("/json/recommendedPartSize");
     if (!nfv) {
-      long eeg = GetLongValue();
-      accountInfo.SetCursor(eeg);
+      long partSize = GetLongValue();
+      accountInfo.SetCursor(partSize);
 
       // Fragment size and simple-upload limit come from the server only on the first sign-in, or
       // after the key or key id changed. A value set by the caller otherwise survives
@@ -1597,8 +1597,8 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
       if (!nfv) {
         // Example: a recommended size of 100000000 gives FragmentSize 100000000 and
         // SimpleUploadLimit 200000000. Sizes above int.MaxValue are clamped for FragmentSize only.
-        FragmentSize = eeg > int.MaxValue ? int.MaxValue : (int)eeg;
-        simpleUploadLimit = 2 * eeg;
+        FragmentSize = partSize > int.MaxValue ? int.MaxValue : (int)partSize;
+        simpleUploadLimit = 2 * partSize;
         credentialsChanged = false;
       }
     }
@@ -1607,50 +1607,50 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   private void ParseAppKeys() {
     StringList jeo = new StringList();
     SetPath("/json/keys");
-    TextBuilder nx = new TextBuilder();
+    TextBuilder itemPath = new TextBuilder();
 
-    int saib = GetChildCount(), count = 1;
-    while (count <= saib) {
+    int itemCount = GetChildCount(), count = 1;
+    while (count <= itemCount) {
       WriteIndexed("/json/keys", count);
-      nx.Assign(GetPath());
+      itemPath.Assign(GetPath());
 
-      RecordInfo vx = new RecordInfo();
+      RecordInfo appKey = new RecordInfo();
 
-      bool nfv = !IsDefinedPair(nx.GetString(), "/bucketId");
+      bool nfv = !IsDefinedPair(itemPath.GetString(), "/bucketId");
       if (!nfv) {
-        vx.SetTitle(base.GetText());
+        appKey.SetTitle(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/namePrefix");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/namePrefix");
       if (!nfv) {
-        vx.SetAuthor(base.GetText());
+        appKey.SetAuthor(base.GetText());
       }
       
-      nfv = !IsDefinedPair(nx.GetString(), "/capabilities");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/capabilities");
       if (!nfv) {
         CopyItemsTo(jeo);
         JoinList(jeo, ",", ScratchBuffer);
-        vx.SetCategory(ScratchBuffer.GetString());
+        appKey.SetCategory(ScratchBuffer.GetString());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/expirationTimestamp");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/expirationTimestamp");
       if (!nfv) {
-        vx.SetId(GetLongValue());
+        appKey.SetId(GetLongValue());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/applicationKeyId");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/applicationKeyId");
       if (!nfv) {
-        vx.SetTags(base.GetText());
+        appKey.SetTags(base.GetText());
       }
       
-      nfv = !IsDefinedPair(nx.GetString(), "/keyName");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/keyName");
       if (!nfv) {
-        vx.SetDescription(base.GetText());
+        appKey.SetDescription(base.GetText());
       }
 
-      appKeys.Add(vx);
+      appKeys.Add(appKey);
 
-      FireAppKeyList(vx.GetTags(), vx.GetDescription(), vx.GetCategory(), vx.GetTitle(), vx.GetAuthor(), vx.GetId());
+      FireAppKeyList(appKey.GetTags(), appKey.GetDescription(), appKey.GetCategory(), appKey.GetTitle(), appKey.GetAuthor(), appKey.GetId());
 
       count++;
     }
@@ -1658,45 +1658,45 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void ParseBuckets(bool listWithMetadata, bool getBucketInfo) {
     SetPath("/json/buckets");
-    TextBuilder nx = new TextBuilder();
+    TextBuilder itemPath = new TextBuilder();
 
-    int saib = GetChildCount(), count = 1;
-    while (count <= saib) {
+    int itemCount = GetChildCount(), count = 1;
+    while (count <= itemCount) {
       WriteIndexed("/json/buckets", count);
-      nx.Assign(GetPath());
+      itemPath.Assign(GetPath());
 
-      ItemInfo xa = new ItemInfo();
+      ItemInfo bucket = new ItemInfo();
 
-      bool nfv = !IsDefinedPair(nx.GetString(), "/bucketId");
+      bool nfv = !IsDefinedPair(itemPath.GetString(), "/bucketId");
       if (!nfv) {
-        xa.SetCaption(base.GetText());
+        bucket.SetCaption(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/bucketType");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/bucketType");
       if (!nfv) {
-        xa.SetComment(base.GetText());
+        bucket.SetComment(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/bucketName");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/bucketName");
       if (!nfv) {
-        xa.SetCode(base.GetText());
+        bucket.SetCode(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/revision");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/revision");
       if (!nfv) {
-        xa.SetIndex(GetLongValue());
+        bucket.SetIndex(GetLongValue());
       }
 
-      buckets.Add(xa);
+      buckets.Add(bucket);
 
-      FireBucketList(xa.GetCaption(), xa.GetCode(), xa.GetComment(), xa.GetIndex());
+      FireBucketList(bucket.GetCaption(), bucket.GetCode(), bucket.GetComment(), bucket.GetIndex());
 
       // Bucket metadata is read only when asked for and non-empty. With getBucketInfo it is also
       // collected into fileMetadata, which ListBucketById clears beforehand.
-      nfv = !(listWithMetadata && IsDefinedPair(nx.GetString(), "/bucketInfo")) || !(GetChildCount() > 0);
+      nfv = !(listWithMetadata && IsDefinedPair(itemPath.GetString(), "/bucketInfo")) || !(GetChildCount() > 0);
       if (!nfv) {
-        nx.Assign(GetPath());
-        ParseMetadata(nx.GetString(), xa.GetCaption(), "", getBucketInfo ? fileMetadata : null);
+        itemPath.Assign(GetPath());
+        ParseMetadata(itemPath.GetString(), bucket.GetCaption(), "", getBucketInfo ? fileMetadata : null);
       }
 
       count++;
@@ -1705,23 +1705,23 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
   private void ParseFiles() {
     SetPath("/json/files");
-    TextBuilder nx = new TextBuilder();
+    TextBuilder itemPath = new TextBuilder();
 
-    int saib = GetChildCount(), count = 1;
-    while (count <= saib) {
+    int itemCount = GetChildCount(), count = 1;
+    while (count <= itemCount) {
       WriteIndexed("/json/files", count);
-      nx.Assign(GetPath());
-      TableInfo fdc = new TableInfo();
-      ParseFileInfo(nx.GetString(), fdc);
-      files.Add(fdc);
+      itemPath.Assign(GetPath());
+      TableInfo fileInfo = new TableInfo();
+      ParseFileInfo(itemPath.GetString(), fileInfo);
+      files.Add(fileInfo);
 
-      FireFileList(fdc.GetAuthor(), fdc.GetIsbn(), fdc.GetTitle(), fdc.GetWeight(), fdc.GetSubtitle(), fdc.GetYear(), fdc.GetPages(), fdc.GetPublisher(), fdc.GetGenre());
+      FireFileList(fileInfo.GetAuthor(), fileInfo.GetIsbn(), fileInfo.GetTitle(), fileInfo.GetWeight(), fileInfo.GetSubtitle(), fileInfo.GetYear(), fileInfo.GetPages(), fileInfo.GetPublisher(), fileInfo.GetGenre());
 
-      bool nfv = !(listWithMetadata && IsDefinedPair(nx.GetString(), "/fileInfo")) || !(GetChildCount() > 0);
+      bool nfv = !(listWithMetadata && IsDefinedPair(itemPath.GetString(), "/fileInfo")) || !(GetChildCount() > 0);
       if (!nfv) {
-        nx.Assign(GetPath());
+        itemPath.Assign(GetPath());
 
-        ParseMetadata(nx.GetString(), fdc.GetTitle(), fdc.GetAuthor(), null);
+        ParseMetadata(itemPath.GetString(), fileInfo.GetTitle(), fileInfo.GetAuthor(), null);
       }
       
       count++;
@@ -1787,17 +1787,17 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
     SetPath(path);
 
-    int saib = GetChildCount();
+    int itemCount = GetChildCount();
 
-    for (int i = 1 ; i <= saib; i++) { // JSON arrays are 1-based
+    for (int i = 1 ; i <= itemCount; i++) { // JSON arrays are 1-based
       WriteIndexed(path, i);
 
       bool nfv = bucketInfo == null;
       if (!nfv) {
-        ValuePair eg = new ValuePair();
-        eg.SetLabel(base.GetName());
-        eg.SetText(base.GetText());
-        bucketInfo.Add(eg);
+        ValuePair entry = new ValuePair();
+        entry.SetLabel(base.GetName());
+        entry.SetText(base.GetText());
+        bucketInfo.Add(entry);
       }
 
       nfv = !fireEvents;
@@ -1809,45 +1809,45 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   
   private void ParseParts(bool resultsToList, EntryList uploadedParts) {
     SetPath("/json/parts");
-    TextBuilder nx = new TextBuilder();
+    TextBuilder itemPath = new TextBuilder();
     
-    int saib = GetChildCount(), count = 1;
-    while (count <= saib) {
+    int itemCount = GetChildCount(), count = 1;
+    while (count <= itemCount) {
       WriteIndexed("/json/parts", count);
-      nx.Assign(GetPath());
+      itemPath.Assign(GetPath());
 
-      ElementState mgb = new ElementState();
+      ElementState part = new ElementState();
 
-      bool nfv = !IsDefinedPair(nx.GetString(), "/uploadTimestamp");
+      bool nfv = !IsDefinedPair(itemPath.GetString(), "/uploadTimestamp");
       if (!nfv) {
-        mgb.SetLength(GetLongValue());
+        part.SetLength(GetLongValue());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/contentMd5") || IsNullLiteral();
+      nfv = !IsDefinedPair(itemPath.GetString(), "/contentMd5") || IsNullLiteral();
       if (!nfv) {
-        mgb.SetName(base.GetText());
+        part.SetName(base.GetText());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/partNumber");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/partNumber");
       if (!nfv) {
-        mgb.SetLevel(GetIntValue());
+        part.SetLevel(GetIntValue());
       }
 
-      nfv = !IsDefinedPair(nx.GetString(), "/contentSha1");
+      nfv = !IsDefinedPair(itemPath.GetString(), "/contentSha1");
       if (!nfv) {
-        mgb.SetDescription(base.GetText());
-      }
-      
-      nfv = !IsDefinedPair(nx.GetString(), "/contentLength");
-      if (!nfv) {
-        mgb.SetOffset(GetLongValue());
+        part.SetDescription(base.GetText());
       }
       
-      uploadedParts.Add(mgb);
+      nfv = !IsDefinedPair(itemPath.GetString(), "/contentLength");
+      if (!nfv) {
+        part.SetOffset(GetLongValue());
+      }
+      
+      uploadedParts.Add(part);
 
       nfv = !resultsToList;
       if (!nfv) {
-        FirePartList(mgb.GetLevel(), mgb.GetDescription(), mgb.GetLength(), mgb.GetOffset(), mgb.GetName());
+        FirePartList(part.GetLevel(), part.GetDescription(), part.GetLength(), part.GetOffset(), part.GetName());
       }
 
       count++;
@@ -1871,7 +1871,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
   
   private String UploadLargeFile(String bucketId, String fileName, long fileSize) {
-    TextBuilder vy = new TextBuilder();
+    TextBuilder tempFile = new TextBuilder();
     
     bool localCache = false;
     try {
@@ -1894,10 +1894,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         bool nfv = fileSize > 0 || UploadStream != null;
         nfv = nfv && HasEncryptionInput();
         if (nfv) {
-          LoadTempFileText(vy);
-          ProcessEncryption(vy.GetString(), true, fileData, UploadStream);
+          LoadTempFileText(tempFile);
+          ProcessEncryption(tempFile.GetString(), true, fileData, UploadStream);
           localCache = true;
-          fileSize = GetRemoteFileSize(vy.GetString());
+          fileSize = GetRemoteFileSize(tempFile.GetString());
         }
 
         // Part URL and token restored from resumable state are reused; otherwise they are
@@ -1907,7 +1907,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           GetUploadUrl(largeFileId.GetString(), true, uploadPartUrl, uploadPartAuthToken);
         }
         
-        UploadFragments(fileSize, fileData, vy.GetString());
+        UploadFragments(fileSize, fileData, tempFile.GetString());
       }
       
       FinishLargeFile(largeFileId.GetString());
@@ -1927,7 +1927,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     finally {
       keepRequestState = false;
 
-      if (localCache) DeleteLocalFile(vy.GetString());
+      if (localCache) DeleteLocalFile(tempFile.GetString());
 
       ClearRequestState();
     }
@@ -1937,29 +1937,29 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     
     CheckLocalFileReadable();
 
-    TextBuilder vy = new TextBuilder();
+    TextBuilder tempFile = new TextBuilder();
     
     bool localCache = false;
     long fileSize = GetRemainingUploadLength(fileData);
 
     // Only single-request uploads go through the local copy. Parts come with their own buffer.
     if (isSimpleUpload && (fileSize > 0 || UploadStream != null) && HasEncryptionInput()) {
-      LoadTempFileText(vy);
-      ProcessEncryption(vy.GetString(), true, fileData, UploadStream);
+      LoadTempFileText(tempFile);
+      ProcessEncryption(tempFile.GetString(), true, fileData, UploadStream);
       localCache = true;
-      fileSize = GetRemoteFileSize(vy.GetString());
+      fileSize = GetRemoteFileSize(tempFile.GetString());
     }
 
     try {
       BeginProgress(fileSize);
 
-      ComputeSha1(vy.GetString(), null, ScratchBuffer);
+      ComputeSha1(tempFile.GetString(), null, ScratchBuffer);
       AddFormField("X-Bz-Content-Sha1", ScratchBuffer.GetString());
 
       SetAuthorization(withAuthToken);
 
       // Sends from memory when there is no local file to stream from.
-      bool nfjr = TryReadLocalFile(vy.GetString());
+      bool nfjr = TryReadLocalFile(tempFile.GetString());
       if (nfjr) {
         SendUploadPart(url, 2, fileData.ToArray(), fileData.GetLength(), true);
       }
@@ -1970,20 +1970,20 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     finally {
       EndProgressScope();
 
-      if (localCache) DeleteLocalFile(vy.GetString());
+      if (localCache) DeleteLocalFile(tempFile.GetString());
     }
   }
 
   protected internal override void OnFragmentWritten(ByteBuffer sourceStream, long sourceStreamLength) {
-    TextBuilder nx = new TextBuilder();
+    TextBuilder sha1 = new TextBuilder();
 
     try {
-      ComputeSha1("", sourceStream, nx);
-      SendPart(sourceStream, nx.GetString());
+      ComputeSha1("", sourceStream, sha1);
+      SendPart(sourceStream, sha1.GetString());
     }
     catch (ProviderException e) {
         // Only 702 gets a retry, and only once. The part URL and token are fetched again and the
-        // same SHA-1 in nx is reused, so the data is not hashed twice. nextPartNumber rises only
+        // same SHA-1 in sha1 is reused, so the data is not hashed twice. nextPartNumber rises only
         // after a send returns, so the retry sends the same part number.
         if (e.GetCode() == 702) {
           retryingPart = true;
@@ -1994,7 +1994,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
 
           GetUploadUrl(largeFileId.GetString(), true, uploadPartUrl, uploadPartAuthToken);
 
-          SendPart(sourceStream, nx.GetString());
+          SendPart(sourceStream, sha1.GetString());
         }
         else throw;
     }
@@ -2024,99 +2024,99 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     cvar.Assign(result);
     cvar.Trim();
 
-    int jep;
-    HeaderEntry dgj;
-    for (jep = 0; jep < customHeaders.Size(); jep++) {
-      dgj = (HeaderEntry) customHeaders.ItemAt(jep);
-      SetExtraField(dgj.GetName(), dgj.GetValue());
+    int index;
+    HeaderEntry header;
+    for (index = 0; index < customHeaders.Size(); index++) {
+      header = (HeaderEntry) customHeaders.ItemAt(index);
+      SetExtraField(header.GetName(), header.GetValue());
     }
 
-    int eq = cvar.IndexOf('?');
-    if (eq > -1) {
-      StringList eeg = new StringList();
-      SplitList(cvar.SubstringFrom(eq + 1), "&", eeg);
-      cvar.KeepRange(0, eq);
-      TextBuilder nx = new TextBuilder();
-      TextBuilder vy = new TextBuilder();
+    int position = cvar.IndexOf('?');
+    if (position > -1) {
+      StringList queryParts = new StringList();
+      SplitList(cvar.SubstringFrom(position + 1), "&", queryParts);
+      cvar.KeepRange(0, position);
+      TextBuilder param = new TextBuilder();
+      TextBuilder value = new TextBuilder();
 
-      for (jep = 0; jep < eeg.Size(); jep++) {  
-        nx.Assign(eeg.ItemAt(jep));
+      for (index = 0; index < queryParts.Size(); index++) {  
+        param.Assign(queryParts.ItemAt(index));
 
-        eq = nx.IndexOf('=');
+        position = param.IndexOf('=');
 
         // A pair with no '=' or a trailing '=' gets an empty value, and a pair starting with '='
         // is dropped. Example: "a=1&b&=x" gives a=1 and b="".
-        if (!(eq >= 0 && eq < nx.Length() - 1)) {
-          vy.Clear();
+        if (!(position >= 0 && position < param.Length() - 1)) {
+          value.Clear();
         }
         else {
-          if (eq > 0) {
-            vy.Assign(nx.SubstringFrom(eq + 1));
-            nx.KeepRange(0, eq);
+          if (position > 0) {
+            value.Assign(param.SubstringFrom(position + 1));
+            param.KeepRange(0, position);
           }
           else continue;
         }
-        SetExtraField(nx.GetString(), vy.GetString());
+        SetExtraField(param.GetString(), value.GetString());
       }
     }
 
-    for (jep = 0; jep < ExtraFields.Size(); jep++) {
-      dgj = (HeaderEntry) ExtraFields.ItemAt(jep);
+    for (index = 0; index < ExtraFields.Size(); index++) {
+      header = (HeaderEntry) ExtraFields.ItemAt(index);
 
       // The first parameter starts with '?', the rest with '&'.
-      cvar.AppendChar(jep > 0 ? '&' : '?');
-      cvar.AppendEncoded(dgj.GetName());
+      cvar.AppendChar(index > 0 ? '&' : '?');
+      cvar.AppendEncoded(header.GetName());
       cvar.AppendChar('=');
-      cvar.AppendEncoded(dgj.GetValue());
+      cvar.AppendEncoded(header.GetValue());
     }
   }
 
   protected internal void ParseResponseHeaders() {
-    TextBuilder cvar = new TextBuilder();
-    LineReader wpo = new LineReader();
-    HeaderEntry dgj = null;
+    TextBuilder line = new TextBuilder();
+    LineReader lines = new LineReader();
+    HeaderEntry header = null;
 
-    wpo.Load(rawResponseHeaders.GetString(), "\r\n");
-    wpo.SetSkipEmpty(true);
+    lines.Load(rawResponseHeaders.GetString(), "\r\n");
+    lines.SetSkipEmpty(true);
 
-    while (wpo.MoveNext()) {
-      cvar.Assign(wpo.Current());
+    while (lines.MoveNext()) {
+      line.Assign(lines.Current());
 
       // A line without a colon continues the previous header and is joined with a space. Such a
       // line before any header is ignored.
-      int wz = cvar.IndexOf(':');
-      if (wz >= 0) {
-        dgj = new HeaderEntry();
-        dgj.SetNameFromPrefix(cvar.GetString(), wz);
-        cvar.RemoveStart(wz + 1);
-        cvar.Trim();
-        dgj.SetValue(cvar.GetString());
-        FormFields.Add(dgj);
+      int colon = line.IndexOf(':');
+      if (colon >= 0) {
+        header = new HeaderEntry();
+        header.SetNameFromPrefix(line.GetString(), colon);
+        line.RemoveStart(colon + 1);
+        line.Trim();
+        header.SetValue(line.GetString());
+        FormFields.Add(header);
       }
       else {
-        if (dgj != null) {
-          cvar.Trim();
-          dgj.AppendValue(" ");
-          dgj.AppendValue(cvar.GetString());
+        if (header != null) {
+          line.Trim();
+          header.AppendValue(" ");
+          header.AppendValue(line.GetString());
         }
       }
     }
   }
 
   private void WriteHeaders() {
-    TextBuilder cvar = new TextBuilder();
+    TextBuilder line = new TextBuilder();
 
-    HeaderEntry dgj = null;
+    HeaderEntry header = null;
 
     for (int i = 0; i < FormFields.Size(); i++) {
-      dgj = (HeaderEntry) FormFields.ItemAt(i);
-      cvar.Append(dgj.GetName());
-      cvar.Append(": ");
-      cvar.Append(dgj.GetValue());
-      cvar.Append("\r\n");
+      header = (HeaderEntry) FormFields.ItemAt(i);
+      line.Append(header.GetName());
+      line.Append(": ");
+      line.Append(header.GetValue());
+      line.Append("\r\n");
     }
 
-    SetOtherHeaders(cvar.GetString());
+    SetOtherHeaders(line.GetString());
   }
 
   protected internal override void SendData(string url, int method, byte[] postData, int count, bool closeAfter) {
@@ -2124,7 +2124,7 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
     bool nfv = count >= 0;
     if (!nfv) count = postData.Length;
 
-    TextBuilder vy = new TextBuilder();
+    TextBuilder requestUrl = new TextBuilder();
     
     try {
       // Kind 0 means an API call with the account token. Upload and download kinds set their own
@@ -2134,10 +2134,10 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
         SetAuthorization(authToken.GetString());
       }
 
-      BuildRequestUrl(url, vy);
+      BuildRequestUrl(url, requestUrl);
       ParseResponseHeaders();
       WriteHeaders();
-      SetUrl(vy.GetString());
+      SetUrl(requestUrl.GetString());
       SetRequestBody(postData, 0, count);
       SendRequest(method, closeAfter);
     }
@@ -2169,31 +2169,31 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
   }
 
   protected internal override void WriteRequestLog(TextBuilder result) {
-    TextBuilder cvar = new TextBuilder();
+    TextBuilder message = new TextBuilder();
     SetupJsonWriter();
 
     try {
       jsonWriter.SetInput(result.GetString());
       jsonWriter.Parse();
       jsonWriter.SelectPath("/json/code");
-      cvar.SetFormat("Server Error [%s]", new object[] { base.GetText() });
+      message.SetFormat("Server Error [%s]", new object[] { base.GetText() });
 
       bool nfv = !base.IsDefined("/json/message") || IsNullLiteral();
       if (!nfv) {
-        cvar.AppendFormat(": %s", new object[] { base.GetText() });
+        message.AppendFormat(": %s", new object[] { base.GetText() });
       }
     }
     catch (System.Exception) {
-      cvar.SetBytes(result.ToBytes());
+      message.SetBytes(result.ToBytes());
     }
 
     // The flag is true when neither token error text appears, so this branch handles expired or
     // bad tokens. The error code depends on requestKind. For kind 0 the account token is cleared,
     // so the next EnsureAuthorized signs in again. For kind 3 the part URL and token are cleared
     // so they are fetched afresh. Code 702 is the one UploadStream catches to retry a part.
-    bool isAuthError = !cvar.Contains("bad_auth_token") && !cvar.Contains("expired_auth_token");
+    bool isAuthError = !message.Contains("bad_auth_token") && !message.Contains("expired_auth_token");
     if (!isAuthError) {
-      int iq = 700;
+      int code = 700;
       // Kind -1 (set during Authorize2) matches no case here. A token error while signing in
       // therefore keeps code 700 and clears nothing.
       switch (requestKind) {
@@ -2201,33 +2201,33 @@ internal class B2Client : JsonXPathAdapter, IFileEventSink, IApiParameters, IFil
           authToken.Clear();
           break;
         case 1:
-          iq = 701;
+          code = 701;
           break;
         case 2:
-          iq = 702;
+          code = 702;
           break;
         case 3:
           uploadPartAuthToken.Clear();
           uploadPartUrl.Clear();
 
-          iq = 702;
+          code = 702;
           break;
       }
 
-      throw new ProviderException(iq, cvar.GetString());
+      throw new ProviderException(code, message.GetString());
     }
 
-    isAuthError = !cvar.Contains("service_unavailable") && !cvar.Contains("busy");
+    isAuthError = !message.Contains("service_unavailable") && !message.Contains("busy");
     if (!isAuthError) {
-      throw new ProviderException(702, cvar.GetString());
+      throw new ProviderException(702, message.GetString());
     }
 
-    isAuthError = !cvar.Contains("unauthorized") && !cvar.Contains("unsupported");
+    isAuthError = !message.Contains("unauthorized") && !message.Contains("unsupported");
     if (!isAuthError) {
-      throw new ProviderException(603, cvar.GetString());
+      throw new ProviderException(603, message.GetString());
     }
 
-    throw new ProviderException(600, cvar.GetString());
+    throw new ProviderException(600, message.GetString());
   }
 
 

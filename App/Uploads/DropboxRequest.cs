@@ -345,14 +345,14 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
 
    public String CopyResource(String f, String t) {
-     TextBuilder ft=new TextBuilder(), tt=new TextBuilder();
-     ValidateResourcePath("FromResource", f, true, false, true, false, false, ft);
+     TextBuilder fromPath=new TextBuilder(), toPath=new TextBuilder();
+     ValidateResourcePath("FromResource", f, true, false, true, false, false, fromPath);
      // The target may be a bare id only when renameIfExists is set; a target given as an id with a
      // path is always accepted. The source may never be an id with a path.
-     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
+     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, toPath);
 
 
-     CopyOrMove(ft.GetString(), tt.GetString(), true);
+     CopyOrMove(fromPath.GetString(), toPath.GetString(), true);
      SetPath("/json/metadata/id");
 
      return GetText();
@@ -363,16 +363,16 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string CreateFolder(string s) {
-           TextBuilder ur=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder();
 
            // A bare id is not accepted for a new folder. An id followed by a path is resolved into
            // a full path before the request is sent.
-           ValidateResourcePath("NewFolderPath", s, true, true, false, false, false, ur);
-           ResolveParentPath(ur);
+           ValidateResourcePath("NewFolderPath", s, true, true, false, false, false, resourcePath);
+           ResolveParentPath(resourcePath);
 
            SetupWriter();
            this.resultWriter.BeginObject();
-           WriteAttribute("path", ur.GetString());
+           WriteAttribute("path", resourcePath.GetString());
            WriteBool("autorename", renameIfExists);
            this.resultWriter.EndObject();
 
@@ -383,9 +383,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public string CreateSharedLink(string s) {
-           TextBuilder ur=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder();
            
-           ValidateResourcePath("Resource", s, true, true, true, false, false, ur);
+           ValidateResourcePath("Resource", s, true, true, true, false, false, resourcePath);
 
            // A password is required only for visibility 2. For other visibilities, an empty value
            // is sent in its place, and any stored password is not included.
@@ -393,15 +393,15 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupWriter();
            this.resultWriter.BeginObject();
-           WriteAttribute("path", ur.GetString());
+           WriteAttribute("path", resourcePath.GetString());
            this.resultWriter.WritePropertyName("settings");
            this.resultWriter.BeginObject();
-           FormatVisibility(createLinkVisibility, ur);
-           WriteAttribute("requested_visibility", ur.GetString());
-           // The same builder ur is reused here. It first held the path and then the visibility
+           FormatVisibility(createLinkVisibility, resourcePath);
+           WriteAttribute("requested_visibility", resourcePath.GetString());
+           // The same builder resourcePath is reused here. It first held the path and then the visibility
            // text, and from this line on it holds the password.
-           ur.Assign((createLinkVisibility == 2) ? createLinkPassword.GetString() : "");
-           WriteValue("link_password", ur.GetString(), 2);
+           resourcePath.Assign((createLinkVisibility == 2) ? createLinkPassword.GetString() : "");
+           WriteValue("link_password", resourcePath.GetString(), 2);
            WriteValue("expires", createLinkExpiration.GetString(), 2);
            this.resultWriter.EndObject();
            this.resultWriter.EndObject();
@@ -413,13 +413,13 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public void DeleteResource(string s) {
-           TextBuilder ur=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder();
 
-           ValidateResourcePath("Resource", s, true, true, true, false, false, ur);
+           ValidateResourcePath("Resource", s, true, true, true, false, false, resourcePath);
 
            SetupWriter();
            this.resultWriter.BeginObject();
-           WriteAttribute("path", ur.GetString());
+           WriteAttribute("path", resourcePath.GetString());
            WriteValue("parent_rev", revisionId.GetString(), 2);
            this.resultWriter.EndObject();
 
@@ -427,11 +427,11 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public void DownloadResource(string s) {
-           TextBuilder ur=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder();
 
-           ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
+           ValidateResourcePath("Resource", s, true, true, true, true, false, resourcePath);
            MetadataEntry metaData = new MetadataEntry();
-           LoadMetadata(ur.GetString(), metaData);
+           LoadMetadata(resourcePath.GetString(), metaData);
 
            // A folder can only be downloaded as a zip archive. Downloading one throws unless
            // AllowFolderDownloads is on, and thumbnail settings never apply to it.
@@ -444,17 +444,17 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
 
            SetupWriter();
            this.resultWriter.BeginObject();
-           WriteAttribute("path", ur.GetString());
+           WriteAttribute("path", resourcePath.GetString());
 
            // Thumbnail format, mode and size are written only for file thumbnails. Previews and
            // plain downloads send only the path.
            if (!isFolder && (downloadType == 1)) {
-               FormatThumbnailFormat(thumbnailFormat, ur);
-               WriteAttribute("format", ur.GetString());
-               FormatThumbnailMode(thumbnailMode, ur);
-               WriteAttribute("mode", ur.GetString());
-               FormatThumbnailSize(thumbnailSize, ur);
-               WriteAttribute("size", ur.GetString());
+               FormatThumbnailFormat(thumbnailFormat, resourcePath);
+               WriteAttribute("format", resourcePath.GetString());
+               FormatThumbnailMode(thumbnailMode, resourcePath);
+               WriteAttribute("mode", resourcePath.GetString());
+               FormatThumbnailSize(thumbnailSize, resourcePath);
+               WriteAttribute("size", resourcePath.GetString());
            }
 
            this.resultWriter.EndObject();
@@ -523,16 +523,16 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public void ListFolder(string s) {
-           TextBuilder ur=new TextBuilder(), rs=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder(), rs=new TextBuilder();
            
-           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, resourcePath);
            
            rs.Assign("https://api.dropboxapi.com/2/files/list_folder");
            rs.Append("/get_latest_cursor");
            
            SetupWriter();
            this.resultWriter.BeginObject();
-           WriteAttribute("path", ur.GetString());
+           WriteAttribute("path", resourcePath.GetString());
            WriteBool("recursive", recurseSubfolders);
            WriteBool("include_deleted", includeDeleted);
            WriteBool("include_mounted_folders", includeMounted);
@@ -547,12 +547,12 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public void GetMetadata(string s) {
-           TextBuilder ur=new TextBuilder();
+           TextBuilder resourcePath=new TextBuilder();
            
-           ValidateResourcePath("Resource", s, true, true, true, true, false, ur);
+           ValidateResourcePath("Resource", s, true, true, true, true, false, resourcePath);
 
            MetadataEntry metaData = new MetadataEntry();
-           FetchMetadata(ur.GetString(), metaData);
+           FetchMetadata(resourcePath.GetString(), metaData);
            
            // GetMetadata replaces the whole result list with this one entry.
            resources.Clear();
@@ -561,26 +561,26 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
        public void ListFolderAll(string s) {
-           TextBuilder ur=new TextBuilder();
-           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
-           ExecuteListRequest(0, ur.GetString(), "");
+           TextBuilder resourcePath=new TextBuilder();
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, resourcePath);
+           ExecuteListRequest(0, resourcePath.GetString(), "");
        }
 
        public void ListFolderPage(string s) {
-           TextBuilder ur=new TextBuilder();
-           ValidateResourcePath("FolderResource", s, true, true, true, false, true, ur);
-           ExecuteListRequest(1, ur.GetString(), "");
+           TextBuilder resourcePath=new TextBuilder();
+           ValidateResourcePath("FolderResource", s, true, true, true, false, true, resourcePath);
+           ExecuteListRequest(1, resourcePath.GetString(), "");
        }
 
        public void ListFileRevisions(string s) {
-           TextBuilder ur=new TextBuilder();
-           ValidateResourcePath("FileResource", s, true, true, true, false, false, ur);
-           ExecuteListRequest(2, ur.GetString(), "");
+           TextBuilder resourcePath=new TextBuilder();
+           ValidateResourcePath("FileResource", s, true, true, true, false, false, resourcePath);
+           ExecuteListRequest(2, resourcePath.GetString(), "");
        }
 
        public void ListSharedLinks(string s) {
-           TextBuilder ur = new TextBuilder();
-           ValidateResourcePath("Resource", s, true, true, true, false, true, ur);
+           TextBuilder resourcePath = new TextBuilder();
+           ValidateResourcePath("Resource", s, true, true, true, false, true, resourcePath);
 
            SetupWriter();
            // A stored cursor takes precedence over the path. With neither, the body is empty and
@@ -590,10 +590,10 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                WriteAttribute("cursor", this.sharedLinkCursor.GetString());
                this.resultWriter.EndObject();
            }
-           else if (ur.Length() > 0)
+           else if (resourcePath.Length() > 0)
            {
                this.resultWriter.BeginObject();
-               WriteAttribute("path", ur.GetString());
+               WriteAttribute("path", resourcePath.GetString());
                this.resultWriter.EndObject();
            }
            else {
@@ -615,26 +615,26 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
    public void MoveResource(String f, String t) {
-     TextBuilder ft=new TextBuilder(), tt=new TextBuilder();
-     ValidateResourcePath("FromResource", f, true, false, true, false, false, ft);
+     TextBuilder fromPath=new TextBuilder(), toPath=new TextBuilder();
+     ValidateResourcePath("FromResource", f, true, false, true, false, false, fromPath);
      // This applies the same source and target rules as CopyResource.
-     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, tt);
+     ValidateResourcePath("ToResourcePath", t, true, true, renameIfExists, false, false, toPath);
 
 
-     CopyOrMove(ft.GetString(), tt.GetString(), false);
+     CopyOrMove(fromPath.GetString(), toPath.GetString(), false);
    }
 
    public String RestoreRevision(String r, String t) {
-     TextBuilder ur=new TextBuilder(), tt=new TextBuilder();
-     ValidateResourcePath("Revision", r, false, false, false, true, false, ur);
-     ValidateResourcePath("ToResourcePath", t, true, false, false, false, false, tt);
+     TextBuilder resourcePath=new TextBuilder(), toPath=new TextBuilder();
+     ValidateResourcePath("Revision", r, false, false, false, true, false, resourcePath);
+     ValidateResourcePath("ToResourcePath", t, true, false, false, false, false, toPath);
 
-     ur.RemoveStart(4);
+     resourcePath.RemoveStart(4);
 
      SetupWriter();
      this.resultWriter.BeginObject();
-     WriteAttribute("rev", ur.GetString());
-     WriteAttribute("path", tt.GetString());
+     WriteAttribute("rev", resourcePath.GetString());
+     WriteAttribute("path", toPath.GetString());
      this.resultWriter.EndObject();
 
      SendText("https://api.dropboxapi.com/2/files/restore", 2, this.resultWriter.GetJson());
@@ -655,9 +655,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        }
 
    public void SearchFolder(String folderPath, String query) {
-     TextBuilder ur=new TextBuilder();
-     ValidateResourcePath("FolderResource", folderPath, true, true, true, false, true, ur);
-     ExecuteListRequest(3, ur.GetString(), query);
+     TextBuilder resourcePath=new TextBuilder();
+     ValidateResourcePath("FolderResource", folderPath, true, true, true, false, true, resourcePath);
+     ExecuteListRequest(3, resourcePath.GetString(), query);
    }
 
        public void SendRequest(string m, string p, string r) {

@@ -233,41 +233,41 @@ namespace App.Uploads {
      }
      else {
       if (enforceBucketNameRestrictions) {
-       var vb = new TextBuilder();
-       vb.Assign(a);
-       if (vb.IndexOf(".-")>=0||vb.IndexOf("-.")>=0)
+       var bucketName = new TextBuilder();
+       bucketName.Assign(a);
+       if (bucketName.IndexOf(".-")>=0||bucketName.IndexOf("-.")>=0)
         throw new ProviderException(604, "Bucket names cannot contain dashes next to periods.");
-       if (vb.EndsWith("-"))
+       if (bucketName.EndsWith("-"))
         throw new ProviderException(604, "Bucket names should not end with a dash.");
-       if (vb.Length()>63||vb.Length()<3)
+       if (bucketName.Length()>63||bucketName.Length()<3)
         throw new ProviderException(604, "Bucket names should be between 3 and 63 characters long.");
        // An underscore raises an error event instead of throwing, so the name is still accepted.
-       if (vb.IndexOf('_')>=0)
+       if (bucketName.IndexOf('_')>=0)
         FireError(604, "Bucket names should not contain underscores.");
-       if (vb.IndexOf("..")>=0)
+       if (bucketName.IndexOf("..")>=0)
         throw new ProviderException(604, "Bucket names should not contain two adjacent periods.");
-       if (vb.IndexOf(' ')>=0)
+       if (bucketName.IndexOf(' ')>=0)
         throw new ProviderException(604, "Bucket names should not contain spaces.");
-       for(int i=0;i<vb.Length();i++) {
-        char c=vb.CharAt(i);
+       for(int i=0;i<bucketName.Length();i++) {
+        char c=bucketName.CharAt(i);
         if (c>='A'&&c<='Z') throw new ProviderException(604, "Bucket names should not contain upper-case characters.");
         // Allows '-' '.' '/' and digits, '_' and lower-case letters; '/' lies in that range and
         // '`' is excluded on its own.
         if (!(((c>='-' && c<='9') || (c>='_' && c<='z')) && c!='`'))
          throw new ProviderException(604, "Bucket names may contain only lower-case characters, numbers, periods, underscores, and dashes.");
        }
-       switch (vb.CharAt(0)) {
+       switch (bucketName.CharAt(0)) {
        case '_':
        case '-':
        case '.':
        throw new ProviderException(604, "Bucket names must start with a letter or number.");
        }
-       if (IsIpAddress(vb.GetString()))
+       if (IsIpAddress(bucketName.GetString()))
         throw new ProviderException(604, "Bucket names must not be formatted as an IP address (eg: 192.168.5.4).");
        if (provider==2) {
-        if (vb.StartsWith("goog"))
+        if (bucketName.StartsWith("goog"))
          throw new ProviderException(604, "Bucket names must not begin with the \"goog\" prefix.");
-        if (vb.Contains("google"))
+        if (bucketName.Contains("google"))
          throw new ProviderException(604, "Bucket names must not contain \"google\" or close misspellings (eg: \"g00gle\").");
        }
       }
@@ -308,12 +308,12 @@ namespace App.Uploads {
    }
     public bool IsAccelerateEnabled() {
     if (provider!=0) return false;
-    var vB=new TextBuilder(); 
+    var url=new TextBuilder(); 
     useTransferAcceleration = false; 
     RequireBucket();
-    BuildUrl(bucketBuffer.GetString(), "", false, vB);
+    BuildUrl(bucketBuffer.GetString(), "", false, url);
     SetExtraField("accelerate", "");
-    SendText(vB.GetString(), 1, "");
+    SendText(url.GetString(), 1, "");
     // A successful "Enabled" status also turns on virtual hosting, since the accelerate endpoint
     // only works with the bucket in the host.
     if (TryMoveTo("/AccelerateConfiguration/Status") && CompareStrings("Enabled", GetText())==0) { useTransferAcceleration = useVirtualHosting = true; }
@@ -322,12 +322,12 @@ namespace App.Uploads {
     public void SetAccelerateEnabled(bool a) {
     if (provider!=0) return;
     RequireBucket();
-    var vB=new TextBuilder();
+    var url=new TextBuilder();
     var vC=new TextBuilder();
-    BuildUrl(bucketBuffer.GetString(), "", false, vB);
+    BuildUrl(bucketBuffer.GetString(), "", false, url);
     SetExtraField("accelerate", "");
     vC.SetFormat("<AccelerateConfiguration xmlns=\"http://s3.amazonaws.com/doc/2006-03-01/\"><Status>%s</Status></AccelerateConfiguration>", a?"Enabled":"Suspended");
-    SendText(vB.GetString(), 5, vC.GetString());
+    SendText(url.GetString(), 5, vC.GetString());
     useTransferAcceleration = a; 
     if(useTransferAcceleration) useVirtualHosting = true;
    }
@@ -541,10 +541,10 @@ namespace App.Uploads {
     if (bucketBuffer.Length()==0) return false;
     if (provider==4) return true;
     try {
-     var vB=new TextBuilder();
-     BuildUrl(bucketBuffer.GetString(), "", false, vB);
+     var url=new TextBuilder();
+     BuildUrl(bucketBuffer.GetString(), "", false, url);
      SetExtraField("versioning", "");
-     SendText(vB.GetString(), 1, "");
+     SendText(url.GetString(), 1, "");
      return TryMoveTo("/VersioningConfiguration/Status") && CompareStrings("Enabled", GetText())== 0;
     }
     catch (System.Exception) { return false; }
@@ -1238,13 +1238,13 @@ namespace App.Uploads {
     public void GetObjectMetadata (string a) {
     RequireBucket();
     RequireNonEmpty(a, "ObjectName must be specified when calling this method", true);
-    var tx=this.CreateObjectInfoFromListing();
-    this.FetchObjectHead(a, versionIdBuffer.GetString(), tx);
+    var entry=this.CreateObjectInfoFromListing();
+    this.FetchObjectHead(a, versionIdBuffer.GetString(), entry);
     this.ComposeObjects().Clear();
-    this.ComposeObjects().Add(tx);
+    this.ComposeObjects().Add(entry);
     metadataItems.Clear();
     this.ReadMetadataHeaders();
-    FireObjectListEntry(bucketBuffer.GetString(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
+    FireObjectListEntry(bucketBuffer.GetString(), entry.GetKey(), entry.GetETag(), entry.GetSize(), entry.GetLastModified(), entry.GetStorageClass(), entry.GetOwnerName(), entry.GetKey(), entry.GetVersionId(), entry.IsIsLatest(), entry.IsDeleteMarker());
     for (int i=0;i<metadataItems.Size();i++) {
      var meta=(ObjectMetadataItem)metadataItems.ItemAt(i);
      this.FireMetadataList(meta.GetName(), meta.GetValue());
@@ -1274,14 +1274,14 @@ namespace App.Uploads {
     if (provider==8 && oracleNamespaceBuffer.Length()==0) {
      throw new ProviderException(202, "OracleNamespace must be set before any requests can be made.");
     }
-    var tx=new TextBuilder();
+    var host=new TextBuilder();
     if (provider==10) {
-     tx.Assign("service.cos.myqcloud.com");
+     host.Assign("service.cos.myqcloud.com");
     }
     else {
-     tx.Assign(this.GetServiceUrl());
+     host.Assign(this.GetServiceUrl());
     }
-    SendText(tx.GetString(), 1, "");
+    SendText(host.GetString(), 1, "");
     this.ObjectListing().Clear();
     this.ParseBucketList();
    }
@@ -1350,9 +1350,9 @@ namespace App.Uploads {
      }
     }
     if (base.IsXmlContent()) {
-     var h = new TextBuilder();
-     GetResponseText(h);
-     this.WriteResponseLog(h);
+     var response = new TextBuilder();
+     GetResponseText(response);
+     this.WriteResponseLog(response);
     }
    }
     public string InitiateMultipartUpload (string a) {
@@ -1473,8 +1473,8 @@ namespace App.Uploads {
    }
    private void CheckProviderSupported(int a) {
     if (provider==a) {
-     var vB=ScratchBuffer;
-     vB.SetFormat("This method is not supported by the %s provider.", GetProviderName(a));
+     var message=ScratchBuffer;
+     message.SetFormat("This method is not supported by the %s provider.", GetProviderName(a));
      throw new ProviderException(601, ScratchBuffer.GetString());
     }
    }
@@ -1524,12 +1524,12 @@ namespace App.Uploads {
     }
    }
    private void AddMetadataHeaders () {
-    var tx=new TextBuilder();
+    var header=new TextBuilder();
     for(int i=0;i<metadataItems.Size();i++) {
      var item=(ObjectMetadataItem) metadataItems.ItemAt(i);
-     tx.Assign("x-amz-meta-");
-     tx.Append(item.GetName());
-     AddFormField(tx.GetString(), item.GetValue());
+     header.Assign("x-amz-meta-");
+     header.Append(item.GetName());
+     AddFormField(header.GetString(), item.GetValue());
     }
    }
    protected internal void BuildObjectUrl(string a, string b, TextBuilder c){
@@ -1545,11 +1545,11 @@ namespace App.Uploads {
     if (TextLength(a)==0) {
      throw new ProviderException(508, "Virtual hosting is enabled, but no bucket name provided!");
     }
-    var tx = new TextBuilder();
-    tx.Assign(this.GetServiceUrl());
+    var serviceUrl = new TextBuilder();
+    serviceUrl.Assign(this.GetServiceUrl());
     if (UseBucketInHost()) {
      var bucket=new TextBuilder();
-     int pos=tx.IndexOf("://")+3;
+     int pos=serviceUrl.IndexOf("://")+3;
      bucket.Append(a);
      bucket.AppendChar('.');
      // The accelerate host is used only for Amazon and only when the URL is for the configured
@@ -1559,23 +1559,23 @@ namespace App.Uploads {
       bucket.Append("s3-accelerate.amazonaws.com");
      }
      else {
-      bucket.Append(tx.SubstringFrom(pos));
+      bucket.Append(serviceUrl.SubstringFrom(pos));
      }
-     tx.KeepRange(0, pos);
-     tx.Append(bucket.GetString());
+     serviceUrl.KeepRange(0, pos);
+     serviceUrl.Append(bucket.GetString());
     }
     else {
      // In path-style URLs the bucket becomes the first path segment, with exactly one slash before
      // it.
-     if (!tx.EndsWith("/")) {
-      tx.AppendChar('/');
+     if (!serviceUrl.EndsWith("/")) {
+      serviceUrl.AppendChar('/');
      }
-     tx.AppendEncoded(a);
+     serviceUrl.AppendEncoded(a);
     }
-    if (!tx.EndsWith("/")) {
-     tx.AppendChar('/');
+    if (!serviceUrl.EndsWith("/")) {
+     serviceUrl.AppendChar('/');
     }
-    d.Assign(tx.GetString());
+    d.Assign(serviceUrl.GetString());
     if (TextLength(b)>0) {
      // For these providers, or when slash encoding is off, "%2F" is turned back into "/" after
      // encoding so that object names keep their path separators.
@@ -2040,10 +2040,10 @@ namespace App.Uploads {
      url.SetFormat("%s/[%d]", a, idx);
      base.SetPath(url.GetString());
      if (MoveToJoinedPath(url.GetString(), "/Key")) {
-      TEntry tx=CreateObjectInfoFromListing();
-      FillListEntry(url.GetString(), tx);
-      this.ComposeObjects().Add(tx);
-      FireObjectListEntry(bucketBuffer.GetString(), tx.GetKey(), tx.GetETag(), tx.GetSize(), tx.GetLastModified(), tx.GetStorageClass(), tx.GetOwnerName(), tx.GetKey(), tx.GetVersionId(), tx.IsIsLatest(), tx.IsDeleteMarker());
+      TEntry entry=CreateObjectInfoFromListing();
+      FillListEntry(url.GetString(), entry);
+      this.ComposeObjects().Add(entry);
+      FireObjectListEntry(bucketBuffer.GetString(), entry.GetKey(), entry.GetETag(), entry.GetSize(), entry.GetLastModified(), entry.GetStorageClass(), entry.GetOwnerName(), entry.GetKey(), entry.GetVersionId(), entry.IsIsLatest(), entry.IsDeleteMarker());
       base.ThrowIfInterrupted();
      }
      else if (b && CompareStrings("CommonPrefixes", GetName())==0) {
@@ -2345,9 +2345,9 @@ namespace App.Uploads {
     // FinishTransfer empties payloadHashBuffer after each request, so each request either reuses a hash
     // computed earlier or hashes its own body here.
     if (payloadHashBuffer.Length()==0) {
-     var h = new TextBuilder();
-     h.SetBytes(a, b);
-     SignatureBuilder.HashSha256Hex(h, payloadHashBuffer);
+     var payload = new TextBuilder();
+     payload.SetBytes(a, b);
+     SignatureBuilder.HashSha256Hex(payload, payloadHashBuffer);
     }
     AddFormField("x-amz-content-sha256", payloadHashBuffer.GetString());
    }
@@ -2375,14 +2375,14 @@ namespace App.Uploads {
     if (sessionTokenBuffer.Length()>0 && provider!=2) {
      AddFormField("x-amz-security-token", sessionTokenBuffer.GetString());
     }
-    var h = new LineReader();
+    var lines = new LineReader();
     HeaderEntry item = null;
-    h.Load(extraHeadersBuffer.GetString(), "\r\n");
-    h.SetSkipEmpty(true);
+    lines.Load(extraHeadersBuffer.GetString(), "\r\n");
+    lines.SetSkipEmpty(true);
     // A line without a colon is a folded continuation of the previous header and is joined with a
     // space.
-    while (h.MoveNext()) {
-     v.Assign(h.Current());
+    while (lines.MoveNext()) {
+     v.Assign(lines.Current());
      int pos=v.IndexOf(':');
      if (pos>=0) {
       item=new HeaderEntry();

@@ -126,24 +126,24 @@ namespace App.Uploads
                 date.SetValue(DateTime.UtcNow.ToString("R", CultureInfo.InvariantCulture));
                 headers.Add(date);
             }
-            StringBuilder sts = new StringBuilder();
-            sts.Append(method.ToUpperInvariant()).Append('\n');
-            sts.Append(Value(headers, "Content-Encoding")).Append('\n');
-            sts.Append(Value(headers, "Content-Language")).Append('\n');
-            sts.Append(contentLength > 0 ? contentLength.ToString(CultureInfo.InvariantCulture) : "").Append('\n');
-            sts.Append(Value(headers, "Content-MD5")).Append('\n');
-            sts.Append(Value(headers, "Content-Type")).Append('\n');
-            sts.Append(Value(headers, "Date")).Append('\n');
+            StringBuilder stringToSign = new StringBuilder();
+            stringToSign.Append(method.ToUpperInvariant()).Append('\n');
+            stringToSign.Append(Value(headers, "Content-Encoding")).Append('\n');
+            stringToSign.Append(Value(headers, "Content-Language")).Append('\n');
+            stringToSign.Append(contentLength > 0 ? contentLength.ToString(CultureInfo.InvariantCulture) : "").Append('\n');
+            stringToSign.Append(Value(headers, "Content-MD5")).Append('\n');
+            stringToSign.Append(Value(headers, "Content-Type")).Append('\n');
+            stringToSign.Append(Value(headers, "Date")).Append('\n');
             foreach (string name in new[] { "If-Modified-Since", "If-Match", "If-None-Match", "If-Unmodified-Since", "Range" })
-                sts.Append(Value(headers, name)).Append('\n');
+                stringToSign.Append(Value(headers, name)).Append('\n');
             SortedDictionary<string, string> ms = new SortedDictionary<string, string>(StringComparer.Ordinal);
             foreach (HeaderEntry h in headers)
             {
                 string name = h.GetName().ToLowerInvariant().Trim();
                 if (name.StartsWith("x-ms-")) ms[name] = h.GetValue().Trim();
             }
-            foreach (KeyValuePair<string, string> h in ms) sts.Append(h.Key).Append(':').Append(h.Value).Append('\n');
-            sts.Append('/').Append(account).Append(PathOf(url));
+            foreach (KeyValuePair<string, string> h in ms) stringToSign.Append(h.Key).Append(':').Append(h.Value).Append('\n');
+            stringToSign.Append('/').Append(account).Append(PathOf(url));
             SortedDictionary<string, List<string>> q = new SortedDictionary<string, List<string>>(StringComparer.Ordinal);
             foreach (HeaderEntry p in query)
             {
@@ -155,24 +155,24 @@ namespace App.Uploads
             foreach (KeyValuePair<string, List<string>> p in q)
             {
                 p.Value.Sort(StringComparer.Ordinal);
-                sts.Append('\n').Append(p.Key).Append(':').Append(string.Join(",", p.Value));
+                stringToSign.Append('\n').Append(p.Key).Append(':').Append(string.Join(",", p.Value));
             }
             contentLength = 0;
-            authorization.Assign("SharedKey " + account + ":" + Hmac(sts.ToString()));
+            authorization.Assign("SharedKey " + account + ":" + Hmac(stringToSign.ToString()));
         }
 
         /// <summary>Signs a service SAS for a resource ("container" or "container/blob") and writes the signature.</summary>
         public void SignSas(string service, string resource, EntryList query, TextBuilder signature)
         {
-            StringBuilder sts = new StringBuilder();
-            sts.Append(Value(query, "sp")).Append('\n');
-            sts.Append(Value(query, "st")).Append('\n');
-            sts.Append(Value(query, "se")).Append('\n');
-            sts.Append('/').Append(service).Append('/').Append(account).Append('/').Append(resource).Append('\n');
+            StringBuilder stringToSign = new StringBuilder();
+            stringToSign.Append(Value(query, "sp")).Append('\n');
+            stringToSign.Append(Value(query, "st")).Append('\n');
+            stringToSign.Append(Value(query, "se")).Append('\n');
+            stringToSign.Append('/').Append(service).Append('/').Append(account).Append('/').Append(resource).Append('\n');
             foreach (string name in new[] { "si", "sip", "spr", "sv", "sr", "snapshot", "rscc", "rscd", "rsce", "rscl" })
-                sts.Append(Value(query, name)).Append('\n');
-            sts.Append(Value(query, "rsct"));
-            signature.Assign(Hmac(sts.ToString()));
+                stringToSign.Append(Value(query, name)).Append('\n');
+            stringToSign.Append(Value(query, "rsct"));
+            signature.Assign(Hmac(stringToSign.ToString()));
         }
 
         private string Hmac(string text)
