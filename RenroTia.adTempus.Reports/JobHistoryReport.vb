@@ -141,8 +141,8 @@ Public Class JobHistoryReport
         footerSummary.DataBindings.Add(New XRBinding("Tag", Nothing, BindingFieldName))
         footerSummary.AutoWidth = True
         footerSummary.WordWrap = False
-        HeaderLabel.CanGrow = True
-        HeaderLabel.CanShrink = True
+        footerSummary.CanGrow = True
+        footerSummary.CanShrink = True
         footerSummary.LeftF = (indentLevel + 1) * indentAmount
 
         footerBand.HeightF = footerSummary.HeightF
