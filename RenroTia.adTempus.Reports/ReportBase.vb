@@ -256,6 +256,7 @@ Public Class ReportBase
             MyBase.Landscape = ps.PageSettings.Landscape
 
             MyBase.CreateDocument()
+            FixDocumentMap()
         End If
     End Sub
 

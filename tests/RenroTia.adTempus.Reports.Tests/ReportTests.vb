@@ -41,7 +41,7 @@ Public Class ServerFixture
         Scheduler.Connect()
     End Sub
 
-    Private Shared Function Run(job As JobDTO, instance As Integer, status As Integer, start As Date, seconds As Integer, userTime As Integer, kernelTime As Integer) As ExecutionHistoryItemDTO
+    Friend Shared Function Run(job As JobDTO, instance As Integer, status As Integer, start As Date, seconds As Integer, userTime As Integer, kernelTime As Integer) As ExecutionHistoryItemDTO
         Dim started As DateTimeOffset = start
         Dim item As New ExecutionHistoryItemDTO With {.Job = job, .InstanceID = instance, .Status = CType(status, JobState), .ExecutionStart = started,
             .ExecutionFinish = started.AddSeconds(seconds), .UserModeTime = userTime, .KernelModeTime = kernelTime}
@@ -67,9 +67,9 @@ Public Class ReportTests
         Me.fixture = fixture
     End Sub
 
-    Private Function Prepare(provider As ReportDataProvider, Optional report As ReportBase = Nothing) As ReportBase
+    Private Function Prepare(provider As ReportDataProvider, Optional report As ReportBase = Nothing, Optional scheduler As Scheduler = Nothing) As ReportBase
         report = If(report, provider.CreateReport())
-        Dim instance As ReportDataProviderInstance = provider.CreateInstance(New ClientContext(fixture.Scheduler.DataContext))
+        Dim instance As ReportDataProviderInstance = provider.CreateInstance(New ClientContext(If(scheduler, fixture.Scheduler).DataContext))
         Dim ranged = TryCast(instance, ReportDataProviderInstanceWithDateRange)
         If ranged IsNot Nothing Then
             ranged.StartDateTime = ServerFixture.Day
@@ -159,5 +159,26 @@ Public Class ReportTests
         Finally
             File.Delete(fileName)
         End Try
+    End Sub
+    <Fact>
+    Public Sub PageLayoutChangeKeepsOneBookmarkPerGroupName()
+        Using server As New StandInServer
+            server.Start()
+            Dim finance As New JobGroupDTO With {.Name = "Finance"}
+            Dim sales As New JobGroupDTO With {.Name = "Sales"}
+            Dim ledger As New JobDTO With {.Name = "Ledger", .Group = New JobGroupDTO With {.Name = "Daily", .ParentGroup = finance}}
+            Dim leads As New JobDTO With {.Name = "Leads", .Group = New JobGroupDTO With {.Name = "Daily", .ParentGroup = sales}}
+            server.Store(finance, sales, ledger.Group, leads.Group, ledger, leads, ServerFixture.Run(ledger, 1, 1, ServerFixture.Day.AddHours(1), 10, 1, 1),
+                         ServerFixture.Run(leads, 1, 1, ServerFixture.Day.AddHours(2), 10, 1, 1))
+            Using scheduler As New Scheduler With {.HostName = "127.0.0.1", .Port = server.Port}
+                scheduler.Connect()
+                Dim report = Prepare(New JobAccountingReportDataProvider, Nothing, scheduler)
+                Assert.Equal({"Daily"}, report.PrintingSystem.Document.BookmarkNodes.Select(Function(n) n.Text))
+                report.PrintingSystem.PageMargins = New Drawing.Printing.Margins(50, 50, 100, 100)
+                report.PageLayoutChanged(report.PrintingSystem)
+                Assert.Equal({"Daily"}, report.PrintingSystem.Document.BookmarkNodes.Select(Function(n) n.Text))
+                Assert.Equal({"Ledger", "Leads"}, report.PrintingSystem.Document.BookmarkNodes(0).Nodes.Select(Function(n) n.Text))
+            End Using
+        End Using
     End Sub
 End Class
