@@ -128,38 +128,38 @@ Public Class ReportBase
     ''' appears on.
     ''' </summary>
     Protected Class BookMarkList
-        Private node_Renamed As BookmarkNode
-        Private page_Renamed As Integer
-        Private name_Renamed As String
+        Private m_Node As BookmarkNode
+        Private m_Page As Integer
+        Private m_Name As String
 
         Public Property Node() As BookmarkNode
             Get
-                Return node_Renamed
+                Return m_Node
             End Get
             Set(ByVal value As BookmarkNode)
-                node_Renamed = value
+                m_Node = value
             End Set
         End Property
         Public Property Page() As Integer
             Get
-                Return page_Renamed
+                Return m_Page
             End Get
             Set(ByVal value As Integer)
-                page_Renamed = value
+                m_Page = value
             End Set
         End Property
         Public Property Name() As String
             Get
-                Return name_Renamed
+                Return m_Name
             End Get
             Set(ByVal value As String)
-                name_Renamed = value
+                m_Name = value
             End Set
         End Property
-        Public Sub New(ByVal node_Renamed As BookmarkNode, ByVal page_Renamed As Integer, ByVal name_Renamed As String)
-            Me.node_Renamed = node_Renamed
-            Me.page_Renamed = page_Renamed
-            Me.name_Renamed = name_Renamed
+        Public Sub New(ByVal node As BookmarkNode, ByVal page As Integer, ByVal name As String)
+            Me.m_Node = node
+            Me.m_Page = page
+            Me.m_Name = name
         End Sub
     End Class
 
