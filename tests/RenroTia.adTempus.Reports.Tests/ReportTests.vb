@@ -160,6 +160,7 @@ Public Class ReportTests
             File.Delete(fileName)
         End Try
     End Sub
+
     <Fact>
     Public Sub PageLayoutChangeKeepsOneBookmarkPerGroupName()
         Using server As New StandInServer
