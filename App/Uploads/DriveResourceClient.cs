@@ -1402,7 +1402,7 @@ namespace App.Uploads
 			{
 				childResourceItems.Clear();
 			}
-			else if (!(base.appendResults && fileListPageToken.Length() != 0))
+			else if (!children && !(base.appendResults && fileListPageToken.Length() != 0))
 			{
 				resourceItems.Clear();
 			}
@@ -1559,7 +1559,7 @@ namespace App.Uploads
 			int count;
 			if (base.IsDefinedPair(path, "/copyRequiresWriterPermission"))
 			{
-				item.SetCopyRequiresWriterPermission(!this.IsTrueLiteral());
+				item.SetCopyRequiresWriterPermission(this.IsTrueLiteral());
 			}
 			if (base.IsDefinedPair(path, "/createdTime"))
 			{
@@ -2003,7 +2003,7 @@ namespace App.Uploads
 				}
 				else if (CompareNoCase(format.Value(), "svg") == 0)
 				{
-					mimeType.Assign("");
+					mimeType.Assign("image/svg+xml");
 				}
 				else
 				{

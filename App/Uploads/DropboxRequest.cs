@@ -882,6 +882,9 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
        private void ExecuteDownload(string m, bool isDwnld) {
            TextBuilder tmpDwnld=new TextBuilder(), tmpUpld=new TextBuilder();
 
+           // A copy of the extra header text, taken before any Range line is added, is put back in
+           // the finally block, so the Range header does not carry over to later requests.
+           tmpUpld.Assign(GetOtherHeaders());
            try {
                CheckResumeDownload(isDwnld);
 
@@ -890,9 +893,6 @@ class DropboxRequest : JsonXPathAdapter, IDropboxEvents, IApiParameters, IFileTr
                // file.
                if (StartByte > 0) {
                    tmpDwnld.Assign(GetOtherHeaders());
-                   // A copy taken before the Range line is added is put back in the finally block,
-                   // so the Range header does not carry over to later requests.
-                   tmpUpld.Assign(GetOtherHeaders());
 
                    // If the existing header text does not end with CRLF, one is added so the Range
                    // line starts on its own line.

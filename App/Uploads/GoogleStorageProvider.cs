@@ -42,17 +42,17 @@ internal class GoogleStorageProvider : StorageClientBase <ConfigSection, Request
 		{
 			// Each named property is read when it carries no value and written when it does; a
 			// write falls through to return an empty string.
-			if (!property.IsQuery()) return GetAccessKey();
+			if (property.IsQuery()) return GetAccessKey();
 			SetAccessKey(property.GetValue());
 		}
 		else if (property.IsNamed("SecretKey"))
 		{
-			if (!property.IsQuery()) return GetSessionToken();
+			if (property.IsQuery()) return GetSessionToken();
 			SetSessionToken(property.GetValue());
 		}
 		else if (property.IsNamed("StorageClass"))
 		{
-			if (!property.IsQuery()) return "" + GetStorageClass();
+			if (property.IsQuery()) return "" + GetStorageClass();
 			this.SetStorageClass(property.GetIntValue());
 		}
 		else if (property.IsNamed("CopyPartRange") || property.IsNamed("EnableTransferAcceleration") || property.IsNamed("IncludePartMD5") || property.IsNamed("MaxParts") || property.IsNamed("PartNumberMarker") || property.IsNamed("ProductToken") || property.IsNamed("ResponseCacheControl") || property.IsNamed("ResponseContentDisposition") || property.IsNamed("ResponseContentEncoding") || property.IsNamed("ResponseContentLanguage") || property.IsNamed("ResponseContentType") || property.IsNamed("ResponseExpires") || property.IsNamed("SessionToken") || property.IsNamed("SimpleUploadLimit") || property.IsNamed("UserToken") || property.IsNamed("UseServerSideEncryption") || property.IsNamed("UseTransferAcceleration"))

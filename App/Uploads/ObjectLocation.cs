@@ -64,11 +64,11 @@ namespace App.Uploads {
 		}
 	
 		/// <summary>
-		/// MemberwiseClone copies field references, so the clone shares all four TextBuilder
-		/// instances, and a setter on either object changes both.
+		/// The clone gets its own four TextBuilder instances, so a setter on either object leaves the
+		/// other unchanged.
 		/// </summary>
 		public Object Clone() {
-			return MemberwiseClone();
+			return new ObjectLocation(GetObjectKey(), GetUploadId(), GetVersionId(), GetBucketName());
 		}
 	}
 }

@@ -467,8 +467,8 @@ return objectStorageClient.GetConfigValue(property); default:return base.GetConf
     private void RunAction(int action,string argument){
       this.EnsureIdle();
       currentAction=action;
-      this.PrepareProvider();
       try {
+        this.PrepareProvider();
         // Dispatch is by the action code passed from the public methods. Action 7 is the one
         // AddDirListItem checks for.
         switch (currentAction) {

@@ -237,6 +237,8 @@ namespace CloudHttpServers
             if (!item.IsFolder)
             {
                 resource["size"] = item.Data.Length.ToString();
+                // No copy restriction is modelled, so none is ever set.
+                resource["copyRequiresWriterPermission"] = false;
                 resource["originalFilename"] = item.Name;
                 using (MD5 md5 = MD5.Create())
                 {

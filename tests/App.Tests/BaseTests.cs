@@ -24,6 +24,17 @@ namespace AppTests
         }
 
         [Fact]
+        public void ClonedObjectLocationChangesApartFromTheOriginal()
+        {
+            ObjectLocation original = new ObjectLocation("key", "upload", "version", "bucket");
+            ObjectLocation copy = (ObjectLocation)original.Clone();
+            copy.SetObjectKey("other");
+            copy.ResetAll();
+            Assert.Equal("key", original.GetObjectKey());
+            Assert.Equal("bucket", original.GetBucketName());
+        }
+
+        [Fact]
         public void PresignedS3UrlMatchesTheAwsExample()
         {
             // AWS S3 documentation, "Authenticating Requests: Using Query Parameters" example.

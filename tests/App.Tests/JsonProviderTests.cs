@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Text;
+using App.Uploads;
 using CloudHttpServers;
 using nsoftware.IPWorksCloud;
 using Xunit;
@@ -194,6 +195,48 @@ namespace AppTests
             cloud.Upload();
             cloud.Config("MaxResults=1");
             Assert.Equal(new[] { "a.txt:5", "b.txt:5", "c.txt:5" }, CloudJobs.List(cloud));
+        }
+
+        [Fact]
+        public void A_Drive_drawing_is_named_with_the_extension_of_its_export_format()
+        {
+            Cloudstorage cloud = Folder(CloudstorageServiceProviders.GoogleDrive, "drawing");
+            servers.Drive.Find("drawing-3/a.txt").MimeType = "application/vnd.google-apps.drawing";
+            cloud.Config("DrawingsExportFormat=svg");
+            CloudJobs.List(cloud);
+            Assert.Equal("a.txt.svg", cloud.Config("NormalizedFileName[0]"));
+        }
+
+        [Fact]
+        public void Drive_listings_read_the_copy_flag_as_sent_and_child_pages_keep_the_file_list()
+        {
+            Cloudstorage cloud = Folder(CloudstorageServiceProviders.GoogleDrive, "children");
+            cloud.RemoteFile = "b.txt";
+            cloud.Upload();
+            DriveResourceClient drive = new DriveResourceClient(null, null);
+            drive.Config("HostName=" + servers.Drive.Url);
+            drive.SetAuthorization("Bearer stand-in");
+            drive.ListNextResources();
+            int listed = drive.GetResourceItems().Count();
+            Assert.False(((RemoteItem)drive.GetResourceItems().Get(listed - 1)).GetCopyRequiresWriterPermission());
+
+            drive.Config("MaxResults=1");
+            drive.SetParentQuery(servers.Drive.Find("children-3").Id);
+            drive.SetParentQuery(servers.Drive.Find("children-3").Id);
+            Assert.Equal(2, drive.GetChildCount().Count());
+            Assert.Equal(listed, drive.GetResourceItems().Count());
+        }
+
+        [Fact]
+        public void A_Dropbox_download_keeps_the_extra_header_text()
+        {
+            Folder(CloudstorageServiceProviders.Dropbox, "headers");
+            DropboxRequest dropbox = new DropboxRequest(null, null);
+            dropbox.Config("Endpoint=" + servers.Dropbox.Url);
+            dropbox.SetAuthorization("Bearer stand-in");
+            dropbox.SetOtherHeaders("X-Trace: 1\r\n");
+            dropbox.DownloadResource("/headers-2/a.txt");
+            Assert.Equal("X-Trace: 1\r\n", dropbox.GetOtherHeaders());
         }
 
         [Fact]
